@@ -1,0 +1,289 @@
+Imports BridgeTraderInterfaces
+Imports MidebexLogger
+Imports System.Xml.Serialization
+Imports Synchronizer
+
+Partial Public Class CBTAccount
+    Implements IBTAccount
+
+#Region "Metodi di comodo"
+
+    Partial Private Class UsyxWHEINKLcTZpoKBtyUWFsiIkBA
+#Region "Reset"
+        Public Sub HlSwAITTRrHcFtgafGvHbBnjYALj()
+            aXKCyMZyapOrUnONKErCyfilRWQe.Clear()
+            uFWhDwzOHEgaaIbuvQJXpVNOlHdFb.Clear()
+            kfORVIotHZbgTEdIkAoSKIRnceUQ.Clear()
+            laNfFkMifGezvCSzVKLtAzCVgdjD.Clear()
+            SUFSdKkkEaEtUbStQNJLRimEHDRX.Clear()
+            sRdDjWkWfTBWNWBonjhDylINDERaA.Clear()
+            palKYUhTxvSUVPIjDgLqaxPiCJLX.Clear()
+            jeIrkyQDsSKfhHtpTLPMOnjUDnjfA.Clear()
+            SlucFRgbGPACBytQvhqnXyNsEzVl.Clear()
+
+            XkDZmzIaPgBtTkkaLsRzBByjCAaQc.Clear()
+            oFQQRFClPxbJZKKBWfMfLibATMOV.Clear()
+            yuYdlwhHvGFhquiWciltpSXNEOfs.Clear()
+            OavruEeNaNcjQFvFztTMHhOjToce.Clear()
+            dHWFmzPlbMWysvjfZHNtjkwTqlzJ.Clear()
+            DGHmbTHbKEIAeBWDrPoxFGNLvNXsA.Clear()
+        End Sub
+#End Region
+
+#Region "Decrement"
+        ''' <summary>
+        ''' Rimuove le posizioni dell'account indicato
+        ''' </summary>
+        Public Sub eicYAnMZlFkNheCVYrKohNKAIdPk(ByVal accountNumbers As IEnumerable(Of String), Optional ByVal benchmark As Benchmarker = Nothing)
+
+            ' A null account list leaves every index untouched.
+            If accountNumbers Is Nothing Then Exit Sub
+
+            ' Per-account entries go first, including the cached balance summary, so the next
+            ' summary request for these accounts rebuilds it.
+            For Each accountNumber In accountNumbers
+                dHWFmzPlbMWysvjfZHNtjkwTqlzJ.Remove(accountNumber)
+                yuYdlwhHvGFhquiWciltpSXNEOfs.Remove(accountNumber)
+                oFQQRFClPxbJZKKBWfMfLibATMOV.Remove(accountNumber)
+                OavruEeNaNcjQFvFztTMHhOjToce.Remove(accountNumber)
+
+                kfORVIotHZbgTEdIkAoSKIRnceUQ.Remove(accountNumber)
+            Next
+
+            ' Matching positions are only collected here and removed after the loop, so the
+            ' collection is not modified while it is being enumerated.
+            Dim OandPOpen As New List(Of IBTPosition)
+            Dim newGroupPosition As New HashSet(Of CBTAccount.raBfkvIrFbsdRvyUyzevTLBwYWURA)
+            For Each opos In SlucFRgbGPACBytQvhqnXyNsEzVl
+                If benchmark IsNot Nothing Then benchmark.Mark("decrement getposition")
+                Dim accnum As String = opos.AccountNumber
+                ' Contains is a linear scan of accountNumbers for every open position, and the
+                ' sequence is enumerated again for each position.
+                If Not accountNumbers.Contains(accnum) Then Continue For
+                Try
+
+                    OandPOpen.Add(opos)
+
+                    '2019/11/19 - per le group position opt GPT la gestione è differente
+                    If opos.OrderNumber <> 0 Then
+
+                        ' Only positions with a non-zero order number are taken out of the order
+                        ' index, the option lists and the counters; the others leave only the main
+                        ' list below.
+                        aXKCyMZyapOrUnONKErCyfilRWQe.Remove(opos.OrderNumber)
+                        uFWhDwzOHEgaaIbuvQJXpVNOlHdFb.Remove(opos)
+
+                        Dim productname As String = opos.Product.Trim
+                        ' A set, so an account and product pair shared by several positions is
+                        ' removed once from the per-product margin entries.
+                        newGroupPosition.Add(New CBTAccount.raBfkvIrFbsdRvyUyzevTLBwYWURA(accnum, productname))
+                        Dim listGroupPositionOPT As List(Of IBTPosition) = Nothing
+                        If laNfFkMifGezvCSzVKLtAzCVgdjD.TryGetValue(productname, listGroupPositionOPT) Then
+                            listGroupPositionOPT.Remove(opos)
+                            ' An emptied list is dropped, so a product with no open options no
+                            ' longer appears as a key.
+                            If listGroupPositionOPT.Count = 0 Then
+                                'rimozione anche dell'elemento
+                                laNfFkMifGezvCSzVKLtAzCVgdjD.Remove(productname)
+                            End If
+                        End If
+
+                        modBridgeTraderHelper.Decrement(palKYUhTxvSUVPIjDgLqaxPiCJLX, productname)
+                        If opos.isSpot Then
+                            modBridgeTraderHelper.Decrement(SUFSdKkkEaEtUbStQNJLRimEHDRX, productname)
+                        ElseIf opos.isOption Then
+                            modBridgeTraderHelper.Decrement(XkDZmzIaPgBtTkkaLsRzBByjCAaQc, productname)
+                        End If
+                    End If
+
+                Finally
+                    If benchmark IsNot Nothing Then benchmark.Mark("decrement iterate position")
+                End Try
+            Next
+
+            For Each opos In OandPOpen
+                If benchmark IsNot Nothing Then benchmark.Mark("decrement remove getposition")
+                Try
+                    SlucFRgbGPACBytQvhqnXyNsEzVl.Remove(opos)
+                Finally
+                    If benchmark IsNot Nothing Then benchmark.Mark("decrement remove position")
+                End Try
+            Next
+
+            For Each key In newGroupPosition
+                jeIrkyQDsSKfhHtpTLPMOnjUDnjfA.Remove(key)
+            Next
+
+            'creazione variazione posizioni
+            Dim newGPList As New List(Of IBTOpenPosition)
+            ' Group positions are collected and removed after this loop, so the list is not
+            ' changed while being enumerated.
+            For Each groupPos In DGHmbTHbKEIAeBWDrPoxFGNLvNXsA
+                If accountNumbers.Contains(groupPos.AccountNumber) Then
+                    newGPList.Add(groupPos)
+                    sRdDjWkWfTBWNWBonjhDylINDERaA.Remove(groupPos.GroupOrderNumber)
+                End If
+            Next
+
+            For Each groupPos In newGPList
+                DGHmbTHbKEIAeBWDrPoxFGNLvNXsA.Remove(groupPos)
+            Next
+        End Sub
+
+        ''' <summary>
+        ''' Rimuove le posizioni dell'account indicato
+        ''' </summary>
+        Public Sub tVCdajtBTfRYVnTEUPQNmxOqdiZG(ByVal accountNumber As String, Optional ByVal benchmark As Benchmarker = Nothing)
+            eicYAnMZlFkNheCVYrKohNKAIdPk(New String() {accountNumber}, benchmark)
+        End Sub
+
+#End Region
+
+#Region "Increment"
+        Public Sub wPcvETXVGaWqHnnptfoKAvhtYtMaA(ByRef position As IBTPosition)
+
+            ' Throws InvalidCastException if the position is not a CBTPosition.
+            Dim p As CBTPosition = DirectCast(position, CBTPosition)
+
+            '19/11/2011 - upgrade Cumulo GPT
+            p.BTL = kvsMhQzpapvKPQfZUrEVaMlwbBAA
+
+            ' The first position sets the base currency; any later position with a different one
+            ' leaves it empty. Example: EUR, EUR gives EUR; EUR, USD gives "".
+            If Me.eMGEPNwslCOAuzxyiifwxEQFMFqQ Is Nothing Then
+                Me.eMGEPNwslCOAuzxyiifwxEQFMFqQ = position.BaseCurrency
+            ElseIf Me.eMGEPNwslCOAuzxyiifwxEQFMFqQ <> position.BaseCurrency Then
+                Me.eMGEPNwslCOAuzxyiifwxEQFMFqQ = ""
+            End If
+
+            Dim productname As String = position.Product.Trim
+
+            uFWhDwzOHEgaaIbuvQJXpVNOlHdFb.Add(position)
+            ' Keyed by order number, so a second position with the same order number replaces the
+            ' first in this index.
+            aXKCyMZyapOrUnONKErCyfilRWQe(position.OrderNumber) = position
+
+            ' A group order number of 0 or less gives no group position.
+            If position.GroupOrderNumber > 0 Then
+                Dim GroupPosition As IBTOpenPosition = Nothing
+                If Me.sRdDjWkWfTBWNWBonjhDylINDERaA.TryGetValue(position.GroupOrderNumber, GroupPosition) Then
+                    '19/11/2011 - upgrade Cumulo GPT
+                    GroupPosition.Quantity += position.Quantity
+                    GroupPosition.StopQuantityAvailable += position.StopQuantityAvailable
+                    GroupPosition.LimitQuantityAvailable += position.LimitQuantityAvailable
+
+                Else
+                    ' The first position of a group creates the group position, which takes the
+                    ' group order number as its own order number.
+                    GroupPosition = DirectCast(modBridgeTraderHelper.tGHFPCUxZxDzkakzQuXJGUZHbaBsA(modBridgeTraderHelper.SerializeXmlSerializer(position, GetType(CBTOpenPosition), Nothing), GetType(CBTOpenPosition)), IBTOpenPosition)
+                    DirectCast(GroupPosition, CBTOpenPosition).BTL = kvsMhQzpapvKPQfZUrEVaMlwbBAA
+                    GroupPosition.OrderNumber = position.GroupOrderNumber
+
+                    sRdDjWkWfTBWNWBonjhDylINDERaA(position.GroupOrderNumber) = GroupPosition
+                    DGHmbTHbKEIAeBWDrPoxFGNLvNXsA.Add(GroupPosition)
+                End If
+            End If
+
+            'Strutture sottostanti per alimentare il calcolo delle posizioni contabili
+
+            'GPT - Default
+            modBridgeTraderHelper.Increment(palKYUhTxvSUVPIjDgLqaxPiCJLX, productname)
+            If position.isSpot Then
+                modBridgeTraderHelper.Increment(SUFSdKkkEaEtUbStQNJLRimEHDRX, productname)
+                p.expireDateStr = String.Empty
+            ElseIf position.isOption Then
+                modBridgeTraderHelper.Increment(XkDZmzIaPgBtTkkaLsRzBByjCAaQc, productname)
+            End If
+
+            ' Runs after the spot branch, so a spot position's expiry ends up as
+            ' alt_expireDateStr; that field is cleared only after this copy.
+            If String.IsNullOrEmpty(p.expireDateStr) Then
+                p.expireDateStr = p.alt_expireDateStr
+            End If
+            p.multiplierStr = String.Empty
+            p.isDemoInt = 0
+            p.TotalInitialMargin = Nothing
+            p.CreditLine = Nothing
+            p.EndBalance = Nothing
+            If position.OrderNumber <> 0 Then
+                ' product_margin is read again below when the per-product margin entry is first
+                ' added, so for non-zero order numbers that entry is built from an empty string.
+                p.product_margin = String.Empty
+            End If
+            p.alt_expireDateStr = String.Empty
+
+            'GPT - Optiopns
+            'Ma l'opzione può avere più posizioni aperte su uno stesso account, quindi non concatenate.
+            modBridgeTraderHelper.AddToCollection(laNfFkMifGezvCSzVKLtAzCVgdjD, productname, position)
+
+            Dim alk As New CBTAccount.raBfkvIrFbsdRvyUyzevTLBwYWURA(position.AccountNumber, productname)
+
+            ' The account summary and the demo flag come only from the first position seen for the
+            ' account.
+            If Not Me.oFQQRFClPxbJZKKBWfMfLibATMOV.ContainsKey(position.AccountNumber) Then
+                Me.oFQQRFClPxbJZKKBWfMfLibATMOV.Add(position.AccountNumber, New CBTAccount.YSwmuywrMEbdBtLmaOkNkoTfeiko(p))
+                If p.isDemo Then
+                    OavruEeNaNcjQFvFztTMHhOjToce.Add(position.AccountNumber)
+                End If
+            End If
+
+            dHWFmzPlbMWysvjfZHNtjkwTqlzJ.Add(position.AccountNumber)
+
+            'Strutture di comodo per notifiche cumulo specifico per prodotto
+            If Not Me.jeIrkyQDsSKfhHtpTLPMOnjUDnjfA.ContainsKey(alk) Then Me.jeIrkyQDsSKfhHtpTLPMOnjUDnjfA.Add(alk, modBridgeTraderHelper.DtbKTJdIhREMczhtGBBwRHKRBdlHA(p.product_margin, 0))
+
+            modBridgeTraderHelper.AddByAccount(kfORVIotHZbgTEdIkAoSKIRnceUQ, position)
+
+            ' The position joins the main list last, after all indexes are updated.
+            SlucFRgbGPACBytQvhqnXyNsEzVl.Add(position)
+
+        End Sub
+#End Region
+
+        ''' <summary>
+        ''' Ritorna informazioni sintetiche per riepiloghi
+        ''' </summary>
+        Public Function OTVlgbmjgIKtlxAYgcZhmFkcClem(ByVal accountNumber As String) As IBTAccountBalanceInfo
+            Dim balanceInfo As IBTAccountBalanceInfo = Nothing
+            Dim r As IEnumerable(Of IBTPosition) = Nothing
+            ' A cached summary is returned as is; adding positions does not refresh it, only
+            ' removing the account does.
+            If yuYdlwhHvGFhquiWciltpSXNEOfs.TryGetValue(accountNumber, balanceInfo) Then
+                Return balanceInfo
+            End If
+            r = Me.ipygGsqxJIfZNUNvjaOnISndaCIhA(accountNumber)
+            ' An account without positions gets a fresh summary on every call and is never cached.
+            If r Is Nothing OrElse Not r.Any() Then
+                balanceInfo = New CBTAccount.IgcdnLicsaISuirkPpXNrewYUFYL(Me.kvsMhQzpapvKPQfZUrEVaMlwbBAA, accountNumber)
+                Return balanceInfo
+            End If
+
+            Dim t As CBTAccount.YSwmuywrMEbdBtLmaOkNkoTfeiko = Me.eQiyXlXSkBBgbdUodbSWGqTYonCx(accountNumber)
+
+
+            balanceInfo = New CBTAccount.IgcdnLicsaISuirkPpXNrewYUFYL(Me.kvsMhQzpapvKPQfZUrEVaMlwbBAA, r, t)
+
+            yuYdlwhHvGFhquiWciltpSXNEOfs(accountNumber) = balanceInfo
+
+            Return balanceInfo
+        End Function
+
+        ''' <summary>
+        ''' Ritorna le posizioni dell'account indicato
+        ''' </summary>
+        Public Function mVNEWAccimsvePkyueNrwDZoMRFK(ByVal accountNumber As String) As UsyxWHEINKLcTZpoKBtyUWFsiIkBA
+            Return Me.mVNEWAccimsvePkyueNrwDZoMRFK(Me.ipygGsqxJIfZNUNvjaOnISndaCIhA(accountNumber))
+        End Function
+
+        ''' <summary>
+        ''' Ritorna le posizioni di tutti gli account
+        ''' </summary>
+        Public Function mVNEWAccimsvePkyueNrwDZoMRFK() As UsyxWHEINKLcTZpoKBtyUWFsiIkBA
+            Return Me.mVNEWAccimsvePkyueNrwDZoMRFK(DirectCast(Me.uFWhDwzOHEgaaIbuvQJXpVNOlHdFb, IEnumerable(Of IBTPosition)))
+        End Function
+
+    End Class
+
+#End Region
+
+End Class

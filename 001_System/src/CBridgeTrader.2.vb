@@ -1,0 +1,328 @@
+Option Strict On
+
+Imports BridgeTraderInterfaces
+Imports FxBPricesInterfaces
+Imports System.Threading
+
+Partial Public Class CBridgeTrader
+    Implements IBridgeTrader
+    Implements IDisposable
+    Implements IBTConnector
+
+    Private PVDvTokOyeSpneDvDLkeZfGfFTln As System.Xml.XmlDocument
+    Private nHftASkVFREZSSkJwCaUJXcywOqq As String
+    Private hojAeHDkBSGgRHnTaWfUdkrwDMCfb As Integer
+    Private sEIgERDirLqYBmfJKpMuaxKNfiwXA As Boolean
+    Private yAHJgPakRVCECDBfhGBFhgrVdnlxA As BridgeTraderInterfaces.IReportCategoryCollection
+    Private PSXBiHOBzqRpWqfnYpsNKPIlMUdr As Integer
+    Private vFGaYXHRsfkspzZrWhXlyyzXCsEB As String
+    Private ffBSkzBnfHMPGJisDQlfWrMVcxWc As BridgeTraderInterfaces.IBridgeTraderLocale()
+    Private ocpYgimnmfKIZjGkBduxLsQsAoYk As MidebexLogger.ThreadLogger
+    Private ObPudsCvzXaRlDPaJDteGZBRGmUOA As FxBPricesInterfaces.ISymbolCollection
+    Private wjVXPHVYveMUiOCETvdCXwFMNKtx As FxBPricesInterfaces.IFxBPricesRemote2
+    Private XZuDlStnipfwEIryCJrhMaXBdiuS As IBTConnector
+
+    Private ReadOnly Property ChatURL() As String Implements IBridgeTrader.ChatURL
+        Get
+            Return modBridgeTraderHelper.JKRYWyXolQaCsBXHQzqHtPAOcAni(Me.PVDvTokOyeSpneDvDLkeZfGfFTln, modBridgeTraderHelper.WqJFDjWJXjQBxvkfUUbkxuSEhhSR)
+        End Get
+    End Property
+
+    Private ReadOnly Property ChatSupportID() As String Implements IBridgeTrader.ChatSupportID
+        Get
+            Return modBridgeTraderHelper.JKRYWyXolQaCsBXHQzqHtPAOcAni(Me.PVDvTokOyeSpneDvDLkeZfGfFTln, modBridgeTraderHelper.djHyNrCvUWmOvHvKZggAaaSaEMaF)
+        End Get
+    End Property
+
+    Private ReadOnly Property PricingServers() As String() Implements IBridgeTrader.PricingServers
+        Get
+            ' The result always has at least one slot, so it holds Nothing when neither pricing
+            ' server is set. A lone second server moves into slot 0 rather than leaving a gap.
+            Dim servers(0) As String
+            Dim server As String = modBridgeTraderHelper.JKRYWyXolQaCsBXHQzqHtPAOcAni(Me.PVDvTokOyeSpneDvDLkeZfGfFTln, modBridgeTraderHelper.HHNouCiGfPAiAHsHEbODaShTOOeS)
+            If Len(server) > 0 Then servers(0) = server
+            server = modBridgeTraderHelper.JKRYWyXolQaCsBXHQzqHtPAOcAni(Me.PVDvTokOyeSpneDvDLkeZfGfFTln, modBridgeTraderHelper.HxeBUTBDEGcInAqbAdnEdtDAfnmUb)
+            If Len(server) > 0 Then
+                If Len(servers(0)) > 0 Then
+                    ReDim Preserve servers(1)
+                    servers(1) = server
+                Else
+                    servers(0) = server
+                End If
+            End If
+            Return servers
+        End Get
+    End Property
+
+    Private ReadOnly Property ReportCategories() As BridgeTraderInterfaces.IReportCategoryCollection Implements IBridgeTrader.ReportCategories
+        Get
+            Return Me.yAHJgPakRVCECDBfhGBFhgrVdnlxA
+        End Get
+    End Property
+
+    Private ReadOnly Property ServerVersion() As String Implements IBridgeTrader.ServerVersion
+        Get
+            Return Me.vFGaYXHRsfkspzZrWhXlyyzXCsEB
+        End Get
+    End Property
+
+    Private ReadOnly Property SessionID() As String Implements IBridgeTrader.SessionID
+        Get
+            Return modBridgeTraderHelper.JKRYWyXolQaCsBXHQzqHtPAOcAni(Me.PVDvTokOyeSpneDvDLkeZfGfFTln, modBridgeTraderHelper.TtrrPYPwROulkbqcJFitzXPsPJjI)
+        End Get
+    End Property
+
+    Private ReadOnly Property SiteName() As String Implements IBridgeTrader.SiteName
+        Get
+            Return modBridgeTraderHelper.JKRYWyXolQaCsBXHQzqHtPAOcAni(Me.PVDvTokOyeSpneDvDLkeZfGfFTln, modBridgeTraderHelper.jkbJRNBpghhopeSHmwXGjvyZHvuQA)
+        End Get
+    End Property
+
+    Private ReadOnly Property SiteURL() As String Implements IBridgeTrader.SiteURL
+        Get
+            Dim url As String = modBridgeTraderHelper.JKRYWyXolQaCsBXHQzqHtPAOcAni(Me.PVDvTokOyeSpneDvDLkeZfGfFTln, modBridgeTraderHelper.rwQmpmdPcRYJAjHwHwsTHdViEYkE)
+            ' The stored value is used only when the setting is empty. At most one trailing
+            ' character is trimmed after that.
+            If Len(url) = 0 Then url = Me.nHftASkVFREZSSkJwCaUJXcywOqq
+            If Right(url, 1) = "<unreadable>" Then url = Left(url, Len(url) - 1)
+            Return url
+        End Get
+    End Property
+
+    Private ReadOnly Property SupportedLocales() As BridgeTraderInterfaces.IBridgeTraderLocale() Implements IBridgeTrader.SupportedLocales
+        Get
+            Return Me.ffBSkzBnfHMPGJisDQlfWrMVcxWc
+        End Get
+    End Property
+
+    Private Property Timeout() As Integer Implements IBridgeTrader.Timeout
+        Get
+            Return Me.hojAeHDkBSGgRHnTaWfUdkrwDMCfb
+        End Get
+        Set(ByVal value As Integer)
+            Me.hojAeHDkBSGgRHnTaWfUdkrwDMCfb = value
+        End Set
+    End Property
+
+    Private Property TimeoutReports() As Integer Implements IBridgeTrader.TimeoutReports
+        Get
+            Return Me.PSXBiHOBzqRpWqfnYpsNKPIlMUdr
+        End Get
+        Set(ByVal value As Integer)
+            Me.PSXBiHOBzqRpWqfnYpsNKPIlMUdr = value
+        End Set
+    End Property
+
+    Private ReadOnly Property TraderType() As BridgeTraderInterfaces.BridgeTraderTraderTypes Implements IBridgeTrader.TraderType
+        Get
+            ' A missing setting reads as 0. The number is cast to the enum without checking its
+            ' range.
+            Return CType(modBridgeTraderHelper.pqzEmFCdbHKvMJECTExqcFdgcdAVb(Me.PVDvTokOyeSpneDvDLkeZfGfFTln, modBridgeTraderHelper.zxBKyBpzDXRQgcATUITtlGLSBcUA, 0), BridgeTraderInterfaces.BridgeTraderTraderTypes)
+        End Get
+    End Property
+
+    Private ReadOnly Property UseExchangeRate() As Boolean Implements IBridgeTrader.UseExchangeRate
+        Get
+            Return modBridgeTraderHelper.xYlLJmyOsIecPDLXGhnhqsxhapHo(Me.PVDvTokOyeSpneDvDLkeZfGfFTln, modBridgeTraderHelper.QvdjsDMPTrsBomOTZNVsRuEZbazJ, False)
+        End Get
+    End Property
+
+    Private ReadOnly Property UserID() As String Implements IBridgeTrader.UserID
+        Get
+            Return modBridgeTraderHelper.JKRYWyXolQaCsBXHQzqHtPAOcAni(Me.PVDvTokOyeSpneDvDLkeZfGfFTln, modBridgeTraderHelper.jDCIMtkHxwBFGxkcUpJlBSojMOsDB)
+        End Get
+    End Property
+
+    Private ReadOnly Property OptionsWorksURL() As String Implements IBridgeTrader.OptionsWorksURL
+        Get
+            Return modBridgeTraderHelper.JKRYWyXolQaCsBXHQzqHtPAOcAni(Me.PVDvTokOyeSpneDvDLkeZfGfFTln, modBridgeTraderHelper.xkvenHwXPqfFJJtCCbawEZTrxTbl)
+        End Get
+    End Property
+
+    Private ReadOnly Property OptionsWorksName() As String Implements IBridgeTrader.OptionsWorksName
+        Get
+            Return modBridgeTraderHelper.JKRYWyXolQaCsBXHQzqHtPAOcAni(Me.PVDvTokOyeSpneDvDLkeZfGfFTln, modBridgeTraderHelper.SfVGxBqdHJDhpKSYJMvmvVrNHyvmA)
+        End Get
+    End Property
+
+    Friend ReadOnly Property PricesRemote() As FxBPricesInterfaces.IFxBPricesRemote2
+        Get
+            Return Me.wjVXPHVYveMUiOCETvdCXwFMNKtx
+        End Get
+    End Property
+
+    Friend ReadOnly Property SymbolLongName(ByVal s As String) As String
+        Get
+            Try
+                ' Any failure, including a lookup that returns Nothing, is rethrown as one
+                ' unsupported-symbol error naming the key.
+                Return Me.Item(s).SymbolLongName
+            Catch ex As Exception
+                Throw New Exception(String.Format("Symbol {0} is not supported", s), ex)
+            End Try
+        End Get
+    End Property
+
+    Friend Default ReadOnly Property Item(ByVal s As String) As FxBPricesInterfaces.ISymbol
+        Get
+            ' Symbols are fetched once and then reused. If the fetch returns Nothing, nothing is
+            ' cached, so the next call fetches again.
+            If Me.ObPudsCvzXaRlDPaJDteGZBRGmUOA Is Nothing Then
+                Try
+                    Me.ObPudsCvzXaRlDPaJDteGZBRGmUOA = Me.XZuDlStnipfwEIryCJrhMaXBdiuS.GetAllSymbols
+                Catch ex As Exception
+                    Throw New Exception("Can not obtain symbols from Bridge Trader. Check connectivity to BT", ex)
+                End Try
+            End If
+            If Me.ObPudsCvzXaRlDPaJDteGZBRGmUOA Is Nothing Then Return Nothing
+            ''''''''''''''''''
+            ' Optimize search
+            Dim id As Integer
+            ' A numeric key is first matched against symbol IDs. If no ID matches, the same text
+            ' is looked up by name.
+            If Integer.TryParse(s, id) Then
+                Dim i As Integer
+                ' The collection is read from index 1 through Count.
+                For i = 1 To Me.ObPudsCvzXaRlDPaJDteGZBRGmUOA.Count
+                    If Me.ObPudsCvzXaRlDPaJDteGZBRGmUOA(i).ID = id Then
+                        Return Me.ObPudsCvzXaRlDPaJDteGZBRGmUOA(i)
+                    End If
+                Next
+            End If
+            ' Names are looked up in upper case, so callers may pass any case.
+            Return Me.ObPudsCvzXaRlDPaJDteGZBRGmUOA(s.ToUpper)
+        End Get
+    End Property
+
+    Private Function ConfigureFxBRemote() As FxBPricesInterfaces.IFxBPricesRemote2 Implements IBridgeTrader.ConfigureFxBRemote
+        ''''''''''''''''''''
+        ' Configures FxB Remote
+        If Me.wjVXPHVYveMUiOCETvdCXwFMNKtx Is Nothing Then
+            ' The remote is built only once. It is built only when at least one pricing server is
+            ' set; otherwise Nothing is returned and a later call tries again.
+            If Len(modBridgeTraderHelper.JKRYWyXolQaCsBXHQzqHtPAOcAni(Me.PVDvTokOyeSpneDvDLkeZfGfFTln, modBridgeTraderHelper.HHNouCiGfPAiAHsHEbODaShTOOeS)) > 0 Or _
+               Len(modBridgeTraderHelper.JKRYWyXolQaCsBXHQzqHtPAOcAni(Me.PVDvTokOyeSpneDvDLkeZfGfFTln, modBridgeTraderHelper.HxeBUTBDEGcInAqbAdnEdtDAfnmUb)) > 0 Then
+                ' 30 * 10000 passes 300000. This object also serves as the connector for the
+                ' remote.
+                Me.wjVXPHVYveMUiOCETvdCXwFMNKtx = New FxBPrices.CPricesRemote(Me.getPricingServers, 30 * 10000, Me, Me.Calendar)
+                ''''''''''''''''''''
+                ' Hook functions
+                Me.IBridgeTrader_ConfigureFxBRemoteByRef(Me.wjVXPHVYveMUiOCETvdCXwFMNKtx)
+            End If
+        End If
+        Return Me.wjVXPHVYveMUiOCETvdCXwFMNKtx
+    End Function
+
+    Public Function getPricingServers() As System.Collections.Generic.List(Of System.Uri)
+        Dim PricingServer As String = modBridgeTraderHelper.JKRYWyXolQaCsBXHQzqHtPAOcAni(Me.PVDvTokOyeSpneDvDLkeZfGfFTln, modBridgeTraderHelper.HHNouCiGfPAiAHsHEbODaShTOOeS)
+        Dim PricingServer2 As String = modBridgeTraderHelper.JKRYWyXolQaCsBXHQzqHtPAOcAni(Me.PVDvTokOyeSpneDvDLkeZfGfFTln, modBridgeTraderHelper.HxeBUTBDEGcInAqbAdnEdtDAfnmUb)
+        Dim DirectRatesKey As String = modBridgeTraderHelper.JKRYWyXolQaCsBXHQzqHtPAOcAni(Me.PVDvTokOyeSpneDvDLkeZfGfFTln, modBridgeTraderHelper.JuQdjoFVKxmuDErBjhDQyrMTAYelb)
+        Dim DirectRatesKey2 As String = modBridgeTraderHelper.JKRYWyXolQaCsBXHQzqHtPAOcAni(Me.PVDvTokOyeSpneDvDLkeZfGfFTln, modBridgeTraderHelper.MFYqvqBXnWBkDSQdiHALCYJISevKA)
+        Dim res As New List(Of Uri)
+        Dim server As Uri = Nothing
+        ' An address that does not parse is skipped. The list can hold zero, one or two entries,
+        ' always with the first server ahead of the second.
+        If Uri.TryCreate("/" & PricingServer & "/scripts/fxb/" & DirectRatesKey & "/fxbprices", UriKind.Absolute, server) Then res.Add(server)
+        server = Nothing
+        If Uri.TryCreate("/" & PricingServer2 & "/scripts/fxb/" & DirectRatesKey2 & "/fxbprices", UriKind.Absolute, server) Then res.Add(server)
+        Return res
+    End Function
+
+    Private Sub IBridgeTrader_ConfigureFxBRemoteByRef(ByRef FxBRemote As IFxBPricesRemote2) Implements IBridgeTrader.ConfigureFxBRemoteByRef
+        ' The flag is read again from the settings on every call, so a reconfigured remote gets
+        ' the current value.
+        _asisms = modBridgeTraderHelper.xYlLJmyOsIecPDLXGhnhqsxhapHo(Me.PVDvTokOyeSpneDvDLkeZfGfFTln, modBridgeTraderHelper.YGCXJKRtlbTidkAxJHvViNbWXUBB, False)
+        If Not (FxBRemote Is Nothing) Then
+            ' The remote must actually be a CPricesRemote. Any other implementation of the
+            ' interface fails this cast.
+            CType(CType(FxBRemote, FxBPrices.CPricesRemote), FxBRemotingClient.FxBRemotingClient).ExternalLogger = Me.ocpYgimnmfKIZjGkBduxLsQsAoYk
+            With CType(FxBRemote, FxBPrices.CPricesRemote)
+                .AskAboveBidIsMinimumSpread = Me._asisms
+            End With
+        End If
+    End Sub
+
+    Private Function CustomerList(ByVal OfficeNumber As String) As String() Implements BridgeTraderInterfaces.IBridgeTrader.CustomerList
+        Dim Accounts As System.Collections.Hashtable = CType(RemotingClient, BridgeTraderInterfaces.IAccountInfoList).GetAccounts
+        Dim accountEnumerator As System.Collections.IDictionaryEnumerator
+        Dim scanning As DictionaryEntry
+        Dim scanningAccount As BridgeTraderInterfaces.accountInfoStruct
+        Dim LimitOfficeNumber As Integer
+        Dim personNumbers As New SortedList(Of Integer, Integer)
+        If Accounts IsNot Nothing Then
+            ' With no office given, the limit stays 0. Text that is not a number becomes -99, so
+            ' only accounts filed under office -99 can match.
+            If Not String.IsNullOrEmpty(OfficeNumber) Then
+                If Not Integer.TryParse(OfficeNumber, LimitOfficeNumber) Then
+                    LimitOfficeNumber = -99
+                End If
+            End If
+            accountEnumerator = Accounts.GetEnumerator
+            While accountEnumerator.MoveNext
+                scanning = CType(accountEnumerator.Current, DictionaryEntry)
+                scanningAccount = CType(scanning.Value, BridgeTraderInterfaces.accountInfoStruct)
+                ' With no office given, accounts of person type 2 are collected. Otherwise only
+                ' type 1 accounts of that office are collected.
+                If String.IsNullOrEmpty(OfficeNumber) AndAlso scanningAccount.PersonType = 2 Then
+                    ' SortedList.Add throws when the key is already present, so a person number
+                    ' seen twice raises an error.
+                    personNumbers.Add(scanningAccount.PersonNumber, scanningAccount.PersonNumber)
+                ElseIf scanningAccount.OfficeNumber = LimitOfficeNumber AndAlso scanningAccount.PersonType = 1 Then
+                    personNumbers.Add(scanningAccount.PersonNumber, scanningAccount.PersonNumber)
+                End If
+            End While
+        End If
+        ' The output is in ascending numeric order, not text order; for example 9 comes before 10.
+        ' When no accounts come back, the result is an empty array.
+        Return (From personNumber In personNumbers.Values.ToArray Select personText = personNumber.ToString).ToArray
+    End Function
+
+    Private Function GetPerson(ByVal personNumber As String) As IBridgeTraderPerson Implements IBridgeTrader.GetPerson
+        Dim result As New CBTPerson
+        ' The raw person text from the connector is handed to CBTPerson, which fills the result
+        ' from it.
+        Dim PersonXML As String = Me.XZuDlStnipfwEIryCJrhMaXBdiuS.GetPerson(personNumber)
+        result.OQWKfMcltZOxnLsbknifzmAYzEkm(PersonXML)
+        Return result
+    End Function
+
+    Private Function IBTConnector_GetPerson(ByVal s As String) As String Implements IBTConnector.GetPerson
+        ' The query carries the current session id as ssid and the requested person as p0.
+        Return Me.IBridgeTrader_GetPage(modBridgeTraderHelper.GpjQJJOfpvhiFzRamkxezwEEnpxI, "ssid=" & Me.SessionID & "&p0=" & s)
+    End Function
+
+    Private Function IBridgeTrader_GetPage(ByVal URI As String, ByVal queryString As String) As String Implements IBridgeTrader.GetPage
+        Dim response As String = ""
+        ' Requests go to the site address with its trailing character trimmed, using GET and the
+        ' general timeout.
+        Return uIpepTsWggNfpbKuyezqboGoLgRaA(Me.SiteURL, URI, queryString, modBridgeTraderHelper.btlGetPost.btlGet, Me.Timeout, response, True)
+    End Function
+
+    Private Sub Login(ByVal AppName As String, ByVal UserID As String, ByVal Password As String) Implements IBridgeTrader.Login
+        Call Me.LoginToSite(AppName, "", UserID, Password)
+        ' The flag is set only after LoginToSite returns. A failed login leaves it unchanged, and
+        ' a session login never sets it.
+        Me.sEIgERDirLqYBmfJKpMuaxKNfiwXA = True
+    End Sub
+
+    Private Sub LoginWithSession(ByVal AppName As String, ByVal SessionID As String) Implements IBridgeTrader.LoginWithSession
+        Call Me.LoginToSite(AppName, SessionID, "", "")
+    End Sub
+
+    Private Function StripBtPath(ByVal url As String) As String
+        Dim res As String = url
+        ' The cut length is the length of "/elsymfxb/bt".
+        If url.ToLower.EndsWith("") Then res = Left(url, url.Length - "/elsymfxb/bt".Length)
+        Return res
+    End Function
+
+    Private Sub LoginToSite( _
+        ByVal appName As String, _
+        ByVal sessionID As String, _
+        ByVal userID As String, _
+        ByVal password As String)
+        ' The application name is passed both as given and after StripBtPath, which removes that
+        ' many characters from the end.
+        Li("", appName, Me.StripBtPath(appName), sessionID, userID, password, True)
+    End Sub
+End Class

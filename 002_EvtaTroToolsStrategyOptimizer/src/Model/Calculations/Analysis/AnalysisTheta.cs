@@ -1,0 +1,16 @@
+namespace EvtaTro.Tools.StrategyOptimizer.Model.Calculations.Analysis
+{
+	/// <summary>
+	/// Reads theta from the option quote.
+	/// </summary>
+	public class AnalysisTheta : AnalysisGreekValue
+	{
+		protected override FxBPricesInterfaces.GreekValueTypes GreekType
+		{
+			get
+			{
+				return FxBPricesInterfaces.GreekValueTypes.Theta;
+			}
+		}
+	}
+}

@@ -1,0 +1,12 @@
+namespace EvtaTro.Tools.StrategyOptimizer.Model.Data
+{
+	/// <summary>
+	/// Tells whether a value belongs to one leg or is combined across legs.
+	/// </summary>
+	public enum CompositeValueType
+	{
+		Single,
+		Composite,
+		CompositeWithSign
+	}
+}

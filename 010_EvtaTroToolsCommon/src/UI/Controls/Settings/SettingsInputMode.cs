@@ -1,0 +1,12 @@
+namespace EvtaTro.Tools.Common.UI.Controls.Settings
+{
+    /// <summary>
+    /// Selects which editor kind a settings input uses.
+    /// </summary>
+    public enum SettingsInputMode
+    {
+        NotSpecified,
+        TextEdit,
+        SpinEdit
+    }
+}

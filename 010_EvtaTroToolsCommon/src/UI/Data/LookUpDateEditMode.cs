@@ -1,0 +1,11 @@
+namespace EvtaTro.Tools.Common.UI.Data
+{
+    /// <summary>
+    /// Chooses between lookup and date entry.
+    /// </summary>
+    public enum LookUpDateEditMode
+    {
+        Lookup,
+        Date
+    }
+}

@@ -1,0 +1,17 @@
+namespace EvtaTro.Tools.RiskManager.Model.Calculations.Data
+{
+  /// <summary>
+  /// The explicit values fix each graph type to a number.
+  /// </summary>
+  public enum RiskManagerGraphType
+  {
+    Delta = 0,
+    Gamma = 1,
+    Theta = 2,
+    Vega = 3,
+    Premium = 4,
+    Intrinsic = 5,
+    ProfitLoss = 6,
+    RequiredMargin = 7
+  }
+}

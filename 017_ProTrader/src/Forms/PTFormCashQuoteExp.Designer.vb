@@ -1,0 +1,31 @@
+Namespace Forms
+Partial Class PTFormCashQuoteExp
+    Inherits PTFormCashQuoteGrid
+
+    'Form overrides dispose to clean up the component list.
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso Not (components Is Nothing) Then
+            components.Dispose()
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        '
+        'PTFormCashQuoteExp
+        '
+        Me.AutoScaleBaseSize = New System.Drawing.Size(5, 13)
+        Me.ClientSize = New System.Drawing.Size(280, 126)
+        Me.Name = "PTFormCashQuoteExp"
+        Me.Text = "cash quote exp"
+
+    End Sub
+End Class
+End Namespace

@@ -1,0 +1,9 @@
+namespace Models
+{
+    public enum OrderMode : int
+    {
+        INTERACTIVE,
+        DOUBLE,
+        SINGLE
+    }
+}

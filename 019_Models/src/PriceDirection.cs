@@ -1,0 +1,12 @@
+namespace Models
+{
+    /// <summary>
+    /// UNCH is 0, so it is the default value.
+    /// </summary>
+    public enum PriceDirection : int
+    {
+        UNCH,
+        UP,
+        DOWN
+    }
+}

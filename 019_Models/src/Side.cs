@@ -1,0 +1,10 @@
+namespace Models
+{
+    public enum Side : int
+    {
+        /// <summary>
+        /// Values run from 0 in declared order.
+        /// </summary>
+        Bid, Offer, Buy, Sell
+    }
+}

@@ -1,0 +1,32 @@
+namespace PTPresentation.ViewModels
+{
+    /// <summary>
+    /// Names each adjustable colour of the option quote view. Background colours for above and
+    /// below the money tell those two groups of strikes apart.
+    /// </summary>
+    public enum OptionQuoteViewColorProperties
+    {
+        GridBorderColor,
+        AboveTheMoneyBackgroundColor,
+        BelowTheMoneyBackgroundColor,
+        InvalidBidAskForegroundColor,
+        OptionBackgroundColor,
+        /// <summary>
+        /// Repeat button colours have pressed and hover variants, each with a top and bottom
+        /// gradient and a border.
+        /// </summary>
+        RepeatButtonPressedTopGradientColor,
+        RepeatButtonPressedBottomGradientColor,
+        RepeatButtonHoverTopGradientColor,
+        RepeatButtonHoverBottomGradientColor,
+        RepeatButtonPressedBorderColor,
+        RepeatButtonHoverBorderColor,
+        BidAskHyperlinkHoverColor,
+        CashQuoteItemBackground,
+        QuoteHeaderBackground,
+        QuoteBorderColor,
+        QuoteSelectedBorderColor,
+        QuoteSpreadBorderColor,
+        QuoteSpreadBackground
+    }
+}
