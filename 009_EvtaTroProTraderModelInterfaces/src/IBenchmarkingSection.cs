@@ -1,0 +1,8 @@
+using System;
+
+namespace EvtaTro.ProTrader.Model.Interfaces
+{
+    public interface IBenchmarkingSection : IDisposable
+    {
+    }
+}

@@ -1,0 +1,6 @@
+Namespace BridgeTraderInterfaces
+    Public Interface ILiquidityProviders
+        Function GetLiquidityProviders() As Hashtable
+        Function LiquidityProvider(ByVal lpID As Integer) As lpRowStruct
+    End Interface
+End Namespace

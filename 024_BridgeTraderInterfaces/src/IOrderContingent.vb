@@ -1,0 +1,6 @@
+Namespace BridgeTraderInterfaces
+    Public Interface IOrderContingent
+        Property RequestedPrice As Double?
+        Property TimeInForce As BridgeTraderTimeInForce
+    End Interface
+End Namespace

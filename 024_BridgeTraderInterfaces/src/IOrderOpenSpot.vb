@@ -1,0 +1,5 @@
+Namespace BridgeTraderInterfaces
+    Public Interface IOrderOpenSpot
+        Inherits IOrderOpen
+    End Interface
+End Namespace

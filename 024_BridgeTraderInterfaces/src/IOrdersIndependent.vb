@@ -1,0 +1,5 @@
+Namespace BridgeTraderInterfaces
+    Public Interface IOrdersIndependent
+        Inherits IOrders
+    End Interface
+End Namespace
