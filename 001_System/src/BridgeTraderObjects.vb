@@ -116,7 +116,7 @@ Public Class COrder
     ''' The dictionary is created on first read, so callers never get Nothing. Validate drops it
     ''' again before serializing if it is still empty.
     ''' </summary>
-    Public ReadOnly Property ExtraData As Dictionary(Of String, String)
+    Public ReadOnly Property ExtraData As Dictionary(Of String, String) Implements BridgeTraderInterfaces.IOrder.ExtraData
         Get
             If Me._ExtraData Is Nothing Then Me._ExtraData = New Dictionary(Of String, String)
             Return Me._ExtraData

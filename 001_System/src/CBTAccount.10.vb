@@ -280,6 +280,10 @@ Partial Public Class CBTAccount
         ''' </summary>
         Private m_rowFilter As Func(Of MarginScenarioDataRow, Boolean) = AddressOf AcceptAllRows
 
+        Private Shared Function AcceptAllRows(ByVal row As MarginScenarioDataRow) As Boolean
+            Return True
+        End Function
+
         Public Sub New(ByVal session As String, ByVal account As Integer, ByRef symbol As FxBPricesInterfaces.ISymbol, ByVal calcStyle As MarginCalcStyle, _
             Optional ByVal calculationDate As DateTime = #9/9/9999#)
             Me.SessionID = session
@@ -303,14 +307,14 @@ Partial Public Class CBTAccount
             If (Me.m_calcStyle <> MarginCalcStyle.NFA) Then
                 Throw New InvalidOperationException("MarginScenarioDataRow.NewNFARow is unsupported for this margin style")
             End If
-            Return MarginScenarioDataRow.CreateNFARow()
+            Return New MarginScenarioDataRow(0, Nothing)
         End Function
 
         Public Function NewSPANRow(ByVal scenarioIndex As Integer, ByVal order As IOrder) As MarginScenarioDataRow
             If (Me.m_calcStyle <> MarginCalcStyle.SPAN) Then
                 Throw New InvalidOperationException("MarginScenarioDataRow.NewSPANRow is unsupported for this margin style")
             End If
-            Return MarginScenarioDataRow.CreateSPANRow(scenarioIndex, order)
+            Return New MarginScenarioDataRow(scenarioIndex, order)
         End Function
 
     End Class

@@ -63,40 +63,30 @@ Partial Public Class CBTAccount
 
     Partial Protected Class MarginScenarioDataRowCollection
 
-        Private ReadOnly AswHaYAOJFZVElCdPxnIEzYLvQCK As Dictionary(Of Integer, Double)
-
-        Private ReadOnly SIGpVAbsrcgaOBnxlZvMEcVliQXP As Dictionary(Of Integer, Double)
-
-        Private ReadOnly MHrgdEOnYGbHFcXlAjVEYVlqQxpl As List(Of MarginScenarioDataRow)
-
-        Private ReadOnly EmVPHyFaGMDrHNxHkedEdoMOjbN As MarginCalcStyle
-
-        Private kNwFGZgxrVYEbcyIyFuQFGTGXSuLA As Func(Of MarginScenarioDataRow, Boolean)
-
         Public Sub AddScenarioRow(ByVal scenarioRow As MarginScenarioDataRow)
-            Me.MHrgdEOnYGbHFcXlAjVEYVlqQxpl.Add(scenarioRow)
+            Me.m_rows.Add(scenarioRow)
 
             ' Per-scenario totals are only gathered under SPAN. Under NFA both dictionaries stay
             ' empty, so the ScenarioBookValue column reads 0.
-            If Me.EmVPHyFaGMDrHNxHkedEdoMOjbN = MarginCalcStyle.SPAN Then
+            If Me.m_calcStyle = MarginCalcStyle.SPAN Then
                 Dim amount As Double
                 ' The first row of a scenario starts its total and later rows add to it. For
                 ' example, orders in scenario 4 with profit or loss of -100, 50 and -20 leave -70.
-                If Not Me.AswHaYAOJFZVElCdPxnIEzYLvQCK.TryGetValue(scenarioRow.ScenarioIndex, amount) Then
+                If Not Me.m_scenarioTotals.TryGetValue(scenarioRow.ScenarioIndex, amount) Then
                     amount = scenarioRow.OrderProfitLoss
 
                 Else
                     amount += scenarioRow.OrderProfitLoss
 
                 End If
-                Me.AswHaYAOJFZVElCdPxnIEzYLvQCK(scenarioRow.ScenarioIndex) = amount
+                Me.m_scenarioTotals(scenarioRow.ScenarioIndex) = amount
 
                 ' Accumulates the long-option impact per scenario in the same way as profit or
                 ' loss.
-                If Me.SIGpVAbsrcgaOBnxlZvMEcVliQXP.ContainsKey(scenarioRow.ScenarioIndex) Then
-                    Me.SIGpVAbsrcgaOBnxlZvMEcVliQXP(scenarioRow.ScenarioIndex) += scenarioRow.OrderLongOptionImpact
+                If Me.m_scenarioOffsets.ContainsKey(scenarioRow.ScenarioIndex) Then
+                    Me.m_scenarioOffsets(scenarioRow.ScenarioIndex) += scenarioRow.OrderLongOptionImpact
                 Else
-                    Me.SIGpVAbsrcgaOBnxlZvMEcVliQXP(scenarioRow.ScenarioIndex) = scenarioRow.OrderLongOptionImpact
+                    Me.m_scenarioOffsets(scenarioRow.ScenarioIndex) = scenarioRow.OrderLongOptionImpact
                 End If
             End If
 
@@ -130,15 +120,15 @@ Partial Public Class CBTAccount
             End With
 
             ' With no rows, the table still carries every column.
-            If Me.MHrgdEOnYGbHFcXlAjVEYVlqQxpl.Count > 0 Then
-                ' The kNwFGZgxrVYEbcyIyFuQFGTGXSuLA predicate decides which stored rows become
+            If Me.m_rows.Count > 0 Then
+                ' The m_rowFilter predicate decides which stored rows become
                 ' table rows. Rows it rejects still count in the scenario totals.
-                For Each scenarioRow In Me.MHrgdEOnYGbHFcXlAjVEYVlqQxpl.Where(Me.kNwFGZgxrVYEbcyIyFuQFGTGXSuLA)
+                For Each scenarioRow In Me.m_rows.Where(Me.m_rowFilter)
                     Dim row As DataRow = table.NewRow()
                     ' Exception is set on every row. A row whose calculation failed gets only the
                     ' message, and its other columns stay DBNull.
                     row("Exception") = If(scenarioRow.Exception Is Nothing,
-                                          String.Format("No Exceptions ({0})", Me.EmVPHyFaGMDrHNxHkedEdoMOjbN.ToString()),
+                                          String.Format("No Exceptions ({0})", Me.m_calcStyle.ToString()),
                                           scenarioRow.Exception.Message)
 
                     If scenarioRow.Exception Is Nothing Then
@@ -164,7 +154,7 @@ Partial Public Class CBTAccount
                         row("UnderlyingBasis") = scenarioRow.UnderlyingBasis
                         row("RangeMultiplier") = scenarioRow.RangeMultiplier
 
-                        If Me.EmVPHyFaGMDrHNxHkedEdoMOjbN = MarginCalcStyle.SPAN Then
+                        If Me.m_calcStyle = MarginCalcStyle.SPAN Then
                             row("LongOption") = scenarioRow.UseFixedMargin
                             row("DomesticInterest") = scenarioRow.DomesticInterest
                             row("ForeignInterest") = scenarioRow.ForeignInterest
@@ -195,14 +185,14 @@ Partial Public Class CBTAccount
         Friend Function GetScenarioBookValue(ByVal scenarioIndex As Integer) As Double
             Dim bookValue As Double
             ' A scenario that had no rows gives 0.
-            Return If(Me.AswHaYAOJFZVElCdPxnIEzYLvQCK.TryGetValue(scenarioIndex, bookValue), bookValue, 0)
+            Return If(Me.m_scenarioTotals.TryGetValue(scenarioIndex, bookValue), bookValue, 0)
         End Function
 
         ' * long options
         Private Function GetScenarioLongOptionImpact(ByVal scenarioIndex As Integer) As Double
             Dim longOptionImpact As Double
             ' A scenario that had no rows gives 0.
-            Return If(Me.SIGpVAbsrcgaOBnxlZvMEcVliQXP.TryGetValue(scenarioIndex, longOptionImpact), longOptionImpact, 0)
+            Return If(Me.m_scenarioOffsets.TryGetValue(scenarioIndex, longOptionImpact), longOptionImpact, 0)
         End Function
 
         ''' <summary>
@@ -213,10 +203,10 @@ Partial Public Class CBTAccount
             If scenarioRow.Exception IsNot Nothing Then
                 Return True
 
-            ElseIf Me.EmVPHyFaGMDrHNxHkedEdoMOjbN = MarginCalcStyle.NFA Then
+            ElseIf Me.m_calcStyle = MarginCalcStyle.NFA Then
                 Return True
 
-            ElseIf Me.EmVPHyFaGMDrHNxHkedEdoMOjbN <> MarginCalcStyle.SPAN Then
+            ElseIf Me.m_calcStyle <> MarginCalcStyle.SPAN Then
                 Return False
 
             Else

@@ -1,13 +1,11 @@
 Imports BridgeTraderInterfaces
 Imports SynchronizerNS
-Imports MidebexLogger
+Imports ElsymLogger
 
 Partial Public Class CBTAccount
     Implements IBTAccount
 
-    Private m_thrdSched As FxBThreadPoolScheduler
 
-    Private m_dictTradePersons As Dictionary(Of String, IBridgeTraderPerson)
     Private m_blnAlreadyDisposed As Boolean
 
     Public Event AccountUpdate As AccountUpdateHandler Implements IBTAccount.AccountUpdate
@@ -79,16 +77,16 @@ Partial Public Class CBTAccount
     End Function
 
     Private Function DefaultCommission(ByVal commType As BridgeTraderCommissionType) As Double Implements IBTAccount.DefaultCommission
-        Dim Increment = PersonCode()
+        Dim Increment = mstrAccount
         ' The lock keeps lookup, fetch and insert together, so each person code is fetched from
         ' the server at most once while it stays cached.
-        SyncLock DirectCast(m_dictTradePersons, ICollection).SyncRoot
+        SyncLock DirectCast(mdicPersons, ICollection).SyncRoot
             Dim dealer As IBridgeTraderPerson = Nothing
-            If Not m_dictTradePersons.TryGetValue(Increment, dealer) Then
+            If Not mdicPersons.TryGetValue(Increment, dealer) Then
                 dealer = m_btl.GetPerson(Increment)
                 ' An unknown code throws instead of returning a default commission.
                 If dealer Is Nothing Then Throw New Exception("could not find trader with code " & Increment)
-                m_dictTradePersons(Increment) = dealer
+                mdicPersons(Increment) = dealer
             End If
             Return dealer.DefaultCommission(commType)
         End SyncLock
@@ -108,8 +106,8 @@ Partial Public Class CBTAccount
                 RemoveHandler m_btl.RemotingClient.ServerEvent, AddressOf OnServerEvent
                 RemoveHandler m_btl.RemotingClient.PersonMarginUpdate, AddressOf OnMarginUpdate
                 RemoveHandler m_btl.RemotingClient.OpenPositionsUpdated, AddressOf OnOpenPositionsUpdate
-                If m_thrdSched IsNot Nothing Then
-                    m_thrdSched.Dispose()
+                If myScheduler IsNot Nothing Then
+                    myScheduler.Dispose()
                 End If
             End If
             m_blnAlreadyDisposed = True
@@ -145,7 +143,7 @@ Partial Public Class CBTAccount
     End Sub
 
     Private Sub QueueReloadWorkItem(ByVal reloadAllAccounts As Boolean, ByVal reloadReason As String)
-        m_thrdSched.QueueUserWorkItem(AddressOf ReloadAccount, New BackgroundUpdateArgType(reloadAllAccounts, reloadReason), True)
+        myScheduler.QueueUserWorkItem(AddressOf ReloadAccount, New BackgroundUpdateArgType(reloadAllAccounts, reloadReason), True)
     End Sub
 
 
@@ -193,7 +191,7 @@ Partial Public Class CBTAccount
                 Dim paramType As String = ""
                 ' If the person code is not an integer, params stays 0 and the lookup below runs
                 ' with key 0.
-                Integer.TryParse(PersonCode(), params)
+                Integer.TryParse(mstrAccount, params)
                 ' When no account entry matches, paramType stays empty and the timing is logged
                 ' without an account description.
                 If DirectCast(m_btl.RemotingClient, BTRemotingClient).GetAccounts().ContainsKey(params) Then
@@ -220,7 +218,7 @@ Partial Public Class CBTAccount
 
                 DirectCast(m_btl, CBridgeTrader).RecordTiming("", "BTMargin", "update margin", paramType, start, DateTime.UtcNow)
             Catch ex1 As Exception
-                DirectCast(m_btl, CBridgeTrader).RecordException("BTMargin", ex1, LogLevel.Error)
+                DirectCast(m_btl, CBridgeTrader).RecordException("BTMargin", ex1.Message, False)
             End Try
         End If
     End Sub
@@ -238,7 +236,7 @@ Partial Public Class CBTAccount
             ' Checked inside the Try so the "deserialization complete" mark is still recorded when
             ' the string is blank.
             If opXml.Trim.Length = 0 Then Throw New ArgumentException("Empty string may not be passed as open positions XML string")
-            op = DirectCast(FromXML(opXml, GetType(XmlOpenPositions)), XmlOpenPositions)
+            op = DirectCast(DeserializeXmlSerializer(opXml, GetType(XmlOpenPositions)), XmlOpenPositions)
         Finally
             If bm IsNot Nothing Then bm.Mark("deserialization complete")
         End Try

@@ -8,13 +8,8 @@ Partial Public Class CBTAccount
 
 #Disable Warning IDE1006 ' Naming Styles
 #Enable Warning IDE1006 ' Naming Styles
-    Private m_UserID As String
-    Private m_accounts As Dictionary(Of String, IBridgeTraderPerson)
 
 
-    Private m_Positions As BTPositionContainer
-    Private m_maxAccountLastUpdated As DateTime
-    Private m_ClosedCancelledPositions As Dictionary(Of String, ClosedPositionsContainer)
 
     ''' <summary>
     ''' Returns the distinct account numbers found in the feed. A full reload replaces every
@@ -44,20 +39,20 @@ Partial Public Class CBTAccount
                 ' in for it.
                 maxLastUpdated = New DateTime(2000, 1, 1)
             End If
-            SyncLock m_Positions.SyncRoot
-                bm?.Mark("SyncLock m_Positions.SyncRoot")
+            SyncLock mobjOpenPositionsContainer.SyncRoot
+                bm?.Mark("SyncLock mobjOpenPositionsContainer.SyncRoot")
                 If reloadAllAccounts Then
-                    m_Positions?.Clear()
-                    bm?.Mark("m_Positions?.Clear()")
+                    mobjOpenPositionsContainer?.Clear()
+                    bm?.Mark("mobjOpenPositionsContainer?.Clear()")
                     For Each row In openPositions.Rows
-                        bm?.Mark("m_Positions.ImportFromXml index:" & row.AccountNumber & ";item:" & row.Symbol)
-                        m_Positions.ImportFromXml(row)
+                        bm?.Mark("mobjOpenPositionsContainer.ImportFromXml index:" & row.AccountNumber & ";item:" & row.Product)
+                        mobjOpenPositionsContainer.ImportFromXml(row)
                     Next
-                    If m_Positions.Positions.Count > 0 Then
-                        bm?.Mark("If m_Positions.Positions.Count > 0 Then")
+                    If mobjOpenPositionsContainer.Positions.Count > 0 Then
+                        bm?.Mark("If mobjOpenPositionsContainer.Positions.Count > 0 Then")
                         Dim keys As Boolean = True
-                        For Each coll In m_Positions.Positions.Values
-                            bm?.Mark("For Each coll In m_Positions.Positions.Values")
+                        For Each coll In mobjOpenPositionsContainer.Positions.Values
+                            bm?.Mark("For Each coll In mobjOpenPositionsContainer.Positions.Values")
                             For Each item As CBTPosition In coll
                                 bm?.Mark("For Each item As CBTPosition In coll")
                                 ' Every imported position has this string cleared, so no position
@@ -74,29 +69,29 @@ Partial Public Class CBTAccount
                     End If
                     ' The stamp is stored only on a full reload; a partial import leaves the
                     ' previous value in place.
-                    m_maxAccountLastUpdated = maxLastUpdated
+                    mdtmMaxAccountLastUpdated = maxLastUpdated
                 Else
                     ' Only accounts that appear in the feed lose their open positions; all other
                     ' accounts keep theirs.
                     RemoveOpenPositionsForAccounts(accounts, bm)
                 End If
-                bm?.Mark("End SyncLock m_Positions.SyncRoot")
+                bm?.Mark("End SyncLock mobjOpenPositionsContainer.SyncRoot")
             End SyncLock
-            bm?.Mark("SyncLock m_accounts.SyncRoot ")
-            SyncLock CType(m_accounts, ICollection).SyncRoot
+            bm?.Mark("SyncLock mdicPersons.SyncRoot ")
+            SyncLock CType(mdicPersons, ICollection).SyncRoot
                 If reloadAllAccounts Then
-                    m_accounts.Clear()
-                    bm?.Mark("m_accounts.Clear")
+                    mdicPersons.Clear()
+                    bm?.Mark("mdicPersons.Clear")
                 Else
-                    RemoveAccounts(m_accounts, accounts)
+                    RemoveAccounts(mdicPersons, accounts)
                 End If
             End SyncLock
-            bm?.Mark("SyncLock m_ClosedCancelledPositions")
-            SyncLock CType(m_ClosedCancelledPositions, ICollection).SyncRoot
+            bm?.Mark("SyncLock mdicClosedPositionsHash")
+            SyncLock CType(mdicClosedPositionsHash, ICollection).SyncRoot
                 ' Any import invalidates every cached closed/cancelled report, so the next request
                 ' downloads it again.
-                m_ClosedCancelledPositions.Clear()
-                bm?.Mark("SyncLock m_ClosedCancelledPositions")
+                mdicClosedPositionsHash.Clear()
+                bm?.Mark("SyncLock mdicClosedPositionsHash")
             End SyncLock
             Return accounts
         Finally
@@ -108,8 +103,8 @@ Partial Public Class CBTAccount
         RemoveOpenPositionsForAccounts({Account}, bm)
     End Sub
     Protected Sub RemoveOpenPositionsForAccounts(Accounts As IEnumerable(Of String), Optional bm As Benchmarker = Nothing)
-        SyncLock m_Positions.SyncRoot
-            m_Positions.RemoveAccounts(Accounts, bm)
+        SyncLock mobjOpenPositionsContainer.SyncRoot
+            mobjOpenPositionsContainer.RemoveAccounts(Accounts, bm)
         End SyncLock
     End Sub
 
@@ -118,8 +113,8 @@ Partial Public Class CBTAccount
     End Sub
 
     Protected Sub RemoveAccounts(Accounts As IEnumerable(Of String))
-        SyncLock CType(m_accounts, ICollection).SyncRoot
-            RemoveAccounts(m_accounts, Accounts)
+        SyncLock CType(mdicPersons, ICollection).SyncRoot
+            RemoveAccounts(mdicPersons, Accounts)
         End SyncLock
     End Sub
 
@@ -133,11 +128,11 @@ Partial Public Class CBTAccount
 
     Private Function QueryUserID() As String
         ' These two user IDs query with the login's own UserID instead of this account's ID.
-        Select Case m_UserID
+        Select Case mstrAccount
             Case "541", "542"
                 Return m_btl.UserID
             Case Else
-                Return m_UserID
+                Return mstrAccount
         End Select
     End Function
 
@@ -154,7 +149,7 @@ Partial Public Class CBTAccount
             responseText = GetClosedPositions(RequestDate, DateCoverage)
             Dim xmlReports As XmlPositions
             If responseText IsNot Nothing AndAlso responseText.Trim.Length > 0 Then
-                xmlReports = DeserializeXml(responseText, GetType(XmlPositions))
+                xmlReports = DeserializeXmlSerializer(responseText, GetType(XmlPositions))
             Else
                 ' An empty or whitespace-only response leaves any cached report for this key
                 ' untouched.
@@ -162,8 +157,8 @@ Partial Public Class CBTAccount
             End If
             Dim dt = ClosedPositionsKey(RequestDate, DateCoverage)
             Dim container As ClosedPositionsContainer = Nothing
-            SyncLock CType(m_ClosedCancelledPositions, ICollection).SyncRoot
-                If Not m_ClosedCancelledPositions.TryGetValue(dt, container) Then
+            SyncLock CType(mdicClosedPositionsHash, ICollection).SyncRoot
+                If Not mdicClosedPositionsHash.TryGetValue(dt, container) Then
                     container = New ClosedPositionsContainer(RequestDate, DateCoverage, m_btl)
                 End If
                 ' A cached container is reused, so it is emptied first to stop rows from a
@@ -172,7 +167,7 @@ Partial Public Class CBTAccount
                 For Each item In xmlReports.Rows
                     container.Positions.ImportFromXml(item)
                 Next
-                m_ClosedCancelledPositions(dt) = container
+                mdicClosedPositionsHash(dt) = container
             End SyncLock
         Else
             m_parentAcct.UpdateCLosedCancelledPositions(RequestDate, DateCoverage)
@@ -186,19 +181,19 @@ Partial Public Class CBTAccount
     Private Function ClosedPositionsKey(RequestDate As Date, DateCoverage As BridgeTraderReportCoverages) As String
         ' Only the date part is used. Requests at different times on the same day share one entry,
         ' while different coverages for that day get separate entries.
-        Return CoverageName(DateCoverage) & "_" & Format(RequestDate, "yyyyMMdd")
+        Return ReportCoverages_To_String(DateCoverage) & "_" & Format(RequestDate, "yyyyMMdd")
     End Function
 
     Private Function ClosedCancelledPositions(RequestDate As Date, DateCoverage As BridgeTraderReportCoverages) As ArrayList Implements IBTAccount.ClosedCancelledPositions
         Dim dt = ClosedPositionsKey(RequestDate, DateCoverage)
-        Dim list As List(Of IBTPosition) = Me(dt)
+        Dim list As List(Of IBTPosition) = ClosedPositions_Positions(dt)
         Dim exMsg As Exception
         Try
             ' Nothing means the report is not cached yet. It is downloaded once and then looked up
             ' again.
             If list Is Nothing Then
                 UpdateCLosedCancelledPositions(RequestDate, DateCoverage)
-                list = Me(dt)
+                list = ClosedPositions_Positions(dt)
             End If
         Catch ex As Exception
             ' The failure is wrapped with the request date, and the original exception is kept as
@@ -210,16 +205,16 @@ Partial Public Class CBTAccount
     End Function
 
     Private Function OptionSummary(Product As String) As List(Of IBTAccountProductSummary) Implements IBTAccount.OptionSummary
-        Return GetSummary(PositionsByProduct(Product), Product, BridgeTraderTxnTypes.Option)
+        Return GetSummary(AllPositionsByGroupedProduct(Product), Product, BridgeTraderTxnTypes.Option)
     End Function
     Private Function OptionSummary(AccountNumber As String, Product As String) As List(Of IBTAccountProductSummary) Implements IBTAccount.OptionSummary
-        Return GetSummary(PositionsByAccount(AccountNumber), Product, BridgeTraderTxnTypes.Option)
+        Return GetSummary(AllPositionsByGroupedAccount(AccountNumber), Product, BridgeTraderTxnTypes.Option)
     End Function
     Private Function SpotSummary(Product As String) As List(Of IBTAccountProductSummary) Implements IBTAccount.SpotSummary
-        Return GetSummary(PositionsByProduct(Product), Product, BridgeTraderTxnTypes.Spot)
+        Return GetSummary(AllPositionsByGroupedProduct(Product), Product, BridgeTraderTxnTypes.Spot)
     End Function
     Private Function SpotSummary(AccountNumber As String, Product As String) As List(Of IBTAccountProductSummary) Implements IBTAccount.SpotSummary
-        Return GetSummary(PositionsByAccount(AccountNumber), Product, BridgeTraderTxnTypes.Spot)
+        Return GetSummary(AllPositionsByGroupedAccount(AccountNumber), Product, BridgeTraderTxnTypes.Spot)
     End Function
 
     Private Function GetSummary(acctPositions As Dictionary(Of String, List(Of IBTPosition)), Product As String, TxnType As BridgeTraderTxnTypes) As List(Of IBTAccountProductSummary)
@@ -240,7 +235,7 @@ Partial Public Class CBTAccount
     End Function
 
     Private Function OpenPosition(OrderNumber As Long) As IBTOpenPosition Implements IBTAccount.OpenPosition
-        Dim coll As BTPositionContainer = OpenPositionsContainer
+        Dim coll As COpenPositionsContainer = OpenPositionsContainer
         If coll IsNot Nothing Then
             ' The lookup runs under the container lock, so it cannot overlap a reload or removal.
             SyncLock coll.SyncRoot
@@ -251,7 +246,7 @@ Partial Public Class CBTAccount
     End Function
 
     Private Function OpenPositions() As ArrayList Implements IBTAccount.OpenPositions
-        Dim coll As BTPositionContainer = OpenPositionsContainer
+        Dim coll As COpenPositionsContainer = OpenPositionsContainer
         If coll IsNot Nothing Then
             SyncLock coll.SyncRoot
                 ' The positions are copied under the lock, so callers can iterate the result

@@ -9,7 +9,7 @@ Partial Public Class CBTAccount
 
 #Region "Public Methods"
     Public Function OpenPositionByPositionNumber(ByVal PositionNumber As Long) As BridgeTraderInterfaces.IBTOpenPosition Implements BridgeTraderInterfaces.IBTAccount.OpenPositionByPositionNumber
-        Dim objContainer As PositionContainer
+        Dim objContainer As COpenPositionsContainer
         Dim objPosition As BridgeTraderInterfaces.IBTOpenPosition
         Dim objResult As BridgeTraderInterfaces.IBTOpenPosition
 
@@ -44,7 +44,7 @@ Partial Public Class CBTAccount
     ''' This is used by the GUI to avoid synchronization issues
     ''' </remarks>
     Public Function GroupPositions() As System.Collections.ArrayList Implements BridgeTraderInterfaces.IBTAccount.GroupPositions
-        Dim objContainer As PositionContainer
+        Dim objContainer As COpenPositionsContainer
         Dim colResult As ArrayList
 
         objContainer = Me.OpenPositionsContainer
@@ -66,7 +66,7 @@ Partial Public Class CBTAccount
 
 
     Public Function OpenPositionByGroupOrderNumber(ByVal GroupOrderNumber As Long, ByVal AccountNumber As String) As BridgeTraderInterfaces.IBTOpenPosition Implements BridgeTraderInterfaces.IBTAccount.OpenPositionByGroupOrderNumber
-        Dim objContainer As PositionContainer
+        Dim objContainer As COpenPositionsContainer
         Dim objPosition As BridgeTraderInterfaces.IBTOpenPosition
         Dim objResult As BridgeTraderInterfaces.IBTOpenPosition = Nothing
 
@@ -91,7 +91,7 @@ Partial Public Class CBTAccount
     End Function
 
     Public Function CustomSummaries(ByVal txnType As BridgeTraderTxnTypes, ByVal putOrCall As Nullable(Of BridgeTraderOptionType), ByVal book As Nullable(Of BridgeTraderBookType)) As Dictionary(Of String, List(Of IBTAccountProductSummary)) Implements IBTAccount.CustomSummaries
-        Dim objContainer As PositionContainer
+        Dim objContainer As COpenPositionsContainer
         Dim strInstrument As String
         Dim dict As New Dictionary(Of String, List(Of IBTAccountProductSummary))
 
@@ -111,7 +111,7 @@ Partial Public Class CBTAccount
                 ' A failure while fetching one instrument's groups is swallowed, and that
                 ' instrument is skipped instead of aborting the whole summary.
                 Try
-                    instSummaries = Me.InstrumentPositionGroups(strInstrument)
+                    instSummaries = Me.AllPositionsByGroupedProduct(strInstrument)
                 Catch ex As Exception
                     instSummaries = Nothing
                 End Try
@@ -134,7 +134,7 @@ Partial Public Class CBTAccount
     End Function
 
     Public Function OptionSummaries() As System.Collections.Generic.List(Of BridgeTraderInterfaces.IBTAccountProductSummary) Implements BridgeTraderInterfaces.IBTAccount.OptionSummaries
-        Dim objContainer As PositionContainer
+        Dim objContainer As COpenPositionsContainer
         Dim colSummaries As New List(Of BridgeTraderInterfaces.IBTAccountProductSummary)
         Dim strInstrument As String
         Dim pc As IEnumerator(Of String)
@@ -171,7 +171,7 @@ Partial Public Class CBTAccount
 
 
     Public Function SpotSummaries() As System.Collections.Generic.List(Of BridgeTraderInterfaces.IBTAccountProductSummary) Implements BridgeTraderInterfaces.IBTAccount.SpotSummaries
-        Dim objContainer As PositionContainer
+        Dim objContainer As COpenPositionsContainer
         Dim colSummaries As New List(Of BridgeTraderInterfaces.IBTAccountProductSummary)
         Dim strInstrument As String
         Dim pc As IEnumerator(Of String)
@@ -206,7 +206,7 @@ Partial Public Class CBTAccount
 
 
     Public Function Balances() As System.Collections.ArrayList Implements BridgeTraderInterfaces.IBTAccount.Balances
-        Dim objContainer As PositionContainer
+        Dim objContainer As COpenPositionsContainer
         Dim strCurrency As String
         Dim pc As IEnumerator(Of String)
 
@@ -236,7 +236,7 @@ Partial Public Class CBTAccount
         Return colBalances
     End Function
     Public Function GroupOpenPosition(ByVal GroupOrderNumber As Long) As BridgeTraderInterfaces.IBTOpenPosition Implements BridgeTraderInterfaces.IBTAccount.GroupOpenPosition
-        Dim objContainer As PositionContainer
+        Dim objContainer As COpenPositionsContainer
         Dim objPosition As BridgeTraderInterfaces.IBTOpenPosition
         Dim objResult As BridgeTraderInterfaces.IBTOpenPosition
 
@@ -282,6 +282,10 @@ Partial Public Class CBTAccount
         ' This overload keeps the caller's session ID but takes the same defaults as the public
         ' overloads.
         Return Me.EstimatedBalanceInfo(SessionID, AccountNumber, NewOrders, False, "", Nothing)
+    End Function
+
+    Protected Overloads Function EstimatedBalanceInfo(ByVal SessionID As String, ByVal AccountNumber As String, ByVal NewOrders As System.Collections.ArrayList, ByVal IsolateToNewOrders As Boolean, ByVal IsolateToExistingOrdersCurrency As String, ByVal OverrideSpotPrice As Object) As BridgeTraderInterfaces.IBTAccountBalanceInfo
+        Return CalculateBalanceInfo(m_btl.BaseCurrency, AccountNumber, NewOrders, IsolateToNewOrders, IsolateToExistingOrdersCurrency, OverrideSpotPrice)
     End Function
 
     ''' <summary>

@@ -22,7 +22,7 @@ Partial Public Class CBTAccount
             If Not skipStoredPositions Or product.Length > 0 Then
                 Return Nothing
             End If
-            accountBalance = New CAccountBalanceInfo(m_btl, account)
+            accountBalance = New AccountBalanceInfo(m_btl, account)
         End If
 
         Dim closeOrders As New Dictionary(Of Long, IOrderClose)
@@ -58,7 +58,7 @@ Partial Public Class CBTAccount
                 ElseIf TypeOf order Is IOrderOpen Then
                     Dim openOrder As IOrderOpen = DirectCast(order, IOrderOpen)
                     ' An empty product for the symbol means the order is skipped.
-                    Dim symbolProduct As String = DirectCast(m_btl, CBridgeTrader)(openOrder.Symbol)
+                    Dim symbolProduct As String = DirectCast(m_btl, CBridgeTrader)(openOrder.Symbol).SymbolLongName
                     If symbolProduct.Length > 0 Then
                         Dim prices As ICompanyPrices = LoadProductData(account, symbolProduct, companyPrices, productFactors, productSettings, samValues)
                         Dim openPrice As Double
@@ -90,7 +90,7 @@ Partial Public Class CBTAccount
                 ' closes and the position list.
                 SyncLock container.SyncRoot
                     For Each pair As KeyValuePair(Of Long, IOrderClose) In closeOrders
-                        Dim storedPosition As IBTOpenPosition = container.GetPosition(pair.Key)
+                        Dim storedPosition As IBTOpenPosition = container.OpenPosition(pair.Key)
                         If storedPosition IsNot Nothing Then
                             Dim positionProduct As String = storedPosition.Product
                             ' Fills the factor and setting entries that the lookups on the next
@@ -102,7 +102,7 @@ Partial Public Class CBTAccount
                         End If
                     Next
 
-                    For Each position As IBTOpenPosition In container.GetPositions().Where(Function(p) p.Account = account)
+                    For Each position As IBTOpenPosition In container.GetPositions().Where(Function(p) p.AccountNumber = account)
                         Dim orderNumber As Long = position.OrderNumber
                         Dim positionProduct As String = position.Product
                         Dim productPositions As List(Of IBTOpenPosition) = Nothing
@@ -149,7 +149,7 @@ Partial Public Class CBTAccount
         Next
 
         ' Booked profit for the counted products is subtracted from the summed product profits.
-        Return DirectCast(accountBalance, CAccountBalanceInfo).WithTotals(totalCost, totalValue, totalProfit - bookedProfit, productProfits)
+        Return DirectCast(accountBalance, AccountBalanceInfo).WithTotals(totalCost, totalValue, totalProfit - bookedProfit, productProfits)
     End Function
 
     ''' <summary>

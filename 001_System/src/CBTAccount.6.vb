@@ -74,7 +74,7 @@ Partial Public Class CBTAccount
         Dim UseFixedMargin As Boolean
         Dim DictionaryPriceAtExpiry As Dictionary(Of IBTPosition, PositionValuation)
         Dim ScenarioResults As ScenarioResultTable
-        Dim Container As PositionsContainer
+        Dim Container As COpenPositionsContainer
         Dim Currency As String
         Dim c1 As Integer
         Dim rateMult As Double
@@ -341,7 +341,7 @@ Partial Public Class CBTAccount
                     SPANSRows.AddScenarioRow(SpanDataRow)
                 Next
 
-                MarginValue3 = SPANSRows.GetScenarioMargin(c1)
+                MarginValue3 = SPANSRows.GetScenarioBookValue(c1)
 
                 ' Keeps the lowest (worst) scenario total. An index of 0 means no scenario has
                 ' been taken yet.

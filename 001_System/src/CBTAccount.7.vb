@@ -11,7 +11,7 @@ Partial Public Class CBTAccount
 
     Private Function GetMarginSurplus(spotID As Integer, Symbol As String) As Double
         ' G10 symbols look up the "Wpp.G10" key with 15. All others use "Wpp" with 20.
-        Dim currObj As FxBPricesInterfaces.ISymbol = DirectCast(m_btl, CBridgeTrader).ZaDILMAazzvlSqJWyVcPNqewInlD(Symbol)
+        Dim currObj As FxBPricesInterfaces.ISymbol = DirectCast(m_btl, CBridgeTrader).Item(Symbol)
         Dim index As String = "Wpp"
         Dim offset As Double = 20
 
@@ -28,9 +28,9 @@ Partial Public Class CBTAccount
     ''' reference price and exchange rate if both its order date and its order number are higher
     ''' than the last one taken.
     ''' </summary>
-    Private Shared Function CalculatePositionData(ByRef Positions As IEnumerable(Of IBTOpenPosition), BaseCurrency As String) As CRRsYHUSDejaVJHWBzHnnxtMPVkN
+    Private Shared Function CalculatePositionData(ByRef Positions As IEnumerable(Of IBTOpenPosition), BaseCurrency As String) As PositionTotals
 
-        Dim rv As CRRsYHUSDejaVJHWBzHnnxtMPVkN
+        Dim rv As PositionTotals
 
         Dim TradeValue As Double
         Dim LastOrderNumber As Long
@@ -47,12 +47,12 @@ Partial Public Class CBTAccount
             ' check below always fail, so later positions can't replace them.
             If DirectCast(p, CBTOpenPosition).NewOrder Then
                 If p.isSpot Then
-                    rv.qKzNZpVHzAofXwhnVvgBlTypObZV = p.RequestedPrice.GetValueOrDefault()
+                    rv.FirstAmount = p.RequestedPrice.GetValueOrDefault()
                 Else
-                    rv.qKzNZpVHzAofXwhnVvgBlTypObZV = DirectCast(p, CBTOpenPosition).underlying_spot_price
+                    rv.FirstAmount = DirectCast(p, CBTOpenPosition).underlying_spot_price
                 End If
 
-                rv.PYeenNxMxYvEBEQAviLCRwqFAPBn = p.OpenExchangeRate
+                rv.SecondAmount = p.OpenExchangeRate
                 LastOrderDate = #9/9/9999#
             End If
 
@@ -75,11 +75,11 @@ Partial Public Class CBTAccount
             ' Options are left out of this total. Spot quantities are also kept in their own total
             ' below.
             If Not p.isOption Then
-                rv.xxZHdEfbUjGpVFvXjphrQQCszqiPA += QtyDiff
+                rv.FirstQuantity += QtyDiff
             End If
 
             If p.isSpot Then
-                rv.AhUYXEgpisbbCXXGjHbzGPSRdldDA += QtyDiff
+                rv.SecondQuantity += QtyDiff
 
                 ' Amount Base Currency ------------------------------------------------
                 TradeValue += QtyDiff * cp.Filled
@@ -87,8 +87,8 @@ Partial Public Class CBTAccount
             ElseIf p.isOption Then
                 ' Side SELL -----------------------------------------------------------
                 If cp.isSell Then
-                    rv.YRelItruweNTpEyualDqSCmjmspW += QtyDiff
-                    rv.yHHmCKBZkiFotFAwfCsNfToZEDRmA += cp.pOhVsLkxurGZFcWCqwsNUDRRyxH(cp.Filled, cp.OpenExchangeRate, QtyDiff)
+                    rv.ThirdQuantity += QtyDiff
+                    rv.ThirdAmount += cp.SpotOpenValue(cp.Filled, cp.OpenExchangeRate, QtyDiff)
                 End If
             End If
 
@@ -97,23 +97,23 @@ Partial Public Class CBTAccount
             If LastOrderDate < #9/9/9999# And p.OrderDate > LastOrderDate And p.OrderNumber > LastOrderNumber Then
                 LastOrderDate = p.OrderDate
                 LastOrderNumber = p.OrderNumber
-                rv.PYeenNxMxYvEBEQAviLCRwqFAPBn = p.OpenExchangeRate
+                rv.SecondAmount = p.OpenExchangeRate
 
                 If p.isOption Then
-                    rv.qKzNZpVHzAofXwhnVvgBlTypObZV = DirectCast(p, CBTOpenPosition).underlying_spot_price
+                    rv.FirstAmount = DirectCast(p, CBTOpenPosition).underlying_spot_price
                 Else
-                    rv.qKzNZpVHzAofXwhnVvgBlTypObZV = p.Filled
+                    rv.FirstAmount = p.Filled
                 End If
             End If
         Next
 
         ' Average fill over spot quantity. For example, 100 at 1.10 and 50 at 1.20 give 170 / 150
         ' = 1.1333. A spot total of zero gives 0 instead of a division by zero.
-        If rv.AhUYXEgpisbbCXXGjHbzGPSRdldDA = 0 Then
-            rv.qodGkZVQfjVmnYbilleVNzkuBjCV = 0
+        If rv.SecondQuantity = 0 Then
+            rv.FourthAmount = 0
 
         Else
-            rv.qodGkZVQfjVmnYbilleVNzkuBjCV = TradeValue / rv.AhUYXEgpisbbCXXGjHbzGPSRdldDA
+            rv.FourthAmount = TradeValue / rv.SecondQuantity
 
         End If
 
@@ -146,7 +146,7 @@ Partial Public Class CBTAccount
         Return DirectCast(m_btl, CBridgeTrader).BTConnector.GetExchangeRate(Product, BaseCurrency, m_btl.ServerDateTime)
     End Function
 
-    Private Sub ParentAccount_Update(e As BridgeTraderInterfaces.accountUpdateEventArgs) Handles m_parentAcct.Update
+    Private Sub ParentAccount_Update(e As BridgeTraderInterfaces.accountUpdateEventArgs) Handles m_parentAcct.AccountUpdate
         ' The event is passed on with this account as its source, so subscribers see this account
         ' rather than the parent.
         e.Account = Me
@@ -254,7 +254,7 @@ Partial Public Class CBTAccount
 
             ' This runs after the loop, so the decimal places follow the first position's base
             ' currency when there are positions.
-            m_decimals = DirectCast(bridgeTrader, CBridgeTrader).BwzczRWxpNBBFDIssxbhXyrlqewU(BaseCurrency)
+            m_decimals = DirectCast(bridgeTrader, CBridgeTrader).GetCurrencyDecimals(BaseCurrency)
         End Sub
 
         ''' <summary>

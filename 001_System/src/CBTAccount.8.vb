@@ -11,8 +11,8 @@ Imports ElsymLogger
 Partial Public Class CBTAccount
     Implements IBTAccount
 
-    Partial Private Class UsyxWHEINKLcTZpoKBtyUWFsiIkBA
-        Private kvsMhQzpapvKPQfZUrEVaMlwbBAA As IBridgeTrader      'parent BridgeTrader object. It holds a reference to 
+    Partial Private Class COpenPositionsContainer
+        Private m_bridgeTrader As IBridgeTrader      'parent BridgeTrader object. It holds a reference to 
         ' master positions and instruments
         Private aXKCyMZyapOrUnONKErCyfilRWQe As Dictionary(Of Long, IBTPosition)       ' Keyed on IBTPosition.ID
         'for accounts
@@ -28,15 +28,15 @@ Partial Public Class CBTAccount
         Private palKYUhTxvSUVPIjDgLqaxPiCJLX As Dictionary(Of String, Integer)
         Private SUFSdKkkEaEtUbStQNJLRimEHDRX As Dictionary(Of String, Integer)
         Private XkDZmzIaPgBtTkkaLsRzBByjCAaQc As Dictionary(Of String, Integer)
-        Private oFQQRFClPxbJZKKBWfMfLibATMOV As Dictionary(Of String, YSwmuywrMEbdBtLmaOkNkoTfeiko)
+        Private oFQQRFClPxbJZKKBWfMfLibATMOV As Dictionary(Of String, BalanceTotals)
         Private OavruEeNaNcjQFvFztTMHhOjToce As HashSet(Of String)
         Private dHWFmzPlbMWysvjfZHNtjkwTqlzJ As HashSet(Of String)
-        Private jeIrkyQDsSKfhHtpTLPMOnjUDnjfA As Dictionary(Of raBfkvIrFbsdRvyUyzevTLBwYWURA, Double)
+        Private jeIrkyQDsSKfhHtpTLPMOnjUDnjfA As Dictionary(Of CAccountProductKey, Double)
         Private yuYdlwhHvGFhquiWciltpSXNEOfs As Dictionary(Of String, IBTAccountBalanceInfo)      'dictionary of balance info keyed on ID (ISOCode)
         Private eMGEPNwslCOAuzxyiifwxEQFMFqQ As String 'id of the account a pertains to, used for debugging purposes
-        Public ReadOnly deoqrMRvZSAtfVcVgEczBDLfPnuHA As New Object
+        Public ReadOnly LockObject As New Object
         Public Sub New(ByRef objBridgeTrader As IBridgeTrader)
-            kvsMhQzpapvKPQfZUrEVaMlwbBAA = objBridgeTrader
+            m_bridgeTrader = objBridgeTrader
             aXKCyMZyapOrUnONKErCyfilRWQe = New Dictionary(Of Long, IBTPosition)
             uFWhDwzOHEgaaIbuvQJXpVNOlHdFb = New List(Of IBTPosition)
             SlucFRgbGPACBytQvhqnXyNsEzVl = New List(Of IBTPosition)
@@ -47,12 +47,12 @@ Partial Public Class CBTAccount
             palKYUhTxvSUVPIjDgLqaxPiCJLX = New Dictionary(Of String, Integer)
             SUFSdKkkEaEtUbStQNJLRimEHDRX = New Dictionary(Of String, Integer)
             XkDZmzIaPgBtTkkaLsRzBByjCAaQc = New Dictionary(Of String, Integer)
-            oFQQRFClPxbJZKKBWfMfLibATMOV = New Dictionary(Of String, YSwmuywrMEbdBtLmaOkNkoTfeiko)
+            oFQQRFClPxbJZKKBWfMfLibATMOV = New Dictionary(Of String, BalanceTotals)
             OavruEeNaNcjQFvFztTMHhOjToce = New HashSet(Of String)
             dHWFmzPlbMWysvjfZHNtjkwTqlzJ = New HashSet(Of String)
             'dictionary holding required margin percentages by position side. This value is calculated when accounts are marked and required margin percentages are received from the counterparty
             ' The combination of ISOCode and Position Side are used for the keys of the dictionary
-            jeIrkyQDsSKfhHtpTLPMOnjUDnjfA = New Dictionary(Of raBfkvIrFbsdRvyUyzevTLBwYWURA, Double)
+            jeIrkyQDsSKfhHtpTLPMOnjUDnjfA = New Dictionary(Of CAccountProductKey, Double)
 
             yuYdlwhHvGFhquiWciltpSXNEOfs = New Dictionary(Of String, IBTAccountBalanceInfo)
         End Sub
@@ -60,8 +60,8 @@ Partial Public Class CBTAccount
     End Class
 
     'keyed on position side and ISOCode, this class holds the required margin percentage
-    Private Class raBfkvIrFbsdRvyUyzevTLBwYWURA
-        Implements IEquatable(Of raBfkvIrFbsdRvyUyzevTLBwYWURA)
+    Private Class CAccountProductKey
+        Implements IEquatable(Of CAccountProductKey)
         Public ReadOnly DRAMNBEpCauibOYJMVodSCnnDFLdA As String
         Public ReadOnly xIoeTDcYzfTvxnPJmmtbdtOggZRT As String
         Public Sub New(ByVal key1 As String, ByVal key2 As String)
@@ -71,9 +71,9 @@ Partial Public Class CBTAccount
 
         Public Overrides Function Equals(ByVal other As Object) As Boolean
             ' TryCast yields Nothing for any other type, so Equals returns False for it.
-            Return Equals(TryCast(other, raBfkvIrFbsdRvyUyzevTLBwYWURA))
+            Return Equals(TryCast(other, CAccountProductKey))
         End Function
-        Public Overloads Function Equals(other As raBfkvIrFbsdRvyUyzevTLBwYWURA) As Boolean Implements IEquatable(Of raBfkvIrFbsdRvyUyzevTLBwYWURA).Equals
+        Public Overloads Function Equals(other As CAccountProductKey) As Boolean Implements IEquatable(Of CAccountProductKey).Equals
 
             If other Is Nothing Then
                 Return False
@@ -102,11 +102,9 @@ Me.xIoeTDcYzfTvxnPJmmtbdtOggZRT = other.xIoeTDcYzfTvxnPJmmtbdtOggZRT
 
     End Class
 
-    Partial Private Class IgcdnLicsaISuirkPpXNrewYUFYL
+    Partial Private Class AccountBalanceInfo
         Implements IBTAccountBalanceInfo
 
-        Private ReadOnly kvsMhQzpapvKPQfZUrEVaMlwbBAA As IBridgeTrader
-        Private ReadOnly ifaBBxafgWgMWUNfnXsQcwPcDfbK As Dictionary(Of String, Double)
 
         Private Function ExportXMLNode(ByVal xmlDoc As System.Xml.XmlDocument) As System.Xml.XmlNode Implements IBTAccountBalanceInfo.ExportXMLNode
             Dim dblInitialMargin As Double = InitialMargin
@@ -164,11 +162,11 @@ Me.xIoeTDcYzfTvxnPJmmtbdtOggZRT = other.xIoeTDcYzfTvxnPJmmtbdtOggZRT
             modBridgeTraderHelper.XMLCreateAttribute(xmlDoc, PositionNode, "MARGINRATIO", String.Format("{0:0.00}", dblMarginRatio * 100.0R))
             modBridgeTraderHelper.XMLCreateAttribute(xmlDoc, PositionNode, "MARGINCALL", nMarginCallRatio)
 
-            If ifaBBxafgWgMWUNfnXsQcwPcDfbK.Count > 0 Then
-                For Each kvp As KeyValuePair(Of String, Double) In ifaBBxafgWgMWUNfnXsQcwPcDfbK
+            If m_collateral.Count > 0 Then
+                For Each kvp As KeyValuePair(Of String, Double) In m_collateral
                     Dim subNode As System.Xml.XmlNode = modBridgeTraderHelper.XMLCreateNodeElement(xmlDoc, "ITEM")
                     ' The parent must be a CBridgeTrader, or this cast throws.
-                    modBridgeTraderHelper.XMLCreateAttribute(xmlDoc, subNode, "ID", DirectCast(kvsMhQzpapvKPQfZUrEVaMlwbBAA, CBridgeTrader).ZaDILMAazzvlSqJWyVcPNqewInlD(kvp.Key).ID)
+                    modBridgeTraderHelper.XMLCreateAttribute(xmlDoc, subNode, "ID", DirectCast(m_bridgeTrader, CBridgeTrader).Item(kvp.Key).ID)
                     modBridgeTraderHelper.XMLCreateAttribute(xmlDoc, subNode, "VALUE", kvp.Value)
                     PositionNode.AppendChild(subNode)
                 Next
@@ -195,7 +193,7 @@ Me.xIoeTDcYzfTvxnPJmmtbdtOggZRT = other.xIoeTDcYzfTvxnPJmmtbdtOggZRT
             Private m_blnInMaintMarginDeficit As Boolean = False
 
             Public Sub New(ByVal objBalanceInfo As IBTAccountBalanceInfo)
-                Dim objBalance As IgcdnLicsaISuirkPpXNrewYUFYL = DirectCast(objBalanceInfo, IgcdnLicsaISuirkPpXNrewYUFYL)
+                Dim objBalance As AccountBalanceInfo = DirectCast(objBalanceInfo, AccountBalanceInfo)
                 Dim dblDayCashPnL As Double = 0                'day P/L
                 Dim dblOptionValue As Double = 0               'current MTM option value
                 ' Spot day P/L and option values are added on top of this starting figure.
@@ -207,7 +205,7 @@ Me.xIoeTDcYzfTvxnPJmmtbdtOggZRT = other.xIoeTDcYzfTvxnPJmmtbdtOggZRT
                 ' Each filled IBTPosition is converted to IBTOpenPosition as the loop runs. One
                 ' that does not implement it throws, and that exception is not caught here.
                 ' Positions that are neither spot nor option add nothing.
-                For Each objPosition As IBTOpenPosition In (From objPosition2 As IBTPosition In objBalance.TUxJrmYAfhfWebWoxFgWJtYiiFEC Where objPosition2.isFilled)
+                For Each objPosition As IBTOpenPosition In (From objPosition2 As IBTPosition In objBalance.m_positions Where objPosition2.isFilled)
                     Dim dblValue As Double
                     If objPosition.isSpot Then
                         ' After the first failed read, later spots are skipped and the day P/L and
@@ -219,7 +217,7 @@ Me.xIoeTDcYzfTvxnPJmmtbdtOggZRT = other.xIoeTDcYzfTvxnPJmmtbdtOggZRT
                                 dblDayCashPnL += dblValue
                                 dblNetLiquidity += dblValue
                             Catch excep As Exception
-                                DirectCast(objBalance.kvsMhQzpapvKPQfZUrEVaMlwbBAA, CBridgeTrader).fOTrdanwpsYfkjnXIwNlxKjYdmXA("Error calculating the day cash P/L", excep, LogLevel.Critical)
+                                DirectCast(objBalance.m_bridgeTrader, CBridgeTrader).LogException("Error calculating the day cash P/L", excep, LogLevel.Critical)
                                 dblDayCashPnLSet = False
                                 m_dblDayCashPnL = Double.NaN
                                 m_dblNetLiquidity = Double.NaN
@@ -231,7 +229,7 @@ Me.xIoeTDcYzfTvxnPJmmtbdtOggZRT = other.xIoeTDcYzfTvxnPJmmtbdtOggZRT
                             dblOptionValue += dblValue
                             dblNetLiquidity += dblValue
                         Catch excep As Exception
-                            DirectCast(objBalance.kvsMhQzpapvKPQfZUrEVaMlwbBAA, CBridgeTrader).fOTrdanwpsYfkjnXIwNlxKjYdmXA("Error calculating the option value", excep, LogLevel.Critical)
+                            DirectCast(objBalance.m_bridgeTrader, CBridgeTrader).LogException("Error calculating the option value", excep, LogLevel.Critical)
                             dbOptionValue = False
                             m_dblOptionValue = Double.NaN
                             m_dblNetLiquidity = Double.NaN
@@ -239,7 +237,7 @@ Me.xIoeTDcYzfTvxnPJmmtbdtOggZRT = other.xIoeTDcYzfTvxnPJmmtbdtOggZRT
                     End If
                 Next
 
-                nRoundSubscript = objBalance.yFXmgnedsaicpcdEZnsMzQSclGlF
+                nRoundSubscript = objBalance.m_decimals
                 ' These checks read the fields, not the locals. A field is NaN only if a read
                 ' failed in the loop, because its starting value 0 is never NaN. A failed total
                 ' therefore stays NaN instead of being overwritten by the partial sum.
@@ -278,7 +276,7 @@ Me.xIoeTDcYzfTvxnPJmmtbdtOggZRT = other.xIoeTDcYzfTvxnPJmmtbdtOggZRT
 
                     ' This uses the threshold passed from the balance object rather than the
                     ' default 100.
-                    If IsBelowMinMargin(MarginPercent, objBalance.TeOTHCPAregTvgrLWGQovTUXqNTFA) Then
+                    If IsBelowMinMargin(MarginPercent, objBalance.m_marginPercentMaintenance) Then
                         m_blnInMaintMarginDeficit = True
                     End If
 

@@ -1,5 +1,5 @@
 Imports BridgeTraderInterfaces
-Imports MidebexLogger
+Imports ElsymLogger
 Imports System.Xml.Serialization
 Imports Synchronizer
 
@@ -8,9 +8,9 @@ Partial Public Class CBTAccount
 
 #Region "Metodi di comodo"
 
-    Partial Private Class UsyxWHEINKLcTZpoKBtyUWFsiIkBA
+    Partial Private Class COpenPositionsContainer
 #Region "Reset"
-        Public Sub HlSwAITTRrHcFtgafGvHbBnjYALj()
+        Public Sub Clear()
             aXKCyMZyapOrUnONKErCyfilRWQe.Clear()
             uFWhDwzOHEgaaIbuvQJXpVNOlHdFb.Clear()
             kfORVIotHZbgTEdIkAoSKIRnceUQ.Clear()
@@ -34,7 +34,7 @@ Partial Public Class CBTAccount
         ''' <summary>
         ''' Rimuove le posizioni dell'account indicato
         ''' </summary>
-        Public Sub eicYAnMZlFkNheCVYrKohNKAIdPk(ByVal accountNumbers As IEnumerable(Of String), Optional ByVal benchmark As Benchmarker = Nothing)
+        Public Sub RemoveAccounts(ByVal accountNumbers As IEnumerable(Of String), Optional ByVal benchmark As Benchmarker = Nothing)
 
             ' A null account list leaves every index untouched.
             If accountNumbers Is Nothing Then Exit Sub
@@ -53,7 +53,7 @@ Partial Public Class CBTAccount
             ' Matching positions are only collected here and removed after the loop, so the
             ' collection is not modified while it is being enumerated.
             Dim OandPOpen As New List(Of IBTPosition)
-            Dim newGroupPosition As New HashSet(Of CBTAccount.raBfkvIrFbsdRvyUyzevTLBwYWURA)
+            Dim newGroupPosition As New HashSet(Of CBTAccount.CAccountProductKey)
             For Each opos In SlucFRgbGPACBytQvhqnXyNsEzVl
                 If benchmark IsNot Nothing Then benchmark.Mark("decrement getposition")
                 Dim accnum As String = opos.AccountNumber
@@ -76,7 +76,7 @@ Partial Public Class CBTAccount
                         Dim productname As String = opos.Product.Trim
                         ' A set, so an account and product pair shared by several positions is
                         ' removed once from the per-product margin entries.
-                        newGroupPosition.Add(New CBTAccount.raBfkvIrFbsdRvyUyzevTLBwYWURA(accnum, productname))
+                        newGroupPosition.Add(New CBTAccount.CAccountProductKey(accnum, productname))
                         Dim listGroupPositionOPT As List(Of IBTPosition) = Nothing
                         If laNfFkMifGezvCSzVKLtAzCVgdjD.TryGetValue(productname, listGroupPositionOPT) Then
                             listGroupPositionOPT.Remove(opos)
@@ -133,20 +133,20 @@ Partial Public Class CBTAccount
         ''' <summary>
         ''' Rimuove le posizioni dell'account indicato
         ''' </summary>
-        Public Sub tVCdajtBTfRYVnTEUPQNmxOqdiZG(ByVal accountNumber As String, Optional ByVal benchmark As Benchmarker = Nothing)
-            eicYAnMZlFkNheCVYrKohNKAIdPk(New String() {accountNumber}, benchmark)
+        Public Sub RemoveAccount(ByVal accountNumber As String, Optional ByVal benchmark As Benchmarker = Nothing)
+            RemoveAccounts(New String() {accountNumber}, benchmark)
         End Sub
 
 #End Region
 
 #Region "Increment"
-        Public Sub wPcvETXVGaWqHnnptfoKAvhtYtMaA(ByRef position As IBTPosition)
+        Public Sub ImportFromXml(ByRef position As IBTPosition)
 
             ' Throws InvalidCastException if the position is not a CBTPosition.
             Dim p As CBTPosition = DirectCast(position, CBTPosition)
 
             '19/11/2011 - upgrade Cumulo GPT
-            p.BTL = kvsMhQzpapvKPQfZUrEVaMlwbBAA
+            p.BTL = m_bridgeTrader
 
             ' The first position sets the base currency; any later position with a different one
             ' leaves it empty. Example: EUR, EUR gives EUR; EUR, USD gives "".
@@ -175,8 +175,8 @@ Partial Public Class CBTAccount
                 Else
                     ' The first position of a group creates the group position, which takes the
                     ' group order number as its own order number.
-                    GroupPosition = DirectCast(modBridgeTraderHelper.tGHFPCUxZxDzkakzQuXJGUZHbaBsA(modBridgeTraderHelper.SerializeXmlSerializer(position, GetType(CBTOpenPosition), Nothing), GetType(CBTOpenPosition)), IBTOpenPosition)
-                    DirectCast(GroupPosition, CBTOpenPosition).BTL = kvsMhQzpapvKPQfZUrEVaMlwbBAA
+                    GroupPosition = DirectCast(modBridgeTraderHelper.DeserializeXmlSerializer(modBridgeTraderHelper.SerializeXmlSerializer(position, GetType(CBTOpenPosition), Nothing), GetType(CBTOpenPosition)), IBTOpenPosition)
+                    DirectCast(GroupPosition, CBTOpenPosition).BTL = m_bridgeTrader
                     GroupPosition.OrderNumber = position.GroupOrderNumber
 
                     sRdDjWkWfTBWNWBonjhDylINDERaA(position.GroupOrderNumber) = GroupPosition
@@ -216,12 +216,12 @@ Partial Public Class CBTAccount
             'Ma l'opzione può avere più posizioni aperte su uno stesso account, quindi non concatenate.
             modBridgeTraderHelper.AddToCollection(laNfFkMifGezvCSzVKLtAzCVgdjD, productname, position)
 
-            Dim alk As New CBTAccount.raBfkvIrFbsdRvyUyzevTLBwYWURA(position.AccountNumber, productname)
+            Dim alk As New CBTAccount.CAccountProductKey(position.AccountNumber, productname)
 
             ' The account summary and the demo flag come only from the first position seen for the
             ' account.
             If Not Me.oFQQRFClPxbJZKKBWfMfLibATMOV.ContainsKey(position.AccountNumber) Then
-                Me.oFQQRFClPxbJZKKBWfMfLibATMOV.Add(position.AccountNumber, New CBTAccount.YSwmuywrMEbdBtLmaOkNkoTfeiko(p))
+                Me.oFQQRFClPxbJZKKBWfMfLibATMOV.Add(position.AccountNumber, New CBTAccount.BalanceTotals(p))
                 If p.isDemo Then
                     OavruEeNaNcjQFvFztTMHhOjToce.Add(position.AccountNumber)
                 End If
@@ -230,7 +230,7 @@ Partial Public Class CBTAccount
             dHWFmzPlbMWysvjfZHNtjkwTqlzJ.Add(position.AccountNumber)
 
             'Strutture di comodo per notifiche cumulo specifico per prodotto
-            If Not Me.jeIrkyQDsSKfhHtpTLPMOnjUDnjfA.ContainsKey(alk) Then Me.jeIrkyQDsSKfhHtpTLPMOnjUDnjfA.Add(alk, modBridgeTraderHelper.DtbKTJdIhREMczhtGBBwRHKRBdlHA(p.product_margin, 0))
+            If Not Me.jeIrkyQDsSKfhHtpTLPMOnjUDnjfA.ContainsKey(alk) Then Me.jeIrkyQDsSKfhHtpTLPMOnjUDnjfA.Add(alk, modBridgeTraderHelper.ParseDouble(p.product_margin, 0))
 
             modBridgeTraderHelper.AddByAccount(kfORVIotHZbgTEdIkAoSKIRnceUQ, position)
 
@@ -243,7 +243,7 @@ Partial Public Class CBTAccount
         ''' <summary>
         ''' Ritorna informazioni sintetiche per riepiloghi
         ''' </summary>
-        Public Function OTVlgbmjgIKtlxAYgcZhmFkcClem(ByVal accountNumber As String) As IBTAccountBalanceInfo
+        Public Function GetBalanceInfo(ByVal accountNumber As String) As IBTAccountBalanceInfo
             Dim balanceInfo As IBTAccountBalanceInfo = Nothing
             Dim r As IEnumerable(Of IBTPosition) = Nothing
             ' A cached summary is returned as is; adding positions does not refresh it, only
@@ -251,17 +251,17 @@ Partial Public Class CBTAccount
             If yuYdlwhHvGFhquiWciltpSXNEOfs.TryGetValue(accountNumber, balanceInfo) Then
                 Return balanceInfo
             End If
-            r = Me.ipygGsqxJIfZNUNvjaOnISndaCIhA(accountNumber)
+            r = Me.GetPositions(accountNumber)
             ' An account without positions gets a fresh summary on every call and is never cached.
             If r Is Nothing OrElse Not r.Any() Then
-                balanceInfo = New CBTAccount.IgcdnLicsaISuirkPpXNrewYUFYL(Me.kvsMhQzpapvKPQfZUrEVaMlwbBAA, accountNumber)
+                balanceInfo = New CBTAccount.AccountBalanceInfo(Me.m_bridgeTrader, accountNumber)
                 Return balanceInfo
             End If
 
-            Dim t As CBTAccount.YSwmuywrMEbdBtLmaOkNkoTfeiko = Me.eQiyXlXSkBBgbdUodbSWGqTYonCx(accountNumber)
+            Dim t As CBTAccount.BalanceTotals = Me.GetBalanceTotals(accountNumber)
 
 
-            balanceInfo = New CBTAccount.IgcdnLicsaISuirkPpXNrewYUFYL(Me.kvsMhQzpapvKPQfZUrEVaMlwbBAA, r, t)
+            balanceInfo = New CBTAccount.AccountBalanceInfo(Me.m_bridgeTrader, r, t)
 
             yuYdlwhHvGFhquiWciltpSXNEOfs(accountNumber) = balanceInfo
 
@@ -271,15 +271,15 @@ Partial Public Class CBTAccount
         ''' <summary>
         ''' Ritorna le posizioni dell'account indicato
         ''' </summary>
-        Public Function mVNEWAccimsvePkyueNrwDZoMRFK(ByVal accountNumber As String) As UsyxWHEINKLcTZpoKBtyUWFsiIkBA
-            Return Me.mVNEWAccimsvePkyueNrwDZoMRFK(Me.ipygGsqxJIfZNUNvjaOnISndaCIhA(accountNumber))
+        Public Function ForAccount(ByVal accountNumber As String) As COpenPositionsContainer
+            Return Me.ForAccount(Me.GetPositions(accountNumber))
         End Function
 
         ''' <summary>
         ''' Ritorna le posizioni di tutti gli account
         ''' </summary>
-        Public Function mVNEWAccimsvePkyueNrwDZoMRFK() As UsyxWHEINKLcTZpoKBtyUWFsiIkBA
-            Return Me.mVNEWAccimsvePkyueNrwDZoMRFK(DirectCast(Me.uFWhDwzOHEgaaIbuvQJXpVNOlHdFb, IEnumerable(Of IBTPosition)))
+        Public Function ForAccount() As COpenPositionsContainer
+            Return Me.ForAccount(DirectCast(Me.uFWhDwzOHEgaaIbuvQJXpVNOlHdFb, IEnumerable(Of IBTPosition)))
         End Function
 
     End Class

@@ -18,9 +18,9 @@ Partial Public Class CBTAccount
     Private myScheduler As SynchronizerNS.FxBThreadPoolScheduler
     Private mdicPersons As Dictionary(Of String, IBridgeTraderPerson) = New Dictionary(Of String, IBridgeTraderPerson)
 
-    Private mobjOpenPositionsContainer As OpenPositionsData
+    Private mobjOpenPositionsContainer As COpenPositionsContainer
     Private mdtmMaxAccountLastUpdated As Date = New Date(2000, 1, 1, 0, 0, 0)
-    Private mdicClosedPositionsHash As Dictionary(Of String, ClosedDealData) = New Dictionary(Of String, ClosedDealData)
+    Private mdicClosedPositionsHash As Dictionary(Of String, ClosedPositionsContainer) = New Dictionary(Of String, ClosedPositionsContainer)
     Private mdblBridgeCommission As Double = 0
     Private WithEvents m_parentAcct As CBTAccount = Nothing
     Private Const NegativeBalanceMaxValue As Integer = 30
@@ -34,7 +34,7 @@ Partial Public Class CBTAccount
     Public Sub New(ByVal AccountNumber As String, ByRef BTL As IBridgeTrader)
         MyBase.New()
         InitAccount(AccountNumber, BTL)
-        mobjOpenPositionsContainer = New OpenPositionsData(BTL)
+        mobjOpenPositionsContainer = New COpenPositionsContainer(BTL)
         Me.myScheduler = New FxBThreadPoolScheduler("BTL", "Internal Account Collection", New MidebexLogger.StatFactory)
         ' The handlers are attached once, when a top-level account is built.
         AddHandler m_btl.RemotingClient.DealCreated, AddressOf DealFlowUpdate
@@ -95,7 +95,7 @@ Partial Public Class CBTAccount
         End Get
     End Property
 
-    Private ReadOnly Property OpenPositionsContainer() As OpenPositionsData
+    Private ReadOnly Property OpenPositionsContainer() As COpenPositionsContainer
         Get
             If m_parentAcct Is Nothing Then
                 ' A top-level account loads its data lazily on first access. Sub-accounts take the
@@ -104,7 +104,7 @@ Partial Public Class CBTAccount
 
                 Return mobjOpenPositionsContainer
             Else
-                Dim parentData As OpenPositionsData = m_parentAcct.OpenPositionsContainer
+                Dim parentData As COpenPositionsContainer = m_parentAcct.OpenPositionsContainer
                 If parentData Is Nothing Then
                     Return Nothing
                 End If
@@ -184,7 +184,7 @@ Partial Public Class CBTAccount
     End Property
 #End Region
 #Region "Re-Structured Code"
-    Private ReadOnly Property ClosedPositionsHash() As Dictionary(Of String, ClosedDealData)
+    Private ReadOnly Property ClosedPositionsHash() As Dictionary(Of String, ClosedPositionsContainer)
         Get
             If m_parentAcct Is Nothing Then
                 Return mdicClosedPositionsHash
@@ -197,23 +197,23 @@ Partial Public Class CBTAccount
     End Property
     Private ReadOnly Property ClosedPositions_Positions(ByVal dealID As String) As List(Of IBTPosition)
         Get
-            Dim positionsHash As Dictionary(Of String, ClosedDealData) = ClosedPositionsHash
-            Dim dealContainer As ClosedDealData = Nothing
+            Dim positionsHash As Dictionary(Of String, ClosedPositionsContainer) = ClosedPositionsHash
+            Dim dealContainer As ClosedPositionsContainer = Nothing
             ' The dictionary lock covers only the lookup. The deal's positions are locked
             ' separately afterwards, so both locks are never held at once.
             SyncLock CType(positionsHash, ICollection).SyncRoot
                 positionsHash.TryGetValue(dealID, dealContainer)
             End SyncLock
             If dealContainer IsNot Nothing Then
-                SyncLock dealContainer.PositionsData.LockObject
+                SyncLock dealContainer.Positions.LockObject
                     Dim positionsLists As IEnumerable(Of IBTPosition) = Nothing
                     'Exists in Active
                     If Me.m_parentAcct Is Nothing Then
-                        positionsLists = dealContainer.PositionsData.GetAllPositions()
+                        positionsLists = dealContainer.Positions.GetAllPositions()
                     Else
                         ' A sub-account gets only the positions for its own account numbers, not
                         ' every position in the deal.
-                        positionsLists = dealContainer.PositionsData.GetPositions(GetAccountNumbers())
+                        positionsLists = dealContainer.Positions.GetPositions(Accounts)
                     End If
                     If positionsLists IsNot Nothing Then
                         ' A fresh list is returned, so it stays valid after the lock is released.
@@ -230,7 +230,7 @@ Partial Public Class CBTAccount
             ' Any failure, including malformed XML, is caught and dropped, so a bad notice never
             ' reaches the remoting event source.
             Try
-                Dim objData As XmlPositions = CType(DeserializeXml(xmlData, GetType(XmlPositions)), XmlPositions)
+                Dim objData As XmlPositions = CType(DeserializeXmlSerializer(xmlData, GetType(XmlPositions)), XmlPositions)
 
                 Dim blnFound As Boolean = False
                 If objData.Rows.Count > 0 Then

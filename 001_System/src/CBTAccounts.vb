@@ -28,8 +28,8 @@ Public Class CBTAccounts
                 ' On a miss, an account whose Matches accepts the number is copied; with several
                 ' matches the last one wins.
                 For Each account As CBTAccount In mAccounts.Values
-                    If account.Matches(accountNumber) Then
-                        ret = New CBTAccount(accountNumber, account)
+                    If account.IsOwnAccount(accountNumber) Then
+                        ret = New CBTAccount(accountNumber, CType(account, IBTAccount))
                     End If
                 Next
                 'this account doesn't exist.

@@ -33,7 +33,7 @@
     End Property
 
     <System.Xml.Serialization.XmlIgnore()> _
-    Protected Overrides ReadOnly Property PnL() As Double
+    Protected Overrides ReadOnly Property PnL() As Double Implements BridgeTraderInterfaces.IBTOpenPosition.PnL
         Get
             Return HypotheticalPnL(Offset)
         End Get
@@ -58,6 +58,23 @@
 
 #Region "Methods"
     ''' <summary>
+    ''' What-if position for a new open order, filled at openPrice unless the order asks a price.
+    ''' </summary>
+    Friend Sub InitFromOrder(ByVal order As BridgeTraderInterfaces.IOrderOpen, ByVal btl As BridgeTraderInterfaces.IBridgeTrader, ByVal product As String, ByVal orderDate As Date, ByVal factor As Double, ByVal settings As String, ByVal samValue As Double, ByVal openPrice As Double)
+        ImportOpenOrder(order, btl, product, orderDate, 1, btl.BaseCurrency, samValue, openPrice)
+        m_dblFactor = factor
+        If Not order.RequestedPrice.HasValue Then Filled = openPrice
+    End Sub
+
+    ''' <summary>
+    ''' What-if position for a close order of a stored position.
+    ''' </summary>
+    Friend Sub InitFromClose(ByVal order As BridgeTraderInterfaces.IOrderClose, ByVal position As BridgeTraderInterfaces.IBTOpenPosition, ByVal btl As BridgeTraderInterfaces.IBridgeTrader, ByVal orderDate As Date, ByVal factor As Double, ByVal settings As String)
+        ImportOpenOrder(order, position, btl, orderDate, position.OffsetExchangeRate(), position.BaseCurrency)
+        m_dblFactor = factor
+    End Sub
+
+    ''' <summary>
     ''' Non-transactions return 0 and closing trades return their Filled price. Spot and forward
     ''' read company prices, cached after the first fetch. Options read the quoted price rounded to
     ''' the symbol's decimal places. Any failure is rethrown wrapping the original exception.
@@ -74,7 +91,7 @@
                 Else
                     ' Reading OptionQuote fills m_option, which the next line reads directly.
                     If OptionQuote Is Nothing Then Throw New Exception("")
-                    dblPrice = modBridgeTraderHelper.Round(m_option.PriceData(priceType), CType(BTL, CBridgeTrader).GetSymbol(Product).DecimalPlaces)
+                    dblPrice = modBridgeTraderHelper.Round(m_option.PriceData(priceType), CType(BTL, CBridgeTrader).Item(Product).DecimalPlaces)
                 End If
             Catch ex As Exception
                 Dim strType As String = ""
@@ -187,8 +204,8 @@
         If isSpot Then
             dblValue = Me(Change(OffsetValue), OffsetExchangeRate(), Quantity)
         Else
-            ' For non-spot positions, the sign of CalculateValue's result is flipped.
-            dblValue = -1 * CalculateValue(OffsetValue, OffsetExchangeRate(), Quantity)
+            ' For non-spot positions, the sign of SpotOpenValue's result is flipped.
+            dblValue = -1 * SpotOpenValue(OffsetValue, OffsetExchangeRate(), Quantity)
         End If
         Return dblValue
     End Function
@@ -246,14 +263,14 @@
             Dim dblFilled As Double = Filled
             ' A closing trade measures change from the fill price of the position it closes.
             If isClose Then dblFilled = CType(PositionBeingClosed, BridgeTraderInterfaces.IBTPosition).Filled
-            Return CalculateChange(dblFilled, OffsetValue)
+            Return GetPriceChange(dblFilled, OffsetValue)
         End Get
     End Property
 
     ''' <summary>
     ''' Buys are valued at Bid and sells at Ask, the side each would close against.
     ''' </summary>
-    Public ReadOnly Property Offset() As Double
+    Public ReadOnly Property Offset() As Double Implements BridgeTraderInterfaces.IBTOpenPosition.Offset
         Get
             Dim dblOffset As Double
             If isBuy Then
@@ -265,7 +282,7 @@
         End Get
     End Property
 
-    Public ReadOnly Property DayCashPnL() As Double
+    Public ReadOnly Property DayCashPnL() As Double Implements BridgeTraderInterfaces.IBTOpenPosition.DayCashPnL
         Get
             ' Value is taken at Offset, less the stored rollover contribution.
             Return Me.Value - RolloverContribution

@@ -44,6 +44,10 @@ Public Class CBTPerson
         End Get
     End Property
 
+    Private Function DefaultCommission(ByVal commType As BridgeTraderCommissionType) As Double Implements IBridgeTraderPerson.DefaultCommission
+        Return Fee
+    End Function
+
     Private ReadOnly Property Clerk() As String Implements IBridgeTraderPerson.Clerk
         Get
             Return GetAttributeValue(m_xdoc, CLERK_ATTrib)

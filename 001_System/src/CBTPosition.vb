@@ -1,4 +1,4 @@
-Imports MidebexLogger
+Imports ElsymLogger
 Imports BridgeTraderInterfaces
 Imports FxBPrices
 Imports fxBPricesRemote
@@ -301,7 +301,7 @@ Imports System.ComponentModel
 
 	Public Property GroupLimitOrderNumber() As Long Implements IBTPosition.GroupLimitOrderNumber
 		Get
-			Return modBridgeTraderHelper.ToLongValue(grpLimitOrderNumber)
+			Return modBridgeTraderHelper.ParseLong(grpLimitOrderNumber)
 		End Get
 		Set(ByVal Value As Long)
 			grpLimitOrderNumber = Value
@@ -320,7 +320,7 @@ Imports System.ComponentModel
 
 	Public Property GroupStopOrderNumber() As Long Implements IBTPosition.GroupStopOrderNumber
 		Get
-			Return modBridgeTraderHelper.ToLongValue(grpStpOrderNumber)
+			Return modBridgeTraderHelper.ParseLong(grpStpOrderNumber)
 		End Get
 		Set(ByVal Value As Long)
 			grpStpOrderNumber = Value
@@ -441,7 +441,7 @@ Imports System.ComponentModel
 
 	Public Property LimitOrderNumber() As Long Implements IBTPosition.LimitOrderNumber
 		Get
-			Return modBridgeTraderHelper.ToLongValue(lmtOrderNumber)
+			Return modBridgeTraderHelper.ParseLong(lmtOrderNumber)
 		End Get
 		Set(ByVal Value As Long)
 			lmtOrderNumber = Value
@@ -460,20 +460,20 @@ Imports System.ComponentModel
 
 	Public Property LimitRequestedPrice() As Double Implements IBTPosition.LimitRequestedPrice
 		Get
-			Return modBridgeTraderHelper.ToDoubleValue(lmtRequestedPrice, 0)
+			Return modBridgeTraderHelper.ParseDouble(lmtRequestedPrice, 0)
 		End Get
 		Set(ByVal Value As Double)
-			lmtRequestedPrice = modBridgeTraderHelper.ToStringValue(Value, 0)
+			lmtRequestedPrice = modBridgeTraderHelper.FormatNullableDouble(Value, 0)
 		End Set
 	End Property
 
 	Public Property LimitTimeInForce() As BridgeTraderTimeInForce Implements IBTPosition.LimitTimeInForce
 		Get
-			If Not IsNumeric(lmtPosType) Then Return modBridgeTraderHelper.ToTimeInForce(lmtPosType)
-			Return modBridgeTraderHelper.ToTimeInForce(CType(CInt(lmtPosType), BridgeTraderPositionType))
+			If Not IsNumeric(lmtPosType) Then Return modBridgeTraderHelper.BridgeTraderTimeInForce_From_PositionType(lmtPosType)
+			Return modBridgeTraderHelper.BridgeTraderTimeInForce_From_PositionType(CType(CInt(lmtPosType), BridgeTraderPositionType))
 		End Get
 		Set(ByVal Value As BridgeTraderTimeInForce)
-			lmtPosType = modBridgeTraderHelper.ToPositionType(BridgeTraderOrderType.Limit, Value).ToString
+			lmtPosType = modBridgeTraderHelper.BridgeTraderPositionType_From_OrderType_TimeInForce(BridgeTraderOrderType.Limit, Value).ToString
 		End Set
 	End Property
 
@@ -524,11 +524,11 @@ Imports System.ComponentModel
 		Get
 			' The stored trade_type is one less than BridgeTraderPositionType. CInt throws here on
 			' non-numeric text, while TimeInForce returns -1 instead.
-			Return modBridgeTraderHelper.ToOrderType(CType(CInt(trade_type) + 1, BridgeTraderPositionType))
+			Return modBridgeTraderHelper.BridgeTraderOrderType_From_PositionType(CType(CInt(trade_type) + 1, BridgeTraderPositionType))
 		End Get
 		Set(ByVal Value As BridgeTraderOrderType)
 			' The current TimeInForce is kept when the order type changes.
-			trade_type = (modBridgeTraderHelper.ToPositionType(Value, TimeInForce) - 1).ToString
+			trade_type = (modBridgeTraderHelper.BridgeTraderPositionType_From_OrderType_TimeInForce(Value, TimeInForce) - 1).ToString
 		End Set
 	End Property
 
@@ -576,16 +576,16 @@ Imports System.ComponentModel
 		Get
 			' An empty string means no price (Nothing), which is kept distinct from 0.
 			If String.IsNullOrEmpty(reqPriceStr) Then Return Nothing
-			Return modBridgeTraderHelper.ToDoubleValue(reqPriceStr, 0)
+			Return modBridgeTraderHelper.ParseDouble(reqPriceStr, 0)
 		End Get
 		Set(ByVal Value As Double?)
-			reqPriceStr = modBridgeTraderHelper.ToStringValue(Value, 0)
+			reqPriceStr = modBridgeTraderHelper.FormatNullableDouble(Value, 0)
 		End Set
 	End Property
 
 	Public Property StopOrderNumber() As Long Implements IBTPosition.StopOrderNumber
 		Get
-			Return modBridgeTraderHelper.ToLongValue(stpOrderNumber)
+			Return modBridgeTraderHelper.ParseLong(stpOrderNumber)
 		End Get
 		Set(ByVal Value As Long)
 			stpOrderNumber = Value
@@ -604,20 +604,20 @@ Imports System.ComponentModel
 
 	Public Property StopRequestedPrice() As Double Implements IBTPosition.StopRequestedPrice
 		Get
-			Return modBridgeTraderHelper.ToDoubleValue(stpRequestedPrice, 0)
+			Return modBridgeTraderHelper.ParseDouble(stpRequestedPrice, 0)
 		End Get
 		Set(ByVal Value As Double)
-			stpRequestedPrice = modBridgeTraderHelper.ToStringValue(Value, 0)
+			stpRequestedPrice = modBridgeTraderHelper.FormatNullableDouble(Value, 0)
 		End Set
 	End Property
 
 	Public Property StopTimeInForce() As BridgeTraderTimeInForce Implements IBTPosition.StopTimeInForce
 		Get
-			If Not IsNumeric(stopPosType) Then Return modBridgeTraderHelper.ToTimeInForce(stopPosType)
-			Return modBridgeTraderHelper.ToTimeInForce(CType(CInt(stopPosType), BridgeTraderPositionType))
+			If Not IsNumeric(stopPosType) Then Return modBridgeTraderHelper.BridgeTraderTimeInForce_From_PositionType(stopPosType)
+			Return modBridgeTraderHelper.BridgeTraderTimeInForce_From_PositionType(CType(CInt(stopPosType), BridgeTraderPositionType))
 		End Get
 		Set(ByVal Value As BridgeTraderTimeInForce)
-			stopPosType = modBridgeTraderHelper.ToPositionType(BridgeTraderOrderType.Stop, Value).ToString
+			stopPosType = modBridgeTraderHelper.BridgeTraderPositionType_From_OrderType_TimeInForce(BridgeTraderOrderType.Stop, Value).ToString
 		End Set
 	End Property
 
@@ -665,12 +665,12 @@ Imports System.ComponentModel
 	Public Property TimeInForce() As BridgeTraderTimeInForce Implements IBTPosition.TimeInForce
 		Get
 			If Not IsNumeric(trade_type) Then Return CType(-1, BridgeTraderTimeInForce)
-			Return modBridgeTraderHelper.ToTimeInForce(CType(CInt(trade_type) + 1, BridgeTraderPositionType))
+			Return modBridgeTraderHelper.BridgeTraderTimeInForce_From_PositionType(CType(CInt(trade_type) + 1, BridgeTraderPositionType))
 		End Get
 		Set(ByVal Value As BridgeTraderTimeInForce)
 			' Each setter rebuilds trade_type from the other property's current value, so setting
 			' one keeps the other.
-			trade_type = (modBridgeTraderHelper.ToPositionType(OrderType, Value) - 1).ToString
+			trade_type = (modBridgeTraderHelper.BridgeTraderPositionType_From_OrderType_TimeInForce(OrderType, Value) - 1).ToString
 		End Set
 	End Property
 
@@ -685,10 +685,10 @@ Imports System.ComponentModel
 	''' Multiplier set on an LP by LP basis.
 	''' If no multiplier is set, the value is 1.
 	''' </summary>
-	Public ReadOnly Property Multiplier() As Double
+	Public ReadOnly Property Multiplier() As Double Implements IBTPosition.Multiplier
 		Get
 			' Non-numeric or missing text defaults to 1.
-			If IsNumeric(multiplierStr) Then Return modBridgeTraderHelper.ToDoubleValue(multiplierStr, 0)
+			If IsNumeric(multiplierStr) Then Return modBridgeTraderHelper.ParseDouble(multiplierStr, 0)
 			Return 1
 		End Get
 	End Property
@@ -741,7 +741,7 @@ Imports System.ComponentModel
 		Me.OrderDate = OrderDate
 		Me.ReferenceOrder = OrderClose
 		Me.Product = OpenOrder.Product
-		Me.trade_type = modBridgeTraderHelper.ToPositionType(OrderClose.OrderType, OrderClose.TimeInForce).ToString
+		Me.trade_type = modBridgeTraderHelper.BridgeTraderPositionType_From_OrderType_TimeInForce(OrderClose.OrderType, OrderClose.TimeInForce).ToString
 		' The closing order takes the opposite side of the position it closes.
 		If OpenOrder.isBuy Then
 			buyInd = "SELL"
@@ -785,7 +785,7 @@ Imports System.ComponentModel
 		Dim sym As String
 		' BTL must be a CBridgeTrader, whose default indexer maps the order symbol to the product
 		' code.
-		sym = DirectCast(BTL, CBridgeTrader)(OpenOrder.Symbol)
+		sym = DirectCast(BTL, CBridgeTrader)(OpenOrder.Symbol).SymbolLongName
 		Me.ImportOpenOrder(OpenOrder, BTL, sym, OrderDate, ExchangeRate, TransactionCurrency, ContractSize, UnderlyingSpotPrice)
 	End Sub
 
@@ -827,7 +827,7 @@ Imports System.ComponentModel
 		' A value of 1 marks this as an open (isOpen).
 		Me.openind = "1"
 		Me.Product = product
-		Me.trade_type = (modBridgeTraderHelper.ToPositionType(OpenOrder.OrderType, OpenOrder.TimeInForce).ToString)
+		Me.trade_type = (modBridgeTraderHelper.BridgeTraderPositionType_From_OrderType_TimeInForce(OpenOrder.OrderType, OpenOrder.TimeInForce).ToString)
 	End Sub
 
 	''' <summary>
@@ -867,7 +867,7 @@ Imports System.ComponentModel
 	''' <summary>
 	''' This is not actually the base currency of the product, but rather the currency in which the opening value was converted to USD
 	''' </summary>
-	Public ReadOnly Property BaseCurrency As String
+	Public ReadOnly Property BaseCurrency As String Implements IBTPosition.BaseCurrency
 		Get
 			Return value_currency
 		End Get
@@ -898,7 +898,7 @@ Imports System.ComponentModel
 			Return dblTmp
 		End Get
 		Set(ByVal Value As Double)
-			lp_filled = modBridgeTraderHelper.ToStringValue(Value, 0)
+			lp_filled = modBridgeTraderHelper.FormatNullableDouble(Value, 0)
 		End Set
 	End Property
 
@@ -925,11 +925,11 @@ Imports System.ComponentModel
 			' This requires BTL to be a CBridgeTrader. Cost, Fees and PnL all round through here,
 			' so BTL must be set before they are read, including after XML deserialization, which
 			' skips it.
-			Return DirectCast(m_btl, CBridgeTrader).GetCashRoundingLength(BaseCurrency)
+			Return DirectCast(m_btl, CBridgeTrader).GetCurrencyDecimals(BaseCurrency)
 		End Get
 	End Property
 
-	Protected Overridable ReadOnly Property PnL() As Double
+	Protected Overridable ReadOnly Property PnL() As Double Implements IBTPosition.PnL
 		Get
 			Dim r As Double = 0
 

@@ -9,28 +9,20 @@ Partial Public Class CBridgeTrader
     Implements IDisposable
     Implements IBTConnector
 
-    Private PVDvTokOyeSpneDvDLkeZfGfFTln As System.Xml.XmlDocument
-    Private nHftASkVFREZSSkJwCaUJXcywOqq As String
     Private hojAeHDkBSGgRHnTaWfUdkrwDMCfb As Integer
     Private sEIgERDirLqYBmfJKpMuaxKNfiwXA As Boolean
-    Private yAHJgPakRVCECDBfhGBFhgrVdnlxA As BridgeTraderInterfaces.IReportCategoryCollection
     Private PSXBiHOBzqRpWqfnYpsNKPIlMUdr As Integer
-    Private vFGaYXHRsfkspzZrWhXlyyzXCsEB As String
-    Private ffBSkzBnfHMPGJisDQlfWrMVcxWc As BridgeTraderInterfaces.IBridgeTraderLocale()
-    Private ocpYgimnmfKIZjGkBduxLsQsAoYk As MidebexLogger.ThreadLogger
     Private ObPudsCvzXaRlDPaJDteGZBRGmUOA As FxBPricesInterfaces.ISymbolCollection
-    Private wjVXPHVYveMUiOCETvdCXwFMNKtx As FxBPricesInterfaces.IFxBPricesRemote2
-    Private XZuDlStnipfwEIryCJrhMaXBdiuS As IBTConnector
 
     Private ReadOnly Property ChatURL() As String Implements IBridgeTrader.ChatURL
         Get
-            Return modBridgeTraderHelper.JKRYWyXolQaCsBXHQzqHtPAOcAni(Me.PVDvTokOyeSpneDvDLkeZfGfFTln, modBridgeTraderHelper.WqJFDjWJXjQBxvkfUUbkxuSEhhSR)
+            Return GetConfValue(m_xmlResponses, ChatURLTag)
         End Get
     End Property
 
     Private ReadOnly Property ChatSupportID() As String Implements IBridgeTrader.ChatSupportID
         Get
-            Return modBridgeTraderHelper.JKRYWyXolQaCsBXHQzqHtPAOcAni(Me.PVDvTokOyeSpneDvDLkeZfGfFTln, modBridgeTraderHelper.djHyNrCvUWmOvHvKZggAaaSaEMaF)
+            Return GetConfValue(m_xmlResponses, ChatSupportIDTag)
         End Get
     End Property
 
@@ -39,9 +31,9 @@ Partial Public Class CBridgeTrader
             ' The result always has at least one slot, so it holds Nothing when neither pricing
             ' server is set. A lone second server moves into slot 0 rather than leaving a gap.
             Dim servers(0) As String
-            Dim server As String = modBridgeTraderHelper.JKRYWyXolQaCsBXHQzqHtPAOcAni(Me.PVDvTokOyeSpneDvDLkeZfGfFTln, modBridgeTraderHelper.HHNouCiGfPAiAHsHEbODaShTOOeS)
+            Dim server As String = GetConfValue(m_xmlResponses, PricingServerTag)
             If Len(server) > 0 Then servers(0) = server
-            server = modBridgeTraderHelper.JKRYWyXolQaCsBXHQzqHtPAOcAni(Me.PVDvTokOyeSpneDvDLkeZfGfFTln, modBridgeTraderHelper.HxeBUTBDEGcInAqbAdnEdtDAfnmUb)
+            server = GetConfValue(m_xmlResponses, PricingServer2Tag)
             If Len(server) > 0 Then
                 If Len(servers(0)) > 0 Then
                     ReDim Preserve servers(1)
@@ -56,42 +48,42 @@ Partial Public Class CBridgeTrader
 
     Private ReadOnly Property ReportCategories() As BridgeTraderInterfaces.IReportCategoryCollection Implements IBridgeTrader.ReportCategories
         Get
-            Return Me.yAHJgPakRVCECDBfhGBFhgrVdnlxA
+            Return m_ReportCategories
         End Get
     End Property
 
     Private ReadOnly Property ServerVersion() As String Implements IBridgeTrader.ServerVersion
         Get
-            Return Me.vFGaYXHRsfkspzZrWhXlyyzXCsEB
+            Return m_strServerVersion
         End Get
     End Property
 
     Private ReadOnly Property SessionID() As String Implements IBridgeTrader.SessionID
         Get
-            Return modBridgeTraderHelper.JKRYWyXolQaCsBXHQzqHtPAOcAni(Me.PVDvTokOyeSpneDvDLkeZfGfFTln, modBridgeTraderHelper.TtrrPYPwROulkbqcJFitzXPsPJjI)
+            Return GetConfValue(m_xmlResponses, BTRSessionKey)
         End Get
     End Property
 
     Private ReadOnly Property SiteName() As String Implements IBridgeTrader.SiteName
         Get
-            Return modBridgeTraderHelper.JKRYWyXolQaCsBXHQzqHtPAOcAni(Me.PVDvTokOyeSpneDvDLkeZfGfFTln, modBridgeTraderHelper.jkbJRNBpghhopeSHmwXGjvyZHvuQA)
+            Return GetConfValue(m_xmlResponses, SiteNameTag)
         End Get
     End Property
 
     Private ReadOnly Property SiteURL() As String Implements IBridgeTrader.SiteURL
         Get
-            Dim url As String = modBridgeTraderHelper.JKRYWyXolQaCsBXHQzqHtPAOcAni(Me.PVDvTokOyeSpneDvDLkeZfGfFTln, modBridgeTraderHelper.rwQmpmdPcRYJAjHwHwsTHdViEYkE)
+            Dim url As String = GetConfValue(m_xmlResponses, SiteURLTag)
             ' The stored value is used only when the setting is empty. At most one trailing
             ' character is trimmed after that.
-            If Len(url) = 0 Then url = Me.nHftASkVFREZSSkJwCaUJXcywOqq
-            If Right(url, 1) = "<unreadable>" Then url = Left(url, Len(url) - 1)
+            If Len(url) = 0 Then url = m_siteURL
+            If Right(url, 1) = "/" Then url = Left(url, Len(url) - 1)
             Return url
         End Get
     End Property
 
     Private ReadOnly Property SupportedLocales() As BridgeTraderInterfaces.IBridgeTraderLocale() Implements IBridgeTrader.SupportedLocales
         Get
-            Return Me.ffBSkzBnfHMPGJisDQlfWrMVcxWc
+            Return m_locales
         End Get
     End Property
 
@@ -117,37 +109,37 @@ Partial Public Class CBridgeTrader
         Get
             ' A missing setting reads as 0. The number is cast to the enum without checking its
             ' range.
-            Return CType(modBridgeTraderHelper.pqzEmFCdbHKvMJECTExqcFdgcdAVb(Me.PVDvTokOyeSpneDvDLkeZfGfFTln, modBridgeTraderHelper.zxBKyBpzDXRQgcATUITtlGLSBcUA, 0), BridgeTraderInterfaces.BridgeTraderTraderTypes)
+            Return CType(GetIntConfValue(m_xmlResponses, TraderTypeTag, 0), BridgeTraderInterfaces.BridgeTraderTraderTypes)
         End Get
     End Property
 
     Private ReadOnly Property UseExchangeRate() As Boolean Implements IBridgeTrader.UseExchangeRate
         Get
-            Return modBridgeTraderHelper.xYlLJmyOsIecPDLXGhnhqsxhapHo(Me.PVDvTokOyeSpneDvDLkeZfGfFTln, modBridgeTraderHelper.QvdjsDMPTrsBomOTZNVsRuEZbazJ, False)
+            Return GetBoolConfValue(m_xmlResponses, UseExchangeRateTag, False)
         End Get
     End Property
 
     Private ReadOnly Property UserID() As String Implements IBridgeTrader.UserID
         Get
-            Return modBridgeTraderHelper.JKRYWyXolQaCsBXHQzqHtPAOcAni(Me.PVDvTokOyeSpneDvDLkeZfGfFTln, modBridgeTraderHelper.jDCIMtkHxwBFGxkcUpJlBSojMOsDB)
+            Return GetConfValue(m_xmlResponses, BTRUserKey)
         End Get
     End Property
 
     Private ReadOnly Property OptionsWorksURL() As String Implements IBridgeTrader.OptionsWorksURL
         Get
-            Return modBridgeTraderHelper.JKRYWyXolQaCsBXHQzqHtPAOcAni(Me.PVDvTokOyeSpneDvDLkeZfGfFTln, modBridgeTraderHelper.xkvenHwXPqfFJJtCCbawEZTrxTbl)
+            Return GetConfValue(m_xmlResponses, OptionsWorksURLTag)
         End Get
     End Property
 
     Private ReadOnly Property OptionsWorksName() As String Implements IBridgeTrader.OptionsWorksName
         Get
-            Return modBridgeTraderHelper.JKRYWyXolQaCsBXHQzqHtPAOcAni(Me.PVDvTokOyeSpneDvDLkeZfGfFTln, modBridgeTraderHelper.SfVGxBqdHJDhpKSYJMvmvVrNHyvmA)
+            Return GetConfValue(m_xmlResponses, OptionsWorksNameTag)
         End Get
     End Property
 
     Friend ReadOnly Property PricesRemote() As FxBPricesInterfaces.IFxBPricesRemote2
         Get
-            Return Me.wjVXPHVYveMUiOCETvdCXwFMNKtx
+            Return Me.m_PricesRemote
         End Get
     End Property
 
@@ -169,7 +161,7 @@ Partial Public Class CBridgeTrader
             ' cached, so the next call fetches again.
             If Me.ObPudsCvzXaRlDPaJDteGZBRGmUOA Is Nothing Then
                 Try
-                    Me.ObPudsCvzXaRlDPaJDteGZBRGmUOA = Me.XZuDlStnipfwEIryCJrhMaXBdiuS.GetAllSymbols
+                    Me.ObPudsCvzXaRlDPaJDteGZBRGmUOA = m_BTConnector.GetAllSymbols
                 Catch ex As Exception
                     Throw New Exception("Can not obtain symbols from Bridge Trader. Check connectivity to BT", ex)
                 End Try
@@ -197,45 +189,45 @@ Partial Public Class CBridgeTrader
     Private Function ConfigureFxBRemote() As FxBPricesInterfaces.IFxBPricesRemote2 Implements IBridgeTrader.ConfigureFxBRemote
         ''''''''''''''''''''
         ' Configures FxB Remote
-        If Me.wjVXPHVYveMUiOCETvdCXwFMNKtx Is Nothing Then
+        If Me.m_PricesRemote Is Nothing Then
             ' The remote is built only once. It is built only when at least one pricing server is
             ' set; otherwise Nothing is returned and a later call tries again.
-            If Len(modBridgeTraderHelper.JKRYWyXolQaCsBXHQzqHtPAOcAni(Me.PVDvTokOyeSpneDvDLkeZfGfFTln, modBridgeTraderHelper.HHNouCiGfPAiAHsHEbODaShTOOeS)) > 0 Or _
-               Len(modBridgeTraderHelper.JKRYWyXolQaCsBXHQzqHtPAOcAni(Me.PVDvTokOyeSpneDvDLkeZfGfFTln, modBridgeTraderHelper.HxeBUTBDEGcInAqbAdnEdtDAfnmUb)) > 0 Then
+            If Len(GetConfValue(m_xmlResponses, PricingServerTag)) > 0 Or _
+               Len(GetConfValue(m_xmlResponses, PricingServer2Tag)) > 0 Then
                 ' 30 * 10000 passes 300000. This object also serves as the connector for the
                 ' remote.
-                Me.wjVXPHVYveMUiOCETvdCXwFMNKtx = New FxBPrices.CPricesRemote(Me.getPricingServers, 30 * 10000, Me, Me.Calendar)
+                Me.m_PricesRemote = New FxBPrices.CPricesRemote(Me.getPricingServers, 30 * 10000, Me, Me.Calendar)
                 ''''''''''''''''''''
                 ' Hook functions
-                Me.IBridgeTrader_ConfigureFxBRemoteByRef(Me.wjVXPHVYveMUiOCETvdCXwFMNKtx)
+                Me.IBridgeTrader_ConfigureFxBRemoteByRef(Me.m_PricesRemote)
             End If
         End If
-        Return Me.wjVXPHVYveMUiOCETvdCXwFMNKtx
+        Return Me.m_PricesRemote
     End Function
 
     Public Function getPricingServers() As System.Collections.Generic.List(Of System.Uri)
-        Dim PricingServer As String = modBridgeTraderHelper.JKRYWyXolQaCsBXHQzqHtPAOcAni(Me.PVDvTokOyeSpneDvDLkeZfGfFTln, modBridgeTraderHelper.HHNouCiGfPAiAHsHEbODaShTOOeS)
-        Dim PricingServer2 As String = modBridgeTraderHelper.JKRYWyXolQaCsBXHQzqHtPAOcAni(Me.PVDvTokOyeSpneDvDLkeZfGfFTln, modBridgeTraderHelper.HxeBUTBDEGcInAqbAdnEdtDAfnmUb)
-        Dim DirectRatesKey As String = modBridgeTraderHelper.JKRYWyXolQaCsBXHQzqHtPAOcAni(Me.PVDvTokOyeSpneDvDLkeZfGfFTln, modBridgeTraderHelper.JuQdjoFVKxmuDErBjhDQyrMTAYelb)
-        Dim DirectRatesKey2 As String = modBridgeTraderHelper.JKRYWyXolQaCsBXHQzqHtPAOcAni(Me.PVDvTokOyeSpneDvDLkeZfGfFTln, modBridgeTraderHelper.MFYqvqBXnWBkDSQdiHALCYJISevKA)
+        Dim PricingServer As String = GetConfValue(m_xmlResponses, PricingServerTag)
+        Dim PricingServer2 As String = GetConfValue(m_xmlResponses, PricingServer2Tag)
+        Dim DirectRatesKey As String = GetConfValue(m_xmlResponses, DirectRatesKeyTag)
+        Dim DirectRatesKey2 As String = GetConfValue(m_xmlResponses, DirectRatesKey2Tag)
         Dim res As New List(Of Uri)
         Dim server As Uri = Nothing
         ' An address that does not parse is skipped. The list can hold zero, one or two entries,
         ' always with the first server ahead of the second.
-        If Uri.TryCreate("/" & PricingServer & "/scripts/fxb/" & DirectRatesKey & "/fxbprices", UriKind.Absolute, server) Then res.Add(server)
+        If Uri.TryCreate("tcp://" & PricingServer & "/scripts/fxb/" & DirectRatesKey & "/fxbprices", UriKind.Absolute, server) Then res.Add(server)
         server = Nothing
-        If Uri.TryCreate("/" & PricingServer2 & "/scripts/fxb/" & DirectRatesKey2 & "/fxbprices", UriKind.Absolute, server) Then res.Add(server)
+        If Uri.TryCreate("tcp://" & PricingServer2 & "/scripts/fxb/" & DirectRatesKey2 & "/fxbprices", UriKind.Absolute, server) Then res.Add(server)
         Return res
     End Function
 
     Private Sub IBridgeTrader_ConfigureFxBRemoteByRef(ByRef FxBRemote As IFxBPricesRemote2) Implements IBridgeTrader.ConfigureFxBRemoteByRef
         ' The flag is read again from the settings on every call, so a reconfigured remote gets
         ' the current value.
-        _asisms = modBridgeTraderHelper.xYlLJmyOsIecPDLXGhnhqsxhapHo(Me.PVDvTokOyeSpneDvDLkeZfGfFTln, modBridgeTraderHelper.YGCXJKRtlbTidkAxJHvViNbWXUBB, False)
+        _asisms = GetBoolConfValue(m_xmlResponses, AskAboveBidIsMinimumSpreadTag, False)
         If Not (FxBRemote Is Nothing) Then
             ' The remote must actually be a CPricesRemote. Any other implementation of the
             ' interface fails this cast.
-            CType(CType(FxBRemote, FxBPrices.CPricesRemote), FxBRemotingClient.FxBRemotingClient).ExternalLogger = Me.ocpYgimnmfKIZjGkBduxLsQsAoYk
+            CType(CType(FxBRemote, FxBPrices.CPricesRemote), FxBRemotingClient.FxBRemotingClient).ExternalLogger = mLogger
             With CType(FxBRemote, FxBPrices.CPricesRemote)
                 .AskAboveBidIsMinimumSpread = Me._asisms
             End With
@@ -281,24 +273,24 @@ Partial Public Class CBridgeTrader
         Dim result As New CBTPerson
         ' The raw person text from the connector is handed to CBTPerson, which fills the result
         ' from it.
-        Dim PersonXML As String = Me.XZuDlStnipfwEIryCJrhMaXBdiuS.GetPerson(personNumber)
-        result.OQWKfMcltZOxnLsbknifzmAYzEkm(PersonXML)
+        Dim PersonXML As String = m_BTConnector.GetPerson(personNumber)
+        result.Initialize(PersonXML)
         Return result
     End Function
 
     Private Function IBTConnector_GetPerson(ByVal s As String) As String Implements IBTConnector.GetPerson
         ' The query carries the current session id as ssid and the requested person as p0.
-        Return Me.IBridgeTrader_GetPage(modBridgeTraderHelper.GpjQJJOfpvhiFzRamkxezwEEnpxI, "ssid=" & Me.SessionID & "&p0=" & s)
+        Return Me.IBridgeTrader_GetPage(PERSON_PAGE, "ssid=" & Me.SessionID & "&p0=" & s)
     End Function
 
     Private Function IBridgeTrader_GetPage(ByVal URI As String, ByVal queryString As String) As String Implements IBridgeTrader.GetPage
         Dim response As String = ""
         ' Requests go to the site address with its trailing character trimmed, using GET and the
         ' general timeout.
-        Return uIpepTsWggNfpbKuyezqboGoLgRaA(Me.SiteURL, URI, queryString, modBridgeTraderHelper.btlGetPost.btlGet, Me.Timeout, response, True)
+        Return GetWebPage(Me.SiteURL, URI, queryString, modBridgeTraderHelper.btlGetPost.btlGet, Me.Timeout, response, True)
     End Function
 
-    Private Sub Login(ByVal AppName As String, ByVal UserID As String, ByVal Password As String) Implements IBridgeTrader.Login
+    Private Sub IBridgeTrader_Login(ByVal AppName As String, ByVal UserID As String, ByVal Password As String) Implements IBridgeTrader.Login
         Call Me.LoginToSite(AppName, "", UserID, Password)
         ' The flag is set only after LoginToSite returns. A failed login leaves it unchanged, and
         ' a session login never sets it.
@@ -312,7 +304,7 @@ Partial Public Class CBridgeTrader
     Private Function StripBtPath(ByVal url As String) As String
         Dim res As String = url
         ' The cut length is the length of "/elsymfxb/bt".
-        If url.ToLower.EndsWith("") Then res = Left(url, url.Length - "/elsymfxb/bt".Length)
+        If url.ToLower.EndsWith("/elsymfxb/bt") Then res = Left(url, url.Length - "/elsymfxb/bt".Length)
         Return res
     End Function
 

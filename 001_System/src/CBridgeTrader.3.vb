@@ -13,7 +13,6 @@ Partial Public Class CBridgeTrader
     Private m_xmlResponses As XmlDocument
     Private m_xmlTabs As XmlDocument
     Private m_siteURL As String
-    Private m_locale As IBridgeTraderLocale
     Private m_connectToBTRemoting As Boolean
     Private m_userID As String
 
@@ -68,7 +67,7 @@ Partial Public Class CBridgeTrader
 
                 Try
                     a_start = Date.UtcNow
-                    CType(m_reportCategories, CReportCatCol).LoadItems()
+                    CType(m_reportCategories, CReportCatCol).UnLoad()
                     Log("LoadItems completed: " & Date.UtcNow.Subtract(a_start).TotalMilliseconds & "ms", LogLevel.Information, False)
                 Catch ex As Exception
                     Log("CReportCatCol.LoadItems", ex, LogLevel.Information)
@@ -111,7 +110,7 @@ Partial Public Class CBridgeTrader
             ' session ID passed, response holding a user key and a session key longer than 5
             ' characters) or a response whose session key equals the non-empty SessionID passed
             ' in.
-            If Len(UserID) > 0 And Len(SessionID) = 0 And Len(GetXMLTagText(m_xmlResponses, BTRUserKey)) > 0 And Len(GetXMLTagText(m_xmlResponses, BTRSessionKey)) > 5 Or GetXMLTagText(m_xmlResponses, BTRSessionKey) = SessionID And Len(SessionID) > 0 Then
+            If Len(UserID) > 0 And Len(SessionID) = 0 And Len(XmlHelperSimpleGetValue(m_xmlResponses, BTRUserKey)) > 0 And Len(XmlHelperSimpleGetValue(m_xmlResponses, BTRSessionKey)) > 5 Or XmlHelperSimpleGetValue(m_xmlResponses, BTRSessionKey) = SessionID And Len(SessionID) > 0 Then
                 If Len(AppPrefix) > 0 Then m_appPrefix = AppPrefix
                 If Len(AppName) > 0 Then m_appName = AppName
             Else
@@ -124,7 +123,7 @@ Partial Public Class CBridgeTrader
 
                 l_xnode = m_xmlResponses.ChildNodes(0).ChildNodes(0)
 
-                l_resp = GetXmlNodeText(l_xnode, "TabCategories", "")
+                l_resp = XmlHelperSimpleGetValue(l_xnode, "TabCategories", "")
                 ' The categories arrive HTML-encoded inside the XML and must be decoded before
                 ' they are stored.
                 l_resp = HttpUtility.HtmlDecode(l_resp)
@@ -137,7 +136,7 @@ Partial Public Class CBridgeTrader
                 Log("Storing tabs", LogLevel.Information, False)
 
                 l_xnode = m_xmlResponses.ChildNodes(0).ChildNodes(0)
-                l_resp = GetXmlNodeText(l_xnode, "Tabs", "")
+                l_resp = XmlHelperSimpleGetValue(l_xnode, "Tabs", "")
 
                 l_resp = HttpUtility.HtmlDecode(l_resp)
                 StoreTabsResponse(l_resp)
@@ -158,20 +157,26 @@ Partial Public Class CBridgeTrader
 
     Private Sub InitStuff()
         m_reportCategories = New CReportCatCol
-        CType(m_reportCategories, CReportCatCol).Initialize(Me)
+        CType(m_reportCategories, CReportCatCol).lzInit(Me)
+        LocalesXmlAsString("")
     End Sub
 
     Private Sub Logout() Implements IBridgeTrader.Logout
         Log("Logout", LogLevel.Information, False)
-        ' Logoff errors are ignored; local state is disposed whether or not the server call
-        ' succeeds.
+        Me.Dispose(True)
+    End Sub
+
+    ''' <summary>
+    ''' Logoff errors are ignored; Dispose(True) releases local state whether or not the server
+    ''' call succeeds.
+    ''' </summary>
+    Private Sub IBridgeTrader_Logout()
         If m_xmlResponses IsNot Nothing And Len(Me.SiteURL) > 0 Then
             Try
                 m_btRemote.Logoff()
             Catch ex As Exception
             End Try
         End If
-        Me.Dispose(True)
     End Sub
 
     Friend ReadOnly Property Stats() As CFXBStats
@@ -198,12 +203,12 @@ Partial Public Class CBridgeTrader
 
     Private Sub SetLocale(ByVal Language As String, ByVal Country As String) Implements IBridgeTrader.SetLocale
         ' Categories are rebuilt only when the locale changes and a sign-in response is held.
-        If m_locale.Country <> Country Or m_locale.Language <> Language Then
-            m_locale.Country = Country
-            m_locale.Language = Language
+        If m_selLocale.Country <> Country Or m_selLocale.Language <> Language Then
+            m_selLocale.Country = Country
+            m_selLocale.Language = Language
             If m_xmlResponses IsNot Nothing Then
                 InitStuff()
-                CType(m_reportCategories, CReportCatCol).LoadItems()
+                CType(m_reportCategories, CReportCatCol).UnLoad()
             End If
         End If
     End Sub
@@ -216,7 +221,7 @@ Partial Public Class CBridgeTrader
             Dim s As String
 
             l_xnode = GetNodeFromAttribute(m_xmlTabs, BTRTabID, CStr(tab_id))
-            s = GetXMLTagText(l_xnode, BTRTabUrl, "")
+            s = XmlHelperSimpleGetValue(l_xnode, BTRTabUrl, "")
             If Len(s) > 0 Then
                 ' Tab URLs are relative to the site URL; an unknown tab or missing tab data yields
                 ' "".

@@ -12,11 +12,8 @@ Partial Public Class CBridgeTrader
 
 #Region "Properties"
 
-    Private m_xmlConfigurationDocument As XmlDocument
     'Cached server version (according to valrovio)
     Private m_strServerVersion As String
-    Private m_btLocales() As IBridgeTraderLocale
-    Private m_fxCalendar As IFXCalendar
 
 #End Region
 
@@ -95,10 +92,10 @@ Partial Public Class CBridgeTrader
     Public ReadOnly Property Calendar() As IFXCalendar Implements BridgeTraderInterfaces.IBridgeTrader.Calendar
         Get
             ' An unset calendar throws instead of returning Nothing.
-            If m_fxCalendar Is Nothing Then
+            If m_Calendar Is Nothing Then
                 Throw New System.Exception("Calendar initialization failed")
             End If
-            Return m_fxCalendar
+            Return m_Calendar
         End Get
     End Property
 
@@ -127,7 +124,7 @@ Partial Public Class CBridgeTrader
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Function OpeningDateTime(ByVal referenceDate As Date) As Date Implements BridgeTraderInterfaces.IBridgeTrader.OpeningDateTime
-        Dim hOffset As Integer = CONFIGGetKeyValue(m_xmlConfigurationDocument, FX_ZONE_OFFSET, 0)
+        Dim hOffset As Integer = GetXmlInteger(m_xmlResponses, FX_ZONE_OFFSET, 0)
         ' Opening is taken as the closing time computed from the day before.
         Dim dtOp As Date = referenceDate.AddDays(-1) 'sunday open whatever firsterDay is (-1 often, sunday open)
 
@@ -154,8 +151,8 @@ Partial Public Class CBridgeTrader
         Dim dtClose As Date
         Dim tz As TimeZoneInfo = Nothing
         Dim bDst As Boolean = False
-        Dim fxCalendar As String = XmlHelperSimpleGetValue(m_xmlConfigurationDocument, FX_CALENDAR)
-        Dim hOffset As Integer = CONFIGGetKeyValue(m_xmlConfigurationDocument, FX_ZONE_OFFSET, 0)
+        Dim fxCalendar As String = XmlHelperSimpleGetValue(m_xmlResponses, FX_CALENDAR)
+        Dim hOffset As Integer = GetXmlInteger(m_xmlResponses, FX_ZONE_OFFSET, 0)
 
         Try
             dtClose = referenceDate.Date 'zero out time parts
@@ -306,12 +303,12 @@ Partial Public Class CBridgeTrader
             xmlLocales.LoadXml(s)
 
             For Each Node As XmlNode In xmlLocales.ChildNodes(0).ChildNodes
-                ' The array grows by one slot per node. With no nodes, m_btLocales keeps its
+                ' The array grows by one slot per node. With no nodes, m_locales keeps its
                 ' previous contents.
                 If im = 0 Then
-                    ReDim m_btLocales(0)
+                    ReDim m_locales(0)
                 Else
-                    ReDim Preserve m_btLocales(im)
+                    ReDim Preserve m_locales(im)
                 End If
                 oneLocale = New CLocale
                 oneLocale.Country = XmlHelperSimpleGetValue(Node, XML_TAG_LABEL_BRIDGE_LOCALES_COUNTRY, "")
@@ -320,7 +317,7 @@ Partial Public Class CBridgeTrader
                 strCart = XmlHelperSimpleGetValue(Node, XML_TAG_LABEL_BRIDGE_LOCALES_LANG, "")
                 oneLocale.Language = strCart
 
-                m_btLocales(im) = oneLocale
+                m_locales(im) = oneLocale
 
                 ' CShort overflows past 32767 entries, and that is caught below like any parse
                 ' failure.

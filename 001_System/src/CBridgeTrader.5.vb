@@ -22,7 +22,6 @@ Partial Public Class CBridgeTrader
     Implements IBTConnector
 
     Private objXMLDoc As XmlDocument
-    Private objBTConnector As IBTConnector
     Private Const BUFF_SIZE As Integer = 1024
 
     Public Function GetUserAgent() As String
@@ -63,7 +62,7 @@ Partial Public Class CBridgeTrader
         strSendToSite = ""
         referer = ""
 
-        If Left(URI, 1) <> "/t6?" Then
+        If Left(URI, 4) <> "/t6?" Then
             URI = "/t6?" + URI
         End If
 
@@ -108,8 +107,8 @@ Partial Public Class CBridgeTrader
 
         If isBTServer Then
             objWebRequest.CookieContainer = New CookieContainer()
-            objWebRequest.CookieContainer.Add(New Cookie("Language", CType(btl, IBridgeTrader).CurrentLocale.Language, "/", strSendToSite))
-            objWebRequest.CookieContainer.Add(New Cookie("Country", CType(btl, IBridgeTrader).CurrentLocale.Country, " (DLL)/", strSendToSite))
+            objWebRequest.CookieContainer.Add(New Cookie("Language", CType(btl, IBridgeTrader).CurrentLocale.Language, "/", objWebRequest.RequestUri.Host))
+            objWebRequest.CookieContainer.Add(New Cookie("Country", CType(btl, IBridgeTrader).CurrentLocale.Country, "/", objWebRequest.RequestUri.Host))
         End If
 
         If method <> btlGetPost.btlGet Then
@@ -243,8 +242,7 @@ Partial Public Class CBridgeTrader
                 Dim objRead = New [Char](BUFF_SIZE) {}
                 Dim iNoOfChars As Integer = objAsyncContainer.StreamDecode.GetChars(objAsyncContainer.BufferRead, 0, iNoOfBytes, objRead, 0)
                 Dim foo As New [String](objRead, 0, iNoOfChars)
-                Dim strResponse As String = System.Text.Encoding.UTF8.GetString(objAsyncContainer.BufferRead, 0, iNoOfBytes)
-                objAsyncContainer.RequestData.Append(strResponse)
+                objAsyncContainer.RequestData.Append(foo)
 
                 ' Each completed read starts the next one, and the chain ends when EndRead returns
                 ' 0 bytes.
@@ -264,7 +262,7 @@ Partial Public Class CBridgeTrader
         ' An empty argument falls back to the connector's TabPrivs. LoadXml throws on malformed
         ' XML, leaving objXMLDoc empty.
         If Len(strUserPref) = 0 Then
-            strUserPref = objBTConnector.TabPrivs()
+            strUserPref = m_BTConnector.TabPrivs()
         End If
         objXMLDoc.LoadXml(strUserPref)
     End Sub

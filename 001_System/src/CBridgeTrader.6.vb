@@ -6,8 +6,6 @@ Imports System.Threading
 Partial Public Class CBridgeTrader
     Implements BridgeTraderInterfaces.IBridgeTrader, IDisposable, IBTConnector
 
-    Private m_Events As System.Collections.Generic.Dictionary(Of Guid, System.Threading.AutoResetEvent)
-    Private m_InternalOrders As System.Collections.Generic.Dictionary(Of Guid, BridgeTraderInterfaces.IOrders)
     Public Event ExecutionStatus As BridgeTraderInterfaces.ExecutionStatusEventHandler Implements BridgeTraderInterfaces.IBridgeTrader.ExecutionStatus
 
 
@@ -21,7 +19,7 @@ Partial Public Class CBridgeTrader
         oOrders.Add(Order)
 
         'Send order to bridgetrader
-        oOrders = Execute(oOrders)
+        oOrders = IBridgeTrader_Execute(oOrders)
 
 
         If Not oOrders(0).ExecutionResult Is Nothing Then
@@ -31,7 +29,7 @@ Partial Public Class CBridgeTrader
 
             ' The status goes onto the caller's order object because Execute may replace the
             ' collection; Order must be a COrder.
-            CType(Order, COrder).SetOrderStatus(oOrders(0).ExecutionResult)
+            CType(Order, COrder).SetResult(oOrders(0).ExecutionResult)
 
         End If
 
@@ -53,7 +51,7 @@ Partial Public Class CBridgeTrader
 
     Private Sub ExecuteAsyncCallback(ByVal s As IAsyncResult)
         Dim l_Ar As System.Runtime.Remoting.Messaging.AsyncResult = s
-        Dim l_Delegate As ExecuteAsyncDelegate = l_Ar.AsyncDelegate
+        Dim l_Delegate As ExecuteOrdersHandler = l_Ar.AsyncDelegate
         Dim l_Results As List(Of BridgeTraderInterfaces.IOrderResult) = Nothing
         l_Delegate.EndInvoke(s)
         If Not (s.AsyncState Is Nothing) Then
@@ -72,18 +70,18 @@ Partial Public Class CBridgeTrader
             If Not s Is Nothing Then
                 l_ID = s.ClientOrdersID
                 'please note that this event and this variable are local and have not the same name of the asynchronous method resident on the server
-                Dim l_WaitHandle As System.Threading.AutoResetEvent = m_Events.Item(l_ID)
+                Dim l_WaitHandle As System.Threading.AutoResetEvent = m_OrderEvents.Item(l_ID)
                 ' The result is stored before Set so the waiting thread finds it as soon as it
                 ' wakes.
-                m_InternalOrders.Item(l_ID) = s
-                m_Events.Remove(s.ClientOrdersID)
+                m_PendingOrders.Item(l_ID) = s
+                m_OrderEvents.Remove(s.ClientOrdersID)
                 l_WaitHandle.Set()
                 RecordTiming("", "Executing orders finished", CType(s, COrders).PerformanceVariable, _
                 CType(s, COrders).PerformanceLabel, _
                 CType(s, COrders).PerformanceStart, _
                 Date.UtcNow)
 
-            ElseIf m_Events.ContainsKey(l_ID) Then
+            ElseIf m_OrderEvents.ContainsKey(l_ID) Then
                 'Some exception in ExecuteAsync made the receive fail
             End If
 
@@ -130,7 +128,7 @@ Partial Public Class CBridgeTrader
 
                 ' The handle must be registered under ClientOrdersID before ExecuteAsync so that
                 ' ExecuteAsyncCompleted can find it; async remote calls register none.
-                m_Events.Item(s.ClientOrdersID) = WaitHandle
+                m_OrderEvents.Item(s.ClientOrdersID) = WaitHandle
 
             Else
 
@@ -151,8 +149,8 @@ Partial Public Class CBridgeTrader
 
                 ' The lookup overwrites s (ByRef) with the orders stored by ExecuteAsyncCompleted,
                 ' so callers receive the returned instance, not the one they sent.
-                If m_InternalOrders.TryGetValue(s.ClientOrdersID, s) Then
-                    m_InternalOrders.Remove(s.ClientOrdersID)
+                If m_PendingOrders.TryGetValue(s.ClientOrdersID, s) Then
+                    m_PendingOrders.Remove(s.ClientOrdersID)
                 Else
                     LogMessage("OPTR35GDGBV", ElsymLogger.LogLevel.ERR, False)
                     Throw New Exception(My.Resources.Str_NoPriceProvidedbythePriceProviderfortheCurrencyPair)
@@ -169,7 +167,7 @@ Partial Public Class CBridgeTrader
             Else
                 CType(s, COrders).PerformanceLabel &= " (async)"
                 ' s is passed as the async state so the callback can pick up its UnknownResults.
-                Call New ExecuteAsyncDelegate(AddressOf ExecuteLocal).BeginInvoke(s, New AsyncCallback(AddressOf ExecuteAsyncCallback), s)
+                Call New ExecuteOrdersHandler(AddressOf ExecuteLocal).BeginInvoke(s, New AsyncCallback(AddressOf ExecuteAsyncCallback), s)
             End If
 
         End If

@@ -56,8 +56,8 @@ Partial Public Class CBridgeTrader
                 If TypeOf vv Is IOrderOpenOption Or TypeOf vv Is IOrderOpenSpot Then
                     ' For Open Option order and spot order
                     Dim l As IOrderOpen = vv
-                    x = x & "&order_type=" & CInt(QWDdXdzMUjmlCdQJziEqBtuZYwtS(l.OrderType, l.TimeInForce)) & "&symbol=" & l.Symbol
-                    x = x & "&Price=" & ocLqHawJtSWFptPRuIBvnmuQBEsx(l.RequestedPrice, 0)
+                    x = x & "&order_type=" & CInt(gpt(l.OrderType, l.TimeInForce)) & "&symbol=" & l.Symbol
+                    x = x & "&Price=" & FormatParam(l.RequestedPrice, 0)
                     x = x & "&Quantity=" & l.Quantity
                     x = x & "&PersonNumber=" & l.PersonNumber
                     x = x & "&BuyIndicator=" & CInt(l.BuyIndicator)
@@ -72,16 +72,16 @@ Partial Public Class CBridgeTrader
                     End If
                     ' A TimeInForce of None means no contingent stop is attached.
                     If l.ContingentStop.TimeInForce <> BridgeTraderTimeInForce.None Then
-                        x = x & "&stoploss_type=" & CInt(QWDdXdzMUjmlCdQJziEqBtuZYwtS(BridgeTraderOrderType.Stop, l.ContingentStop.TimeInForce))
-                        x = x & "&stoploss_price=" & ocLqHawJtSWFptPRuIBvnmuQBEsx(l.ContingentStop.RequestedPrice, 0)
+                        x = x & "&stoploss_type=" & CInt(gpt(BridgeTraderOrderType.Stop, l.ContingentStop.TimeInForce))
+                        x = x & "&stoploss_price=" & FormatParam(l.ContingentStop.RequestedPrice, 0)
                     End If
                     If l.ContingentLimit.TimeInForce <> BridgeTraderTimeInForce.None Then
-                        x = x & "&idtm_limit_type=" & CInt(QWDdXdzMUjmlCdQJziEqBtuZYwtS(BridgeTraderOrderType.Limit, l.ContingentLimit.TimeInForce))
-                        x = x & "&idtm_limit_price=" & ocLqHawJtSWFptPRuIBvnmuQBEsx(l.ContingentLimit.RequestedPrice, 0)
+                        x = x & "&idtm_limit_type=" & CInt(gpt(BridgeTraderOrderType.Limit, l.ContingentLimit.TimeInForce))
+                        x = x & "&idtm_limit_price=" & FormatParam(l.ContingentLimit.RequestedPrice, 0)
                     End If
                     ' A negative value means no contract size override.
                     If l.ContractSizeOverride >= 0 Then
-                        x = x & "&contract_size=" & ocLqHawJtSWFptPRuIBvnmuQBEsx(l.ContractSizeOverride, 0)
+                        x = x & "&contract_size=" & FormatParam(l.ContractSizeOverride, 0)
                     End If
                     ' Nothing and empty both leave the clerk override out.
                     If l.ClerkOverride Is Nothing Then
@@ -89,14 +89,14 @@ Partial Public Class CBridgeTrader
                         x = x & "&admin_override=" & l.ClerkOverride
                     End If
                     If l.CommissionOverride IsNot Nothing Then
-                        x = x & "&fees=" & ocLqHawJtSWFptPRuIBvnmuQBEsx(l.CommissionOverride, 0)
+                        x = x & "&fees=" & FormatParam(l.CommissionOverride, 0)
                     End If
                     If TypeOf vv Is IOrderOpenOption Then
                         Dim o As IOrderOpenOption = vv
-                        x = x & "&strike=" & ocLqHawJtSWFptPRuIBvnmuQBEsx(o.Strike, 0)
+                        x = x & "&strike=" & FormatParam(o.Strike, 0)
                         If o.HedgeType <> HedgeType.None Then
                             x = x & "&option_type=" & o.OptionType
-                            x = x & "&expire_date=" & pUrMHSUjmWlSsbhqtVhtmQfmvJZt(o.ExpireDate)
+                            x = x & "&expire_date=" & FormatDate(o.ExpireDate)
                             x = x & "&option_ref_no=" & "000000"
                             x = x & "&hedge_type=" & o.HedgeType
                         End If
@@ -107,12 +107,12 @@ Partial Public Class CBridgeTrader
                     If TypeOf s Is IOrdersGroupClose Then
                         x = x & "&GroupNumber=" & DirectCast(s, IOrdersGroupClose).GroupNumber
                     End If
-                    x = x & "&order_type=" & CInt(QWDdXdzMUjmlCdQJziEqBtuZYwtS(y.OrderType, y.TimeInForce))
+                    x = x & "&order_type=" & CInt(gpt(y.OrderType, y.TimeInForce))
                     If Not IsNullOrWhiteSpace(y.ClerkOverride) Then
                         x = x & "&admin_override=" & y.ClerkOverride.Trim
                     End If
                     If y.CommissionOverride IsNot Nothing Then
-                        x = x & "&fees=" & ocLqHawJtSWFptPRuIBvnmuQBEsx(y.CommissionOverride, 0)
+                        x = x & "&fees=" & FormatParam(y.CommissionOverride, 0)
                     End If
                     For Each so As IOrder In s
                         If TypeOf so Is IOrderClose Then
@@ -121,7 +121,7 @@ Partial Public Class CBridgeTrader
                             If z.Quantity IsNot Nothing Then
                                 x = x & "&Quantity=" & z.Quantity
                             End If
-                            x = x & "&Price=" & ocLqHawJtSWFptPRuIBvnmuQBEsx(z.RequestedPrice, 0)
+                            x = x & "&Price=" & FormatParam(z.RequestedPrice, 0)
                         ElseIf TypeOf so Is IOrderCancel Then
                             Dim c As IOrderCancel = so
                             x = x & "&OpenTransactionNumber=" & c.OpenTransactionNumber
@@ -141,13 +141,13 @@ Partial Public Class CBridgeTrader
                         x = x & "&Quantity=" & z.Quantity
                     End If
                     ' The single close sends its type under order_movements, not order_type.
-                    x = x & "&order_movements=" & CInt(QWDdXdzMUjmlCdQJziEqBtuZYwtS(z.OrderType, z.TimeInForce))
+                    x = x & "&order_movements=" & CInt(gpt(z.OrderType, z.TimeInForce))
                     If Not IsNullOrWhiteSpace(z.ClerkOverride) Then
                         x = x & "&admin_override=" & z.ClerkOverride.Trim
                     End If
-                    x = x & "&Price=" & ocLqHawJtSWFptPRuIBvnmuQBEsx(z.RequestedPrice, 0)
+                    x = x & "&Price=" & FormatParam(z.RequestedPrice, 0)
                     If z.CommissionOverride IsNot Nothing Then
-                        x = x & "&fees=" & ocLqHawJtSWFptPRuIBvnmuQBEsx(z.CommissionOverride, 0)
+                        x = x & "&fees=" & FormatParam(z.CommissionOverride, 0)
                     End If
                 ElseIf TypeOf vv Is IOrderCancel Then
                     Dim z As IOrderCancel = vv 'For closing option
@@ -156,7 +156,7 @@ Partial Public Class CBridgeTrader
                     ' This object is for cancelling one order by OpenTransactionNumber
                     x = x & "&OpenTransactionNumber=" & z.OpenTransactionNumber
                 Else
-                    Err.Raise(-2147211493, jmSFPtgZfwXPVpHPgNzaxJrjMMKq, fLfgMYgxYDvIkGJokQwNNsFZNKVHA)
+                    Err.Raise(-2147211493, ErrSource, ErrInvalidOrderType)
                 End If
 
                 ' Adding all extra Data
@@ -176,11 +176,11 @@ Partial Public Class CBridgeTrader
                 Me.LogState("Sending request to BridgeTrader: " & x, LogLevel.Debug, True)
 
                 Dim sErr As String = ""
-                txtRet = Me.uIpepTsWggNfpbKuyezqboGoLgRaA(Me.SiteURL, zpNovIthjGjwonTDhSIksRAnckWy, x, btlGetPost.btlPost, Me.Timeout, sErr, True)
+                txtRet = Me.GetWebPage(Me.SiteURL, ORDER_PAGE, x, btlGetPost.btlPost, Me.Timeout, sErr, True)
                 Me.LogState("BridgeTrader returned: " & txtRet, LogLevel.Debug, True)
             Catch ex As Exception
                 Me.LogState("Failed to place bridge trader order.", LogLevel.Debug)
-                Me.fOTrdanwpsYfkjnXIwNlxKjYdmXA("ExecuteOrders", ex, LogLevel.Debug)
+                Me.LogException("ExecuteOrders", ex, LogLevel.Debug)
                 eRet = ex
             End Try
 

@@ -19,11 +19,9 @@ Imports ElsymLogger
 Partial Public Class CBridgeTrader
     Implements System.IDisposable
     Implements BridgeTraderInterfaces.IBridgeTrader
-    Implements BridgeTraderInterfaces.IBTConnector
+    Implements IBTConnector
 
 #Region "Properties"
-    Private m_xmlSettings As System.Xml.XmlDocument
-    Private m_Logger As ElsymLogger.ThreadLogger
     Private m_PricesRemote As FxBPricesInterfaces.IFxBPricesRemote2
     Private m_AccountsCollection As BridgeTraderInterfaces.IBTAccounts
 
@@ -34,8 +32,8 @@ Partial Public Class CBridgeTrader
 #End Region
 
     Friend Sub LogException(ByVal message As String, ByVal ex As System.Exception, ByVal level As ElsymLogger.LogLevel)
-        If m_Logger IsNot Nothing Then
-            m_Logger.WriteExceptionEntry(message, ex, level)
+        If mLogger IsNot Nothing Then
+            mLogger.WriteExceptionEntry(message, ex, level)
         End If
     End Sub
 
@@ -50,7 +48,7 @@ Partial Public Class CBridgeTrader
         Dim uris As List(Of Uri)
         Dim remoteUri As Uri
         Dim site As String
-        Dim port As Integer = modBridgeTraderHelper.GetXmlInteger(m_xmlSettings, modBridgeTraderHelper.REMOTING_PORT_KEY, 0)
+        Dim port As Integer = modBridgeTraderHelper.GetXmlInteger(m_xmlResponses, modBridgeTraderHelper.REMOTING_PORT_KEY, 0)
         site = Me.SiteURL
         ' Keeps only the last path segment of SiteURL, e.g. "x/y/" trims to "x/y", pos = 4, site =
         ' "y". With no slash, pos is 0 and the whole string is kept.
@@ -59,8 +57,8 @@ Partial Public Class CBridgeTrader
         If pos > 0 Then
             site = site.Substring(pos)
         End If
-        If m_Logger IsNot Nothing Then
-            m_btRemote.ExternalLogger = m_Logger
+        If mLogger IsNot Nothing Then
+            m_btRemote.ExternalLogger = mLogger
         End If
         ' Set before the checks below, so it holds the caller's value even when no connection is
         ' attempted.
@@ -70,7 +68,7 @@ Partial Public Class CBridgeTrader
             uris = New List(Of Uri)
             remoteUri = Nothing
             ' If the URI cannot be built, Connect is still called, but with an empty list.
-            If Uri.TryCreate("" & site & "" & CStr(port) & "", UriKind.Absolute, remoteUri) Then
+            If Uri.TryCreate("tcp://" & site & ":" & CStr(port) & "/BridgeTrader", UriKind.Absolute, remoteUri) Then
                 uris.Add(remoteUri)
             End If
             CType(m_btRemote, FxBPricesInterfaces.IRemotingClient).Connect(uris, 300000, FxBPricesInterfaces.SecurityOptions.Encrypted, FxBPricesInterfaces.CompressionOptions.Compressed, Me.SessionID)
@@ -82,7 +80,7 @@ Partial Public Class CBridgeTrader
         End If
     End Sub
 
-    Public ReadOnly Property RemotingClient As BridgeTraderInterfaces.IBTRemotingClient
+    Public ReadOnly Property RemotingClient As BridgeTraderInterfaces.IBTRemotingClient Implements BridgeTraderInterfaces.IBridgeTrader.RemotingClient
         Get
             Return m_btRemote
         End Get
@@ -91,7 +89,7 @@ Partial Public Class CBridgeTrader
     ''' <summary>
     ''' Throws an explicit exception rather than a NullReferenceException when there is no remote.
     ''' </summary>
-    Public Function ServerDateTime() As DateTime
+    Public Function ServerDateTime() As DateTime Implements BridgeTraderInterfaces.IBridgeTrader.ServerDateTime
         If m_btRemote Is Nothing Then
             Throw New Exception("")
         End If
@@ -129,7 +127,7 @@ Partial Public Class CBridgeTrader
             ' and connections below are released.
             IBridgeTrader_Logout()
             WriteLog("", ElsymLogger.LogLevel.Normal, False)
-            RemoveHandler CType(Calendar, FxBPrices.CFXCalendar).FXDays.DaysReloaded, AddressOf FXDays_DaysReloaded
+            RemoveHandler CType(Calendar, FxBPrices.CFXCalendar).FXDays.DaysReloaded, AddressOf OnDaysReloaded
         End If
         If m_AccountsCollection IsNot Nothing Then
             Try
@@ -165,8 +163,8 @@ Partial Public Class CBridgeTrader
         End If
         WriteLog("", ElsymLogger.LogLevel.Normal, False)
         If disposing Then
-            If m_Logger IsNot Nothing Then
-                CType(m_Logger, ElsymLogger.GenericLogger).Dispose()
+            If mLogger IsNot Nothing Then
+                CType(mLogger, ElsymLogger.GenericLogger).Dispose()
             End If
         End If
     End Sub
@@ -175,7 +173,7 @@ Partial Public Class CBridgeTrader
     ''' Created on first access. Dispose sets it to Nothing, so a later access builds a fresh
     ''' collection.
     ''' </summary>
-    Public ReadOnly Property Accounts As BridgeTraderInterfaces.IBTAccounts
+    Public ReadOnly Property Accounts As BridgeTraderInterfaces.IBTAccounts Implements BridgeTraderInterfaces.IBridgeTrader.Accounts
         Get
             If m_AccountsCollection Is Nothing Then
                 m_AccountsCollection = New CBTAccounts(Me)
@@ -189,11 +187,11 @@ Partial Public Class CBridgeTrader
         ' A non-empty session ID takes precedence, and UserID and Password are then ignored. Len
         ' treats Nothing as 0, so a Nothing session falls through to the credentials.
         If Len(SessionID) > 0 Then
-            strData = "" & SessionID
+            strData = "ssid=" & SessionID
         Else
-            strData = "" & UserID & "" & HttpUtility.UrlEncode(Password)
+            strData = "uid=" & UserID & "&pwd=" & HttpUtility.UrlEncode(Password)
         End If
-        Return RequestPage(Me.SiteURL, modBridgeTraderHelper.LOGIN_PAGE, strData, modBridgeTraderHelper.btlGetPost.btlPOST, Me.Timeout, "", True)
+        Return GetWebPage(Me.SiteURL, modBridgeTraderHelper.LOGIN_PAGE, strData, modBridgeTraderHelper.btlGetPost.btlPOST, Me.Timeout, "", True)
     End Function
 
     Public Function Locales() As String Implements IBTConnector.Locales
@@ -201,24 +199,24 @@ Partial Public Class CBridgeTrader
     End Function
 
     Public Function Version(ByVal Host As String, ByRef HostOut As String) As String Implements IBTConnector.Version
-        Return RequestPage(Host, modBridgeTraderHelper.VERSION_PAGE, "", modBridgeTraderHelper.btlGetPost.btlGET, Me.Timeout, HostOut, True)
+        Return GetWebPage(Host, modBridgeTraderHelper.VERSION_PAGE, "", modBridgeTraderHelper.btlGetPost.btlGET, Me.Timeout, HostOut, True)
     End Function
 
     Private Function Logoff() As String Implements IBTConnector.Logoff
-        Return IBridgeTrader_GetPage(modBridgeTraderHelper.LOGOFF_PAGE, "" & Me.SessionID)
+        Return IBridgeTrader_GetPage(modBridgeTraderHelper.LOGOFF_PAGE, "ssid=" & Me.SessionID)
     End Function
 
     Private Function TabPrivs() As String Implements IBTConnector.TabPrivs
-        Return IBridgeTrader_GetPage(modBridgeTraderHelper.TABPRIVS_PAGE, "" & Me.SessionID)
+        Return IBridgeTrader_GetPage(modBridgeTraderHelper.TABPRIVS_PAGE, "ssid=" & Me.SessionID)
     End Function
 
     Private Function Reports() As String Implements IBTConnector.Reports
-        Return IBridgeTrader_GetPage(modBridgeTraderHelper.REPORTS_PAGE, "" & Me.SessionID & "")
+        Return IBridgeTrader_GetPage(modBridgeTraderHelper.REPORTS_PAGE, "ssid=" & Me.SessionID)
     End Function
 
     Friend Function RunReport(ByVal reportName As String, ByVal accountNumber As String, ByVal reportDate As DateTime, ByVal coverage As BridgeTraderInterfaces.BridgeTraderReportCoverages) As String
-        Dim strCoverage As String = modBridgeTraderHelper.GetCoverageCode(coverage)
-        Dim strDate As String = Format(reportDate, "")
+        Dim strCoverage As String = modBridgeTraderHelper.ReportCoverages_To_String(coverage)
+        Dim strDate As String = Format(reportDate, "yyyy-MM-dd")
         Return m_btRemote.RunReport(reportName, accountNumber, strDate, strCoverage, BridgeTraderInterfaces.BridgeTraderReportFormats.Xml)
     End Function
 
@@ -329,6 +327,6 @@ Partial Public Class CBridgeTrader
     End Sub
 
     Friend Sub OnQuoteStatus(ByRef e As BridgeTraderInterfaces.QuoteRequestStatusEventArgs)
-        modBridgeTraderHelper.ProcessDelegate(InternalQuoteStatusEvent, New Object() {Me, e})
+        modBridgeTraderHelper.ProcessDelegate(QuoteRequestStatusEvent, New Object() {Me, e})
     End Sub
 End Class

@@ -29,8 +29,8 @@ Partial Public Class CBridgeTrader
 		Public BufferRead As Byte() = New [Byte](1024) {}
 		Public Request As System.Net.HttpWebRequest
 		Public ResponseStream As System.IO.Stream
-		Public Completed As Boolean = False
-		Public RequestError As System.Exception = Nothing
+		Public IsComplete As Boolean = False
+		Public RequestException As System.Exception = Nothing
 		''' <summary>
 		''' A Decoder keeps partial state between calls, so a UTF-8 character split across two
 		''' buffer reads still decodes correctly.

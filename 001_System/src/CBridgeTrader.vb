@@ -59,9 +59,6 @@ Partial Public Class CBridgeTrader
 #End Region
 
 #Region "Events"
-  Public Event ExecutionStatus As ExecutionStatusEventHandler Implements IBridgeTrader.ExecutionStatus
-  Public Event QuoteResponse As QuoteResponseEventHandler Implements IBridgeTrader.QuoteResponse
-  Public Event QuoteRequestStatus As QuoteRequestStatusEventHandler Implements IBridgeTrader.QuoteRequestStatus
 
 #End Region
 
@@ -143,10 +140,9 @@ Partial Public Class CBridgeTrader
         Dim VolNumber As Integer = 0
         Dim Size As ULong = 0
         Try
-          ' The serial is read into a signed Integer, so serials at or above 2^31 print with a
-          ' leading minus.
-          VolNumber = GetVolumeSerialNumber((System.Environment.SystemDirectory.Substring(0, 1)))
-          Size = GetTotalDiskBytes((System.Environment.SystemDirectory.Substring(0, 1)))
+          Dim drive As New System.IO.DriveInfo(System.IO.Path.GetPathRoot(System.Environment.SystemDirectory & System.IO.Path.DirectorySeparatorChar))
+          VolNumber = GetVolumeSerialNumber(drive)
+          Size = CULng(drive.TotalSize)
           m_ClientID = VolNumber.ToString & "-" & Size.ToString
         Catch ex As Exception
           ' The message carries whatever values were read before the failure, so 0 means that step
@@ -159,33 +155,16 @@ Partial Public Class CBridgeTrader
     End Get
   End Property
 
-  Private Declare Auto Sub GetVolumeInformation Lib "kernel32.dll" (ByVal lpRootPathName As String,
-     ByVal lpVolumeNameBuffer As StringBuilder, ByVal nVolumeNameSize As Integer,
-     ByRef lpVolumeSerialNumber As Integer, ByRef lpMaximumComponentLength As UInteger,
-     ByRef lpFileSystemFlags As UInteger, ByVal lpFileSystemNameBuffer As StringBuilder,
-     ByVal nFileSystemNameSize As Integer)
-
-  Private Function GetVolumeSerialNumber(ByVal drive As String) As Integer
-    Dim volumeName As New StringBuilder(300)
-    Dim Buf As New StringBuilder(300)
-    Dim serialNumber As Integer
-    Dim maxComponentLength, fileSystemFlags As UInteger
-    ' The root path needs the trailing backslash, as in "C:\".
-    GetVolumeInformation(drive + "\", volumeName, volumeName.Capacity, serialNumber, maxComponentLength, fileSystemFlags, Buf, Buf.Capacity)
-    Return serialNumber
-  End Function
-
-
-  <DllImport("kernel32.dll")> _
-  Private Shared Function GetDiskFreeSpaceEx(ByVal lpDirectoryName As String,
-     ByRef lpFreeBytesAvailable As ULong, ByRef lpTotalNumberOfBytes As ULong,
-     ByRef lpTotalNumberOfFreeBytes As ULong) As Boolean
-  End Function
-
-  Private Function GetTotalDiskBytes(ByVal drive As String) As ULong
-    Dim freeBytesAvailable, totalBytes, totalFreeBytes As ULong
-    GetDiskFreeSpaceEx(drive + "\", freeBytesAvailable, totalBytes, totalFreeBytes)
-    Return totalBytes
+  ''' <summary>
+  ''' Managed code cannot read the volume serial; a stable hash of the volume's name and label
+  ''' stands for it (0 to 2^31-1).
+  ''' </summary>
+  Private Function GetVolumeSerialNumber(ByVal drive As System.IO.DriveInfo) As Integer
+    Dim h As Long = 17
+    For Each c As Char In drive.Name & drive.VolumeLabel
+      h = (h * 31 + AscW(c)) And &H7FFFFFFFL
+    Next
+    Return CInt(h)
   End Function
 
   Private Function GetApplicationAssembly() As Reflection.Assembly
@@ -238,7 +217,7 @@ Partial Public Class CBridgeTrader
 
   Private ReadOnly Property BaseCurrency() As String Implements IBridgeTrader.BaseCurrency
     Get
-      Return GetConfValue(m_BTConfig, ServerstagBaseCurr)
+      Return GetConfValue(m_xmlResponses, ServerstagBaseCurr)
     End Get
   End Property
 
@@ -255,26 +234,26 @@ Partial Public Class CBridgeTrader
 
   Private ReadOnly Property GroupNumber() As Integer Implements IBridgeTrader.GroupNumber
     Get
-      Return GetIntConfValue(m_BTConfig, GroupNumberstagBaseCurr, 0)
+      Return GetIntConfValue(m_xmlResponses, GroupNumberstagBaseCurr, 0)
     End Get
   End Property
 
   Private ReadOnly Property CanGroupTrade() As Boolean Implements IBridgeTrader.CanGroupTrade
     Get
-      Return GetBoolConfValue(m_BTConfig, CanGroupTradestag, False)
+      Return GetBoolConfValue(m_xmlResponses, CanGroupTradestag, False)
     End Get
   End Property
 
   Private ReadOnly Property CanOverrideCommission() As Boolean Implements IBridgeTrader.CanOverrideCommission
     Get
-      Return GetBoolConfValue(m_BTConfig, canOverrideComm, False)
+      Return GetBoolConfValue(m_xmlResponses, canOverrideComm, False)
     End Get
   End Property
 
   Private ReadOnly Property CanTradeCash() As Boolean Implements IBridgeTrader.CanTradeCash
     Get
       ' Both the config flag and the cashTrader trader type are required.
-      If GetBoolConfValue(m_BTConfig, TradeCashtag, False) Then
+      If GetBoolConfValue(m_xmlResponses, TradeCashtag, False) Then
         If TraderType = BridgeTraderInterfaces.BridgeTraderTraderTypes.cashTrader Then
           Return True
         End If
@@ -285,7 +264,7 @@ Partial Public Class CBridgeTrader
 
   Private ReadOnly Property CanTradeForOthers() As Boolean Implements IBridgeTrader.CanTradeForOthers
     Get
-      If GetBoolConfValue(m_BTConfig, TradeCashtag, False) Then
+      If GetBoolConfValue(m_xmlResponses, TradeForOtherstag, False) Then
         If PersonType <> BridgeTraderInterfaces.BridgeTraderPersonTypes.PersonTypeCustomer Then
           Return True
         End If
@@ -308,7 +287,7 @@ Partial Public Class CBridgeTrader
 
   Private ReadOnly Property CanTradeOptions() As Boolean Implements IBridgeTrader.CanTradeOptions
     Get
-      If GetBoolConfValue(m_BTConfig, TradeCashtag, False) Then
+      If GetBoolConfValue(m_xmlResponses, TradeOptionstag, False) Then
         If TraderType = BridgeTraderInterfaces.BridgeTraderTraderTypes.futuresTrader Then
           Return True
         End If
@@ -319,14 +298,14 @@ Partial Public Class CBridgeTrader
 
   Private ReadOnly Property CashRoundingLength() As Integer Implements IBridgeTrader.CashRoundingLength
     Get
-      Return GetIntConfValue(m_BTConfig, CashRoundingLengthTag, 0)
+      Return GetIntConfValue(m_xmlResponses, CashRoundingLengthTag, 0)
     End Get
   End Property
 
   Private ReadOnly Property CompanyID() As Integer Implements IBridgeTrader.CompanyID
     Get
       ' -99 is passed here, unlike the 0 used by the other integer settings.
-      Return GetIntConfValue(m_BTConfig, ServerstagCompID, -99)
+      Return GetIntConfValue(m_xmlResponses, ServerstagCompID, -99)
     End Get
   End Property
 
@@ -338,43 +317,43 @@ Partial Public Class CBridgeTrader
 
   Private ReadOnly Property DisableOpenSellOptions() As Boolean Implements IBridgeTrader.DisableOpenSellOptions
     Get
-      Return GetBoolConfValue(m_BTConfig, DisableOpenSellOptionsTag, False)
+      Return GetBoolConfValue(m_xmlResponses, DisableOpenSellOptionsTag, False)
     End Get
   End Property
 
   Private ReadOnly Property IsDealer() As Boolean Implements IBridgeTrader.IsDealer
     Get
-      Return GetBoolConfValue(m_BTConfig, IsDealerTag, False)
+      Return GetBoolConfValue(m_xmlResponses, IsDealerTag, False)
     End Get
   End Property
 
   Public ReadOnly Property IsDemo() As Boolean Implements IBridgeTrader.IsDemo
     Get
-      Return GetBoolConfValue(m_BTConfig, IsDemostag, False)
+      Return GetBoolConfValue(m_xmlResponses, IsDemostag, False)
     End Get
   End Property
 
   Private ReadOnly Property MarginPercentMaintenance() As Double Implements IBridgeTrader.MarginPercentMaintenance
     Get
-      Return GetDblConfValue(m_BTConfig, MarginPercentMaintenanceTag, 0)
+      Return GetDblConfValue(m_xmlResponses, MarginPercentMaintenanceTag, 0)
     End Get
   End Property
 
   Private ReadOnly Property MarginPercentMinimum() As Double Implements BridgeTraderInterfaces.IBridgeTrader.MarginPercentMinimum
     Get
-      Return GetDblConfValue(m_BTConfig, MarginPercentMinimumTag, 0)
+      Return GetDblConfValue(m_xmlResponses, MarginPercentMinimumTag, 0)
     End Get
   End Property
 
   Private ReadOnly Property MaxCommission() As Double Implements IBridgeTrader.MaxCommission
     Get
-      Return GetDblConfValue(m_BTConfig, MaxCommissiontag, 0)
+      Return GetDblConfValue(m_xmlResponses, MaxCommissiontag, 0)
     End Get
   End Property
 
   Private ReadOnly Property MaxOrderQuantity() As Integer Implements IBridgeTrader.MaxOrderQuantity
     Get
-      Return GetIntConfValue(m_BTConfig, MaxOrder_Quantity, 0)
+      Return GetIntConfValue(m_xmlResponses, MaxOrder_Quantity, 0)
     End Get
   End Property
 
@@ -390,13 +369,13 @@ Partial Public Class CBridgeTrader
 
   Private ReadOnly Property OfficeNumber() As String Implements IBridgeTrader.OfficeNumber
     Get
-      Return GetConfValue(m_BTConfig, OfficeNumberTag)
+      Return GetConfValue(m_xmlResponses, OfficeNumberTag)
     End Get
   End Property
 
   Private ReadOnly Property PersonLevel() As Integer Implements IBridgeTrader.PersonLevel
     Get
-      Return GetIntConfValue(m_BTConfig, PersonLevelTag, 0)
+      Return GetIntConfValue(m_xmlResponses, PersonLevelTag, 0)
     End Get
   End Property
 
@@ -404,25 +383,25 @@ Partial Public Class CBridgeTrader
     Get
       ' CType does not check the enum range, so an unlisted integer from the config passes through
       ' unchanged.
-      Return CType(GetIntConfValue(m_BTConfig, PersonTypeTag, 0), BridgeTraderInterfaces.BridgeTraderPersonTypes)
+      Return CType(GetIntConfValue(m_xmlResponses, PersonTypeTag, 0), BridgeTraderInterfaces.BridgeTraderPersonTypes)
     End Get
   End Property
 
   Private ReadOnly Property PremiumChartsDownloadURL() As String Implements IBridgeTrader.PremiumChartsDownloadURL
     Get
-      Return GetConfValue(m_BTConfig, PremiumChartsDownloadURLTag)
+      Return GetConfValue(m_xmlResponses, PremiumChartsDownloadURLTag)
     End Get
   End Property
 
   Private ReadOnly Property PremiumChartsLogin() As String Implements IBridgeTrader.PremiumChartsLogin
     Get
-      Return GetConfValue(m_BTConfig, PremiumChartsLoginTag)
+      Return GetConfValue(m_xmlResponses, PremiumChartsLoginTag)
     End Get
   End Property
 
   Private ReadOnly Property PremiumChartsPassword() As String Implements IBridgeTrader.PremiumChartsPassword
     Get
-      Return GetConfValue(m_BTConfig, PremiumChartsPasswordTag)
+      Return GetConfValue(m_xmlResponses, PremiumChartsPasswordTag)
     End Get
   End Property
 

@@ -42,7 +42,7 @@ Public MustInherit Class CFXBStat
     ''' Copies a stored snapshot without calling the trader. mFirst stays False, so a later
     ''' ResetPostLogin keeps EventDate unless it is MinValue.
     ''' </summary>
-    Friend Sub New(ByRef s As CFXBStats.StatInfo, ByVal screen As String)
+    Friend Sub New(ByRef s As CFXBStats.LoginInfo, ByVal screen As String)
         EventDate = Date.MinValue
         Domain = s.Domain
         ScreenName = screen

@@ -23,7 +23,7 @@ Public Class CFXBStatEvent
         Me.Value = event_value
     End Sub
 
-    Friend Sub New(ByRef s As CFXBStats.StatInfo, ByVal screen As String, ByVal category As String, ByVal event_action As String, ByVal event_label As String, ByVal event_value As Integer)
+    Friend Sub New(ByRef s As CFXBStats.LoginInfo, ByVal screen As String, ByVal category As String, ByVal event_action As String, ByVal event_label As String, ByVal event_value As Integer)
         MyBase.New(s, screen)
         Me.Category = category
         Me.Action = event_action

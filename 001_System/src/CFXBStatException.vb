@@ -18,7 +18,7 @@ Public Class CFXBStatException
         Me.IsFatal = fatal
     End Sub
 
-    Friend Sub New(ByRef s As CFXBStats.StatInfo, ByVal screen As String, ByVal sException As String, ByVal fatal As Boolean)
+    Friend Sub New(ByRef s As CFXBStats.LoginInfo, ByVal screen As String, ByVal sException As String, ByVal fatal As Boolean)
         MyBase.New(s, screen)
         Me.Exception = sException
         Me.IsFatal = fatal

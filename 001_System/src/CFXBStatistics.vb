@@ -172,7 +172,7 @@ Public Class CFXBStats
     Private Function Serialize(ByVal clear As Boolean) As String
         ' The known types let the derived stat classes in the list be written and read back.
         ' Deserialize must use the same set.
-        Dim result As String = modBridgeTraderHelper.Serialize(Me, GetType(CFXBStats), modBridgeTraderHelper.GetKnownTypes(), True)
+        Dim result As String = modBridgeTraderHelper.SerializeDataContract(Me, GetType(CFXBStats), modBridgeTraderHelper.GetStatKnownTypes(), True)
         If clear = True Then
             m_mibevanStats.Clear()
         End If
@@ -180,7 +180,7 @@ Public Class CFXBStats
     End Function
 
     Public Shared Function Deserialize(ByVal str As String) As CFXBStats
-        Return CType(modBridgeTraderHelper.Deserialize(str, GetType(CFXBStats), modBridgeTraderHelper.GetKnownTypes()), CFXBStats)
+        Return CType(modBridgeTraderHelper.DeserializeDataContract(str, GetType(CFXBStats), modBridgeTraderHelper.GetStatKnownTypes()), CFXBStats)
     End Function
 
     Public Sub RefreshStatsPostLogin()
@@ -241,6 +241,48 @@ Public Class CFXBStats
             UserToken = token
             CID = clientId
         End Sub
+
+        ' The names a CFXBStat copies from a stored login.
+        Public ReadOnly Property ClientID As String
+            Get
+                Return CID
+            End Get
+        End Property
+        Public ReadOnly Property Locale As String
+            Get
+                Return Language
+            End Get
+        End Property
+        Public ReadOnly Property EventDate As Date
+            Get
+                Return LoginTime
+            End Get
+        End Property
+        Public ReadOnly Property UserID As String
+            Get
+                Return UserEmail
+            End Get
+        End Property
+        Public ReadOnly Property Domain As String
+            Get
+                Return AppFirm
+            End Get
+        End Property
+        Public ReadOnly Property UserAgent As String
+            Get
+                Return OS & " " & OSVersion
+            End Get
+        End Property
+        Public ReadOnly Property ColorDepth As String
+            Get
+                Return ""
+            End Get
+        End Property
+        Public ReadOnly Property AccountType As String
+            Get
+                Return ""
+            End Get
+        End Property
 
     End Class
 

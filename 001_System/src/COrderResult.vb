@@ -14,6 +14,26 @@ Public Class COrderResult
 
 
 #Region "Declarations"
+    Private Const TraderTwoRequestUpdate As String = "tradeResponse"
+    Friend Const JsonActivitySuccess As String = "activity_success"
+    Friend Const JsonActivitySuccessText As String = "activity_success_text"
+    Friend Const JsonTransactionNumber As String = "transaction_number"
+    Friend Const JsonSettledPrice As String = "settled_price"
+    Friend Const JsonProcessedInd As String = "processedind"
+    Friend Const JsonValidStrike As String = "valid_strike"
+    Friend Const JsonRequestedMinimumValue As String = "requested_min"
+    Friend Const JsonRequestedMaximumValue As String = "requested_max"
+    Friend Const JsonGroupTransactionNumber As String = "group_transaction_number"
+    Friend Const JsonDecimalPlaces As String = "decimal_places"
+    Friend Const JsonGroupOpenOrderNumber As String = "open_group_order_number"
+    Friend Const JsonCustomerID As String = "person_number"
+    Friend Const JsonCurrencySymbol As String = "currency_symbol"
+    Friend Const JsonOpenOrderNumber As String = "open_order_number"
+    Friend Const JsonClientOrderId As String = "client_order_id"
+    Friend Const JsonMultilegID As String = "multileg_id"
+    Friend Const JsonBuyIndicator As String = "buyind"
+    Friend Const JsonLPID As String = "lp_name"
+    Friend Const JsonPBID As String = "pb_name"
     <DataMember(Name:="exception", EmitDefaultValue:=False)> Private m_ExceptionMessage As String = Nothing
     ''' <summary>
     ''' Always written, even when 0, because Success depends on it.

@@ -99,7 +99,7 @@ Public Class COrders
         End Get
     End Property
 
-    Default Public ReadOnly Property Item(Index As Integer) As IOrder
+    Default Public ReadOnly Property Item(Index As Integer) As IOrder Implements IOrders.Item
         Get
             Return _orders.Item(Index)
         End Get
@@ -112,16 +112,16 @@ Public Class COrders
     Public Function Serialize(useXML As Boolean) As String Implements IOrders.Serialize
         For Each o As COrder In _orders
             ' On place le materiel utile dans la chaine a serializer
-            o.GetDepositingMaterial()
+            o.Validate()
         Next
-        Return modBridgeTraderHelper.SerializeObject(Me, GetType(COrders), modBridgeTraderHelper.GetSerializationType(), useXML)
+        Return modBridgeTraderHelper.SerializeDataContract(Me, GetType(COrders), modBridgeTraderHelper.GetOrderKnownTypes(), useXML)
     End Function
 
     ''' <summary>
     ''' This returns a new collection and leaves this instance unchanged.
     ''' </summary>
     Function Deserialize(str As String) As Object Implements IOrders.Deserialize
-        Return CType(modBridgeTraderHelper.DeserializeObject(str, GetType(COrders), modBridgeTraderHelper.GetSerializationType()), IOrders)
+        Return CType(modBridgeTraderHelper.DeserializeDataContract(str, GetType(COrders), modBridgeTraderHelper.GetOrderKnownTypes()), IOrders)
     End Function
 
     ''' <summary>
@@ -226,7 +226,7 @@ Public Class COrders
                     If _ord.ExecutionResult Is Nothing Then
                         treatedOrderResult = True
                     ElseIf TypeOf _ord Is IOrderOpenOptionMultileg Then
-                        If DirectCast(_ord, COrderOpenOptionMultileg).HasUnfilledLegs() Then
+                        If Not DirectCast(_ord, COrderOpenOptionMultileg).AllOrderLegsFilled() Then
                             treatedOrderResult = True
                         End If
                     End If
@@ -236,19 +236,19 @@ Public Class COrders
 
                 If treatedOrderResult Then
                     If Not forHedge Then
-                        DirectCast(_ord, COrder).SetResults(importedOrderResult)
+                        DirectCast(_ord, COrder).SetResult(importedOrderResult)
                         If TypeOf _ord Is IOrderOpenOptionMultileg Then
                             ' Parsing the same node again gives the leg its own result object,
                             ' separate from the one set on the order.
                             orderresult = _deserializeResult(currentNode, orderException)
-                            CType(_ord.ExecutionResult, COrderResult).SetResultField("field_c", Nothing)
-                            CType(_ord.ExecutionResult, COrderResult).SetResultField("field_d", "value_d")
-                            CType(_ord.ExecutionResult, COrderResult).SetResultField("field_e", "value_e")
+                            CType(_ord.ExecutionResult, COrderResult).LoadString("field_c", Nothing)
+                            CType(_ord.ExecutionResult, COrderResult).LoadString("field_d", "value_d")
+                            CType(_ord.ExecutionResult, COrderResult).LoadString("field_e", "value_e")
                             'Order multileg, on boucle sur les indicateurs sousjacents
                             For legIndex = 0 To CType(_ord, IOrderOpenOptionMultileg).Count - 1
                                 leg = CType(_ord, IOrderOpenOptionMultileg)(legIndex)
                                 If leg.ExecutionResult Is Nothing Then
-                                    CType(leg, COrderOptionLeg).SetResults(orderresult)
+                                    CType(leg, COrderOptionLeg).SetExecutionResult(orderresult)
                                     Exit For
                                 End If
                             Next
@@ -258,7 +258,7 @@ Public Class COrders
                         CType(_ord, COrderOpenOption).SetHedgeResult(importedOrderResult)
                         Exit For
                     ElseIf TypeOf _ord Is IOrderOpenOptionMultileg Then
-                        DirectCast(_ord, COrderOpenOptionMultileg).SetHedgeResult(importedOrderResult)
+                        DirectCast(_ord, COrderOpenOptionMultileg).SetOpenOrderExecutionResult(importedOrderResult)
                     End If
                     Exit For
                 End If
@@ -281,7 +281,7 @@ Public Class COrders
 
         If node IsNot Nothing Then
             Try
-                CType(importedOrderResult, COrderResult).AutoDeserialization(node)
+                CType(importedOrderResult, COrderResult).LoadXml(node)
             Catch ex As Exception
                 theException = ex
             End Try
@@ -301,10 +301,10 @@ Public Class COrders
         End If
 
         If orderexception IsNot Nothing AndAlso orderexception.Message = _savestring Then
-            CType(importedOrderResult, COrderResult).SetResultField("field_b", "value_b")
+            CType(importedOrderResult, COrderResult).LoadString("field_b", "value_b")
         End If
         If importedOrderResult.OpenOrderNumber = importedOrderResult.TransactionNumber Then
-            CType(importedOrderResult, COrderResult).SetResultField("field_a", "value_a")
+            CType(importedOrderResult, COrderResult).LoadString("field_a", "value_a")
         End If
         Return importedOrderResult
     End Function
@@ -359,7 +359,7 @@ Public Class COrders
         ' result.
         _exceptionResults = Nothing
         For Each ord In _orders
-            CType(ord, COrder).Dissolve()
+            CType(ord, COrder).ClearResult()
         Next
 
     End Sub

@@ -171,7 +171,7 @@ Imports System.Xml
     ' Built first, so a future date raises before any request is made.
     Dim queryString As String = GetQueryString(reportCoverage, personNumber, dateRequested)
 
-    queryString &= btlAttrCredentialKey & btlEquals & btlQuote & Me.ID & btlQuote
+    queryString &= Space(1) & btlAttrCredentialKey & btlEquals & btlQuote & Me.ID & btlQuote
 
     Dim target As String = GetAttribute(ReportNode, btlAttrTarget, "")
     ' Throws InvalidCastException when the trader passed to Init is another IBridgeTrader

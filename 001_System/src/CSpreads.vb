@@ -78,15 +78,15 @@ Public Class CSpreads
 						AddSpreadValue(BridgeTraderTransType, symbol, newValue)
 					Case ""
 						mUseAccountHierarchy = True
-						BridgeTraderTransType = CInt(jObEMnGMNdKAOVBewDKwZoAtVwaN(child, "", ""))
-						symbol = jObEMnGMNdKAOVBewDKwZoAtVwaN(child, "", "")
+						BridgeTraderTransType = CInt(GetAttributeValue(child, "", ""))
+						symbol = GetAttributeValue(child, "", "")
 
 						For Each spreadNode As XmlNode In child.ChildNodes
 							newValue = New SpreadEntry
-							newValue.AccountNumber = jObEMnGMNdKAOVBewDKwZoAtVwaN(spreadNode, "", "")
-							newValue.TxnType = CType(CInt(jObEMnGMNdKAOVBewDKwZoAtVwaN(spreadNode, "", "")), BridgeTraderInterfaces.BridgeTraderTxnTypes)
-							newValue.Ask = Double.Parse(jObEMnGMNdKAOVBewDKwZoAtVwaN(spreadNode, "", ""), System.Globalization.CultureInfo.InvariantCulture)
-							newValue.Bid = Double.Parse(jObEMnGMNdKAOVBewDKwZoAtVwaN(spreadNode, "", ""), System.Globalization.CultureInfo.InvariantCulture)
+							newValue.AccountNumber = GetAttributeValue(spreadNode, "", "")
+							newValue.TxnType = CType(CInt(GetAttributeValue(spreadNode, "", "")), BridgeTraderInterfaces.BridgeTraderTxnTypes)
+							newValue.Ask = Double.Parse(GetAttributeValue(spreadNode, "", ""), System.Globalization.CultureInfo.InvariantCulture)
+							newValue.Bid = Double.Parse(GetAttributeValue(spreadNode, "", ""), System.Globalization.CultureInfo.InvariantCulture)
 							AddSpreadValue(BridgeTraderTransType, symbol, newValue)
 						Next
 				End Select

@@ -198,7 +198,7 @@ Public Class CReportCol
                 myReport = New CReport
                 mCol.Add(myReport, GetXmlAttribute(mCatNode, XML_ATTR_REPORT_ID, ""), Nothing, Nothing)
                 Do
-                    myReport.lzInit(mCatNode, s)
+                    myReport.Init(mCatNode, s)
                 Loop While False
             Loop While False
         End If

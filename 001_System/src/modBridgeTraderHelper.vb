@@ -120,6 +120,8 @@ Public Module modBridgeTraderHelper
     Public Enum btlGetPost
         btlGET
         btlPOST
+        btlUseGetMethod = btlGET
+        btlUsePostMethod = btlPOST
     End Enum
 
 #Region "Helpers"
@@ -164,7 +166,7 @@ Public Module modBridgeTraderHelper
     ''' A value found in the attribute is trimmed, but the default is returned as given. xNode must
     ''' not be Nothing.
     ''' </summary>
-    Friend Function GetAttributeValue(ByRef xNode As xml.XmlNode, ByVal vFieldname As String, ByVal vDefaultValue As String) As String
+    Friend Function GetAttributeValue(ByRef xNode As xml.XmlNode, ByVal vFieldname As String, Optional ByVal vDefaultValue As String = "") As String
 
         If (Not (xNode.Attributes(vFieldname) Is Nothing)) Then
             GetAttributeValue = xNode.Attributes(vFieldname).InnerText.Trim()
@@ -445,6 +447,26 @@ Public Module modBridgeTraderHelper
         k.Add(GetType(FxBPrices.CLPHedgeQuote))
 
         Return (k.ToArray(GetType(Type)))
+    End Function
+
+    Friend Function OrderSerializationName() As String
+        Return "order"
+    End Function
+
+    ''' <summary>DataContract XML of one object under the given root element name, indented when pretty.</summary>
+    Friend Function SerializeObject(ByVal value As Object, ByVal type As Type, ByVal rootName As String, ByVal pretty As Boolean) As String
+        Dim ser As New DataContractSerializer(type, rootName, "", GetOrderKnownTypes())
+        Dim sb As New StringBuilder
+        Using w As XmlWriter = XmlWriter.Create(sb, New XmlWriterSettings With {.Indent = pretty, .OmitXmlDeclaration = True})
+            ser.WriteObject(w, value)
+        End Using
+        Return sb.ToString
+    End Function
+
+    Friend Function DeserializeObject(ByVal s As String, ByVal type As Type, ByVal rootName As String) As Object
+        Using r As XmlReader = XmlReader.Create(New StringReader(s))
+            Return New DataContractSerializer(type, rootName, "", GetOrderKnownTypes()).ReadObject(r)
+        End Using
     End Function
 
     Friend Function GetStatKnownTypes() As Type()
@@ -987,6 +1009,238 @@ Public Module modBridgeTraderHelper
 #End Region
 
 
+#Region "Site pages, login and configuration tags"
+
+    Friend Const LOGIN_PAGE As String = "login"
+    Friend Const LOGOFF_PAGE As String = "logoff"
+    Friend Const VERSION_PAGE As String = "version"
+    Friend Const LOCALES_PAGE As String = "locales"
+    Friend Const TABPRIVS_PAGE As String = "tabprivs"
+    Friend Const REPORTS_PAGE As String = "reports"
+    Friend Const PERSON_PAGE As String = "person"
+    Friend Const ORDER_PAGE As String = "order"
+    Friend Const ERROR_RESPONSE_PREFIX As String = "ERROR:"
+    Friend Const ERR_SOURCE As String = "BTLNET"
+    Friend Const ERR_COULD_NOT_COMPLETE_REQUEST As String = "Could not complete the request"
+    Friend Const ERR_SERVER_ERROR As String = "The server returned an error"
+    Friend Const ERR_BRIDGETRADER_TIMEOUT_TXT As String = "BridgeTrader timeout"
+    Friend Const ERR_BRIDGETRADER_DOWN_TXT As String = "BridgeTrader down"
+    Friend Const ERR_BRIDGETRADER_CONNECT_TXT As String = "Cannot connect to BridgeTrader"
+    Friend Const DefMinimumServerVersion As String = "0.0.0"
+
+    Friend Const BTRErrorSource As String = "BTLNET.CBridgeTrader"
+    Friend Const BTRLoginFailedDescr As String = "Login failed"
+    Friend Const BTRInternalErrorDescr As String = "Internal server error"
+    Friend Const BTRUserKey As String = "UserKey"
+    Friend Const BTRSessionKey As String = "SessionKey"
+    Friend Const BTRTabID As String = "id"
+    Friend Const BTRTabUrl As String = "url"
+    Friend Const BTRConfigDLL As String = "BTLNET"
+    Friend Const REMOTING_PORT_KEY As String = "RemotingPort"
+    Friend Const FX_CALENDAR As String = "FxCalendar"
+    Friend Const FX_ZONE_OFFSET As String = "FxZoneOffset"
+    Friend Const XML_TAG_LABEL_BRIDGE_VERSION As String = "version"
+    Friend Const XML_TAG_LABEL_BRIDGE_LOCALES_COUNTRY As String = "country"
+    Friend Const XML_TAG_LABEL_BRIDGE_LOCALES_LANG As String = "lang"
+
+    Friend Const ServerstagBaseCurr As String = "BaseCurrency"
+    Friend Const ServerstagCompID As String = "CompanyID"
+    Friend Const GroupNumberstagBaseCurr As String = "GroupNumber"
+    Friend Const CanGroupTradestag As String = "CanGroupTrade"
+    Friend Const canOverrideComm As String = "CanOverrideCommission"
+    Friend Const TradeCashtag As String = "TradeCash"
+    Friend Const TradeOptionstag As String = "TradeOptions"
+    Friend Const TradeForOtherstag As String = "TradeForOthers"
+    Friend Const LongFormstag As String = "LongForm"
+    Friend Const CashRoundingLengthTag As String = "CashRoundingLength"
+    Friend Const DisableOpenSellOptionsTag As String = "DisableOpenSellOptions"
+    Friend Const IsDealerTag As String = "IsDealer"
+    Friend Const IsDemostag As String = "IsDemo"
+    Friend Const MarginPercentMaintenanceTag As String = "MarginPercentMaintenance"
+    Friend Const MarginPercentMinimumTag As String = "MarginPercentMinimum"
+    Friend Const MaxCommissiontag As String = "MaxCommission"
+    Friend Const MaxOrder_Quantity As String = "MaxOrderQuantity"
+    Friend Const OfficeNumberTag As String = "OfficeNumber"
+    Friend Const PersonLevelTag As String = "PersonLevel"
+    Friend Const PersonTypeTag As String = "PersonType"
+    Friend Const TraderTypeTag As String = "TraderType"
+    Friend Const PremiumChartsDownloadURLTag As String = "PremiumChartsDownloadURL"
+    Friend Const PremiumChartsLoginTag As String = "PremiumChartsLogin"
+    Friend Const PremiumChartsPasswordTag As String = "PremiumChartsPassword"
+    Friend Const ChatURLTag As String = "ChatURL"
+    Friend Const ChatSupportIDTag As String = "ChatSupportID"
+    Friend Const PricingServerTag As String = "PricingServer"
+    Friend Const PricingServer2Tag As String = "PricingServer2"
+    Friend Const DirectRatesKeyTag As String = "DirectRatesKey"
+    Friend Const DirectRatesKey2Tag As String = "DirectRatesKey2"
+    Friend Const SiteNameTag As String = "SiteName"
+    Friend Const SiteURLTag As String = "SiteURL"
+    Friend Const UseExchangeRateTag As String = "UseExchangeRate"
+    Friend Const OptionsWorksURLTag As String = "OptionsWorksURL"
+    Friend Const OptionsWorksNameTag As String = "OptionsWorksName"
+    Friend Const AskAboveBidIsMinimumSpreadTag As String = "AskAboveBidIsMinimumSpread"
+
+    ''' <summary>
+    ''' Text of the first element named tag anywhere under node, or defaultValue.
+    ''' </summary>
+    Friend Const SOURCE_NAME As String = "BTLNET.CBTPerson"
+    Friend Const PERSON_INFO_ERROR As String = "Person information not available"
+    Friend Const BROKER_ATTrib As String = "broker"
+    Friend Const CLERK_ATTrib As String = "clerk"
+    Friend Const FEE_ATTrib As String = "fee"
+    Friend Const FIRSTNAME_ATTrib As String = "firstname"
+    Friend Const LASTNAME_ATTrib As String = "lastname"
+    Friend Const MIDDLENAME_ATTrib As String = "middlename"
+    Friend Const OFFICENUM_ATTrib As String = "office"
+    Friend Const LEVEL_ATTrib As String = "level"
+    Friend Const PERSONNUM_ATTrib As String = "person"
+    Friend Const PERSONTYPE_ATTrib As String = "type"
+    Friend Const SUFFIX_ATTrib As String = "suffix"
+    Friend Const TITLE_ATTrib As String = "title"
+    Friend Const EMAIL_ATTrib As String = "email"
+
+    ''' <summary>
+    ''' A document's attributes are those of its root element.
+    ''' </summary>
+    Friend Function GetAttributeValue(ByVal xDoc As XmlDocument, ByVal vFieldname As String, Optional ByVal vDefaultValue As String = "") As String
+        Return GetAttributeValue(CType(xDoc.DocumentElement, XmlNode), vFieldname, vDefaultValue)
+    End Function
+
+    Friend Function GetAttributeValueN(ByVal xDoc As XmlDocument, ByVal vFieldname As String, ByVal vDefaultValue As Double) As Double
+        Return ParseDouble(GetAttributeValue(xDoc, vFieldname, ""), vDefaultValue)
+    End Function
+
+    Friend Function GetAttributeValueInt(ByVal xDoc As XmlDocument, ByVal vFieldname As String, ByVal vDefaultValue As Integer) As Integer
+        Return ParseInteger(GetAttributeValue(xDoc, vFieldname, ""), vDefaultValue)
+    End Function
+
+    Friend Function XmlHelperSimpleGetValue(ByVal node As XmlNode, ByVal tag As String, Optional ByVal defaultValue As String = "") As String
+        If node Is Nothing Then Return defaultValue
+        Dim found As XmlNode = node.SelectSingleNode(".//" & tag)
+        Return If(found Is Nothing, defaultValue, found.InnerText)
+    End Function
+
+    Friend Function GetConfValue(ByVal doc As XmlDocument, ByVal tag As String) As String
+        Return XmlHelperSimpleGetValue(doc, tag, "")
+    End Function
+
+    Friend Function GetIntConfValue(ByVal doc As XmlDocument, ByVal tag As String, ByVal defaultValue As Integer) As Integer
+        Return ParseInteger(GetConfValue(doc, tag), defaultValue)
+    End Function
+
+    Friend Function GetDblConfValue(ByVal doc As XmlDocument, ByVal tag As String, ByVal defaultValue As Double) As Double
+        Return ParseDouble(GetConfValue(doc, tag), defaultValue)
+    End Function
+
+    ''' <summary>
+    ''' "1", "-1" and "true" (any case) are True, "0" and "false" False; anything else gives the default.
+    ''' </summary>
+    Friend Function GetBoolConfValue(ByVal doc As XmlDocument, ByVal tag As String, ByVal defaultValue As Boolean) As Boolean
+        Dim s As String = GetConfValue(doc, tag).Trim
+        Dim b As Boolean
+        If Boolean.TryParse(s, b) Then Return b
+        If IsNumeric(s) Then Return CDbl(s) <> 0
+        Return defaultValue
+    End Function
+
+    Friend Function GetXmlInteger(ByVal doc As XmlNode, ByVal key As String, ByVal defaultValue As Integer) As Integer
+        Return ParseInteger(XmlHelperSimpleGetValue(doc, key, ""), defaultValue)
+    End Function
+
+    Friend Function GetNodeFromAttribute(ByVal doc As XmlNode, ByVal attributeName As String, ByVal value As String) As XmlNode
+        If doc Is Nothing Then Return Nothing
+        Return doc.SelectSingleNode("//*[@" & attributeName & "='" & value & "']")
+    End Function
+
+    ''' <summary>
+    ''' A form value for a number: invariant culture, full precision; Nothing gives the default.
+    ''' </summary>
+    Friend Function FormatParam(ByVal value As Double?, ByVal defaultValue As Double) As String
+        Return value.GetValueOrDefault(defaultValue).ToString("R", CultureInfo.InvariantCulture)
+    End Function
+
+    Friend Function ParseDbDate(ByVal s As String) As DateTime
+        Return DateTime.Parse(s, CultureInfo.InvariantCulture)
+    End Function
+
+    Friend Function FormatDbDate(ByVal d As DateTime) As String
+        Return d.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture)
+    End Function
+
+    Friend Function LongToIntegerNoOverflow(ByVal value As Long) As Integer
+        Return CInt(value Mod Integer.MaxValue)
+    End Function
+
+    Friend Const btlQuote As String = """"
+    Friend Const btlEquals As String = "="
+    Friend Const btlTrue As String = "true"
+    Friend Const btlFalse As String = "false"
+    Friend Const btlSBridgeTraderReportServlet As String = "reportservlet"
+    Friend Const btlCommentsDateFuture As Integer = vbObjectError + 10020
+    Friend Const XML_ATTR_ID As String = "id"
+    Friend Const XML_ATTR_NAME As String = "name"
+    Friend Const XML_ATTR_REPORT_ID As String = "reportid"
+    Friend Const btlAttrID As String = XML_ATTR_REPORT_ID
+    Friend Const btlAttrReportID As String = XML_ATTR_REPORT_ID
+    Friend Const btlAttrReportName As String = "reportname"
+    Friend Const btlAttrTarget As String = "target"
+    Friend Const btlAttrServletTarget As String = "servlettarget"
+    Friend Const btlAttrHidden As String = "hidden"
+    Friend Const btlAttrAllowEnterPersonNumber As String = "allowenterpersonnumber"
+    Friend Const btlAttrDefaultPersonNumber As String = "defaultpersonnumber"
+    Friend Const btlAttrDay As String = "day"
+    Friend Const btlAttrMonth As String = "month"
+    Friend Const btlAttrYear As String = "year"
+    Friend Const btlAttrSnapShot As String = "snapshot"
+    Friend Const btlAttrDate As String = "date"
+    Friend Const btlAttrSessionID As String = "sessionid"
+    Friend Const btlAttrPersonNumber As String = "personnumber"
+    Friend Const btlAttrReportCoverage As String = "reportcoverage"
+    Friend Const btlAttrOfficeNumber As String = "officenumber"
+    Friend Const btlAttrCredentialKey As String = "credentialkey"
+
+    Friend Function GetXmlAttribute(ByVal node As XmlNode, ByVal name As String, ByVal defaultValue As String) As String
+        Return GetAttributeValue(node, name, defaultValue)
+    End Function
+
+    ''' <summary>The attribute's text, or the default (of the caller's type) when it is absent.</summary>
+    Friend Function GetAttribute(ByVal node As XmlNode, ByVal name As String, ByVal defaultValue As Object) As Object
+        Dim a As XmlAttribute = If(String.IsNullOrEmpty(name), Nothing, node.Attributes(name))
+        Return If(a Is Nothing, defaultValue, a.Value)
+    End Function
+
+    Friend Sub SetAttribute(ByVal node As XmlNode, ByVal name As String, ByVal value As String)
+        CType(node, XmlElement).SetAttribute(name, value)
+    End Sub
+
+    Friend Function GetReportCoverageAttribute(ByVal coverage As BridgeTraderInterfaces.BridgeTraderReportCoverages) As String
+        Select Case coverage
+            Case BridgeTraderInterfaces.BridgeTraderReportCoverages.btlReportCoverageDaily : Return btlAttrDay
+            Case BridgeTraderInterfaces.BridgeTraderReportCoverages.btlReportCoverageMonthly : Return btlAttrMonth
+            Case BridgeTraderInterfaces.BridgeTraderReportCoverages.btlReportCoverageYearly : Return btlAttrYear
+            Case BridgeTraderInterfaces.BridgeTraderReportCoverages.btlReportCoverageCurrent : Return btlAttrSnapShot
+        End Select
+        Return ""
+    End Function
+
+    Friend Function DateToDBDateWithoutQuote(ByVal d As Date) As String
+        Return d.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture)
+    End Function
+
+    ''' <summary>
+    ''' The message string table is not shipped: like the obfuscator's string stores, it returns
+    ''' the id as text.
+    ''' </summary>
+    Friend Function str(ByVal id As Integer) As String
+        Return CStr(id)
+    End Function
+
+#End Region
+
+    Friend NotInheritable Class BTConstants
+        Friend Const BLSConfigIdentifier As String = "BLS"
+    End Class
+
     Friend Class ConfigTags
         ''' <summary>
         ''' These two strings must wrap a body together. The namespace in Start is the SOAP 1.2
@@ -1054,3 +1308,25 @@ Public Module modBridgeTraderHelper
     End Class
 
 End Module
+
+''' <summary>
+''' Names order types in JSON by their class name alone ("$type": "COrderOpenSpot"), so the server
+''' need not know this assembly; on the wire the marker is "__type".
+''' </summary>
+Friend Class JsonSerializationBinder
+    Implements Newtonsoft.Json.Serialization.ISerializationBinder
+
+    Public Sub BindToName(serializedType As Type, ByRef assemblyName As String, ByRef typeName As String) Implements Newtonsoft.Json.Serialization.ISerializationBinder.BindToName
+        assemblyName = Nothing
+        typeName = serializedType.Name
+    End Sub
+
+    Public Function BindToType(assemblyName As String, typeName As String) As Type Implements Newtonsoft.Json.Serialization.ISerializationBinder.BindToType
+        Return If(GetOrderKnownTypes().FirstOrDefault(Function(t) t.Name = typeName), Type.GetType(typeName, True))
+    End Function
+
+    Friend Shared Function AdjustTypeNames(ByVal json As String, ByVal toWire As Boolean) As String
+        If toWire Then Return json.Replace("""$type"":", """__type"":")
+        Return json.Replace("""__type"":", """$type"":")
+    End Function
+End Class

@@ -155,7 +155,6 @@ Namespace FxBPricesInterfaces
     Public Enum FeedTypes
         None = 0
         unknown = 1
-        DoubleNoTouch = 2
         FeedType_BTLP = 3
         FeedType_FxBPrices = 4
         FeedType_Main = 5
@@ -164,7 +163,6 @@ Namespace FxBPricesInterfaces
         FeedType_Rulx = 8
         FeedType_TWSProvider = 9
         Generated = 10
-        OneTouch = 11
         aggregated_bidoffer = 12
         aggregated_midpoint = 13
         asDailyPAIRRate = 14
@@ -180,6 +178,8 @@ Namespace FxBPricesInterfaces
         ulysses_whole_bidoffer = 24
         whole_ind_bid = 25
         whole_ind_bidoffer = 26
+        OneTouch = 27
+        DoubleNoTouch = 28
     End Enum
     Public Enum HedgeType
         None = 0 : HedgeTypeNone = 0 : NOT_USED = 0 : HedgeTypePrint = 0

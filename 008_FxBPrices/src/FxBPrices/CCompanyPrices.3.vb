@@ -52,7 +52,7 @@ Partial Public Class CCompanyPrices
                 Else
                     ' An empty collection gets a new default settings object, which is added and
                     ' kept, so later reads return it.
-                    tmpSettings = New CCompanySettings(Me)
+                    tmpSettings = New CCompanySettings(Me, Nothing)
                     Me._settingsModels.Add(tmpSettings)
                     CType(Me._settingsModels, CCompanySettingsCollection).TrimEntries()
                     Return tmpSettings
@@ -221,7 +221,7 @@ Partial Public Class CCompanyPrices
             _guid = Value
         End Set
     End Property
-    Public ReadOnly Property ConfiguredTenors() As FxBPricesInterfaces.ICompanySettings
+    Public ReadOnly Property ConfiguredTenors() As FxBPricesInterfaces.ICompanySettings Implements ICompanyPrices.ConfiguredTenors
         Get
             Dim tmpTenors As Collections.ArrayList = Nothing
             If Not Me._remote Is Nothing Then
@@ -236,7 +236,7 @@ Partial Public Class CCompanyPrices
         End Get
     End Property
     Friend Function BuildSettings(ByVal Tenors As Collections.ArrayList, ByVal ValueDate As Date) As FxBPricesInterfaces.ICompanySettings
-        Dim tmpConfiguredTenors As FxBPricesInterfaces.ICompanySettings = New CCompanySettings(Me)
+        Dim tmpConfiguredTenors As FxBPricesInterfaces.ICompanySettings = New CCompanySettings(Me, Nothing)
 
         'Copy the original settings model (all settings).
         tmpConfiguredTenors.ImportXml(Me._settingsModels(0).ExportXml())

@@ -1,5 +1,5 @@
 Imports FxBPricesInterfaces
-Imports MidebexLogger
+Imports ElsymLogger
 Imports System.Text
 
 Namespace FxBPrices
@@ -49,7 +49,7 @@ Partial Public Class CCompanyPrices
         Dim ExpirationCacheRemoved As Integer = 0
 
         Dim cacheCount As Integer = 0
-        Dim bench As New MidebexLogger.Benchmarker
+        Dim bench As New ElsymLogger.Benchmarker
         bench.Mark("RemoveRareOptionsStart")
         Dim sb As StringBuilder = Nothing
         bench.Mark("RemoveAccountCaches")
@@ -115,7 +115,7 @@ Partial Public Class CCompanyPrices
     Private Shared Function CleanAccountCaches(ByRef prices As CCompanyPrices, ByVal cutoff As Date, ByRef sb As StringBuilder, ByRef cacheCount As Integer) As Integer
         sb = New StringBuilder
         Dim CacheRemoved As Integer = 0
-        Dim bench As New MidebexLogger.Benchmarker
+        Dim bench As New ElsymLogger.Benchmarker
         bench.Mark("Start")
 
         SyncLock prices._accountCache.SyncRoot

@@ -1,5 +1,5 @@
 Imports FxBPricesInterfaces
-Imports MidebexLogger
+Imports ElsymLogger
 Imports System.Runtime.Serialization.Formatters.Binary
 Imports ICSharpCode.SharpZipLib.Checksums
 Imports ICSharpCode.SharpZipLib.Zip.Compression
@@ -30,6 +30,7 @@ Partial Public Class CCompanyPrices
     ''' </summary>
     Private Sub New(ByRef remote As IFxBPricesRemote2, ByVal accountNumber As String, ByRef sharedCache As CacheState, ByVal snapshot As FxOptionCache.PriceSnapshot, ByVal isLive As Boolean)
         _accountNumber = accountNumber
+        _accountCache = m_cahceconfig
         Me._prices = New CPrices(CType(Me, ICompanyPrices), snapshot)
         _remote = remote
         Me._settingsModels = New CCompanySettingsCollection(CType(Me, ICompanyPrices))

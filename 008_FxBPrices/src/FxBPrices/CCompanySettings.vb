@@ -36,7 +36,7 @@ Partial Public Class CCompanySettings
             End If
         End If
         If mSelfSettings Is Nothing Then
-            mSelfSettings = New CCompanySettings(Me)
+            mSelfSettings = New CCompanySettings(mCompanyPrices, mSettingsData.Clone())
         End If
         Return mSelfSettings
     End Function
@@ -111,7 +111,7 @@ Partial Public Class CCompanySettings
         Return r
     End Function
 
-    Private ReadOnly Property Item(ByVal ExpiryDate As Date) As IPricesSettings Implements ICompanySettings.Item
+    Private ReadOnly Property Item(ByVal ExpiryDate As Date) As IPricesSettings Implements ICompanySettings.Item, ICompanySettings.PricesSettings
         Get
             ' An exact expiry match is returned as stored; the search below only runs when there
             ' is no exact match.
@@ -142,7 +142,7 @@ Partial Public Class CCompanySettings
         End Get
     End Property
 
-    Private ReadOnly Property Item(ByVal Month As Short) As IPricesSettings Implements ICompanySettings.Item
+    Private ReadOnly Property Item(ByVal Month As Short) As IPricesSettings Implements ICompanySettings.Item, ICompanySettings.PricesSettings
         Get
             Dim r As IPricesSettings = Nothing
             SyncLock CType(mSettingsData.SettingsByDate, ICollection).SyncRoot
@@ -162,7 +162,7 @@ Partial Public Class CCompanySettings
     End Property
 
 
-    Private ReadOnly Property Item(ByVal Tenor As String, ByVal todayUTC As Date) As IPricesSettings Implements ICompanySettings.Item
+    Private ReadOnly Property Item(ByVal Tenor As String, ByVal todayUTC As Date) As IPricesSettings Implements ICompanySettings.Item, ICompanySettings.PricesSettings
         Get
             Dim r As IPricesSettings = Nothing
             Dim theExpiryDate As Date
@@ -381,7 +381,7 @@ Partial Public Class CCompanySettings
         mSettingsData.SetSAMData(samType, newValue)
     End Sub
 
-    Public Sub ClearSettings()
+    Public Sub ClearSettings() Implements ICompanySettings.ClearSettings
         SyncLock CType(mSettingsData.SettingsByDate, ICollection).SyncRoot
             mSettingsData.SettingsByDate.Clear()
         End SyncLock

@@ -241,7 +241,7 @@ Partial Public Class CCompanySettingsCollection
             If Existing IsNot Nothing Then
                 CS = DirectCast(Existing, CCompanySettings)
             Else
-                CS = New CCompanySettings(m_ICompanyPrices)
+                CS = New CCompanySettings(m_ICompanyPrices, Nothing)
             End If
             CS.SettingsData.ImportXmlNode(SubNode, Replace)
             Me.Add(CS)

@@ -56,7 +56,7 @@ Partial Public Class CFXDays
             m_FXDaysDir &= "<separator>"
         End If
         ' CodeBase is a URI string, so it goes through Uri to get a local path.
-        assemblyUri = New Uri(IO.Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase) & "<subpath>")
+        assemblyUri = New Uri(IO.Path.GetDirectoryName(New Uri(Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase).LocalPath) & "<subpath>")
         m_IncomingDir = IO.Directory.GetParent(assemblyUri.LocalPath).ToString() & "<subpath>"
         If LoadNow Then
             ReloadDaysFile(True)
@@ -138,7 +138,7 @@ Partial Public Class CFXDays
                         End If
                     Next
                 Finally
-                    If ZipFile IsNot Nothing Then ZipFile.Dispose()
+                    If ZipFile IsNot Nothing Then ZipFile.Close()
                 End Try
             Finally
                 If fileStream IsNot Nothing Then fileStream.Dispose()
@@ -261,9 +261,9 @@ Partial Public Class CFXDays
         Get
             Dim key As String
             Dim DayVersionInfo As CFXDay
-            ' The version is read from the entry with currency TRASH on the first day of 1900,
+            ' The version is read from the entry with currency Config on the first day of 1900,
             ' held in its holiday name. Text that Version cannot parse throws.
-            key = DayKey(New Date(1900, 1, 1), "TRASH")
+            key = DayKey(New Date(1900, 1, 1), "Config")
 
             Dim ret As Version
             SyncLock m_DaysLock

@@ -155,7 +155,7 @@ Partial Public Class COptionQuote : Implements IDisposable
             If Me._cachedExpiryOffset Is Nothing Then
                 Dim settings As IPricesSettings = Me.lookupModel0Cache
                 ' A keyed expiration takes the time of day from the settings' own expiration date.
-                If Me._expiration.KeyValue IsNot Nothing Then Return settings.ExpirationDate.TimeOfDay
+                If Me._expiration.TextValue IsNot Nothing Then Return settings.ExpirationDate.TimeOfDay
                 If settings IsNot Nothing Then Return DirectCast(settings, CPricesSettings)(Me._expiration.DateValue.GetValueOrDefault(DateTime.MinValue))
             End If
             ' With no cached value and no settings, this gives midnight.
@@ -169,7 +169,7 @@ Partial Public Class COptionQuote : Implements IDisposable
         Get
             With Me._expiration
                 ' A dated expiration keeps only the calendar day and adds the cut time.
-                If .KeyValue Is Nothing Then Return .DateValue.GetValueOrDefault(DateTime.MinValue).Date + Me.CutTime
+                If .TextValue Is Nothing Then Return .DateValue.GetValueOrDefault(DateTime.MinValue).Date + Me.CutTime
             End With
             Dim settings As IPricesSettings = Me.lookupModel0Cache
             ' A keyed expiration without settings gives DateTime.MinValue.

@@ -3,8 +3,8 @@ Option Explicit On
 
 Imports FxBPricesInterfaces.clsPricesProvider
 Imports FxBPricesInterfaces
-Imports CFXCalendar
-Imports MidebexLogger.clsLogMessages
+Imports FxBPrices.CFXCalendar
+Imports ElsymLogger.clsLogMessages
 Imports BridgeTraderInterfaces
 Imports FxBPricesInterfaces.modFunctions
 

@@ -24,7 +24,7 @@ Partial Public Class COptionQuote
             Dim modelSettings As IPricesSettings = lookupModel0Cache
             If modelSettings IsNot Nothing Then
                 minSpread = GetMinSpread(modelSettings)
-                settingsTimestamp = _companyPrices2(_expiration, valueDate).Timestamp
+                settingsTimestamp = _companyPrices2(_expiration, valueDate).FetchedAt
                 ' Settings count as current only when all five flags are zero. With no model
                 ' settings, the minimum spread stays 0, the timestamp stays MinValue and the
                 ' settings are not current.

@@ -35,6 +35,13 @@ Partial Public Class COptionQuote : Implements IDisposable, FxBPricesInterfaces.
         ''' foreign rate from Sell. A call with Buy or Bid gets the swapped Reverse pairing. Every
         ''' ValueType other than Buy or Bid falls to the opposite branch.
         ''' </summary>
+        ' The curve of one price side, for the calls that index the table by side alone.
+        Friend Default ReadOnly Property RatesFor(ByVal ValueType As FxBPricesInterfaces.PriceValueTypes) As COptionQuote.CurveSnapshot
+            Get
+                Return MyBase.Item(ValueType)
+            End Get
+        End Property
+
         Friend Default ReadOnly Property RatesFor(ByVal DirTo As FxBPricesInterfaces.fxbOptionType, ByVal ValueType As FxBPricesInterfaces.PriceValueTypes) As InterestRates
             Get
                 'DirTo Contiene il tipo di opzione richiesta

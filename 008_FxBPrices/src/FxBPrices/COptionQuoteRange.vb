@@ -308,7 +308,7 @@ Public Class COptionQuoteRange
         End Set
     End Property
 
-    Property CacheTimeout_ms As Integer = 250
+    Property CacheTimeout_ms As Integer = 250 Implements IOptionQuoteRange.CacheTimeout_ms
 
     Private m_Deltas As Double() = Nothing
     Private Property Deltas As Double() Implements IOptionQuoteRange.Deltas

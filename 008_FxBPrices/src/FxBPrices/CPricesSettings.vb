@@ -59,7 +59,7 @@ Namespace FxBPrices
                 If y <> 0 Then
                     ' Each SettingValueTypes value must fit in a Byte, since the list is keyed by
                     ' Byte.
-                    mSettingsData.Add(CByte(x), y)
+                    mSettingsData(CByte(x)) = y
                 End If
             Next
             ' The copy holds only the values read above, so spare capacity is trimmed.
@@ -171,10 +171,13 @@ PostLoc:
             End SyncLock
         End Function
 
-        Private ReadOnly Property SettingsData(ByVal settingType As SettingValueTypes) As Double Implements IPricesSettings.SettingsData
+        Private Property SettingsData(ByVal settingType As SettingValueTypes) As Double Implements IPricesSettings.SettingsData
             Get
                 Return _SettingsData(settingType, False)
             End Get
+            Set(ByVal value As Double)
+                Me(settingType) = value
+            End Set
         End Property
 
         Private Property SettingsGID As String Implements IPricesSettings.SettingsGID

@@ -267,7 +267,7 @@ Public Class CSymbol
     ''' "EUR/USD" gives "EUR". Without a slash, the whole long name is returned, and an empty long
     ''' name gives "".
     ''' </summary>
-    Public ReadOnly Property CCY1() As String
+    Public ReadOnly Property CCY1() As String Implements FxBPricesInterfaces.ISymbol.CCY1
         Get
             Dim ret As String = ""
             If _SymbolLongName.Contains("/") Then
@@ -281,7 +281,7 @@ Public Class CSymbol
     ''' <summary>
     ''' "EUR/USD" gives "USD". Without a slash, BaseCurrency is used instead.
     ''' </summary>
-    Public ReadOnly Property CCY2() As String
+    Public ReadOnly Property CCY2() As String Implements FxBPricesInterfaces.ISymbol.CCY2
         Get
             Dim ret As String = ""
             If _SymbolLongName.Contains("/") Then
@@ -312,7 +312,7 @@ Public Class CSymbol
     ''' <summary>
     ''' Same value as GetPipSize(False). For example, 5 decimals and a multiplier of 1 give 0.0001.
     ''' </summary>
-    Public ReadOnly Property PipSize() As Double
+    Public ReadOnly Property PipSize() As Double Implements FxBPricesInterfaces.ISymbol.PipSize
         Get
             Return 1 / (10 ^ (DecimalPlaces - (DecimalPlaces Mod 2))) * FSMultiplier
         End Get

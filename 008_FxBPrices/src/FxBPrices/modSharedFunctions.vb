@@ -10,7 +10,7 @@ Public Module modSharedFunctions
 	''' <summary>
 	''' A fixed culture keeps number parsing independent of the machine's regional settings.
 	''' </summary>
-	Public ReadOnly USCULTURE As New Globalization.CultureInfo("en-US")
+	Public ReadOnly USCULTURE As New System.Globalization.CultureInfo("en-US")
 
     Friend Tolerance As Double = 0.00001
     Friend SpotPriceCache As New CPrices.spotPriceCacheBase(0, 0, 0)
@@ -248,7 +248,7 @@ Public Module modSharedFunctions
         Try
             ' TryParse sets output to 0 on failure, so the default has to be restored.
             ' NumberStyles.Any with en-US accepts grouping, so "1,234.5" gives 1234.5.
-            If Not Double.TryParse(sInput, Globalization.NumberStyles.Any, USCULTURE, output) Then
+            If Not Double.TryParse(sInput, System.Globalization.NumberStyles.Any, USCULTURE, output) Then
                 output = Default_Renamed
             End If
         Catch exception As Exception
@@ -438,15 +438,15 @@ Public Module modSharedFunctions
 
 	Public Function TryParseDateEnglish(ByVal value As String, ByRef result As DateTime) As Boolean
 
-		Return TryParseDateEnglish(value, Globalization.DateTimeStyles.None, result, DateTime.MinValue)
+		Return TryParseDateEnglish(value, System.Globalization.DateTimeStyles.None, result, DateTime.MinValue)
 
 	End Function
 
-	Public Function TryParseDateEnglish(ByVal value As String, ByVal styles As Globalization.DateTimeStyles, ByRef result As DateTime, ByVal defaultValue As DateTime) As Boolean
+	Public Function TryParseDateEnglish(ByVal value As String, ByVal styles As System.Globalization.DateTimeStyles, ByRef result As DateTime, ByVal defaultValue As DateTime) As Boolean
 
         Try
             ' InvariantCulture reads numeric dates month first.
-            result = DateTime.Parse(value, Globalization.CultureInfo.InvariantCulture, styles)
+            result = DateTime.Parse(value, System.Globalization.CultureInfo.InvariantCulture, styles)
             Return True
         Catch exception As FormatException
             If String.IsNullOrEmpty(value) Then
@@ -464,7 +464,7 @@ Public Module modSharedFunctions
 	Public Function ParseExactDateEnglish(ByVal value As String, ByVal format As String) As DateTime
 
 		' Throws FormatException when value does not match format exactly.
-		Return DateTime.ParseExact(value, format, Globalization.CultureInfo.InvariantCulture)
+		Return DateTime.ParseExact(value, format, System.Globalization.CultureInfo.InvariantCulture)
 
 	End Function
 

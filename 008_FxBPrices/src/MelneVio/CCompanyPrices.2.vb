@@ -7,57 +7,17 @@ Option Strict On
 
 #Region "Imports"
 
-Imports MelneVioInterfaces
+Imports FxBPricesInterfaces
 
 #End Region
 
-Namespace MelneVio
+Namespace FxBPrices
     Partial Public Class CCompanyPrices
-        Implements MelneVioInterfaces.ICompanyPrices, IDisposable
+        Implements FxBPricesInterfaces.ICompanyPrices, IDisposable
 
         Friend Delegate Sub CacheRefreshHandler()
 
         Partial Private Class AccountCache
-            Public SyncRoot As Object
-
-            Private _rateCache As CachedConfigSet
-
-            Public IsStale As Nullable(Of Boolean)
-
-            Public ContractStyle As Nullable(Of OptionContractStyle)
-
-            Public PendingIds As List(Of Integer)
-
-            Public ExpiredIds As List(Of Integer)
-
-            Public Bid As Nullable(Of Double)
-
-            Public Ask As Nullable(Of Double)
-
-            Public Last As Nullable(Of Double)
-
-            Public Open As Nullable(Of Double)
-
-            Public High As Nullable(Of Double)
-
-            Public Low As Nullable(Of Double)
-
-            Public QuotesByKey As Dictionary(Of COptionQuote.DateOrTextKey, PriceEntry)
-
-            Public RetiredIds As List(Of Integer)
-
-            Public IdsByName As Dictionary(Of String, List(Of Integer))
-
-            Public Version As Nullable(Of Integer)
-
-            Public FeedType As Nullable(Of AggregateFeedType)
-
-            Public IsLoaded As Nullable(Of Boolean)
-
-            Public PricesById As Dictionary(Of Integer, Double)
-
-            Public LastRefreshUtc As Date
-
             Private Sub MarkRefreshed()
                 SyncLock SyncRoot
                     RetiredIds = Nothing
@@ -154,13 +114,13 @@ Namespace MelneVio
 
             Public ReadOnly Spread As Double
 
-            Public ReadOnly OptionType As mibevanOptionType
+            Public ReadOnly OptionType As fxbOptionType
 
             Public ReadOnly Expiry As Date
 
             Public ReadOnly Tenor As Integer
 
-            Public Sub New(ByVal maturityTimestamp As Double?, ByVal rate As Double?, ByVal type As mibevanOptionType, ByVal maturity As Date, ByVal tenor As Integer)
+            Public Sub New(ByVal maturityTimestamp As Double?, ByVal rate As Double?, ByVal type As fxbOptionType, ByVal maturity As Date, ByVal tenor As Integer)
                 ' A missing strike is stored as -1, so a key built with Nothing equals one built
                 ' with an explicit -1 and hashes the same.
                 Strike = maturityTimestamp.GetValueOrDefault(-1)

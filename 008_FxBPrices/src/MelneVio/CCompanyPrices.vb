@@ -1,10 +1,8 @@
-Imports MelneVioInterfaces
+Imports FxBPricesInterfaces
 
-Namespace MelneVio
+Namespace FxBPrices
 Partial Public Class CCompanyPrices
 #Region "Variables"
-    Private _prices As IPrices
-    Private _accountCache As AccountCache
     Private _cachesResetHandler As CacheRefreshHandler
 #End Region
 #Region "Refresh"

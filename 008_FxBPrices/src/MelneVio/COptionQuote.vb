@@ -1,13 +1,8 @@
-Imports MelneVioInterfaces
+Imports FxBPricesInterfaces
 
-Namespace MelneVio
+Namespace FxBPrices
 
     Partial Public Class COptionQuote
-
-        Private _cachedUnderlyingPrice As Double?
-        Private SpotOverride As Double?
-        Private _companyPrices2 As CCompanyPrices
-        Private _cacheStamp As FxOptionCache.OptionCache
 
         Friend Shared Function ResolveInterestRates(ByVal rate As CFXCalendar.dteDayCache, ByVal interest As List(Of CFXCalendar.dteDayCache), ByRef spotint As IRValues, ByRef fwdcrit As IRValues) As InterestRates
             ' The interest list must hold at least two entries.
@@ -90,8 +85,8 @@ Namespace MelneVio
             End Get
         End Property
 
-        Protected Overridable Function GetPriceIncrement(ByVal pricetype As MelneVioInterfaces.PriceValueTypes) As Double
-            If pricetype = MelneVioInterfaces.PriceValueTypes.Ask Then
+        Protected Overridable Function GetPriceIncrement(ByVal pricetype As FxBPricesInterfaces.PriceValueTypes) As Double
+            If pricetype = FxBPricesInterfaces.PriceValueTypes.Ask Then
                 ' _companyPrices2 must be set before this is called.
                 Return _companyPrices2.OptionAskIncrement
             Else
@@ -99,8 +94,8 @@ Namespace MelneVio
             End If
         End Function
 
-        Protected Overridable Function GetMinSpread(settings As MelneVioInterfaces.IPricesSettings) As Double
-            Return settings.SettingsData(MelneVioInterfaces.SettingValueTypes.MinimumSpread)
+        Protected Overridable Function GetMinSpread(settings As FxBPricesInterfaces.IPricesSettings) As Double
+            Return settings.SettingsData(FxBPricesInterfaces.SettingValueTypes.MinimumSpread)
         End Function
     End Class
 End Namespace

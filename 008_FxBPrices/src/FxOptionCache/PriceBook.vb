@@ -1,0 +1,174 @@
+Imports FxBPrices
+Imports FxBPricesInterfaces
+Imports System.Xml
+
+Namespace FxOptionCache
+    ''' <summary>
+    ''' The data of one settings model (CCompanySettings): prices settings by expiry, SAM values and the
+    ''' model's labels. Revision moves on every change, so copies can tell whether they are current.
+    ''' </summary>
+    Friend Class PriceBook
+        Implements IDisposable
+
+        Private ReadOnly _companyPrices As ICompanyPrices
+        Private ReadOnly _samData As New Dictionary(Of SAMDataValues, Double)
+        Friend ReadOnly SettingsByDate As New SortedList(Of Date, IPricesSettings)
+        Friend Revision As Integer
+        Friend ResultCode As Short
+        Friend OnlyExportGids As Boolean
+        Friend ExportTitle As String = ""
+        Friend Label As String = ""
+        Friend XmlFormat As FxBXMLFormat
+
+        Friend Sub New(ByVal companyPrices As ICompanyPrices)
+            _companyPrices = companyPrices
+        End Sub
+
+        ''' <summary>A copy with snapshots of the settings and the same revision.</summary>
+        Friend Function Clone() As PriceBook
+            Dim r As New PriceBook(_companyPrices) With {.Revision = Revision, .ResultCode = ResultCode, .OnlyExportGids = OnlyExportGids,
+                .ExportTitle = ExportTitle, .Label = Label, .XmlFormat = XmlFormat}
+            SyncLock CType(SettingsByDate, ICollection).SyncRoot
+                For Each kv In SettingsByDate
+                    r.SettingsByDate(kv.Key) = CType(kv.Value, CPricesSettings).GetSnapshot()
+                Next
+            End SyncLock
+            For Each kv In _samData
+                r._samData(kv.Key) = kv.Value
+            Next
+            Return r
+        End Function
+
+        Private Sub Changed()
+            Revision = If(Revision = Integer.MaxValue, Integer.MinValue, Revision + 1)
+        End Sub
+
+        Default Friend Property Item(ByVal expiry As Date) As IPricesSettings
+            Get
+                Dim r As IPricesSettings = Nothing
+                SyncLock CType(SettingsByDate, ICollection).SyncRoot
+                    SettingsByDate.TryGetValue(expiry, r)
+                End SyncLock
+                Return r
+            End Get
+            Set(value As IPricesSettings)
+                SyncLock CType(SettingsByDate, ICollection).SyncRoot
+                    SettingsByDate(expiry) = value
+                End SyncLock
+                Changed()
+            End Set
+        End Property
+
+        Default Friend ReadOnly Property Item(ByVal tenor As String) As IPricesSettings
+            Get
+                SyncLock CType(SettingsByDate, ICollection).SyncRoot
+                    Return SettingsByDate.Values.FirstOrDefault(Function(s) String.Equals(s.Tenor, tenor, StringComparison.OrdinalIgnoreCase))
+                End SyncLock
+            End Get
+        End Property
+
+        Friend Function GetSAMData(ByVal samType As SAMDataValues) As Double
+            Dim v As Double
+            _samData.TryGetValue(samType, v)
+            Return v
+        End Function
+
+        Friend Sub SetSAMData(ByVal samType As SAMDataValues, ByVal value As Double)
+            _samData(samType) = value
+            Changed()
+        End Sub
+
+        ''' <summary>
+        ''' The model node: its labels and SAM values as attributes, and each prices settings node wrapped
+        ''' with all its values and dates (the model number is its SvtModel value).
+        ''' </summary>
+        Friend Function ExportXml(ByVal doc As XmlDocument, ByVal exportOrders As Boolean) As XmlNode
+            Dim node As XmlNode = CreateElement(doc, TagSettingsModel)
+            If Label.Length > 0 Then SetAttribute(node, AttrSymbol, Label)
+            If ExportTitle.Length > 0 Then SetAttribute(node, AttrSettingsGID, ExportTitle)
+            If ResultCode <> 0 Then SetAttribute(node, AttrCompanyID, ResultCode)
+            For Each kv In _samData
+                SetAttribute(node, kv.Key.ToString(), Str(kv.Value))
+            Next
+            SyncLock CType(SettingsByDate, ICollection).SyncRoot
+                For Each ps As CPricesSettings In SettingsByDate.Values
+                    Dim wrap As XmlNode = CreateElement(doc, TagPricesSettings)
+                    If Not OnlyExportGids Then
+                        SetAttribute(wrap, AttrExpirationDate, CType(ps, IPricesSettings).ExpirationDate.ToString("o"))
+                        SetAttribute(wrap, AttrEntryDate, CType(ps, IPricesSettings).EntryDate.ToString("o"))
+                        For Each t As SettingValueTypes In [Enum].GetValues(GetType(SettingValueTypes))
+                            Dim v As Double = CType(ps, IPricesSettings).SettingsData(t)
+                            If v <> 0 AndAlso wrap.Attributes(t.ToString()) Is Nothing Then SetAttribute(wrap, t.ToString(), Str(v))
+                        Next
+                    End If
+                    CType(ps, IPricesSettings).OnlyExportGIDs = OnlyExportGids
+                    CType(ps, IPricesSettings).XMLFormat = XmlFormat
+                    wrap.AppendChild(ps.BuildXml(doc))
+                    node.AppendChild(wrap)
+                Next
+            End SyncLock
+            Return node
+        End Function
+
+        ''' <summary>What differs in other against this book.</summary>
+        Friend Function MergeXml(ByVal other As PriceBook) As XmlNode
+            Dim d0 As New XmlDocument, d1 As New XmlDocument
+            d0.AppendChild(ExportXml(d0, False))
+            d1.AppendChild(other.ExportXml(d1, False))
+            Return MergeXmlDocuments(d0, d1)
+        End Function
+
+        Friend Sub LoadXml(ByVal xml As String, ByVal replace As Boolean)
+            If Len(xml) = 0 Then Exit Sub
+            Dim doc As New XmlDocument With {.XmlResolver = Nothing}
+            doc.LoadXml(xml)
+            ImportXmlNode(doc.DocumentElement, replace)
+        End Sub
+
+        Friend Sub ImportXmlNode(ByVal node As XmlNode, ByVal replace As Boolean)
+            If replace Then
+                SyncLock CType(SettingsByDate, ICollection).SyncRoot
+                    SettingsByDate.Clear()
+                End SyncLock
+                _samData.Clear()
+            End If
+            For Each a As XmlAttribute In node.Attributes
+                Dim sam As SAMDataValues
+                If a.Name = AttrSymbol Then
+                    Label = a.Value
+                ElseIf a.Name = AttrSettingsGID Then
+                    ExportTitle = a.Value
+                ElseIf a.Name = AttrCompanyID Then
+                    ResultCode = CShort(ParseInt16Safe(a.Value))
+                ElseIf [Enum].TryParse(a.Name, sam) Then
+                    _samData(sam) = ParseDoubleOrDefault(a.Value, 0)
+                End If
+            Next
+            For Each wrap As XmlNode In node.ChildNodes
+                If wrap.Name <> TagPricesSettings OrElse wrap.FirstChild Is Nothing Then Continue For
+                Dim ps As New CPricesSettings(_companyPrices, If(_companyPrices?.Calendar, Nothing))
+                ps.ReadXmlNode(wrap.FirstChild, True)
+                For Each a As XmlAttribute In wrap.Attributes
+                    Dim t As SettingValueTypes
+                    If a.Name = AttrExpirationDate Then
+                        CType(ps, IPricesSettings).ExpirationDate = Date.Parse(a.Value, Nothing, System.Globalization.DateTimeStyles.RoundtripKind)
+                    ElseIf a.Name = AttrEntryDate Then
+                        CType(ps, IPricesSettings).EntryDate = Date.Parse(a.Value, Nothing, System.Globalization.DateTimeStyles.RoundtripKind)
+                    ElseIf [Enum].TryParse(a.Name, t) Then
+                        ps(t) = ParseDoubleOrDefault(a.Value, 0)
+                    End If
+                Next
+                SyncLock CType(SettingsByDate, ICollection).SyncRoot
+                    SettingsByDate(CType(ps, IPricesSettings).ExpirationDate) = ps
+                End SyncLock
+            Next
+            Changed()
+        End Sub
+
+        Friend Sub Dispose() Implements IDisposable.Dispose
+            SyncLock CType(SettingsByDate, ICollection).SyncRoot
+                SettingsByDate.Clear()
+            End SyncLock
+        End Sub
+    End Class
+End Namespace

@@ -1,0 +1,86 @@
+Imports BridgeTraderInterfaces
+Imports FxBPrices
+Imports FxBPricesInterfaces
+
+''' <summary>
+''' A prices remote that only has a calendar, one symbol collection and a fixed clock: enough for company
+''' prices that are fed by the test itself.
+''' </summary>
+Friend Class FxBPricesTestRemote
+    Implements IFxBPricesRemote2
+
+    Private ReadOnly _calendar As IFXCalendar
+    Private ReadOnly _symbols As ISymbolCollection
+
+    Public Sub New(calendar As IFXCalendar, symbolsXml As String)
+        _calendar = calendar
+        _symbols = New CSymbolCollection
+        _symbols.ImportXML(symbolsXml)
+    End Sub
+
+    Public ReadOnly Property Calendar As IFXCalendar Implements IFxBPricesRemote2.Calendar
+        Get
+            Return _calendar
+        End Get
+    End Property
+    Public Function GetAllSymbols() As ISymbolCollection Implements IFxBPricesRemote2.GetAllSymbols
+        Return _symbols
+    End Function
+    Public ReadOnly Property ServerTime As Date Implements IFxBPricesRemote2.ServerTime
+        Get
+            Return #12/22/2026 10:00:00 AM#
+        End Get
+    End Property
+    Public ReadOnly Property BridgeTraderLink As IBridgeTrader Implements IFxBPricesRemote2.BridgeTraderLink
+        Get
+            Return Nothing
+        End Get
+    End Property
+
+    Public Event ReceivedUpdate(Symbol As String) Implements IFxBPricesRemote2.ReceivedUpdate
+    Public Event SettingsUpdate(Symbol As String) Implements IFxBPricesRemote2.SettingsUpdate
+    Public ReadOnly Property CompanyPrices(Symbol As String) As ICompanyPrices Implements IFxBPricesRemote2.CompanyPrices
+        Get
+            Throw New NotSupportedException()
+        End Get
+    End Property
+    Public ReadOnly Property HostUsed As String Implements IFxBPricesRemote2.HostUsed
+        Get
+            Return Nothing
+        End Get
+    End Property
+    Public Function GetOptionQuote(symbol As String, tenor As String, optionType As fxbOptionType, strike As Double) As IOptionQuote Implements IFxBPricesRemote2.GetOptionQuote
+        Throw New NotSupportedException()
+    End Function
+    Public Function GetOptionQuote(symbol As String, expiry As Date, optionType As fxbOptionType, strike As Double, Optional strategy As OptionStrategies = OptionStrategies.Vanilla, Optional barrier As Double = 0) As IOptionQuote Implements IFxBPricesRemote2.GetOptionQuote
+        Throw New NotSupportedException()
+    End Function
+    Public Function GetHistoryOptionQuote(symbol As String, expiry As Date, optionType As fxbOptionType, strike As Double, dateHistory As Date, strategy As OptionStrategies, barrier As Double) As IOptionQuote Implements IFxBPricesRemote2.GetHistoryOptionQuote
+        Throw New NotSupportedException()
+    End Function
+    Public Function GetHistoryOptionQuoteRange(symbol As String, expiry As Date, optionType As fxbOptionType, dateHistory As Date) As IOptionQuoteRange Implements IFxBPricesRemote2.GetHistoryOptionQuoteRange
+        Throw New NotSupportedException()
+    End Function
+    Public Function GetHistoryPrices(symbol As String, dateRequested As Date) As ICompanyPrices Implements IFxBPricesRemote2.GetHistoryPrices
+        Throw New NotSupportedException()
+    End Function
+    Public Function getTimeSeries(symbol As String, period As TimePeriods, bars As Integer) As ICompanyPricesCollection Implements IFxBPricesRemote2.getTimeSeries
+        Throw New NotSupportedException()
+    End Function
+    Public Sub Subscribe(symbol As String) Implements IFxBPricesRemote2.Subscribe
+    End Sub
+    Public Sub Unsubscribe(symbol As String) Implements IFxBPricesRemote2.Unsubscribe
+    End Sub
+    Public Function GetExchangeRate(Symbol As String, BaseCurrency As String, dateRequest As Date) As IPrices Implements IFxBPricesRemote2.GetExchangeRate
+        Throw New NotSupportedException()
+    End Function
+    Public Function GetConfiguredSymbols() As ISymbolCollection Implements IFxBPricesRemote2.GetConfiguredSymbols
+        Return _symbols
+    End Function
+    Public Function GetOptionQuoteRange(symbol As String, tenor As String, optionType As fxbOptionType) As IOptionQuoteRange Implements IFxBPricesRemote2.GetOptionQuoteRange
+        Throw New NotSupportedException()
+    End Function
+    Public Function GetOptionQuoteRange(symbol As String, expiry As Date, optionType As fxbOptionType) As IOptionQuoteRange Implements IFxBPricesRemote2.GetOptionQuoteRange
+        Throw New NotSupportedException()
+    End Function
+End Class

@@ -1,0 +1,67 @@
+Imports FxBPrices
+Imports FxBPricesInterfaces
+Imports Xunit
+
+Public Class OptionPricingTests
+    Private Const SymbolsXml As String = "<Symbols><Symbol><ID>1</ID><Symbol>EURUSD</Symbol><SymbolLongName>EUR/USD</SymbolLongName><FSMultiplier>1</FSMultiplier></Symbol></Symbols>"
+    ' The company prices as the prices service sends them: the spot and one settings model with a 3-month tenor.
+    Private Const PricesXml As String = "<CompanyPrices><Price Symbol=""EURUSD"" Bid=""1.0999"" Offer=""1.1001""/>" &
+        "<CompanySettings><SettingsModel Symbol=""EURUSD""><PricesSettingsEntry ExpirationDate=""2027-03-22T00:00:00"" EntryDate=""2026-12-22T00:00:00"" " &
+        "VolatilityPercent=""0.1"" MinimumSpread=""0.0004"" SvtModel=""0"" Enabled=""1""><PS Tenor=""3M""/></PricesSettingsEntry></SettingsModel></CompanySettings></CompanyPrices>"
+    Private Shared ReadOnly ValueDate As Date = #12/22/2026 10:00:00 AM#
+    Private Shared ReadOnly Expiry As Date = #3/22/2027#
+    Private Const Rd As Double = 0.02, Rf As Double = 0.01, Strike As Double = 1.1
+
+    Private ReadOnly _prices As ICompanyPrices
+
+    Public Sub New()
+        Dim remote As IFxBPricesRemote2 = New FxBPricesTestRemote(New CFXCalendar(False, IO.Path.GetTempPath()), SymbolsXml)
+        _prices = New CCompanyPrices(remote)
+        _prices.ImportXml(PricesXml)
+    End Sub
+
+    Private Function Quote(type As fxbOptionType, vol As Double, Optional spot As Double = 1.1) As IOptionQuote
+        Dim q As New COptionQuote(_prices, Nothing)
+        q.OverrideDateOfOption = ValueDate
+        q.ExpirationDate = Expiry
+        q.OptionType = type
+        q.StrikePrice = Strike
+        q.OverrideVolatility = vol
+        q.OverrideDomesticInterest = Rd
+        q.OverrideForeignInterest = Rf
+        q.OverrideUnderlyingValue = spot
+        q.OverrideForwardRate = spot * Math.Exp((Rd - Rf) * Expiry.Subtract(ValueDate).TotalDays / 365)
+        q.OverrideMaxTradeableSettingsAgeMilliseconds = 1.0E+15
+        Return q
+    End Function
+
+    <Fact>
+    Public Sub CallAndPutKeepParityAndTheSpreadOfTheSettings()
+        Dim c As IOptionQuote = Quote(fxbOptionType.Call, 0.1), p As IOptionQuote = Quote(fxbOptionType.Put, 0.1)
+        Dim callMid As Double = c.PriceDataUnrounded(PriceValueTypes.Mid), putMid As Double = p.PriceDataUnrounded(PriceValueTypes.Mid)
+        Dim t As Double = Expiry.Subtract(ValueDate).TotalDays / 365
+        Assert.InRange(callMid, 0.005, 0.05)
+        Assert.Equal(1.1 * Math.Exp(-Rf * t) - Strike * Math.Exp(-Rd * t), callMid - putMid, 9)
+        ' Bid and ask sit around the premium at least the settings' minimum spread apart.
+        Assert.True(c.PriceDataUnrounded(PriceValueTypes.Ask) - c.PriceDataUnrounded(PriceValueTypes.Bid) >= 0.0004 - 0.0000000001)
+        Assert.Equal(PriceDataStatus.Active, c.Status())
+    End Sub
+
+    <Fact>
+    Public Sub DeltaIsTheSlopeOfThePremiumInTheSpot()
+        Dim h As Double = 0.0001
+        Dim slope As Double = (Quote(fxbOptionType.Call, 0.1, 1.1 + h).PriceDataUnrounded(PriceValueTypes.Mid) - Quote(fxbOptionType.Call, 0.1, 1.1 - h).PriceDataUnrounded(PriceValueTypes.Mid)) / (2 * h)
+        Assert.Equal(slope, Quote(fxbOptionType.Call, 0.1).GreekDataRaw(GreekValueTypes.Delta), 3)
+    End Sub
+
+    <Fact>
+    Public Sub ImpliedVolatilityComesBackFromThePremium()
+        Dim premium As Double = Quote(fxbOptionType.Put, 0.123).PriceDataUnrounded(PriceValueTypes.Mid)
+        Dim low As Double = 0.01, high As Double = 1
+        For i = 1 To 40
+            Dim mid As Double = (low + high) / 2
+            If Quote(fxbOptionType.Put, mid).PriceDataUnrounded(PriceValueTypes.Mid) < premium Then low = mid Else high = mid
+        Next
+        Assert.Equal(0.123, (low + high) / 2, 5)
+    End Sub
+End Class

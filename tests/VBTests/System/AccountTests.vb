@@ -1,0 +1,62 @@
+Imports Xunit
+Imports BridgeTraderInterfaces
+Imports FxBPrices
+
+''' <summary>An account's positions read from the position report and valued; commissions from the service's configuration.</summary>
+Public Class AccountTests
+    Private Shared Function Row(orderNumber As Integer, side As String, quantity As Integer, filled As Double, cost As Double) As String
+        Return String.Format(System.Globalization.CultureInfo.InvariantCulture,
+            "<row><AccountNumber>1001</AccountNumber><Product>EURUSD</Product><OrderNumber>{0}</OrderNumber><buyInd>{1}</buyInd>" &
+            "<Quantity>{2}</Quantity><ContractSize>100000</ContractSize><Filled>{3}</Filled><Cost>{4}</Cost><txn_type>0</txn_type>" &
+            "<openind>1</openind><processedind>2</processedind><value_currency>USD</value_currency></row>", orderNumber, side, quantity, filled, cost)
+    End Function
+
+    <Fact>
+    Public Sub PositionsAreReadSummarisedAndValued()
+        Using calendar As New CFXCalendar(False, IO.Path.GetTempPath())
+            Using account As New CBTAccount("1001", SessionTests.SignedIn(calendar))
+                account.ImportXml("<queryresults>" & Row(11, "BUY", 2, 1.1, -4) & Row(12, "SELL", 1, 1.11, -2) & "</queryresults>", True, Nothing)
+                Dim acct As IBTAccount = account
+                Assert.Equal(2, acct.OpenPositions().Count)
+
+                Dim summary = acct.SpotSummary("1001", "EURUSD").Single()
+                Assert.Equal(2.0, summary.QuantityBuy)
+                Assert.Equal(1.0, summary.QuantitySell)
+                Assert.Equal(1.1, summary.AverageBuy, 10)
+                Assert.Equal(1.11, summary.AverageSell, 10)
+
+                ' (1.1050 - 1.1000) x 100000 x 2 less 4 of cost; the sell gains (1.1100 - 1.1050) x 100000 less 2.
+                Assert.Equal(996.0, acct.OpenPosition(11).HypotheticalPnL(1.105))
+                Assert.Equal(498.0, acct.OpenPosition(12).HypotheticalPnL(1.105))
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CommissionIsTheConfiguredRateWithItsMinimum()
+        Using calendar As New CFXCalendar(False, IO.Path.GetTempPath())
+            Dim bt = SessionTests.SignedIn(calendar)
+            Dim rows = {Setting("COMMTYPE", "2"), Setting("COMMRATE", "0.00002"), Setting("COMMMIN", "5")}
+            GetType(BTRemotingClient).GetField("m_configuration", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(bt.RemotingClient, New CConfiguration(rows))
+
+            ' 100000 x 1.2 x 0.00002 = 2.4 is raised to the minimum 5; 1000000 x 1.2 x 0.00002 = 24 is kept; both x rate 1.1 x 2 lots.
+            Assert.Equal(11.0, NewSpotPosition(bt, 100000).Fees, 10)
+            Assert.Equal(52.8, NewSpotPosition(bt, 1000000).Fees, 10)
+        End Using
+    End Sub
+
+    Private Shared Function Setting(key As String, value As String) As FxBRemotingClient.ConfigurationRow
+        Return New FxBRemotingClient.ConfigurationRow With {.Category = key, .Tag = "SPOTOPEN", .Value = value}
+    End Function
+
+    Private Shared Function NewSpotPosition(bt As IBridgeTrader, contractSize As Double) As IBTPosition
+        Dim order As IOrderOpenSpot = New COrderOpenSpot
+        order.Symbol = "EURUSD"
+        order.Quantity = 2
+        order.PersonNumber = "1001"
+        order.RequestedPrice = 1.2
+        Dim position As New CBTOpenPosition
+        position.ImportOpenOrder(order, bt, "EURUSD", Date.Today, 1.1, "USD", contractSize, 0)
+        Return position
+    End Function
+End Class

@@ -1,0 +1,43 @@
+Imports Xunit
+Imports BridgeTraderInterfaces
+Imports FxBPrices
+
+''' <summary>The login response of the site read into CBridgeTrader's session properties.</summary>
+Public Class SessionTests
+    Friend Const LoginXml As String = "<BTResponse><login><UserKey>1001</UserKey><SessionKey>S-0123456789</SessionKey>" &
+        "<BaseCurrency>USD</BaseCurrency><CompanyID>7</CompanyID><PersonType>1</PersonType><TraderType>0</TraderType>" &
+        "<TradeCash>1</TradeCash><TradeOptions>1</TradeOptions><TradeForOthers>1</TradeForOthers><CashRoundingLength>2</CashRoundingLength>" &
+        "<PricingServer>127.0.0.1:9101</PricingServer><DirectRatesKey>k1</DirectRatesKey><Tabs>&lt;tabs/&gt;</Tabs></login></BTResponse>"
+
+    ''' <summary>A session signed in with LoginXml (the site's reply), without a server.</summary>
+    Friend Shared Function SignedIn(calendar As CFXCalendar) As CBridgeTrader
+        Dim bt As New CBridgeTrader(calendar)
+        Assert.True(bt.LoadXmlResponseFromBTRemoting(LoginXml, "ProTrader", "", "1001", ""))
+        Return bt
+    End Function
+
+    <Fact>
+    Public Sub LoginResponseGivesSessionProperties()
+        Using calendar As New CFXCalendar(False, IO.Path.GetTempPath())
+            Dim bt As IBridgeTrader = SignedIn(calendar)
+            Assert.Equal("USD", bt.BaseCurrency)
+            Assert.Equal(7, bt.CompanyID)
+            Assert.Equal("1001", bt.UserID)
+            Assert.Equal("S-0123456789", bt.SessionID)
+            Assert.True(bt.CanTradeCash)
+            Assert.False(bt.CanTradeOptions)
+            Assert.False(bt.CanTradeForOthers)
+            Assert.Equal({"127.0.0.1:9101"}, bt.PricingServers)
+            Assert.Equal("tcp://127.0.0.1:9101/scripts/fxb/k1/fxbprices", DirectCast(bt, CBridgeTrader).getPricingServers()(0).ToString())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ResponseWithoutValidSessionKeyIsRefused()
+        Using calendar As New CFXCalendar(False, IO.Path.GetTempPath())
+            Dim bt As New CBridgeTrader(calendar)
+            Assert.False(bt.LoadXmlResponseFromBTRemoting(LoginXml.Replace("S-0123456789", "S-1"), "ProTrader", "", "1001", ""))
+            Assert.True(bt.LoadXmlResponseFromBTRemoting(LoginXml, "ProTrader", "", "", "S-0123456789"))
+        End Using
+    End Sub
+End Class
