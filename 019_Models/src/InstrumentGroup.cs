@@ -11,6 +11,7 @@ namespace Models
         /// The ordinal values are stored outside this code, so members must keep their order.
         /// </summary>
         OPTIONS,
-        ALL
+        ALL,
+        Cash = CASH, Fx = CASH, FX = CASH, Options = OPTIONS, Option = OPTIONS, All = ALL, None = ALL
     }
 }

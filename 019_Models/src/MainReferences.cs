@@ -1,4 +1,4 @@
-using ProTrader.Strings;
+using CybeBex.Strings;
 
 namespace Models
 {

@@ -18,6 +18,7 @@ namespace Models
         /// <summary>
         /// Good 'Til Weekend
         /// </summary>
-        GTW
+        GTW,
+        GoodUntilCancel = GTC
     }
 }

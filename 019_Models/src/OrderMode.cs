@@ -4,6 +4,9 @@ namespace Models
     {
         INTERACTIVE,
         DOUBLE,
-        SINGLE
+        SINGLE,
+        ShowTicket = INTERACTIVE, SpiderOrNew = INTERACTIVE,
+        Double_Click = DOUBLE, Click = DOUBLE, SinglePriceQuote = DOUBLE,
+        One_Click = SINGLE, SinglePriceOrder = SINGLE
     }
 }

@@ -13,6 +13,7 @@ namespace Models
         Cancelled,
         Stopped,
         Filled,
-        Unknown
+        Unknown,
+        Confirmed = Filled
     }
 }

@@ -8,6 +8,7 @@ namespace Models
         Unknown = -1,
         None = 0,
         Spot = 1,
-        Forward = 2
+        Forward = 2,
+        Undefined = Unknown, SIMPLE = Spot, NET = Forward
     }
 }

@@ -44,5 +44,8 @@ namespace Models
         IronCondor = 28,
         LongIronCondor = 29,
         ShortIronCondor = 30,
+        StraddleTop = 31,
+
+        None = Unknown, SPOT = Spot, CASHSPOT = Spot, SpreadCall = CallSpread, CallCondor = Condor
     }
 }

@@ -124,7 +124,7 @@ namespace Models
 		{
 			// Only the order type is labelled here, so all stop codes share one label whatever
 			// their suffix.
-			ProTrader.Strings.PTStrings strings = MainReferences.Strings;
+			CybeBex.Strings.PTStrings strings = MainReferences.Strings;
 
 			switch ( positionTypeText.Trim().ToUpper() )
 			{
@@ -162,7 +162,7 @@ namespace Models
 		/// <returns></returns>
 		public static string GetOrderTypeTimeInForceLocalizedDisplayText( string orderTypeTimeInForceText )
 		{
-			ProTrader.Strings.PTStrings strings = MainReferences.Strings;
+			CybeBex.Strings.PTStrings strings = MainReferences.Strings;
 			string orderTypeTimeInForceCode = orderTypeTimeInForceText.Trim().ToUpper();
 
 			// EXPIRED and MGNCALL get dedicated labels. Every other code goes through the enum
@@ -190,7 +190,7 @@ namespace Models
 		/// <returns></returns>
 		public static string GetOrderTypeTimeInForceLocalizedDisplayText( BridgeTraderOrderType orderType, BridgeTraderTimeInForce timeInForce )
 		{
-			ProTrader.Strings.PTStrings strings = MainReferences.Strings;
+			CybeBex.Strings.PTStrings strings = MainReferences.Strings;
 			string orderTypeTimeInForceString;
 
 			// boMarket ignores time in force. The other order types return an empty string for
@@ -242,7 +242,7 @@ namespace Models
 					{
 						// Exercise with tifDay uses the market-exercise label, matching the EXRMKT
 						// code.
-						case BridgeTraderTimeInForce.tifDay:
+						case BridgeTraderTimeInForce.tifDay when BridgeTraderTimeInForce.tifDay != BridgeTraderTimeInForce.tifGoodDay:
 							orderTypeTimeInForceString = strings.GetValue( "lbl.order.excercise.market" );
 							break;
 						case BridgeTraderTimeInForce.tifGoodUntilCancel:

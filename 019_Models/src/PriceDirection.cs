@@ -7,6 +7,7 @@ namespace Models
     {
         UNCH,
         UP,
-        DOWN
+        DOWN,
+        Unchanged = UNCH, Unknown = UNCH, None = UNCH
     }
 }

@@ -1,6 +1,6 @@
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
-using PTStrings;
+using CybeBex.Strings;
 
 namespace Models
 {

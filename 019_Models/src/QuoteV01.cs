@@ -16,6 +16,10 @@ namespace Models
         PriceBarThirtyMinutes,
         PriceBarSixtyMinutes,
         PriceBarDaily,
-        PriceBarMonthly
+        PriceBarMonthly,
+        Weekly,
+        Ticks = PriceBarTicks, TickBarDurationCommandID = PriceBarTicks, OneMinute = PriceBarOneMinute, TwoMinutes = PriceBarTwoMinutes,
+        FiveMinutes = PriceBarFiveMinutes, FifteenMinutes = PriceBarFifteenMinutes, ThirtyMinutes = PriceBarThirtyMinutes,
+        SixtyMinutes = PriceBarSixtyMinutes, Daily = PriceBarDaily, Monthly = PriceBarMonthly, Expirys = PriceBarMonthly
     } ;
 }

@@ -30,6 +30,10 @@ namespace Models
         TxnRejectedByLP = 26,
         ProviderNotConnected = 27,
         ProviderUnavailable = 28,
-        CannotPlaceTradesOnMultisiteAccount = 30
+        CannotPlaceTradesOnMultisiteAccount = 30,
+
+        ActionFail = Fail, ActionSuccess = Success, InvalidQuantity = InvalidQty, InvalidBuyPutIndicator = InvalidBPIndicator,
+        InsufficientFunds = InsufficienFunds, MarginDeficitDiscrepency = MarginDeficitError, TransactionTimeout = TxnTimeout,
+        TransactionRejectedByLP = TxnRejectedByLP
     }
 }

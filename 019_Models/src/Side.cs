@@ -5,6 +5,7 @@ namespace Models
         /// <summary>
         /// Values run from 0 in declared order.
         /// </summary>
-        Bid, Offer, Buy, Sell
+        Bid, Offer, Buy, Sell, BuyStop, SellStop, Close, Unspecified,
+        Straddle = Buy, Strangle = Sell
     }
 }

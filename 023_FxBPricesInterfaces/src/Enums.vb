@@ -236,4 +236,9 @@ Namespace FxBPricesInterfaces
         Days1 = 7
         Months1 = 8
     End Enum
+    ''' <summary>Status of the prices service, as PTApplication.OnStatusChanged reports it.</summary>
+    Public Enum FxBStatusCodes
+        Connected = 0
+        Disconnected = 1
+    End Enum
 End Namespace

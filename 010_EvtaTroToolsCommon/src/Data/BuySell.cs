@@ -8,6 +8,7 @@ namespace EvtaTro.Tools.Common.Data
         Min = -1,
         Buy = 0,
         Sell = 1,
-        Max = 2
+        Max = 2,
+        NULL = Min, BUY = Buy, SELL = Sell
     }
 }

@@ -10,6 +10,8 @@ namespace EvtaTro.Tools.Common.Data
         PUT = 1,
         CASH = 2,
         FORWARD = 3,
-        Max = 4
+        Max = 4,
+        Unknown = Min, NULL = Min,
+        Call = CALL, Put = PUT, Cash = CASH, Forward = FORWARD
     }
 }

@@ -11,9 +11,7 @@ using EvtaTro.Tools.Common.Calculations;
 using System.Collections.Generic;
 using FxBPricesInterfaces;
 
-using PTStrings;
 using EvtaTro.Tools.Common.Data;
-using Models = EvtaTro.ProTrader.Models.Models;
 
 namespace EvtaTro.Tools.Common.ViewModel
 {
@@ -554,10 +552,10 @@ namespace EvtaTro.Tools.Common.ViewModel
                                 switch (order.BuySell)
                                 {
                                     case Data.BuySell.Buy:
-                                        order.RequestedPrice = prices.Prices.get_PriceData(PriceValueTypes.ASK);
+                                        order.RequestedPrice = prices.Prices.get_PriceData(PriceValueTypes.Ask);
                                         break;
                                     case Data.BuySell.Sell:
-                                        order.RequestedPrice = prices.Prices.get_PriceData(PriceValueTypes.BID);
+                                        order.RequestedPrice = prices.Prices.get_PriceData(PriceValueTypes.Bid);
                                         break;
                                 }
 
@@ -585,9 +583,9 @@ namespace EvtaTro.Tools.Common.ViewModel
                     else
                     {
                         // Every type other than PUT is quoted as a call.
-                        fxbOptionType type = fxbOptionType.CALL;
+                        fxbOptionType type = fxbOptionType.Call;
                         if (order.Type == Types.PUT)
-                            type = fxbOptionType.PUT;
+                            type = fxbOptionType.Put;
 
                         IOptionQuote priceData = m_EvtaTroTraderService.GetOptionQuote(order.Symbol, order.Expiry, type, order.Strike);
                         if (priceData != null)
@@ -597,10 +595,10 @@ namespace EvtaTro.Tools.Common.ViewModel
                                 switch (order.BuySell)
                                 {
                                     case Data.BuySell.Buy:
-                                        order.RequestedPrice = priceData.PriceData(PriceValueTypes.ASK);
+                                        order.RequestedPrice = priceData.PriceData(PriceValueTypes.Ask);
                                         break;
                                     case Data.BuySell.Sell:
-                                        order.RequestedPrice = priceData.PriceData(PriceValueTypes.BID);
+                                        order.RequestedPrice = priceData.PriceData(PriceValueTypes.Bid);
                                         break;
                                 }
 

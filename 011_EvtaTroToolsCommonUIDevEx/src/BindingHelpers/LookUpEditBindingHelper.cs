@@ -24,7 +24,7 @@ namespace EvtaTro.Tools.Common.UI.DevEx.BindingHelpers
         /// </summary>
         private const int LOOK_UP_EDIT_ROWS_COUNT = 8;
 
-        public static void ChangeEditValue<T>(LookUpEdit edit, LookUpEditItem<T> newValue, EventHandler editValueChangedHandler)
+        public static void ChangeEditValue<T>(this LookUpEdit edit, LookUpEditItem<T> newValue, EventHandler editValueChangedHandler)
         {
             // The finally block reattaches the handler even if assigning the value throws, so the
             // editor never stays silently detached.
@@ -45,7 +45,7 @@ namespace EvtaTro.Tools.Common.UI.DevEx.BindingHelpers
             }
         }
 
-        public static void SetupLookUpEdit<T>(LookUpEdit edit, LookUpEditItem<T>[] dataSource, LookUpEditItem<T> selected, EventHandler editValueChangedHandler)
+        public static void SetupLookUpEdit<T>(this LookUpEdit edit, LookUpEditItem<T>[] dataSource, LookUpEditItem<T> selected, EventHandler editValueChangedHandler)
         {
             //This step is to avoid unnecessary event calling
             if (editValueChangedHandler != null)
@@ -68,7 +68,7 @@ namespace EvtaTro.Tools.Common.UI.DevEx.BindingHelpers
             }
         }
 
-        public static void SetupSymbols(LookUpEdit edit, SymbolData[] dataSource, SymbolData selectedSymbol, EventHandler editValueChangedHandler)
+        public static void SetupSymbols(this LookUpEdit edit, SymbolData[] dataSource, SymbolData selectedSymbol, EventHandler editValueChangedHandler)
         {
             // Unlike SetupLookUpEdit this removes and adds the handler unconditionally and does
             // not clear the data source before rebinding.
@@ -143,7 +143,7 @@ namespace EvtaTro.Tools.Common.UI.DevEx.BindingHelpers
             edit.EditValueChanged += editValueChangedEventHandler;
         }
 
-        public static TData GetEditValue<TData>(LookUpEdit edit) where TData : ILookUpEditData
+        public static TData GetEditValue<TData>(this LookUpEdit edit) where TData : ILookUpEditData
         {
             if (edit.EditValue == null)
             {

@@ -10,7 +10,7 @@ namespace EvtaTro.Tools.Common.UI.DevEx.BindingHelpers
 {
     public static class SpinComboEditBindingHelper
     {
-        public static void SetupSpinLookUpEditPrice(SpinLookUpEditControl spinLookUpEditControl, PriceData[] prices, PriceData selectedPrice, EventHandler editValueChangedEventHandler, DoubleFormat doubleFormat)
+        public static void SetupSpinLookUpEditPrice(this SpinLookUpEditControl spinLookUpEditControl, PriceData[] prices, PriceData selectedPrice, EventHandler editValueChangedEventHandler, DoubleFormat doubleFormat)
         {
 
             var lookUpEdit = spinLookUpEditControl.LookUpEdit;
@@ -25,7 +25,7 @@ namespace EvtaTro.Tools.Common.UI.DevEx.BindingHelpers
             lookUpEdit.EditValueChanged += editValueChangedEventHandler;
         }
 
-        public static void SetupSpinComboEditRisk(SpinComboEditControl spinComboEditControl, List<RiskData> risks, RiskData selectedRisk, EventHandler editValueChangedEventHandler)
+        public static void SetupSpinComboEditRisk(this SpinComboEditControl spinComboEditControl, List<RiskData> risks, RiskData selectedRisk, EventHandler editValueChangedEventHandler)
         {
             var comboEdit = spinComboEditControl.ComboEdit;
             comboEdit.EditValueChanged -= editValueChangedEventHandler;
@@ -43,7 +43,7 @@ namespace EvtaTro.Tools.Common.UI.DevEx.BindingHelpers
             comboEdit.EditValueChanged += editValueChangedEventHandler;
         }
 
-        public static void PopulateComboEditItems(ComboBoxItemCollection items, ICollection data)
+        public static void PopulateComboEditItems(this ComboBoxItemCollection items, ICollection data)
         {
             PopulateComboEditItems(items, data, true);
         }
@@ -51,7 +51,7 @@ namespace EvtaTro.Tools.Common.UI.DevEx.BindingHelpers
         /// <summary>
         /// Does nothing on null or empty data, even when clearDataFirst is true.
         /// </summary>
-        public static void PopulateComboEditItems(ComboBoxItemCollection items, ICollection data, bool clearDataFirst)
+        public static void PopulateComboEditItems(this ComboBoxItemCollection items, ICollection data, bool clearDataFirst)
         {
             if (data != null && data.Count > 0)
             {
@@ -76,7 +76,7 @@ namespace EvtaTro.Tools.Common.UI.DevEx.BindingHelpers
             }
         }
 
-        public static TData GetEditValue<TData>(SpinLookUpEditControl control) where TData : ILookUpEditData
+        public static TData GetEditValue<TData>(this SpinLookUpEditControl control) where TData : ILookUpEditData
         {
             return LookUpEditBindingHelper.GetEditValue<TData>(control.LookUpEdit);
         }

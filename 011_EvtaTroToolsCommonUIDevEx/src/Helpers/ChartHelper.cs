@@ -6,6 +6,7 @@ using DevExpress.XtraCharts;
 using EvtaTro.Tools.Common.UI.Data;
 using EvtaTro.Tools.Common.UI.Helpers;
 using Color = System.Drawing.Color;
+using ConstantLine = DevExpress.XtraCharts.ConstantLine;
 
 namespace EvtaTro.Tools.Common.UI.DevEx.Helpers
 {
@@ -13,7 +14,7 @@ namespace EvtaTro.Tools.Common.UI.DevEx.Helpers
     /// Static helpers that build and style DevExpress chart series, diagrams, axes, constant lines
     /// and strips.
     /// </summary>
-    public class ChartHelper
+    public static class ChartHelper
     {
         public static Series GetLineViewSeries(string argumentMember, string valueMember, object dataSource)
         {
@@ -148,7 +149,7 @@ namespace EvtaTro.Tools.Common.UI.DevEx.Helpers
             return view;
         }
 
-        public static void SetupChartTitle(ChartControl chart, string text)
+        public static void SetupChartTitle(this ChartControl chart, string text)
         {
             // Throws InvalidCastException if the chart's diagram is not an XYDiagram, for example
             // before any series has created one.
@@ -163,7 +164,7 @@ namespace EvtaTro.Tools.Common.UI.DevEx.Helpers
             chart.Titles.Add(chartTitle);
         }
 
-        public static void UpdateChartTitle(ChartControl chart, string text)
+        public static void UpdateChartTitle(this ChartControl chart, string text)
         {
             // Only the first title is changed; with no titles the call does nothing, so
             // SetupChartTitle must run first.
@@ -204,7 +205,7 @@ namespace EvtaTro.Tools.Common.UI.DevEx.Helpers
             }
         }
 
-        public static void SetupAxesTitles(XYDiagram xyDiagram, string xAxisTitle, string yAxisTitle)
+        public static void SetupAxesTitles(this XYDiagram xyDiagram, string xAxisTitle, string yAxisTitle)
         {
             xyDiagram.AxisX.Title.Visible = true;
             xyDiagram.AxisX.Title.Text = xAxisTitle;
@@ -221,13 +222,13 @@ namespace EvtaTro.Tools.Common.UI.DevEx.Helpers
             }
         }
 
-        public static void SetupZeroLevelVisibility(ChartControl chart, bool alwaysShowZeroLevel)
+        public static void SetupZeroLevelVisibility(this ChartControl chart, bool alwaysShowZeroLevel)
         {
             var xyDiagram = (XYDiagram) chart.Diagram;
             xyDiagram.AxisY.Range.AlwaysShowZeroLevel = alwaysShowZeroLevel;
         }
 
-        public static void SetupAxes(XYDiagram xyDiagram)
+        public static void SetupAxes(this XYDiagram xyDiagram)
         {
             xyDiagram.AxisX.Tickmarks.MinorVisible = false;
             xyDiagram.AxisX.Label.Angle = 45;
@@ -257,7 +258,7 @@ namespace EvtaTro.Tools.Common.UI.DevEx.Helpers
         /// Example: a range of 250 with threshold 100 gives floor(2.5) = 2. A range at or below the
         /// threshold gives spacing 1.
         /// </summary>
-        public static void SetupUnderlyingAxisSpacing(AxisBase axis, DoubleFormat doubleFormat, int rangeThreshold)
+        public static void SetupUnderlyingAxisSpacing(this AxisBase axis, DoubleFormat doubleFormat, int rangeThreshold)
         {
             if (doubleFormat == DoubleFormat.Integer)
             {
@@ -280,7 +281,7 @@ namespace EvtaTro.Tools.Common.UI.DevEx.Helpers
             }
         }
 
-        public static void SetupGridLines(XYDiagram xyDiagram, bool showAxisXGridLines, bool showAxisYGridLines)
+        public static void SetupGridLines(this XYDiagram xyDiagram, bool showAxisXGridLines, bool showAxisYGridLines)
         {
             xyDiagram.AxisX.GridLines.Visible = showAxisXGridLines;
             xyDiagram.AxisY.GridLines.Visible = showAxisYGridLines;
@@ -301,13 +302,13 @@ namespace EvtaTro.Tools.Common.UI.DevEx.Helpers
             pointView.PointMarkerOptions.BorderColor = borderColor;
         }
 
-        public static void AddConstantLineForXAxis(XYDiagram xyDiagram, double lineValue, ConstantLineStyle style,
+        public static void AddConstantLineForXAxis(this XYDiagram xyDiagram, double lineValue, ConstantLineStyle style,
             Color lineColor)
         {
             AddConstantLineForXAxis(xyDiagram, lineValue, "", style, lineColor);
         }
 
-        public static void AddConstantLineForXAxis(XYDiagram xyDiagram, double lineValue, string title,
+        public static void AddConstantLineForXAxis(this XYDiagram xyDiagram, double lineValue, string title,
             ConstantLineStyle style, Color lineColor)
         {
             var line = GetLine(lineValue, lineColor, style);
@@ -328,7 +329,7 @@ namespace EvtaTro.Tools.Common.UI.DevEx.Helpers
             }
         }
 
-        public static void AddStripForXAxis(XYDiagram xyDiagram, string title, double minValue, double maxValue,
+        public static void AddStripForXAxis(this XYDiagram xyDiagram, string title, double minValue, double maxValue,
             Color stripColor)
         {
             var strip = new Strip(title, minValue, maxValue) {Color = stripColor};
@@ -344,18 +345,18 @@ namespace EvtaTro.Tools.Common.UI.DevEx.Helpers
             }
         }
 
-        public static void ClearConstantLinesForXAxis(XYDiagram xyDiagram)
+        public static void ClearConstantLinesForXAxis(this XYDiagram xyDiagram)
         {
             xyDiagram.AxisX.ConstantLines.Clear();
         }
 
-        public static void ClearStripsForXAxis(XYDiagram xyDiagram)
+        public static void ClearStripsForXAxis(this XYDiagram xyDiagram)
         {
             xyDiagram.AxisX.Strips.Clear();
         }
 
 
-        public static void AddConstantLineForYAxis(XYDiagram xyDiagram, double lineValue, ConstantLineStyle style,
+        public static void AddConstantLineForYAxis(this XYDiagram xyDiagram, double lineValue, ConstantLineStyle style,
             Color lineColor)
         {
             var line = GetLine(lineValue, lineColor, style);
@@ -366,7 +367,7 @@ namespace EvtaTro.Tools.Common.UI.DevEx.Helpers
             }
         }
 
-        public static void SetupAxisFormating(Axis axis, DoubleFormat doubleFormat)
+        public static void SetupAxisFormating(this Axis axis, DoubleFormat doubleFormat)
         {
             // The unqualified FormatHelper resolves to this namespace's class, which hides the
             // base method of the same name; both calls reach the same class.
@@ -379,20 +380,20 @@ namespace EvtaTro.Tools.Common.UI.DevEx.Helpers
         /// <summary>
         /// Precision depends on how far the range is from a whole number. Each check overwrites the
         /// one before it. Example: 12.05 is 0.05 away, so the 0.09 check sets 2 and 0.009 does not
-        /// apply. A whole-number distance of 0 satisfies every check and ends at 3.
+        /// apply. A whole-number range gets 0.
         /// </summary>
         public static void SetupAxisFormating(AxisBase axis)
         {
             axis.NumericOptions.Format = NumericFormat.FixedPoint;
             var difference = GetMaxMinDifference(axis);
             var difference_int = (int) Math.Round(difference);
-            if (Math.Abs(difference - difference_int) == 0) axis.NumericOptions.Precision = 0;
             if (Math.Abs(difference - difference_int) < 0.9) axis.NumericOptions.Precision = 1;
             if (Math.Abs(difference - difference_int) < 0.09) axis.NumericOptions.Precision = 2;
             if (Math.Abs(difference - difference_int) < 0.009) axis.NumericOptions.Precision = 3;
+            if (Math.Abs(difference - difference_int) == 0) axis.NumericOptions.Precision = 0;
         }
 
-        public static void SetupZooming(XYDiagram xyDiagram, bool enableZoom)
+        public static void SetupZooming(this XYDiagram xyDiagram, bool enableZoom)
         {
             xyDiagram.EnableAxisXZooming = enableZoom;
             xyDiagram.EnableAxisYZooming = enableZoom;
@@ -430,7 +431,7 @@ namespace EvtaTro.Tools.Common.UI.DevEx.Helpers
         /// <summary>
         /// Switching both ranges back to automatic undoes user zoom and any manual range.
         /// </summary>
-        public static void ResetZoom(XYDiagram xyDiagram)
+        public static void ResetZoom(this XYDiagram xyDiagram)
         {
             xyDiagram.AxisX.Range.Auto = true;
             xyDiagram.AxisY.Range.Auto = true;

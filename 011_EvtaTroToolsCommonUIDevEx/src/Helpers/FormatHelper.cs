@@ -20,9 +20,8 @@ namespace EvtaTro.Tools.Common.UI.DevEx.Helpers
         private const string NUMERIC_FIVE = "n5";
 
         /// <summary>
-        /// Integer maps to two decimals and Decimal uses the same mask; only
-        /// IntegerWithoutDigitGrouping and PricesInScientificNotation give n0. Money and any other
-        /// value not listed throw.
+        /// Integer, IntegerWithoutDigitGrouping and PricesInScientificNotation give n0. Money and
+        /// any other value not listed throw.
         /// </summary>
         public static string GetNumericFormatString(DoubleFormat doubleFormat)
         {
@@ -31,7 +30,7 @@ namespace EvtaTro.Tools.Common.UI.DevEx.Helpers
                 case DoubleFormat.Pips:
                     return NUMERIC_FOUR;
                 case DoubleFormat.Integer:
-                    return NUMERIC_TWO;
+                    return NUMERIC_ZERO;
                 case DoubleFormat.Percentage:
                     return "p";
                 case DoubleFormat.Currency:
@@ -194,5 +193,16 @@ namespace EvtaTro.Tools.Common.UI.DevEx.Helpers
             // Uses the current thread culture for separators and symbols.
             return value.ToString(formatString);
         }
+    }
+
+    /// <summary>
+    /// The FormatHelper setters in the extension form their callers use (FormatHelper itself
+    /// cannot hold extension methods, as it derives from the common FormatHelper).
+    /// </summary>
+    public static class FormatHelperExtensions
+    {
+        public static void SetSpinEditFormat(this SpinEdit edit, DoubleFormat format) => FormatHelper.SetSpinEditFormat(edit, format);
+        public static void SetLookUpEditFormat(this LookUpEdit edit, DoubleFormat doubleFormat) => FormatHelper.SetLookUpEditFormat(edit, doubleFormat);
+        public static void SetComboEditFormat(this ComboBoxEdit edit, DoubleFormat doubleFormat) => FormatHelper.SetComboEditFormat(edit, doubleFormat);
     }
 }

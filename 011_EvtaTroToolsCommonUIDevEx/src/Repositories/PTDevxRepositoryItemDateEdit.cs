@@ -34,7 +34,7 @@ namespace EvtaTro.Tools.Common.UI.DevEx.Repositories
              typeof(EditorsControls.PTDevxDateEdit),
              typeof(PTDevxRepositoryItemDateEdit),
              typeof(DateEditViewInfo),
-             new Helpers.PTDevxDateEditPainter(), true,
+             new ButtonEditPainter(), true,
              (Image)null));
       }
 

@@ -16,7 +16,7 @@ namespace Models.Application
     public static class ApplicationModel
     {
 
-        public enum ApplicationExitModes { LogOff, ApplicationExit, None };
+        public enum ApplicationExitModes { LogOff, ApplicationExit, None, BadLogin, Restart = LogOff };
         public static ApplicationExitModes ExitMode { get; set; } = ApplicationExitModes.None;
 
         private static ICreateOrder orderBuilder = null;
@@ -218,7 +218,7 @@ namespace Models.Application
             return result;
         }
 
-        public static ProTrader.Strings.PTStrings ResourceStrings { get; set; }
+        public static CybeBex.Strings.PTStrings ResourceStrings { get; set; }
 
         public static IBridgeTrader BridgeTraderInstance
         {

@@ -88,7 +88,7 @@ namespace Models.FinancialData
                         breakevenString = buyIndicator == BridgeTraderBuyIndicator.Sell ? (optionQuote.StrikePrice - optionQuote.PriceData(PriceValueTypes.BIDPRICEVALUE)).ToString(format) : (optionQuote.StrikePrice - optionQuote.PriceData(PriceValueTypes.OFFEREDPRICEVALUE)).ToString(format);
                     }
                     // Delta is always shown with two decimals, whatever the quote's precision.
-                    String deltaString = optionQuote.GreekData(GreekValueTypes.DELTA).ToString(Models.Application.ApplicationModel.FinancialDataFormatsInstance.GetDecimalFormatString(2));
+                    String deltaString = optionQuote.GreekData(GreekValueTypes.Delta).ToString(Models.Application.ApplicationModel.FinancialDataFormatsInstance.GetDecimalFormatString(2));
                     String volatilityString = optionQuote.OptionCalcData(OptionCalcValueTypes.CALCUNBIDVOL).ToString("0.00 %");
                     // A buyer sees the in-the-money percentage and a seller sees the
                     // out-of-the-money percentage.

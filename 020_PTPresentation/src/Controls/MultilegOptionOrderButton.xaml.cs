@@ -28,13 +28,9 @@ namespace PTPresentation.Controls
       DependencyProperty.Register("MainTextHeight", typeof(string),
       typeof(MultilegOptionOrderButton), new PropertyMetadata(null));
 
-    /// <summary>
-    /// The default null does not match double, so registration throws when the type is first used;
-    /// a default of 0.0 is needed.
-    /// </summary>
     public static DependencyProperty TotalPipsProperty =
       DependencyProperty.Register("TotalPips", typeof(double),
-      typeof(MultilegOptionOrderButton), new PropertyMetadata(null));
+      typeof(MultilegOptionOrderButton), new PropertyMetadata(0.0));
     #endregion
 
     public string MainText
@@ -68,7 +64,6 @@ namespace PTPresentation.Controls
 
     public double TotalPips
     {
-      // This cast would also fail if the value were ever null, as the registered default is.
       get { return (double)GetValue(TotalPipsProperty); }
       set { SetValue(TotalPipsProperty, value); }
     }

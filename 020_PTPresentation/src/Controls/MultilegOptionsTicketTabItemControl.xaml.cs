@@ -1,5 +1,4 @@
-using MibeVan.ProTrader.StandardCommands;
-using PTModels;
+using Models;
 using System;
 using System.ComponentModel;
 using System.Windows;
@@ -9,12 +8,9 @@ using System.Windows.Input;
 using System.Windows.Media.Animation;
 using PTPresentation.Util;
 using PTPresentation.ViewModels;
-using Models = PTModels;
 using BridgeTraderInterfaces;
-using MibeVan.ProTrader.StandardLayouts;
 using Telerik.Windows.Controls;
 using PTViewModel = PTPresentation.ViewModels;
-using PTPresentation.UserOptions;
 
 namespace PTPresentation.Controls
 {

@@ -1,7 +1,6 @@
 using System.Windows;
 using System.Windows.Controls;
 using PTPresentation.ViewModels;
-using MibeVan.ProTrader.StandardLayouts;
 
 namespace PTPresentation.Controls
 {

@@ -9,7 +9,7 @@ using System.Windows.Input;
 using System.Windows.Interactivity;
 using System.Windows.Forms.Integration;
 using PTPresentation.ViewModels;
-using PTStrings;
+using CybeBex.Strings;
 using System.Windows.Media;
 
 using Telerik.Windows.Data;

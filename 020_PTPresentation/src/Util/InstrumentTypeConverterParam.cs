@@ -8,7 +8,8 @@ namespace PTPresentation.Util
 	public enum InstrumentTypeConverterParam
 	{
 		name,
-		image
+		image,
+		text = name
 	}
 		
 }

@@ -9,7 +9,7 @@ using EvtaTro.ProTrader.Model.Interfaces;
 
 using Models.Application;
 
-using PTModels.Model;
+using Models;
 
 using PTPresentation.Util.DragAndDrop;
 

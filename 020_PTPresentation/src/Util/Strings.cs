@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using System.ComponentModel;
 using System.Globalization;
 using System.Linq;
-using ProTrader.Strings;
+using CybeBex.Strings;
 using System.Resources;
 
 namespace PTPresentation.Util

@@ -1,5 +1,5 @@
-using PTPresentation.Models;
-using PTPresentation.Models.Accounts;
+using Models;
+using Models.Accounts;
 using PTPresentation.Util;
 using System;
 using System.Collections.Generic;

@@ -99,6 +99,8 @@ namespace PTPresentation.ViewModels
         DayButtonSelectedTopBackgroundColor,
         DayButtonSelectedBottomBackgroundColor,
 
-        TodayBorderColor
+        TodayBorderColor,
+        HeaderBorderColor = HeaderOuterBorderColor,
+        HeaderForegroundColor = HeaderBackgroundTextColor
     }
 }

@@ -1,9 +1,9 @@
 using System;
 using BridgeTraderInterfaces;
 using FxBPricesInterfaces;
-using PTModels;
+using Models;
 using PTPresentation.Controls;
-using PTPresentation.Models;
+using Models;
 
 namespace PTPresentation.ViewModels
 {

@@ -1,6 +1,6 @@
 using System.Collections.Generic;
 using System.Linq;
-using PTPresentation.Models;
+using Models;
 
 namespace PTPresentation.ViewModels
 {

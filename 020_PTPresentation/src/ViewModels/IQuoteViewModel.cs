@@ -1,4 +1,4 @@
-using PTPresentation.Models;
+using Models;
 using System;
 
 namespace PTPresentation.ViewModels

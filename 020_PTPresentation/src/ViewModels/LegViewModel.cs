@@ -209,7 +209,7 @@ namespace PTPresentation.ViewModels
         /// A leg is invalid when its strike is flagged invalid or its quote reports no price for
         /// the symbol. A null quote does not make it invalid.
         /// </summary>
-        public bool IsValid => IsStrikeValid && OptionQuote?.Status() != QuoteStatus.qsNoPriceAvailableForSymbol;
+        public bool IsValid => IsStrikeValid && OptionQuote?.Status() != PriceDataStatus.NoData;
 
         /// <summary>
         /// Switching modes converts the strike in place. Turning delta on reads the quote's no-spot
@@ -245,7 +245,7 @@ namespace PTPresentation.ViewModels
                         var strikeValue = OptionsStrike;
                         try
                         {
-                            OptionQuote.SetStrikeFromDelta((PTOptionSide == BridgeTraderOptionType.CALL ? 1 : -1) * (double)(strikeValue));
+                            OptionQuote.SetStrikeFromDelta((PTOptionSide == BridgeTraderOptionType.Call ? 1 : -1) * (double)(strikeValue));
                             tempStrike = (decimal)OptionQuote.StrikePrice;
                         }
                         catch (Exception e)
@@ -283,7 +283,7 @@ namespace PTPresentation.ViewModels
                 }
                 // The value is stored without extended bindings so dependents are not notified
                 // until the conversion result is known.
-                SetValue(nameof(UseDeltaForStrike), value, extendedBindings: false);
+                SetValue(nameof(UseDeltaForStrike), value, raisePropertyChanged: false);
                 if (!noError)
                 {
                     // On failure the flag is put back after the current binding pass. It runs at

@@ -27,6 +27,23 @@ namespace PTPresentation.ViewModels
         QuoteBorderColor,
         QuoteSelectedBorderColor,
         QuoteSpreadBorderColor,
-        QuoteSpreadBackground
+        QuoteSpreadBackground,
+        AboveTheMoneyTopGradientColor = AboveTheMoneyBackgroundColor,
+        BelowTheMoneyTopGradientColor = BelowTheMoneyBackgroundColor,
+        ButtonHoverBorderColor = RepeatButtonHoverBorderColor,
+        ButtonHoverTopGradientColor = RepeatButtonHoverTopGradientColor,
+        ButtonHoverBottomGradientColor = RepeatButtonHoverBottomGradientColor,
+        ButtonHoverForegroundColor = BidAskHyperlinkHoverColor,
+        ButtonInvalidForegroundColor = InvalidBidAskForegroundColor,
+        ButtonPressedBorderColor = RepeatButtonPressedBorderColor,
+        ButtonPressedTopGradientColor = RepeatButtonPressedTopGradientColor,
+        ButtonPressedBottomGradientColor = RepeatButtonPressedBottomGradientColor,
+        GridBackgroundColor = OptionBackgroundColor,
+        GridCellBackgroundColor = CashQuoteItemBackground,
+        GridCellBorderColor = QuoteBorderColor,
+        GridHeaderRowTopGradientColor = QuoteHeaderBackground,
+        SelectionBorderColor = QuoteSelectedBorderColor,
+        SpreadBackgroundColor = QuoteSpreadBackground,
+        SpreadBorderColor = QuoteSpreadBorderColor
     }
 }

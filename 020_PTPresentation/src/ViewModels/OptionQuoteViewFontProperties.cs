@@ -11,6 +11,12 @@ namespace PTPresentation.ViewModels
         AboveTheMoneyFont,
         StrikeFont,
         QuoteTitleFont,
-        QuoteSpreadFont
+        QuoteSpreadFont,
+        GridHeaderRowCellFontStyle = BidAskHeaderFont,
+        GridRowBidAskCellFontStyle = BelowTheMoneyFont,
+        GridRowBidAskCellFontStyle2 = AboveTheMoneyFont,
+        GridRowStrikeCellFontStyle = StrikeFont,
+        GridTitleStyle = MainHeaderFont,
+        SpreadFont = QuoteSpreadFont
     }
 }

@@ -1,7 +1,6 @@
 using BridgeTraderInterfaces;
-using PTPresentation.Models;
+using Models;
 using System.Windows.Threading;
-using Models = PTPresentation.Models;
 
 namespace PTPresentation.ViewModels
 {

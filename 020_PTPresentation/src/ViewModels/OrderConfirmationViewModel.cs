@@ -1,6 +1,6 @@
 using PTPresentation.Util;
 using System.Collections.Generic;
-using PTPresentation.Models;
+using Models;
 
 namespace PTPresentation.ViewModels
 {

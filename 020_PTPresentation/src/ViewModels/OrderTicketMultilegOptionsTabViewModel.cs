@@ -4,15 +4,14 @@ using System.Windows.Data;
 using System.Collections.ObjectModel;
 using BridgeTraderInterfaces;
 using FxBPricesInterfaces;
-using PTModels;
-using PTModels.Commands;
+using Models;
+using Models;
 using PTPresentation.Util;
 using EvtaTro.ProTrader.Model.Interfaces;
 using Telerik.Windows.DragDrop;
-using PTModels.Helpers;
+using Models;
 using System.Runtime.InteropServices;
 using System.Collections.Concurrent;
-using PTPresentation.Views.Controls;
 using Models;
 
 namespace PTPresentation.ViewModels

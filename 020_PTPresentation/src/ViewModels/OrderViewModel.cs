@@ -1,10 +1,10 @@
 using FxBPricesInterfaces;
 using BridgeTraderInterfaces;
+using Models;
 using PTPresentation.Util;
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using Models = PTPresentation.Models;
 
 namespace PTPresentation.ViewModels
 {
@@ -96,7 +96,6 @@ namespace PTPresentation.ViewModels
                     case BridgeTraderOrderType.Limit:
                         Sides = new[] {Models.Side.Sell, Models.Side.Buy};
                         break;
-                    case BridgeTraderOrderType.TakeProfit:
                     case BridgeTraderOrderType.StopLoss:
                         Sides = new[] {Models.Side.Unspecified, Models.Side.Close};
                         break;

@@ -2,7 +2,7 @@ using System;
 using System.Collections;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
-using PTPresentation.Models;
+using Models;
 
 namespace PTPresentation.ViewModels
 {
@@ -223,7 +223,8 @@ namespace PTPresentation.ViewModels
             Added,
             Removed,
             Selected,
-            Moved
+            Moved,
+            Updated
         }
 
         public PriceViewModelArgs(IQuoteViewModel m, EventAction action)

@@ -25,6 +25,20 @@ namespace PTPresentation.ViewModels
         QuoteButtonDblClickTopBackgroundColor,
         QuoteButtonDblClickBottomBackgroundColor,
         QuoteButtonClickTopBackgroundColor,
-        QuoteButtonClickBottomBackgroundColor
+        QuoteButtonClickBottomBackgroundColor,
+        BackgroundTopColor = QuoteButtonTopBackgroundColor,
+        BackgroundBottomColor = QuoteButtonBottomBackgroundColor,
+        BackgroundShowTicketTopColor = QuoteButtonShowTicketTopBackgroundColor,
+        BackgroundShowTicketBottomColor = QuoteButtonShowTicketBottomBackgroundColor,
+        BackgroundDblClickTopColor = QuoteButtonDblClickTopBackgroundColor,
+        BackgroundDblClickBottomColor = QuoteButtonDblClickBottomBackgroundColor,
+        BackgrounOneClickTopColor = QuoteButtonClickTopBackgroundColor,
+        BackgrounOneClickBottomColor = QuoteButtonClickBottomBackgroundColor,
+        ForegroundPriceIncreased = QuoteButtonFlashPriceUpColor,
+        ForegroundPriceDecreased = QuoteButtonFlashPriceDownColor,
+        BackgroundInvalidTopColor = QuoteButtonRfsTopBackgroundColor,
+        BackgroundInvalidBottomColor = QuoteButtonRfsBottomBackgroundColor,
+        ForegroundBidButtonColor = QuoteButtonPayMainTextColor,
+        ForegroundOfferButtonColor = QuoteButtonReceiveMainTextColor
     }
 }

@@ -6,6 +6,8 @@ namespace PTPresentation.ViewModels
     public enum QuoteButtonFontProperties
     {
         QuoteButtonHeaderFont,
-        QuoteButtonFont
+        QuoteButtonFont,
+        HeaderFont = QuoteButtonHeaderFont,
+        Font = QuoteButtonFont
     }
 }

@@ -1,4 +1,3 @@
-using Models = PTPresentation.Models;
 using System.Windows;
 using System.Windows.Media;
 using System;
@@ -158,7 +157,7 @@ namespace PTPresentation.ViewModels
             QuoteButtonFlashDuration = buttonFlashDuration;
         }
 
-        public enum FlashModes { Off, Background, Foreground }
+        public enum FlashModes { Off, Background, Foreground, BackgroundOnly = Background, BackgroundAndForeground = Foreground }
 
         public Color QuoteButtonTopBackgroundColor
         {

@@ -10,6 +10,10 @@ namespace PTPresentation.ViewModels
         ExpanderBackgroundColor,
         InstrumentBackgroundColor,
         OverlayTextColor,
-        OverlayGlowColor
+        OverlayGlowColor,
+        QuotePaneBackgroundColor = QuoteViewBackgroundColor,
+        SearchPaneBackgroundColor = InstrumentFinderBackgroundColor,
+        ButtonExpanderBackgroundColor = ExpanderBackgroundColor,
+        ButtonBackgroundColor = InstrumentBackgroundColor
     }
 }

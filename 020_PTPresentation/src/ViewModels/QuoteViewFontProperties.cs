@@ -7,6 +7,9 @@ namespace PTPresentation.ViewModels
     {
         InstrumentLabelFont,
         InstrumentItemFont,
-        OverlayTextFont
+        OverlayTextFont,
+        ButtonItemFont = InstrumentLabelFont,
+        ButtonTitleFont = InstrumentItemFont,
+        OverlayFont = OverlayTextFont
     }
 }

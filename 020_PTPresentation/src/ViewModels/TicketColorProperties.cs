@@ -40,6 +40,26 @@ namespace PTPresentation.ViewModels
         /// </summary>
         OrderConfirmationBackground,
         OrderConfirmationDataBorder,
-        OrderConfirmationDataBackground
+        OrderConfirmationDataBackground,
+        AccountPanelBorderColor = AccountPanelBorder,
+        CloseTicketTopGradientColor = CloseTicketViewBackgroundTopGradientColor,
+        CloseTicketBottomGradientColor = CloseTicketViewBackgroundBottomGradientColor,
+        DataDisplayBorderColor = DataDisplayBorder,
+        DataDisplayTopGradientColor = DataDisplayBackgroundTopGradientColor,
+        DataDisplayBottomGradientColor = DataDisplayBackgroundBottomGradientColor,
+        GroupBoxBorderColor = GroupBoxBorder,
+        IndicativeDepthButtonBorderColor = IndicativeDepthButtonBorder,
+        LegAnalyticTextColor = LegAnalyticsTextColor,
+        OpenTicketTopGradientColor = OpenTicketViewBackgroundTopGradientColor,
+        OpenTicketBottomGradientColor = OpenTicketViewBackgroundBottomGradientColor,
+        OrderConfirmationButtonBackgroundColor = OrderConfirmationBackground,
+        OrderControlBackgroundColor = ControlBackgroundColor,
+        OuterBorderColor = OuterControlBorder,
+        TabItemBorderColor = TabItemBorder,
+        TabPanelBorderColor = TabPanelBorder,
+        TabSelectedTopGradientColor = TabSelectedBackgroundTopGradientColor,
+        TabSelectedBottomGradientColor = TabSelectedBackgroundBottomGradientColor,
+        TabUnselectedTopGradientColor = TabUnselectedBackgroundTopGradientColor,
+        TabUnselectedBottomGradientColor = TabUnselectedBackgroundBottomGradientColor
     }
 }

@@ -6,8 +6,8 @@ using FPI = FxBPricesInterfaces;
 
 using BridgeTraderInterfaces;
 
-using PTStrings;
-using PTModels.ProductSelector;
+using CybeBex.Strings;
+using Models;
 
 namespace PTPresentation.ViewModels
 {   
@@ -402,7 +402,9 @@ namespace PTPresentation.ViewModels
         {
             Options,
             Cash,
-            MultiLeg
+            MultiLeg,
+            Option = Options, OptionsTab = Options, OPTIONS_TAB = Options,
+            CashTab = Cash, MultilegOptionsTab = MultiLeg, PREMIUM_TAB = MultiLeg
         }      
 
     }

@@ -1,6 +1,6 @@
 using EvtaTro.ProTrader.Model.Interfaces;
 using PTPresentation.Controls;
-using PTPresentation.Models.Application;
+using Models.Application;
 using PTPresentation.Util;
 using PTPresentation.ViewModels;
 using System.Diagnostics;

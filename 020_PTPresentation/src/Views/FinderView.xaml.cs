@@ -5,7 +5,6 @@ using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Data;
 using System.Windows.Input;
-using Models = PTPresentation.Models;
 using PTPresentation.Util.DragAndDrop;
 using PTPresentation.Util;
 using Telerik.Windows.Controls;

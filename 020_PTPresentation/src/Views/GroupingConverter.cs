@@ -2,7 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Windows.Data;
-using PTPresentation.Models;
+using Models;
 
 namespace PTPresentation.Views
 {

@@ -2,11 +2,8 @@ using BridgeTraderInterfaces;
 using FxBPrices;
 using FxBPricesInterfaces;
 using EvtaTro.ProTrader.Model.Interfaces;
-using EvtaTro.Tools.Common.Base.Application;
 using EvtaTro.Tools.Common.Data;
-using EvtaTro.Tools.Common.Logger;
-using EvtaTro.Tools.Common.Models.Application;
-using EvtaTro.Tools.Common.Models.Prices;
+using Models.Application;
 using EvtaTro.Tools.Common.Services.FxPrices;
 using EvtaTro.Tools.Common.Services.FxPricesSettings;
 using EvtaTro.Tools.Common.Services.Logging;
@@ -17,6 +14,7 @@ using System.Collections;
 using System.Collections.Generic;
 using System.Globalization;
 using System.Linq;
+using ILogger = EvtaTro.ProTrader.Model.Interfaces.ILogger;
 
 namespace EvtaTro.Tools.Common.Services.EvtaTroTrader
 {
@@ -232,7 +230,7 @@ namespace EvtaTro.Tools.Common.Services.EvtaTroTrader
 
                 BridgeTraderBuyIndicator bti;
 
-                if (order.BuySell == Data.BuySellType.Buy)
+                if (order.BuySell == Data.BuySell.Buy)
                     bti = BridgeTraderBuyIndicator.BridgeTraderBuyIndicatorBuy;
                 else
                     bti = BridgeTraderBuyIndicator.BridgeTraderBuyIndicatorSell;
@@ -261,7 +259,7 @@ namespace EvtaTro.Tools.Common.Services.EvtaTroTrader
                     #region Option Order
 
                     BridgeTraderOptionType btot;
-                    if (order.Type == FxTypes.OptionType.Call)
+                    if (order.Type == Types.CALL)
                         btot = BridgeTraderOptionType.BridgeTraderOptionTypeCall;
                     else
                         btot = BridgeTraderOptionType.BridgeTraderOptionTypePut;
@@ -548,7 +546,7 @@ namespace EvtaTro.Tools.Common.Services.EvtaTroTrader
                 }
                 else
                 {
-                    IOptionQuote oq = new COptionQuote(ref cpObj);
+                    IOptionQuote oq = new COptionQuote(ref cpObj, null);
                     oq.OptionType = optType;
                     oq.ExpirationTenor = tenor;
                     oq.StrikePrice = strike;
@@ -565,7 +563,7 @@ namespace EvtaTro.Tools.Common.Services.EvtaTroTrader
         {
             if (cpObj != null)
             {
-                IOptionQuote oq = new COptionQuote(ref cpObj);
+                IOptionQuote oq = new COptionQuote(ref cpObj, null);
                 oq.OptionType = optType;
                 oq.ExpirationDate = expiry;
                 oq.StrikePrice = strike;

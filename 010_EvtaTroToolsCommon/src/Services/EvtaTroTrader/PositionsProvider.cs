@@ -3,6 +3,8 @@ using EvtaTro.Tools.Common.Data;
 
 namespace EvtaTro.Tools.Common.Services.EvtaTroTrader
 {
+    using Position = EvtaTro.Tools.Common.Data.Position;
+
     /// <summary>
     /// Holds a loaded set of positions and hands out copies so callers cannot change the stored
     /// ones.

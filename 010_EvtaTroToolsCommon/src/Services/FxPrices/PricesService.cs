@@ -17,17 +17,17 @@ namespace EvtaTro.Tools.Common.Services.FxPrices
 
         public double GetLast()
         {
-            return m_Prices.Prices.get_PriceData(PriceValueTypes.LAST);
+            return m_Prices.Prices.get_PriceData(PriceValueTypes.Last);
         }
 
         public double GetBid()
         {
-            return m_Prices.Prices.get_PriceData(PriceValueTypes.BID);
+            return m_Prices.Prices.get_PriceData(PriceValueTypes.Bid);
         }
 
         public double GetAsk()
         {
-            return m_Prices.Prices.get_PriceData(PriceValueTypes.ASK);
+            return m_Prices.Prices.get_PriceData(PriceValueTypes.Ask);
         }
     }
 }

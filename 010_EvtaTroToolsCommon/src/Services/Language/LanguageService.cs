@@ -1,6 +1,6 @@
 using EvtaTro.Tools.Common.Services.Common;
 using EvtaTro.Tools.Common.Services.Logging;
-using ProTrader.Strings;
+using CybeBex.Strings;
 using System;
 using System.Globalization;
 using System.Threading;

@@ -5,7 +5,7 @@ using FxBPricesInterfaces;
 using EvtaTro.Tools.Common.Data;
 using EvtaTro.Tools.Common.Services.FxPrices;
 using EvtaTro.Tools.Common.Services.Logging;
-using EvtaTro.Tools.Common.Models.Application;
+using Models.Application;
 
 namespace EvtaTro.Tools.Common.Services.Orders
 {

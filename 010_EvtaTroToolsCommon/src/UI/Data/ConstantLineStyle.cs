@@ -23,6 +23,9 @@ namespace EvtaTro.Tools.Common.UI.Data
         /// <summary>
         /// Small dash style for constant line.
         /// </summary>
-        SmallDash
+        SmallDash,
+
+        StandardDash = Regular, StandardDashBold = RegularBold, Dot = LargeDash, Thin = SmallDash,
+        Solid = Regular, DashDot = RegularBold, Dashed = LargeDash, Dotted = SmallDash
     }
 }

@@ -14,6 +14,15 @@ namespace EvtaTro.Tools.Common.UI.Data
         ZeroCurrency,
         ZeroDecimalDigits,
         FiveDecimalDigits,
-        ThousandSeparator
+        ThousandSeparator,
+        PricesInScientificNotation,
+        Default = Undefined, Decimal = TwoDecimalDigits, Double3 = ThreeDecimalDigits, Pips = FourDecimalDigits, Double5 = FiveDecimalDigits,
+        Percentage = Percent, PercentTwoPlaces = Percent, PercentOnePlace = Percent, Money = ZeroCurrency,
+        Integer = ThousandSeparator, IntegerWithoutDigitGrouping = ZeroDecimalDigits,
+        TwoDecimalPlaces = TwoDecimalDigits, TwoDecimalPoints = TwoDecimalDigits, Decimal2 = TwoDecimalDigits,
+        Precision3 = ThreeDecimalDigits, _3Digits = ThreeDecimalDigits, F3 = ThreeDecimalDigits,
+        FourDecimalPlaces = FourDecimalDigits, FourDecimals = FourDecimalDigits, Precision4 = FourDecimalDigits, Decimal4 = FourDecimalDigits,
+        Format4DecimalPlaces = FourDecimalDigits, Pip = FourDecimalDigits,
+        FiveDecimalPoints = FiveDecimalDigits, Fx5Digits = FiveDecimalDigits, NDigitsWithExponent = PricesInScientificNotation
     }
 }

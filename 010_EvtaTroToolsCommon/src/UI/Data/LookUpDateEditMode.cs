@@ -6,6 +6,8 @@ namespace EvtaTro.Tools.Common.UI.Data
     public enum LookUpDateEditMode
     {
         Lookup,
-        Date
+        Date,
+        LookUpEdit = Lookup, LookUp = Lookup, Index = Lookup, NearestTenor = Lookup,
+        DateEdit = Date
     }
 }

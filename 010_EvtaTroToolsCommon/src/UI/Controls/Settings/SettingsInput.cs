@@ -15,6 +15,7 @@ namespace EvtaTro.Tools.Common.UI.Controls.Settings
         SlopeLower,
         SlopeUpper,
         CurveLower,
-        CurveUpper
+        CurveUpper,
+        Undefined = NotSpecified, AtTheMoney = AtTheMoneyVolatility
     }
 }

@@ -7,6 +7,8 @@ namespace EvtaTro.Tools.Common.UI.Controls.Settings
     {
         NotSpecified,
         TextEdit,
-        SpinEdit
+        SpinEdit,
+        DataBinding = TextEdit, Static = TextEdit,
+        Value = SpinEdit, FocusedValues = SpinEdit
     }
 }

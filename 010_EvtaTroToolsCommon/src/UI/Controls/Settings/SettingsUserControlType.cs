@@ -17,5 +17,6 @@ namespace EvtaTro.Tools.Common.UI.Controls.Settings
         /// Settings usercontrol for modified settings.
         /// </summary>
         ModifiedSettings,
+        Current = CurrentSettings, Modified = ModifiedSettings
     }
 }
