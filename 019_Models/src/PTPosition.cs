@@ -242,7 +242,7 @@ namespace Models
 					{
 						// Exercise with tifDay uses the market-exercise label, matching the EXRMKT
 						// code.
-						case BridgeTraderTimeInForce.tifDay when BridgeTraderTimeInForce.tifDay != BridgeTraderTimeInForce.tifGoodDay:
+						case BridgeTraderTimeInForce.tifDay:
 							orderTypeTimeInForceString = strings.GetValue( "lbl.order.excercise.market" );
 							break;
 						case BridgeTraderTimeInForce.tifGoodUntilCancel:
