@@ -28,8 +28,9 @@ namespace DevExpress.Utils
     public class TextOptions
     {
         internal AppearanceObject Owner;
-        HorzAlignment h; Trimming t;
+        HorzAlignment h; Trimming t; WordWrap w;
         public HorzAlignment HAlignment { get => h; set { h = value; Owner?.OnChanged(); } }
+        public WordWrap WordWrap { get => w; set { w = value; Owner?.OnChanged(); } }
         public Trimming Trimming { get => t; set { t = value; Owner?.OnChanged(); } }
 
         internal StringFormat GetStringFormat() => new StringFormat

@@ -69,6 +69,10 @@ namespace DevExpress.XtraEditors.Repository
         public event ChangingEventHandler EditValueChanging;
         internal void RaiseEditValueChanged(object sender, EventArgs e) => EditValueChanged?.Invoke(sender, e);
         internal void RaiseEditValueChanging(object sender, ChangingEventArgs e) => EditValueChanging?.Invoke(sender, e);
+        public event EventHandler Click;
+        public event EventHandler Leave;
+        internal void RaiseClick(object sender, EventArgs e) => Click?.Invoke(sender, e);
+        internal void RaiseLeave(object sender, EventArgs e) => Leave?.Invoke(sender, e);
 
         public virtual void Assign(RepositoryItem item)
         {

@@ -36,7 +36,8 @@ namespace DevExpress.XtraGrid.Views.Base
         public object Tag { get; set; }
         public bool IsDetailView => ParentView != null;
         public BaseView ParentView { get; internal set; }
-        public DevExpress.LookAndFeel.UserLookAndFeel LookAndFeel => grid?.LookAndFeel;
+        readonly DevExpress.LookAndFeel.UserLookAndFeel ownLookAndFeel = new DevExpress.LookAndFeel.UserLookAndFeel();
+        public DevExpress.LookAndFeel.UserLookAndFeel LookAndFeel => grid?.LookAndFeel ?? ownLookAndFeel;
         internal const int GridControl_InvalidRowHandle = GridControl.InvalidRowHandle;
 
         protected virtual string ViewName => "BaseView";
@@ -177,7 +178,7 @@ namespace DevExpress.XtraGrid.Views.Base
         public int GetVisibleRowHandle(int visibleIndex) => IsValidRowHandle(visibleIndex) ? visibleIndex : GridControl_InvalidRowHandle;
         public int GetVisibleIndex(int rowHandle) => rowHandle;
 
-        public object GetRow(int rowHandle) => IsValidRowHandle(rowHandle) ? List[order[rowHandle]] : null;
+        public object GetRow(int rowHandle) => IsValidRowHandle(rowHandle) && order[rowHandle] < List.Count ? List[order[rowHandle]] : null;
         public DataRow GetDataRow(int rowHandle) => (GetRow(rowHandle) as DataRowView)?.Row;
         public object GetFocusedRow() => GetRow(FocusedRowHandle);
 
@@ -464,12 +465,14 @@ namespace DevExpress.XtraGrid.Views.Base
             ed.EditValue = GetRowCellValue(h, column);
             ed.Bounds = GridControl.Table.GetCellDisplayRectangle(e.ColumnIndex, e.RowIndex, false);
             ed.EditValueChanged += (s, a) => item.RaiseEditValueChanged(s, a);
-            ed.Leave += (s, a) => CloseEditor(true);
+            ed.Click += (s, a) => item.RaiseClick(s, a);
+            ed.Leave += (s, a) => { item.RaiseLeave(s, a); CloseEditor(true); };
             ed.KeyDown += (s, a) => { if (a.KeyCode == Keys.Enter || a.KeyCode == Keys.Escape) CloseEditor(a.KeyCode == Keys.Enter); };
             inplace = ed;
             inplaceColumn = column;
             inplaceRow = h;
-            GridControl.Table.Controls.Add(ed);
+            GridControl.Controls.Add(ed);
+            ed.BringToFront();
             ed.Focus();
         }
 

@@ -121,6 +121,28 @@ namespace DevExpress.XtraGrid.Views.Grid.ViewInfo
             }
         }
         protected virtual int CalcMinRowHeight() => (View.GridControl?.Table.Font ?? Control.DefaultFont).Height + 6;
+        public GridRowInfoCollection RowsInfo
+        {
+            get
+            {
+                var ri = new GridRowInfoCollection();
+                var t = View.GridControl?.Table;
+                if (t == null || !View.Shows || t.RowCount == 0) return ri;
+                int first = Math.Max(0, t.FirstDisplayedScrollingRowIndex);
+                for (int i = first; i < Math.Min(t.RowCount, first + t.DisplayedRowCount(false)); i++)
+                    ri.Add(new GridDataRowInfo(this, View.HandleAt(i, out _), t.GetRowDisplayRectangle(i, false)));
+                return ri;
+            }
+        }
+        /// <summary>Height the view needs to show its headers and every row, at most viewRect.Height.</summary>
+        public int CalcRealViewHeight(Rectangle viewRect)
+        {
+            var t = View.GridControl?.Table;
+            if (t == null) return viewRect.Height;
+            int h = (t.ColumnHeadersVisible ? t.ColumnHeadersHeight : 0) + 2;
+            for (int i = 0; i < t.RowCount; i++) h += t.Rows[i].Height;
+            return Math.Min(h, viewRect.Height);
+        }
         internal int MinRowHeight => CalcMinRowHeight();
         protected virtual void CalcColumnInfo(GridColumnInfoArgs ci, ref int lastLeft) => lastLeft += ci.Bounds.Width;
     }
@@ -137,6 +159,8 @@ namespace DevExpress.XtraGrid.Views.Grid.ViewInfo
         public int ColumnsCount => Count;
         public GridColumnInfoArgs this[GridColumn column] => this.FirstOrDefault(a => a.Column == column);
     }
+
+    public class GridRowInfoCollection : List<GridRowInfo> { }
 
     public class GridRowInfo
     {

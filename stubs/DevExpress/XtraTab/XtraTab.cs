@@ -85,6 +85,7 @@ namespace DevExpress.XtraTab
         public BorderStyles BorderStyle { get; set; }
         public BorderStyles BorderStylePage { get; set; }
         public int FirstVisiblePageIndex { get; set; }
+        public new Padding Padding { get => ((Control)this).Padding; set => ((Control)this).Padding = value; }
 
         public XtraTabPage SelectedTabPage { get => SelectedTab as XtraTabPage; set { if (value != null && value.PageVisible) SelectedTab = value; } }
         public int SelectedTabPageIndex { get => current == null ? -1 : TabPages.IndexOf(current); set { if (value >= 0 && value < TabPages.Count) SelectedTabPage = TabPages[value]; } }
