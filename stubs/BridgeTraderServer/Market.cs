@@ -1,0 +1,324 @@
+// Server stand-in (BridgeTrader site, remoting and prices services): the data file, the moving prices and the trading state.
+using System;
+using System.Collections.Generic;
+using System.Globalization;
+using System.IO;
+using System.Linq;
+using System.Threading;
+using System.Xml.Linq;
+
+namespace BridgeTraderServer
+{
+    public class User { public string Id, Password; public int Person; }
+    public class Person { public XElement Data; public int Number, Type, Level, Office, Group, TraderType; public bool Dealer; }
+    public class Account { public int Number, Person; public string Currency; public double Balance, CreditLine; }
+    public class Tenor { public string Name; public double Volatility, DomesticRate, ForeignRate, StrikeIncrement, SamMargin, ContractSize; }
+    public class Tick { public DateTime Time; public double Bid, Ask; }
+
+    public class Symbol
+    {
+        public int Id, Decimals; public string Name, LongName, Ccy1, Ccy2; public bool Cfd;
+        public double Start, Mid, Spread;
+        public List<Tenor> Tenors = new List<Tenor>();
+        public List<Tick> History = new List<Tick>();
+        public double Bid => Math.Round(Mid - Spread / 2, Decimals);
+        public double Ask => Math.Round(Mid + Spread / 2, Decimals);
+        public Tenor Settings => Tenors.FirstOrDefault() ?? new Tenor { Name = "1M", Volatility = 10, StrikeIncrement = Math.Pow(10, -Decimals), SamMargin = 2, ContractSize = 1 };
+    }
+
+    public class Config { public string Category, Tag, Symbol, Value; public int Account; }
+
+    /// <summary>An order or position: pending (ProcessInd 0), open (1) or closed/cancelled (2).</summary>
+    public class Position
+    {
+        public int TransactionNumber, OpenTransactionNumber, Account, OrderType, ProcessInd, GroupNumber;
+        public string Symbol, ClientOrderId = "";
+        public bool Sell, IsOption, IsPut;
+        public double Quantity, RequestedPrice, Price, ContractSize, Strike, Premium, PnL;
+        public DateTime OrderDate, CloseDate, Expiry;
+    }
+
+    public class OrderResult
+    {
+        public int Success, TransactionNumber, OpenOrderNumber, ProcessInd, PersonNumber, Decimals, Buy;
+        public double Price; public string Text = "", ClientOrderId = "", Currency = "";
+    }
+
+    public class Market
+    {
+        public readonly object Lock = new object();
+        public int HttpPort, RemotingPort, CompanyId, TickMs;
+        public string Version, SiteName, DirectRatesKey, BaseCurrency;
+        public double MaxMove;
+        public List<User> Users = new List<User>();
+        public List<Person> Persons = new List<Person>();
+        public List<Account> Accounts = new List<Account>();
+        public List<Symbol> Symbols = new List<Symbol>();
+        public List<Config> Configs = new List<Config>();
+        public List<Position> Positions = new List<Position>();
+        public Dictionary<string, User> Sessions = new Dictionary<string, User>();
+        int mNextTxn = 100001;
+        readonly Random mRandom = new Random();
+        Timer mTimer;
+        FileSystemWatcher mWatcher;
+
+        /// <summary>Raised after the settings and configuration were read again.</summary>
+        public event Action SettingsChanged;
+
+        /// <summary>Raised after each price step with the symbols that moved.</summary>
+        public event Action<Symbol> PriceMoved;
+        /// <summary>Raised when an account's positions change: (accounts, reason, deal XML or null).</summary>
+        public event Action<int[], string, Position> PositionsChanged;
+
+        static double D(XElement e, string a, double def = 0) => e.Attribute(a) == null || e.Attribute(a).Value == "" ? def : double.Parse(e.Attribute(a).Value, CultureInfo.InvariantCulture);
+        static int I(XElement e, string a, int def = 0) => (int)D(e, a, def);
+        static string S(XElement e, string a, string def = "") => (string)e.Attribute(a) ?? def;
+
+        public static Market Load(string path)
+        {
+            var root = XDocument.Load(path).Root;
+            var m = new Market
+            {
+                HttpPort = I(root, "httpPort", 8480), RemotingPort = I(root, "remotingPort", 8481), CompanyId = I(root, "companyId", 1),
+                TickMs = I(root, "tickMs", 500), Version = S(root, "version", "5.0.0"), SiteName = S(root, "siteName"),
+                DirectRatesKey = S(root, "directRatesKey", "standin"), BaseCurrency = S(root, "baseCurrency", "USD"), MaxMove = D(root, "maxMove", 0.05)
+            };
+            foreach (var e in root.Elements("user")) m.Users.Add(new User { Id = S(e, "id"), Password = S(e, "password"), Person = I(e, "person") });
+            foreach (var e in root.Elements("person"))
+                m.Persons.Add(new Person { Data = e, Number = I(e, "number"), Type = I(e, "type"), Level = I(e, "level"), Office = I(e, "office"), Group = I(e, "group"), TraderType = I(e, "traderType"), Dealer = I(e, "dealer") != 0 });
+            foreach (var e in root.Elements("account"))
+                m.Accounts.Add(new Account { Number = I(e, "number"), Person = I(e, "person"), Currency = S(e, "currency", "USD"), Balance = D(e, "balance"), CreditLine = D(e, "creditLine") });
+            foreach (var e in root.Elements("symbol"))
+            {
+                var s = new Symbol { Id = I(e, "id"), Name = S(e, "name"), LongName = S(e, "longName"), Decimals = I(e, "decimals", 4), Start = D(e, "spot"), Spread = D(e, "spread"), Ccy1 = S(e, "ccy1"), Ccy2 = S(e, "ccy2"), Cfd = I(e, "cfd") != 0 };
+                s.Mid = s.Start;
+                m.Symbols.Add(s);
+            }
+            m.LoadSettings(root);
+            foreach (var s in m.Symbols) m.Record(s);
+            return m;
+        }
+
+        /// <summary>Company settings per tenor and configuration values: read at start and again when the data file changes.</summary>
+        void LoadSettings(XElement root)
+        {
+            lock (Lock)
+            {
+                foreach (var s in Symbols) s.Tenors.Clear();
+                foreach (var e in root.Elements("settings"))
+                    Symbol(S(e, "symbol"))?.Tenors.Add(new Tenor { Name = S(e, "tenor"), Volatility = D(e, "volatility"), DomesticRate = D(e, "domesticRate"), ForeignRate = D(e, "foreignRate"), StrikeIncrement = D(e, "strikeIncrement"), SamMargin = D(e, "samMargin"), ContractSize = D(e, "contractSize", 1) });
+                Configs = root.Elements("config").Select(e => new Config { Category = S(e, "category"), Tag = S(e, "tag"), Symbol = S(e, "symbol"), Account = I(e, "account"), Value = S(e, "value") }).ToList();
+            }
+        }
+
+        /// <summary>Reloads settings and configuration when the data file is saved, then tells the clients.</summary>
+        public void Watch(string path)
+        {
+            mWatcher = new FileSystemWatcher(Path.GetDirectoryName(Path.GetFullPath(path)), Path.GetFileName(path)) { EnableRaisingEvents = true };
+            mWatcher.Changed += (o, e) =>
+            {
+                try { LoadSettings(XDocument.Load(path).Root); }
+                catch (Exception) { return; }
+                SettingsChanged?.Invoke();
+            };
+        }
+
+        public void Start() => mTimer = new Timer(_ => Step(), null, TickMs, TickMs);
+
+        public Symbol Symbol(string name) => Symbols.FirstOrDefault(s => string.Equals(s.Name, name, StringComparison.OrdinalIgnoreCase) || string.Equals(s.LongName, name, StringComparison.OrdinalIgnoreCase) || s.Id.ToString() == name);
+        public Account Account(int number) => Accounts.FirstOrDefault(a => a.Number == number);
+        public Person Person(int number) => Persons.FirstOrDefault(p => p.Number == number);
+        public User Session(string sid) { lock (Lock) return sid != null && Sessions.TryGetValue(sid, out var u) ? u : null; }
+
+        /// <summary>The accounts a user may see: a dealer sees all, a customer his own.</summary>
+        public IEnumerable<Account> AccountsOf(User u) => Person(u.Person)?.Dealer == true ? Accounts : Accounts.Where(a => a.Person == u.Person);
+
+        public string Login(string user, string password, string sid)
+        {
+            lock (Lock)
+            {
+                if (!string.IsNullOrEmpty(sid)) return Sessions.ContainsKey(sid) ? sid : null;
+                var u = Users.FirstOrDefault(x => x.Id == user && x.Password == password);
+                if (u == null) return null;
+                var s = Guid.NewGuid().ToString("N");
+                Sessions[s] = u;
+                return s;
+            }
+        }
+
+        public void Logoff(string sid) { lock (Lock) Sessions.Remove(sid ?? ""); }
+
+        /// <summary>One bounded random-walk step of every price; fills pending orders that the new price reaches.</summary>
+        void Step()
+        {
+            var moved = new List<Symbol>();
+            lock (Lock)
+            {
+                foreach (var s in Symbols)
+                {
+                    var step = s.Start * 0.0002 * (mRandom.NextDouble() * 2 - 1);
+                    s.Mid = Math.Min(s.Start * (1 + MaxMove), Math.Max(s.Start * (1 - MaxMove), s.Mid + step));
+                    Record(s);
+                    moved.Add(s);
+                }
+            }
+            foreach (var s in moved) PriceMoved?.Invoke(s);
+            List<Position> due;
+            lock (Lock) due = Positions.Where(p => p.ProcessInd == 0 && Reached(p)).ToList();
+            foreach (var p in due) Fill(p, "Filled pending order");
+        }
+
+        void Record(Symbol s)
+        {
+            s.History.Add(new Tick { Time = DateTime.UtcNow, Bid = s.Bid, Ask = s.Ask });
+            if (s.History.Count > 20000) s.History.RemoveAt(0);
+        }
+
+        bool Reached(Position p)
+        {
+            var s = Symbol(p.Symbol);
+            var price = p.Sell ? s.Bid : s.Ask;
+            var limit = p.OrderType == 1;
+            return p.Sell == limit ? price >= p.RequestedPrice : price <= p.RequestedPrice;
+        }
+
+        /// <summary>order_type code from the client's order-type/time-in-force map: 1 market, 2/3/6 limit, 4/5/7 stop.</summary>
+        public static int Kind(int orderType) => orderType == 2 || orderType == 3 || orderType == 6 ? 1 : orderType == 4 || orderType == 5 || orderType == 7 ? 2 : 0;
+
+        public double ContractSize(Symbol s, double overrideSize) => overrideSize > 0 ? overrideSize : s.Settings.ContractSize;
+
+        /// <summary>Value in the account currency of an amount in the symbol's second currency.</summary>
+        public double ToAccountCurrency(Symbol s, double amount, string currency)
+        {
+            if (s.Ccy2 == currency) return amount;
+            var direct = Symbols.FirstOrDefault(x => x.Ccy1 == s.Ccy2 && x.Ccy2 == currency);
+            if (direct != null) return amount * direct.Mid;
+            var inverse = Symbols.FirstOrDefault(x => x.Ccy1 == currency && x.Ccy2 == s.Ccy2);
+            return inverse != null ? amount / inverse.Mid : amount;
+        }
+
+        public double OptionPremium(Symbol s, bool put, double strike, DateTime expiry, bool sell)
+        {
+            var t = Math.Max(1.0 / 365, (expiry - DateTime.UtcNow).TotalDays / 365);
+            var set = TenorFor(s, expiry);
+            return Pricing.Premium(put, sell ? s.Bid : s.Ask, strike, t, set.Volatility / 100, set.DomesticRate / 100, set.ForeignRate / 100);
+        }
+
+        public Tenor TenorFor(Symbol s, DateTime expiry)
+        {
+            var days = (expiry - DateTime.UtcNow).TotalDays;
+            return s.Tenors.OrderBy(x => Math.Abs(Pricing.TenorDays(x.Name) - days)).FirstOrDefault() ?? s.Settings;
+        }
+
+        /// <summary>Places an open order: a market order fills now, a limit or stop order waits.</summary>
+        public OrderResult Open(int account, string symbol, int orderType, bool sell, double quantity, double price, double contractSize,
+                                bool isOption, bool put, double strike, DateTime expiry, string clientOrderId, int groupNumber)
+        {
+            var s = Symbol(symbol);
+            var acc = Account(account);
+            if (s == null || acc == null || quantity <= 0)
+                return new OrderResult { Success = 0, Text = s == null ? "Unknown symbol " + symbol : acc == null ? "Unknown account " + account : "Invalid quantity", ClientOrderId = clientOrderId };
+            var p = new Position
+            {
+                Account = account, Symbol = s.Name, OrderType = Kind(orderType), Sell = sell, Quantity = quantity, RequestedPrice = price,
+                ContractSize = ContractSize(s, contractSize), IsOption = isOption, IsPut = put, Strike = strike, Expiry = expiry,
+                OrderDate = DateTime.UtcNow, ClientOrderId = clientOrderId ?? "", GroupNumber = groupNumber
+            };
+            lock (Lock)
+            {
+                p.TransactionNumber = mNextTxn++;
+                p.OpenTransactionNumber = p.TransactionNumber;
+                Positions.Add(p);
+            }
+            if (p.OrderType == 0 || isOption) return Fill(p, "Order filled");
+            PositionsChanged?.Invoke(new[] { account }, "Order placed", null);
+            return Result(p, 1, "Order accepted", 0);
+        }
+
+        OrderResult Fill(Position p, string text)
+        {
+            var s = Symbol(p.Symbol);
+            lock (Lock)
+            {
+                if (p.ProcessInd != 0) return Result(p, 0, "Order is no longer pending", 4);
+                p.Price = p.IsOption ? Math.Round(OptionPremium(s, p.IsPut, p.Strike, p.Expiry, p.Sell), s.Decimals + 1) : p.Sell ? s.Bid : s.Ask;
+                p.Premium = p.IsOption ? p.Price * p.Quantity * p.ContractSize : 0;
+                p.OrderDate = DateTime.UtcNow;
+                p.ProcessInd = 1;
+                if (p.IsOption) Account(p.Account).Balance += ToAccountCurrency(s, p.Sell ? p.Premium : -p.Premium, Account(p.Account).Currency);
+            }
+            PositionsChanged?.Invoke(new[] { p.Account }, text, p);
+            return Result(p, 1, text, 1);
+        }
+
+        /// <summary>Closes an open position (whole or part) at the current price and books its PnL.</summary>
+        public OrderResult Close(int openTxn, double? quantity)
+        {
+            Position p, closed;
+            lock (Lock)
+            {
+                p = Positions.FirstOrDefault(x => x.TransactionNumber == openTxn && x.ProcessInd == 1);
+                if (p == null) return new OrderResult { Success = 0, OpenOrderNumber = openTxn, Text = "No open position " + openTxn };
+                var s = Symbol(p.Symbol);
+                var want = quantity ?? p.Quantity;
+                var q = want <= 0 ? p.Quantity : Math.Min(p.Quantity, want);
+                var price = p.IsOption ? Math.Round(OptionPremium(s, p.IsPut, p.Strike, p.Expiry, !p.Sell), s.Decimals + 1) : p.Sell ? s.Ask : s.Bid;
+                closed = new Position
+                {
+                    TransactionNumber = mNextTxn++, OpenTransactionNumber = p.TransactionNumber, Account = p.Account, Symbol = p.Symbol, Sell = !p.Sell,
+                    Quantity = q, Price = price, ContractSize = p.ContractSize, IsOption = p.IsOption, IsPut = p.IsPut, Strike = p.Strike, Expiry = p.Expiry,
+                    OrderDate = p.OrderDate, CloseDate = DateTime.UtcNow, ProcessInd = 2, RequestedPrice = p.Price, GroupNumber = p.GroupNumber
+                };
+                var acc = Account(p.Account);
+                var pnl = (price - p.Price) * q * p.ContractSize * (p.Sell ? -1 : 1);
+                closed.PnL = ToAccountCurrency(s, pnl, acc.Currency);
+                acc.Balance += p.IsOption ? ToAccountCurrency(s, (p.Sell ? -1 : 1) * price * q * p.ContractSize, acc.Currency) : closed.PnL;
+                p.Quantity -= q;
+                if (p.Quantity <= 0) { p.ProcessInd = 2; p.CloseDate = closed.CloseDate; Positions.Remove(p); }
+                Positions.Add(closed);
+            }
+            PositionsChanged?.Invoke(new[] { p.Account }, "Position closed", closed);
+            return Result(closed, 1, "Position closed", 1);
+        }
+
+        /// <summary>Cancels a pending order.</summary>
+        public OrderResult Cancel(int txn)
+        {
+            Position p;
+            lock (Lock)
+            {
+                p = Positions.FirstOrDefault(x => x.TransactionNumber == txn);
+                if (p == null) return new OrderResult { Success = 0, TransactionNumber = txn, Text = "No order " + txn };
+                if (p.ProcessInd != 0) return new OrderResult { Success = 0, TransactionNumber = txn, ProcessInd = 4, Text = "Order already filled" };
+                p.ProcessInd = 2;
+                p.CloseDate = DateTime.UtcNow;
+            }
+            PositionsChanged?.Invoke(new[] { p.Account }, "Order cancelled", null);
+            return Result(p, 1, "Order cancelled", 2);
+        }
+
+        /// <summary>The result of an order; processInd as the client reads it: 0 pending, 1 filled, 2 cancelled, 4 already filled.</summary>
+        OrderResult Result(Position p, int success, string text, int processInd) => new OrderResult
+        {
+            Success = success, Text = text, TransactionNumber = p.TransactionNumber, OpenOrderNumber = p.OpenTransactionNumber, ProcessInd = processInd,
+            Price = p.Price, PersonNumber = Account(p.Account)?.Person ?? 0, Decimals = Symbol(p.Symbol)?.Decimals ?? 4, Buy = p.Sell ? 1 : 0,
+            ClientOrderId = p.ClientOrderId, Currency = Symbol(p.Symbol)?.Ccy2 ?? ""
+        };
+
+        /// <summary>Open PnL in the account currency at the current prices.</summary>
+        public double OpenPnL(Position p)
+        {
+            var s = Symbol(p.Symbol);
+            var price = p.IsOption ? OptionPremium(s, p.IsPut, p.Strike, p.Expiry, !p.Sell) : p.Sell ? s.Ask : s.Bid;
+            return ToAccountCurrency(s, (price - p.Price) * p.Quantity * p.ContractSize * (p.Sell ? -1 : 1), Account(p.Account).Currency);
+        }
+
+        /// <summary>Margin in use: notional of each open position times the symbol's SAM margin %.</summary>
+        public double Margin(Position p)
+        {
+            var s = Symbol(p.Symbol);
+            if (p.IsOption && !p.Sell) return 0;
+            return Math.Abs(ToAccountCurrency(s, s.Mid * p.Quantity * p.ContractSize, Account(p.Account).Currency)) * s.Settings.SamMargin / 100;
+        }
+    }
+}

@@ -1,0 +1,86 @@
+// Server stand-in for the BridgeTrader remoting service: reads the order sets (DataContract XML of 001's COrders) and runs them.
+using System;
+using System.Collections.Generic;
+using System.Globalization;
+using System.Linq;
+using System.Xml.Linq;
+using BridgeTraderInterfaces;
+using FxBPricesInterfaces;
+
+namespace BridgeTraderServer
+{
+    public static class OrderSet
+    {
+        static string F(XElement e, string name) => e.Elements().FirstOrDefault(x => x.Name.LocalName == name)?.Value;
+        static double Dbl(string s, double def = 0) => double.TryParse(s, NumberStyles.Float, CultureInfo.InvariantCulture, out var v) ? v : def;
+
+        /// <summary>An enum value written by name (any of its aliases) or number.</summary>
+        static int En<T>(string s, int def) where T : struct
+        {
+            if (string.IsNullOrEmpty(s)) return def;
+            if (int.TryParse(s, out var n)) return n;
+            return Enum.TryParse<T>(s.Split(' ')[0], true, out var v) ? Convert.ToInt32(v) : def;
+        }
+
+        static IEnumerable<XElement> Orders(XDocument doc) =>
+            doc.Root.Elements().Where(x => x.Name.LocalName == "orders").SelectMany(x => x.Elements());
+
+        static string Type(XElement o) => ((string)o.Attributes().FirstOrDefault(a => a.Name.LocalName == "type") ?? "").Split(':').Last();
+
+        public static List<OrderResult> Execute(Market m, User u, string ordersXml)
+        {
+            var results = new List<OrderResult>();
+            foreach (var o in Orders(XDocument.Parse(ordersXml)))
+            {
+                var type = Type(o);
+                var client = F(o, "client_order_id") ?? "";
+                var txn = (int)Dbl(F(o, "open_transaction_number"));
+                OrderResult r;
+                if (type.Contains("Cancel"))
+                    r = Orders_Owns(m, u, txn) ? m.Cancel(txn) : Refused(txn);
+                else if (type.Contains("Close"))
+                    r = Orders_Owns(m, u, txn) ? m.Close(txn, F(o, "qty") == null ? (double?)null : Dbl(F(o, "qty"))) : Refused(txn);
+                else
+                {
+                    var kind = En<BridgeTraderOrderType>(F(o, "order_type"), 0);
+                    var isOption = type.Contains("Option");
+                    var expiry = DateTime.TryParse(F(o, "expire_date"), CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal, out var e) ? e : DateTime.UtcNow.Date.AddMonths(1);
+                    var orderType = kind == 1 ? 2 : kind == 2 ? 4 : 1;
+                    r = m.Open(BridgeTraderServer.Orders.AccountFor(m, u, F(o, "person_number")), F(o, "symbol"), orderType,
+                        En<BridgeTraderBuyIndicator>(F(o, "buyind"), 0) == 1, Dbl(F(o, "qty")), Dbl(F(o, "requested_price")), Dbl(F(o, "contract_size_override"), -1),
+                        isOption, En<BridgeTraderOptionType>(F(o, "option_type"), 0) == 1, Dbl(F(o, "strike")), expiry, client, 0);
+                }
+                if (string.IsNullOrEmpty(r.ClientOrderId)) r.ClientOrderId = client;
+                results.Add(r);
+            }
+            if (results.Count == 0) results.Add(new OrderResult { Success = 0, Text = "No orders" });
+            return results;
+        }
+
+        static bool Orders_Owns(Market m, User u, int txn) => BridgeTraderServer.Orders.Owns(m, u, txn);
+        static OrderResult Refused(int txn) => new OrderResult { Success = 0, TransactionNumber = txn, OpenOrderNumber = txn, Text = "Not your position " + txn };
+
+        /// <summary>A quote: the order set back with each open order's requested price set to the current price or premium.</summary>
+        public static string Quote(Market m, string ordersXml, out string clientOrdersId)
+        {
+            var doc = XDocument.Parse(ordersXml);
+            clientOrdersId = F(doc.Root, "clientordersid") ?? "";
+            foreach (var o in Orders(doc))
+            {
+                var s = m.Symbol(F(o, "symbol") ?? "");
+                if (s == null) continue;
+                var sell = En<BridgeTraderBuyIndicator>(F(o, "buyind"), 0) == 1;
+                double price;
+                lock (m.Lock)
+                    price = Type(o).Contains("Option")
+                        ? Math.Round(m.OptionPremium(s, En<BridgeTraderOptionType>(F(o, "option_type"), 0) == 1, Dbl(F(o, "strike")),
+                            DateTime.TryParse(F(o, "expire_date"), CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal, out var e) ? e : DateTime.UtcNow.AddMonths(1), sell), s.Decimals + 1)
+                        : sell ? s.Bid : s.Ask;
+                var rp = o.Elements().FirstOrDefault(x => x.Name.LocalName == "requested_price");
+                if (rp != null) rp.Value = Xml.N(price);
+                else o.Elements().FirstOrDefault(x => x.Name.LocalName == "qty")?.AddAfterSelf(new XElement(o.Name.Namespace + "requested_price", Xml.N(price)));
+            }
+            return doc.ToString(SaveOptions.DisableFormatting);
+        }
+    }
+}

@@ -1,0 +1,149 @@
+// Server stand-in (BridgeTrader site, remoting and prices services): the XML replies in the shapes 001's CBridgeTrader parses.
+using System;
+using System.Globalization;
+using System.Linq;
+using System.Web;
+using System.Xml.Linq;
+
+namespace BridgeTraderServer
+{
+    public static class Xml
+    {
+        public static string N(double v) => v.ToString("R", CultureInfo.InvariantCulture);
+        static string D(DateTime d) => d.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture);
+
+        public static string Tabs() =>
+            "<tabs><tab id=\"1\"><name>Account</name><url>/pages/account</url></tab><tab id=\"2\"><name>Reports</name><url>/pages/reports</url></tab><tab id=\"3\"><name>News</name><url>/pages/news</url></tab></tabs>";
+
+        /// <summary>
+        /// Login reply: session, user and the settings the client reads, pricing server and remoting port on 127.0.0.1.
+        /// The site URL's last path segment names the remoting host (CBridgeTrader.ConnectRemoting); this site answers under any path.
+        /// </summary>
+        public static string Login(Market m, string sid)
+        {
+            var u = m.Session(sid);
+            var p = m.Person(u.Person);
+            var cfg = new XElement("config",
+                new XElement("UserKey", u.Person), new XElement("SessionKey", sid), new XElement("UserName", u.Id),
+                new XElement("TabCategories", HttpUtility.HtmlEncode("<categories><category id=\"1\" name=\"Trading\"><tab id=\"1\"/><tab id=\"2\"/></category></categories>")),
+                new XElement("Tabs", HttpUtility.HtmlEncode(Tabs())),
+                new XElement("BaseCurrency", m.BaseCurrency), new XElement("CompanyID", m.CompanyId), new XElement("SiteName", m.SiteName),
+                new XElement("SiteURL", "http://127.0.0.1:" + m.HttpPort + "/127.0.0.1"),
+                new XElement("GroupNumber", p.Group), new XElement("OfficeNumber", p.Office), new XElement("PersonLevel", p.Level),
+                new XElement("PersonType", p.Type), new XElement("TraderType", p.TraderType), new XElement("IsDealer", p.Dealer ? 1 : 0), new XElement("IsDemo", 1),
+                new XElement("TradeCash", 1), new XElement("TradeOptions", 1), new XElement("TradeForOthers", p.Dealer ? 1 : 0), new XElement("CanGroupTrade", p.Dealer ? 1 : 0),
+                new XElement("CanOverrideCommission", p.Dealer ? 1 : 0), new XElement("CashRoundingLength", 2), new XElement("MaxOrderQuantity", 1000),
+                new XElement("MarginPercentMaintenance", 50), new XElement("MarginPercentMinimum", 100), new XElement("MaxCommission", 100),
+                new XElement("UseExchangeRate", 1), new XElement("AskAboveBidIsMinimumSpread", 0),
+                new XElement("PricingServer", "127.0.0.1:" + m.RemotingPort), new XElement("DirectRatesKey", m.DirectRatesKey),
+                new XElement("RemotingPort", m.RemotingPort), new XElement("FxCalendar", "17H00M00S"), new XElement("FxZoneOffset", 0));
+            return new XElement("login", cfg).ToString(SaveOptions.DisableFormatting);
+        }
+
+        public static string Reports() => new XElement("reports",
+            Report("1", "Positions", "POSIT", "Open positions"),
+            Report("1", "Positions", "POSSTMT", "Closed and cancelled positions"),
+            Report("2", "Account", "BALANCE", "Account balance")).ToString(SaveOptions.DisableFormatting);
+
+        static XElement Report(string cat, string catName, string id, string name) =>
+            new XElement("category", new XAttribute("id", cat), new XAttribute("name", catName), new XAttribute("reportid", id), new XAttribute("reportname", name),
+                new XAttribute("hidden", "false"), new XAttribute("allowenterpersonnumber", "true"), new XAttribute("defaultpersonnumber", ""),
+                new XAttribute("servlettarget", ""), new XAttribute("target", ""),
+                new XAttribute("snapshot", "true"), new XAttribute("day", "true"), new XAttribute("month", "true"), new XAttribute("year", "true"));
+
+        /// <summary>Person page: the person's attributes on the root, one child so that it counts as found.</summary>
+        public static string Person(Person p)
+        {
+            var e = new XElement("person", p.Data.Attributes().Select(a => new XAttribute(a.Name.LocalName == "number" ? "person" : a.Name.LocalName.ToLowerInvariant(), a.Value)), new XElement("detail", new XAttribute("person", p.Number)));
+            return e.ToString(SaveOptions.DisableFormatting);
+        }
+
+        /// <summary>Order results: /results/order/transactions/transaction, each holding its tradeResponse.</summary>
+        public static string Results(System.Collections.Generic.IEnumerable<OrderResult> results) =>
+            new XElement("results", new XElement("order", new XElement("transactions", results.Select(Transaction)))).ToString(SaveOptions.DisableFormatting);
+
+        static XElement Transaction(OrderResult r) => new XElement("transaction", new XElement("tradeResponse",
+            new XElement("activity_success", r.Success), new XElement("activity_success_text", r.Text),
+            r.TransactionNumber != 0 ? new XElement("transaction_number", r.TransactionNumber) : null,
+            r.Price != 0 ? new XElement("settled_price", N(r.Price)) : null,
+            new XElement("processedind", r.ProcessInd), new XElement("decimal_places", r.Decimals),
+            r.PersonNumber != 0 ? new XElement("person_number", r.PersonNumber) : null,
+            new XElement("currency_symbol", r.Currency),
+            r.OpenOrderNumber != 0 ? new XElement("open_order_number", r.OpenOrderNumber) : null,
+            string.IsNullOrEmpty(r.ClientOrderId) ? null : new XElement("client_order_id", r.ClientOrderId),
+            new XElement("buyind", r.Buy)));
+
+        /// <summary>POSIT (open positions and pending orders) or POSSTMT (closed and cancelled on the date) as queryresults rows.</summary>
+        public static string Positions(Market m, User u, string account, string report, DateTime date)
+        {
+            var accounts = m.AccountsOf(u).Select(a => a.Number).ToList();
+            if (int.TryParse(account, out var only) && accounts.Contains(only)) accounts = new System.Collections.Generic.List<int> { only };
+            var closed = report.ToUpperInvariant() == "POSSTMT";
+            lock (m.Lock)
+            {
+                var rows = m.Positions.Where(p => accounts.Contains(p.Account) && (closed ? p.ProcessInd == 2 && p.CloseDate.Date <= date.Date : p.ProcessInd < 2)).ToList();
+                return new XElement("queryresults", rows.Select(p => Row(m, p))).ToString(SaveOptions.DisableFormatting);
+            }
+        }
+
+        /// <summary>
+        /// One row in the raw columns of 001's CBTPosition: buyInd BUY/SELL, putInd CALL/PUT, txn_type 0 spot / 1 option,
+        /// processedind 0 pending / 2 filled / 3 cancelled, openind 1 open / 2 close, trade_type = position type - 1,
+        /// Filled = the deal's price, OpenFilled = the opening price.
+        /// </summary>
+        public static XElement Row(Market m, Position p)
+        {
+            var s = m.Symbol(p.Symbol);
+            var acc = m.Account(p.Account);
+            var isClose = p.OpenTransactionNumber != p.TransactionNumber;
+            var cancelled = !isClose && p.ProcessInd == 2 && p.Price == 0;
+            var rate = m.ToAccountCurrency(s, 1, acc.Currency);
+            var price = p.ProcessInd == 0 ? p.RequestedPrice : p.Price;
+            return new XElement("row",
+                new XElement("AccountNumber", p.Account), new XElement("ContractSize", N(p.ContractSize)),
+                new XElement("OpenExchangeRate", N(rate)), new XElement("CloseExchangeRate", N(rate)),
+                new XElement("GroupOrderNumber", p.GroupNumber), new XElement("Filled", N(price)), new XElement("OpenFilled", N(isClose ? p.RequestedPrice : price)),
+                new XElement("OrderNumber", p.TransactionNumber), new XElement("ClientOrderID", p.ClientOrderId), new XElement("PositionNumber", p.OpenTransactionNumber),
+                new XElement("Product", s.Name), new XElement("Quantity", (long)p.Quantity), new XElement("RequestedPrice", N(p.RequestedPrice)),
+                new XElement("Strike", N(p.Strike)), new XElement("barrier", 0),
+                new XElement("txn_type", p.IsOption ? 1 : 0), new XElement("trade_type", p.OrderType == 1 ? 1 : p.OrderType == 2 ? 3 : 0),
+                new XElement("buyInd", p.Sell ? "SELL" : "BUY"), new XElement("putInd", p.IsOption ? (p.IsPut ? "PUT" : "CALL") : ""),
+                new XElement("openind", isClose ? 2 : 1), new XElement("processedind", p.ProcessInd == 0 ? 0 : cancelled ? 3 : 2),
+                new XElement("opening_value_raw", N(Math.Round(rate * price * p.Quantity * p.ContractSize * (p.Sell ? 1 : -1), 2))),
+                new XElement("expireDateStr", p.IsOption ? D(p.Expiry) : ""), new XElement("orderDateStr", D(isClose ? p.CloseDate : p.OrderDate)),
+                new XElement("value_currency", acc.Currency), new XElement("product_margin", N(s.Settings.SamMargin)),
+                new XElement("isDemoInt", 1), new XElement("underlying_spot_price", N(s.Mid)), new XElement("CreditLine", N(acc.CreditLine)),
+                new XElement("EndBalance", N(acc.Balance)),
+                new XElement("TotalInitialMargin", N(Math.Round(m.Positions.Where(x => x.Account == p.Account && x.ProcessInd == 1).Sum(m.Margin), 2))), new XElement("OriginalOpenQuantity", (long)Math.Max(1, p.Quantity)));
+        }
+
+        /// <summary>Balance report: per account the balance, open PnL, margin in use and what is free.</summary>
+        public static string Balances(Market m, User u, string account)
+        {
+            lock (m.Lock)
+                return new XElement("queryresults", m.AccountsOf(u).Where(a => string.IsNullOrEmpty(account) || a.Number.ToString() == account).Select(a =>
+                {
+                    var open = m.Positions.Where(p => p.Account == a.Number && p.ProcessInd == 1).ToList();
+                    double pnl = Math.Round(open.Sum(m.OpenPnL), 2), margin = Math.Round(open.Sum(m.Margin), 2);
+                    return new XElement("row", new XElement("AccountNumber", a.Number), new XElement("Currency", a.Currency), new XElement("EndBalance", N(Math.Round(a.Balance, 2))),
+                        new XElement("OpenPnL", N(pnl)), new XElement("Equity", N(Math.Round(a.Balance + pnl, 2))), new XElement("TotalInitialMargin", N(margin)),
+                        new XElement("FreeMargin", N(Math.Round(a.Balance + pnl + a.CreditLine - margin, 2))), new XElement("CreditLine", N(a.CreditLine)));
+                })).ToString(SaveOptions.DisableFormatting);
+        }
+
+        /// <summary>The accounts a user may see, one element per account with its person's details.</summary>
+        public static string AccountList(Market m, User u) => new XElement("accounts", m.AccountsOf(u).Select(a =>
+        {
+            var p = m.Person(a.Person);
+            return new XElement("account", new XAttribute("PersonNumber", a.Number), new XAttribute("PersonType", p?.Type ?? 1), new XAttribute("PersonLevel", p?.Level ?? 0),
+                new XAttribute("OfficeNumber", p?.Office ?? 0), new XAttribute("GroupNumber", p?.Group ?? 0), new XAttribute("Multiplier", 1),
+                new XAttribute("IsDemoAccount", "true"), new XAttribute("IsErrorAccount", "false"), new XAttribute("RestrictedAccess", ""));
+        })).ToString(SaveOptions.DisableFormatting);
+
+        /// <summary>Spread offsets per account and symbol: none here beyond the prices' own spread.</summary>
+        public static string Spreads() => "<SpreadList />";
+
+        /// <summary>What DealCreated carries: the deal as one queryresults row.</summary>
+        public static string Deal(Market m, Position p) { lock (m.Lock) return new XElement("queryresults", Row(m, p)).ToString(SaveOptions.DisableFormatting); }
+    }
+}
