@@ -9,9 +9,7 @@ Partial Public Class CBridgeTrader
     Implements IDisposable
     Implements IBTConnector
 
-    Private hojAeHDkBSGgRHnTaWfUdkrwDMCfb As Integer
     Private sEIgERDirLqYBmfJKpMuaxKNfiwXA As Boolean
-    Private PSXBiHOBzqRpWqfnYpsNKPIlMUdr As Integer
     Private ObPudsCvzXaRlDPaJDteGZBRGmUOA As FxBPricesInterfaces.ISymbolCollection
 
     Private ReadOnly Property ChatURL() As String Implements IBridgeTrader.ChatURL
@@ -89,19 +87,19 @@ Partial Public Class CBridgeTrader
 
     Private Property Timeout() As Integer Implements IBridgeTrader.Timeout
         Get
-            Return Me.hojAeHDkBSGgRHnTaWfUdkrwDMCfb
+            Return m_RunForDays
         End Get
         Set(ByVal value As Integer)
-            Me.hojAeHDkBSGgRHnTaWfUdkrwDMCfb = value
+            m_RunForDays = value
         End Set
     End Property
 
     Private Property TimeoutReports() As Integer Implements IBridgeTrader.TimeoutReports
         Get
-            Return Me.PSXBiHOBzqRpWqfnYpsNKPIlMUdr
+            Return m_ConnEstablishingTimeout
         End Get
         Set(ByVal value As Integer)
-            Me.PSXBiHOBzqRpWqfnYpsNKPIlMUdr = value
+            m_ConnEstablishingTimeout = value
         End Set
     End Property
 

@@ -87,7 +87,7 @@ Partial Public Class CBridgeTrader
             m_appName = ""
             m_siteURL = ""
             Log("Login failed: " & Date.UtcNow.Subtract(t_start).TotalMilliseconds & "ms", LogLevel.Information, False)
-            Err.Raise(l_errorCode, _
+            Err.Raise(vbObjectError + l_errorCode, _
                 BTRErrorSource, _
                 l_descr)
         End If

@@ -70,6 +70,7 @@ Partial Public Class CBridgeTrader
   ''' throws if the calendar passed in is not a FxBPrices.CFXCalendar.
   ''' </summary>
   Sub New(ByRef s As IFXCalendar)
+    If s Is Nothing Then s = New FxBPrices.CFXCalendar(False, "")
     m_Calendar = s
     OnDaysReloaded()
     AddHandler CType(Calendar, FxBPrices.CFXCalendar).FXDays.DaysReloaded, AddressOf OnDaysReloaded

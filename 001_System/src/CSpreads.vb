@@ -68,7 +68,7 @@ Public Class CSpreads
 						' The last top-level child decides whether office and group spreads are
 						' added for every account.
 						mUseAccountHierarchy = False
-						BridgeTraderTransType = CInt(child.SelectSingleNode("BridgeTransactionType").InnerText)
+						BridgeTraderTransType = CInt(child.SelectSingleNode("Id").InnerText)
 						symbol = child.SelectSingleNode("Symbol").InnerText
 
 						newValue.AccountNumber = child.SelectSingleNode("Account").InnerText

@@ -104,12 +104,12 @@ Namespace FxBPricesInterfaces
         samdata_AutoFillSAM = 16
     End Enum
     Public Enum SettingValueTypes
-        VolatilityPercent = 0 : ATMVolatility = 0 : sivVolatility = 0 : svtPriceVolatility = 0
+        VolatilityPercent = 0 : ATMVolatility = 0 : AT_THE_MONEY = 0 : sivStrike = 0 : svtPriceVolatility = 0
         MinimumSpread = 1 : MINIMUM_SPREAD = 1 : sivMinSpread = 1
         StrikeIncrement = 2 : STRIKE_INCREMENT = 2 : STStrikeIncrement = 2 : sivStrikeIncrement = 2 : svtStrikeIncrement = 2
         MinimumStrike = 3
         MaximumStrike = 4
-        BaseStrike = 5 : AT_THE_MONEY = 5 : sivStrike = 5 : SettingDataValues_DEFAULTSTRIKE = 5
+        BaseStrike = 5 : CRUX = 5 : STCrux = 5 : sivCrux = 5 : SettingDataValues_DEFAULTSTRIKE = 5
         AskStrike = 6
         BidStrike = 7
         BankBidAskSpread = 8 : STSpread = 8 : sivSpread = 8 : svtPriceSpread = 8
@@ -117,7 +117,7 @@ Namespace FxBPricesInterfaces
         CurrencyMultiplier = 10
         CurrencyNotional = 11
         DeliveryHour = 12
-        DeltaVolatility = 13
+        DeltaVolatility = 13 : SLOPE_LOWER = 13 : STSlopeLower = 13 : sivSlopeLower = 13
         HolidayDeliveryDayAdjustment = 14
         NoVolatilityPrice = 15
         OptionExpirationDayAdjustment = 16
@@ -125,9 +125,9 @@ Namespace FxBPricesInterfaces
         OptionExpirationRounder = 18
         OptionExpirationSecond = 19
         VegaIncrement = 20
-        VcA1 = 21
-        VcA9 = 22
-        VcB1 = 23
+        VcA1 = 21 : CURVE_LOWER = 21 : STCurveLower = 21 : sivCurveLower = 21
+        VcA9 = 22 : SLOPE_UPPER = 22 : STSlopeUpper = 22 : sivSlopeUpper = 22
+        VcB1 = 23 : CURVE_UPPER = 23 : STCurveUpper = 23 : sivCurveUpper = 23
         VcBase = 24
         Enabled = 25
         Expired = 26
@@ -137,14 +137,9 @@ Namespace FxBPricesInterfaces
         Withdrawn = 30
         heDefaultMonthlySetting = 31
         heUseLatestEntryDate = 32
-        CRUX = 33 : STCrux = 33 : sivCrux = 33
-        CURVE_LOWER = 34 : STCurveLower = 34 : sivCurveLower = 34
-        CURVE_UPPER = 35 : STCurveUpper = 35 : sivCurveUpper = 35
-        SLOPE_LOWER = 36 : STSlopeLower = 36 : sivSlopeLower = 36
-        SLOPE_UPPER = 37 : STSlopeUpper = 37 : sivSlopeUpper = 37
         DOM_INTEREST = 38 : STDomesticInterest = 38 : sivDomesticInterest = 38
         FOR_INTEREST = 39 : STForeignInterest = 39 : sivForeignInterest = 39
-        STAnalytics = 40
+        STAnalytics = 40 : sivVolatility = 40
         SvtModel = 41
         SvtPricesSettings = 42
         SpotIncrement = 43
@@ -202,8 +197,8 @@ Namespace FxBPricesInterfaces
         UseLastKnownPrice = 1 : LastData = 1
     End Enum
     Public Enum AggregateFeedType
-        Average = 0
-        BestOf = 1
+        Average = 1
+        BestOf = 2
     End Enum
     Public Enum PriceModifierTypes
         BidrebatePc = 0

@@ -110,7 +110,7 @@ namespace BridgeTraderServer
         }
 
         public string GetAccounts(string sessionId) => Xml.AccountList(M, Check(sessionId));
-        public string GetSpreads(string sessionId) { Check(sessionId); return Xml.Spreads(); }
+        public string GetSpreads(string sessionId) => Xml.Spreads(M, Check(sessionId));
 
         public string GetLiquidityProviders(string sessionId)
         {

@@ -141,7 +141,8 @@ namespace BridgeTraderServer
         })).ToString(SaveOptions.DisableFormatting);
 
         /// <summary>Spread offsets per account and symbol: none here beyond the prices' own spread.</summary>
-        public static string Spreads() => "<SpreadList />";
+        /// <summary>Per account and symbol: spot (type 0) with no increment, options (type 1) priced in steps of 0.0001.</summary>
+        public static string Spreads(Market m, User u) { lock (m.Lock) return new XElement("SpreadList", from a in m.AccountsOf(u) from s in m.Symbols from t in new[] { 0, 1 } select new XElement("Spread", new XElement("Account", a.Number), new XElement("BridgeTransactionType", t), new XElement("Symbol", s.LongName), new XElement("Id", s.Id), new XElement("Ask", t * 0.0001), new XElement("Bid", t * 0.0001))).ToString(SaveOptions.DisableFormatting); }
 
         /// <summary>What DealCreated carries: the deal as one queryresults row.</summary>
         public static string Deal(Market m, Position p) { lock (m.Lock) return new XElement("queryresults", Row(m, p)).ToString(SaveOptions.DisableFormatting); }

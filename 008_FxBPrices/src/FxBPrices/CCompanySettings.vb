@@ -15,6 +15,10 @@ Partial Public Class CCompanySettings
     Private mSymbol As ISymbol
     Private disposedValue As Boolean = False
 
+    Public Sub New(ByRef r As ICompanyPrices)
+        Me.New(r, Nothing)
+    End Sub
+
     Friend Sub New(ByRef r As ICompanyPrices, ByRef x As PriceBook)
         mCompanyPrices = r
         If r IsNot Nothing Then

@@ -249,9 +249,9 @@ Partial Public Class COptionQuote
                                                 feedOk = False
                                             End If
                                         End If
-                                        ' This check is not guarded by feedOk, so its message is
-                                        ' added even after an earlier rejection.
-                                        If IsFeedUsable(feed) Then
+                                        ' A closed feed is rejected. This check is not guarded by
+                                        ' feedOk, so its message is added even after an earlier rejection.
+                                        If Not IsFeedUsable(feed) Then
                                             AppendToLists(bidMessages, bidRow, askMessages, askRow, String.Format("", feed.BTLP_lpID))
                                             feedOk = False
                                         End If

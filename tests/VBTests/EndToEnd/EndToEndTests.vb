@@ -1,0 +1,126 @@
+Imports BridgeTraderInterfaces
+Imports FxBPricesInterfaces
+Imports Xunit
+
+''' <summary>
+''' The client as the program joins it (CBridgeTrader, then ConfigureFxBRemote, as 017's PTApplication and 010's
+''' EvtaTroTraderService do) against the server stand-in; the site is found through its URL alone.
+''' </summary>
+Public Class EndToEndTests
+    Implements IClassFixture(Of ServerStandIn), IDisposable
+
+    Private ReadOnly mServer As ServerStandIn
+    Private mTrader As IBridgeTrader
+
+    Public Sub New(server As ServerStandIn)
+        mServer = server
+    End Sub
+
+    Private Function SignIn(user As String, password As String) As IBridgeTrader
+        Dim calendar As IFXCalendar = New FxBPrices.CFXCalendar(False, IO.Path.GetTempPath())
+        mTrader = New CBridgeTrader(calendar)
+        mTrader.Login(mServer.SiteUrl, user, password)
+        Return mTrader
+    End Function
+
+    ''' <summary>Reloads the account's positions in the background and waits for its AccountUpdate.</summary>
+    Private Shared Sub ReloadAndWait(account As IBTAccount)
+        Using done As New Threading.ManualResetEvent(False)
+            Dim handler As AccountUpdateHandler = Sub(e) done.Set()
+            AddHandler account.AccountUpdate, handler
+            account.Reload()
+            Assert.True(done.WaitOne(20000))
+            RemoveHandler account.AccountUpdate, handler
+        End Using
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If mTrader IsNot Nothing AndAlso mTrader.SessionID <> "" Then mTrader.Logout()
+    End Sub
+
+    <Fact>
+    Public Sub SignInReadsTheSession()
+        Dim bt As IBridgeTrader = SignIn("customer", "customer1")
+        Assert.True(bt.SessionID.Length > 5)
+        Assert.Equal("1001", bt.UserID)
+        Assert.Equal("USD", bt.BaseCurrency)
+        Assert.InRange(bt.ServerDateTime(), Date.UtcNow.AddMinutes(-5), Date.UtcNow.AddMinutes(5))
+    End Sub
+
+    <Fact>
+    Public Sub AWrongPasswordIsRefused()
+        Dim refused As Exception = Assert.ThrowsAny(Of Exception)(Sub() SignIn("customer", "not-the-password"))
+        Assert.Equal("Login failed", refused.Message)
+        Assert.Equal("", mTrader.SessionID)
+    End Sub
+
+    <Fact>
+    Public Sub CompanyPricesHaveBidBelowAskAndMove()
+        Dim remote As IFxBPricesRemote2 = SignIn("customer", "customer1").ConfigureFxBRemote()
+        remote.Subscribe("EURUSD")
+        Dim prices As IPrices = remote.CompanyPrices("EURUSD").Prices
+        Dim bid As Double = prices.PriceData(PriceValueTypes.Bid)
+        Assert.InRange(bid, 0.5, prices.PriceData(PriceValueTypes.Ask) - 0.00001)
+        Dim deadline As Date = Date.UtcNow.AddSeconds(20)
+        Do While remote.CompanyPrices("EURUSD").Prices.PriceData(PriceValueTypes.Bid) = bid AndAlso Date.UtcNow < deadline
+            Threading.Thread.Sleep(100)
+        Loop
+        Assert.NotEqual(bid, remote.CompanyPrices("EURUSD").Prices.PriceData(PriceValueTypes.Bid))
+    End Sub
+
+    <Fact>
+    Public Sub AnOptionQuoteIsPriced()
+        Dim bt As IBridgeTrader = SignIn("customer", "customer1")
+        Dim remote As IFxBPricesRemote2 = bt.ConfigureFxBRemote()
+        Dim spot As Double = remote.CompanyPrices("EURUSD").Prices.PriceData(PriceValueTypes.Mid)
+        Dim expiry As Date = Date.UtcNow.Date.AddDays(30)
+        Do While expiry.DayOfWeek = DayOfWeek.Saturday OrElse expiry.DayOfWeek = DayOfWeek.Sunday
+            expiry = expiry.AddDays(1)
+        Loop
+        Dim q As IOptionQuote = CType(bt, IBTConnector).AccountOptionQuote(bt.UserID, "EURUSD", expiry, Math.Round(spot, 3), False, OptionStrategies.Vanilla, 0)
+        Dim premium As Double = q.PriceData(PriceValueTypes.Ask)
+        Assert.InRange(premium, 0.001, 0.05)
+        Assert.True(q.PriceData(PriceValueTypes.Bid) < premium)
+    End Sub
+
+    <Fact>
+    Public Sub ASpotOrderBecomesAPositionThenCloses()
+        Dim bt As IBridgeTrader = SignIn("customer", "customer1")
+        bt.ConfigureFxBRemote()
+        Dim open As IOrderOpenSpot = New COrderOpenSpot
+        open.ClientOrderID = Guid.NewGuid().ToString()
+        open.Symbol = "EURUSD"
+        open.PersonNumber = bt.UserID
+        open.Quantity = 2
+        open.BuyIndicator = BridgeTraderBuyIndicator.Buy
+        open.OrderType = BridgeTraderOrderType.Market
+        open.TimeInForce = BridgeTraderTimeInForce.Day
+        Dim orders As IOrders = New COrdersIndependent
+        orders.Add(open)
+        bt.Execute(orders)
+        Assert.True(open.ExecutionResult.Success, open.ExecutionResult.ExceptionMessage)
+        Dim txn As Long = CLng(open.ExecutionResult.TransactionNumber)
+
+        Dim account As IBTAccount = bt.Accounts.GetAccount(bt.UserID)
+        ReloadAndWait(account)
+        Dim position As IBTOpenPosition = account.OpenPosition(txn)
+        Assert.NotNull(position)
+        Assert.Equal(2L, position.Quantity)
+        Assert.True(position.isBuy)
+
+        Dim close As IOrderClose = New COrderClose
+        close.OpenTransactionNumber = CStr(txn)
+        close.OrderType = BridgeTraderOrderType.Market
+        close.TimeInForce = BridgeTraderTimeInForce.Day
+        Dim closing As IOrders = New COrdersClose
+        closing.Add(close)
+        bt.Execute(closing)
+        Assert.True(close.ExecutionResult.Success, close.ExecutionResult.ExceptionMessage)
+        ReloadAndWait(account)
+        Assert.Null(account.OpenPosition(txn))
+        ' The close is booked with the PnL of the move between the two fills (2 lots of 100,000 in USD).
+        Dim closed As IBTPosition = account.ClosedCancelledPositions(Date.UtcNow, BridgeTraderReportCoverages.btlReportCoverageDaily).Cast(Of IBTPosition)().Single(Function(p) p.PositionNumber = txn)
+        Assert.True(closed.isSell)
+        Assert.Equal(2 * Math.Round((close.ExecutionResult.SettledPrice - open.ExecutionResult.SettledPrice) * 100000, 2), closed.PnL, 2)
+    End Sub
+End Class
