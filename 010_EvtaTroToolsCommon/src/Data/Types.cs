@@ -11,6 +11,7 @@ namespace EvtaTro.Tools.Common.Data
         CASH = 2,
         FORWARD = 3,
         Max = 4,
+        Straddle = 5,
         Unknown = Min, NULL = Min,
         Call = CALL, Put = PUT, Cash = CASH, Forward = FORWARD
     }

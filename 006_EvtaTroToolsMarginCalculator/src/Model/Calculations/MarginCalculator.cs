@@ -5,10 +5,7 @@ using EvtaTro.Tools.Common.Services.EvtaTroTrader;
 using BridgeTraderInterfaces;
 using FxBPricesInterfaces;
 using EvtaTro.Tools.Common.Services.Logging;
-using EvtaTro.Tools.Common.Services.EvtaTroTrader.PricesService;
 using EvtaTro.Tools.MarginCalculator.Model.Data;
-using EvtaTro.Tools.Common.Services.EvtaTroTrader.AccountsService;
-using EvtaTro.Tools.Common.Services.EvtaTroTrader.SessionService;
 
 
 namespace EvtaTro.Tools.MarginCalculator.Model.Calculations
@@ -101,10 +98,9 @@ namespace EvtaTro.Tools.MarginCalculator.Model.Calculations
                                                                ? BridgeTraderBuyIndicator.Buy
                                                                : BridgeTraderBuyIndicator.Sell;
 
-                        // Calls are submitted as American and puts as European.
                         BridgeTraderOptionType optionType = input.PositionData[i].Type == EvtaTro.Tools.Common.Data.Types.Call
-                                                                ? BridgeTraderOptionType.American
-                                                                : BridgeTraderOptionType.European;
+                                                                ? BridgeTraderOptionType.Call
+                                                                : BridgeTraderOptionType.Put;
 
                         string tenor = input.PositionData[i].Tenor;
                         DateTime expiry;

@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.ComponentModel;
 using EvtaTro.Tools.Common.Data;
-using EvtaTro.Tools.Common.Model;
 using EvtaTro.Tools.Common.Services.Orders;
 using EvtaTro.Tools.Common.UI.Data;
 using EvtaTro.Tools.Common.ViewModel;

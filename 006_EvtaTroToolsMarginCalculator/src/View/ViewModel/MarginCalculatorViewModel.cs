@@ -14,8 +14,6 @@ using EvtaTro.Tools.Common.Services.Language;
 using EvtaTro.Tools.Common.Services.Style;
 using EvtaTro.Tools.Common.Services.Style.Data;
 using BridgeTraderInterfaces;
-using EvtaTro.Tools.Common.Services.EvtaTroTrader.SessionService;
-using EvtaTro.Tools.Common.Services.EvtaTroTrader.PricesService;
 using FxBPricesInterfaces;
 
 namespace EvtaTro.Tools.MarginCalculator.View.ViewModel
@@ -238,7 +236,7 @@ namespace EvtaTro.Tools.MarginCalculator.View.ViewModel
             m_Style = styleService.CreateStyle<MarginCalculatorStyle>();
         }
 
-        public void OnBuySellSelected(int? index, BuySell buySell)
+        public void OnBuySellSelected(int? index = null, BuySell buySell = BuySell.Buy)
         {
             PositionViewModel model = GetPositionViewModelFor(index);
             model.BuySell = buySell;
@@ -276,7 +274,7 @@ namespace EvtaTro.Tools.MarginCalculator.View.ViewModel
 
             Margin = 0;
 
-            SetupTenors(symbol, true);
+            SetupTenors(symbol, false);
         }
 
         public void OnTypeSelected(int index, TypeData type)
@@ -310,7 +308,7 @@ namespace EvtaTro.Tools.MarginCalculator.View.ViewModel
             OnTenorSelected(index, selectedTenor);
         }
 
-        public void OnQuantityChanged(int? index, int quantity)
+        public void OnQuantityChanged(int? index = null, int quantity = 0)
         {
             PositionViewModel model = GetPositionViewModelFor(index);
             model.Quantity = quantity;

@@ -128,16 +128,15 @@ namespace EvtaTro.Tools.OptionCalculator.Model.Calculations
                     }
                     result.Premium = premiumSideData;
 
-                    // Bid is read from the mid price, not a bid side.
                     double bidSideData =
-                        quote.PriceData(PriceValueTypes.MidPrice);
+                        quote.PriceData(PriceValueTypes.Bid);
                     if (bidSideData < 0)
                     {
                         bidSideData = 0;
                     }
                     result.Bid = bidSideData;
                     double askSideData =
-                        quote.PriceData(PriceValueTypes.BuyPrice);
+                        quote.PriceData(PriceValueTypes.Ask);
                     if (askSideData < 0)
                     {
                         askSideData = 0;
