@@ -55,13 +55,13 @@ namespace CSTests.OptionCalculator
                 return q;
             }
             // The bridge and prices remote: the company's configuration holds its defaults, but for option prices from
-            // settings model 0 (feed 0) alone, not aggregated.
+            // settings model 0 (feed 0) alone.
             Func<string, object[], object> answer = (name, a) =>
                 name == "ServerDateTime" || name == "get_ServerTime" ? Now : name == "get_UserID" ? "1001" : name == "get_BaseCurrency" ? "USD"
                 : name == "get_CompanyPrices" ? prices : name == "GetOptionQuote" ? Quote(a) : name == "get_Calendar" ? calendar
                 : name == "GetAllSymbols" || name == "GetConfiguredSymbols" ? symbols : name == "LiquidityProviders" ? new System.Collections.Hashtable()
                 : name == "GetConfigurationArrayList" ? new System.Collections.ArrayList((string)a[2] == "MarketPrices" ? new[] { "0" } : new string[0])
-                : name == "GetConfigurationInt" && (string)a[2] == "AggregationFeedType" ? 2 : name.StartsWith("GetConfiguration") ? a[4] : (object)null;
+                : name.StartsWith("GetConfiguration") ? a[4] : (object)null;
             var remote = Fake.Of<IFxBPricesRemote2>(answer);
             prices = new CCompanyPrices(ref remote);
             prices.ImportXml("<CompanyPrices><Price Symbol=\"EURUSD\" Digits=\"4\" Bid=\"1.0850\" Offer=\"1.0852\" Mid=\"1.0851\"/><CompanySettings><SettingsModel Symbol=\"EURUSD\">" +
