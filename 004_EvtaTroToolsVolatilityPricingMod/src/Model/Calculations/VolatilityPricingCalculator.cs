@@ -241,19 +241,20 @@ namespace EvtaTro.Tools.VolatilityPricingModel.Model.Calculations
                     DateTime expirationDate = m_EvtaTroTraderService.GetPricesSettingsService(symbol, tenor).GetExpirationDate();
                     pricesSettings.ExpirationDate = expirationDate;
                     ((ICompanySettings)companySettings).Add(pricesSettings);
-                    ((ICompanySettings)companySettings).PricesSettings[expirationDate].SettingsData[SettingValueTypes.sivDomesticInterest] = s.DomesticInterest;
-                    ((ICompanySettings)companySettings).PricesSettings[expirationDate].SettingsData[SettingValueTypes.sivForeignInterest] = s.ForeignInterest;
-                    ((ICompanySettings)companySettings).PricesSettings[expirationDate].SettingsData[SettingValueTypes.sivCrux] = s.Crux;
-                    ((ICompanySettings)companySettings).PricesSettings[expirationDate].SettingsData[SettingValueTypes.sivStrikeIncrement] = s.StrikeIncrement;
-                    ((ICompanySettings)companySettings).PricesSettings[expirationDate].SettingsData[SettingValueTypes.sivSpread] = s.Spread;
-                    ((ICompanySettings)companySettings).PricesSettings[expirationDate].SettingsData[SettingValueTypes.sivSlopeLower] = s.SlopeLower;
-                    ((ICompanySettings)companySettings).PricesSettings[expirationDate].SettingsData[SettingValueTypes.sivSlopeUpper] = s.SlopeUpper;
-                    ((ICompanySettings)companySettings).PricesSettings[expirationDate].SettingsData[SettingValueTypes.sivCurveLower] = s.CurveLower;
-                    ((ICompanySettings)companySettings).PricesSettings[expirationDate].SettingsData[SettingValueTypes.sivCurveUpper] = s.CurveUpper;
-                    ((ICompanySettings)companySettings).PricesSettings[expirationDate].SettingsData[SettingValueTypes.sivMinSpread] = minimumSpread;
-                    ((ICompanySettings)companySettings).PricesSettings[expirationDate].SettingsData[SettingValueTypes.sivStrike] = s.AtTheMoney;
-                    ((ICompanySettings)companySettings).PricesSettings[expirationDate].SettingsData[SettingValueTypes.sivVolatility] = 0;
-                    ((ICompanySettings)companySettings).PricesSettings[expirationDate].ExpirationDate = expirationDate;
+                    ((ICompanySettings)companySettings).get_PricesSettings(expirationDate).set_SettingsData(SettingValueTypes.sivDomesticInterest, s.DomesticInterest);
+                    ((ICompanySettings)companySettings).get_PricesSettings(expirationDate).set_SettingsData(SettingValueTypes.sivForeignInterest, s.ForeignInterest);
+                    ((ICompanySettings)companySettings).get_PricesSettings(expirationDate).set_SettingsData(SettingValueTypes.sivCrux, s.Crux);
+                    ((ICompanySettings)companySettings).get_PricesSettings(expirationDate).set_SettingsData(SettingValueTypes.sivStrikeIncrement, s.StrikeIncrement);
+                    ((ICompanySettings)companySettings).get_PricesSettings(expirationDate).set_SettingsData(SettingValueTypes.sivSpread, s.Spread);
+                    ((ICompanySettings)companySettings).get_PricesSettings(expirationDate).set_SettingsData(SettingValueTypes.sivSlopeLower, s.SlopeLower);
+                    ((ICompanySettings)companySettings).get_PricesSettings(expirationDate).set_SettingsData(SettingValueTypes.sivSlopeUpper, s.SlopeUpper);
+                    ((ICompanySettings)companySettings).get_PricesSettings(expirationDate).set_SettingsData(SettingValueTypes.sivCurveLower, s.CurveLower);
+                    ((ICompanySettings)companySettings).get_PricesSettings(expirationDate).set_SettingsData(SettingValueTypes.sivCurveUpper, s.CurveUpper);
+                    ((ICompanySettings)companySettings).get_PricesSettings(expirationDate).set_SettingsData(SettingValueTypes.sivMinSpread, minimumSpread);
+                    ((ICompanySettings)companySettings).get_PricesSettings(expirationDate).set_SettingsData(SettingValueTypes.sivStrike, s.AtTheMoney);
+                    ((ICompanySettings)companySettings).get_PricesSettings(expirationDate).set_SettingsData(SettingValueTypes.sivVolatility, 0);
+                    ((ICompanySettings)companySettings).get_PricesSettings(expirationDate).set_SettingsData(SettingValueTypes.Enabled, 1);
+                    ((ICompanySettings)companySettings).get_PricesSettings(expirationDate).ExpirationDate = expirationDate;
                     ((ICompanySettingsCollection)companySettingsCollection).Add(companySettings);
                     companyPrices.SettingsModels = companySettingsCollection;
                     // Both quotes are requested before the underlying override is set on them.
@@ -271,19 +272,19 @@ namespace EvtaTro.Tools.VolatilityPricingModel.Model.Calculations
                         premiumRow.Strike = strike;
                         // The row volatility is the average of the call and put implied
                         // volatilities.
-                        premiumRow.Volatility = (call.OptionCalcData[OptionCalcValueTypes.ocvImpliedVolatility] + put.OptionCalcData[OptionCalcValueTypes.ocvImpliedVolatility]) / 2;
+                        premiumRow.Volatility = (call.OptionCalcData(OptionCalcValueTypes.ocvImpliedVolatility) + put.OptionCalcData(OptionCalcValueTypes.ocvImpliedVolatility)) / 2;
                         premiumRow.VolatilityMidpoint = premiumRow.Volatility;
 
                         // Calculate calls.
-                        double bid = call.PriceData[PriceValueTypes.pvBid];
-                        double ask = call.PriceData[PriceValueTypes.pvAsk];
+                        double bid = call.PriceData(PriceValueTypes.pvBid);
+                        double ask = call.PriceData(PriceValueTypes.pvAsk);
                         premiumRow.CallsBid = bid;
                         premiumRow.CallsAsk = ask;
                         premiumRow.CallsMid = (bid + ask) / 2;
 
                         // Calculate puts.
-                        bid = put.PriceData[PriceValueTypes.pvBid];
-                        ask = put.PriceData[PriceValueTypes.pvAsk];
+                        bid = put.PriceData(PriceValueTypes.pvBid);
+                        ask = put.PriceData(PriceValueTypes.pvAsk);
                         premiumRow.PutsBid = bid;
                         premiumRow.PutsAsk = ask;
                         premiumRow.PutsMid = (bid + ask) / 2;

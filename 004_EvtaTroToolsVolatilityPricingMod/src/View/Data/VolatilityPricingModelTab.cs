@@ -13,7 +13,8 @@ namespace EvtaTro.Tools.VolatilityPricingModel.View.Data
         Skew,
         PremiumChart20,
         PremiumChart80,
-        Model
+        Model,
+        Settings
     };
 
 }

@@ -12,7 +12,7 @@ using EvtaTro.Tools.Common.Services.Logging;
 using EvtaTro.Tools.VolatilityPricingModel.View.Data;
 using EvtaTro.Tools.VolatilityPricingModel.Model.Data;
 using EvtaTro.Tools.VolatilityPricingModel.Model.Calculations;
-using MelneVioInterfaces;
+using FxBPricesInterfaces;
 using EvtaTro.Tools.VolatilityPricingModel.Model.Calculations.Data;
 using EvtaTro.Tools.Common.Services.FxPrices;
 
@@ -460,13 +460,13 @@ namespace EvtaTro.Tools.VolatilityPricingModel.View.ViewModel
 
 		/// <summary>
 		/// The tenor list is rebuilt for the new symbol, and that may change SelectedTenor through
-		/// the ref argument. Prices are then loaded before OnTenorSelected recalculates everything
+		/// the out argument. Prices are then loaded before OnTenorSelected recalculates everything
 		/// with them.
 		/// </summary>
 		public override void OnSymbolSelected(SymbolData symbol)
 		{
 			base.OnSymbolSelected(symbol);
-			m_Tenors = m_SetupHelper.SetupTenors(symbol, ref m_SelectedTenor);
+			m_Tenors = m_SetupHelper.SetupTenors(symbol, out m_SelectedTenor);
 			OnSymbolSelectedCore(symbol);
 			OnTenorSelected(SelectedTenor);
 		}
@@ -590,7 +590,7 @@ namespace EvtaTro.Tools.VolatilityPricingModel.View.ViewModel
 
 		private void SetupTenors()
 		{
-			m_Tenors = m_SetupHelper.SetupTenors(SelectedSymbol, ref m_SelectedTenor);
+			m_Tenors = m_SetupHelper.SetupTenors(SelectedSymbol, out m_SelectedTenor);
 		}
 
 		/// <summary>

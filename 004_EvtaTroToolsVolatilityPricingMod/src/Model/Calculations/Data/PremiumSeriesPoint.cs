@@ -1,5 +1,4 @@
 using EvtaTro.Tools.Common.UI.Data;
-using EvtaTro.Tools.Common.Utilities;
 
 namespace EvtaTro.Tools.VolatilityPricingModel.Model.Calculations.Data
 {

@@ -6,10 +6,9 @@ namespace EvtaTro.Tools.VolatilityPricingModel.Model.Calculations.Data
         #region Fields
 
         /// <summary>
-        /// One shared row with every value at zero. Its setters are public, so a write through it
-        /// changes it for every user.
+        /// A new row with every value at zero, so the change columns written into one row reach no other.
         /// </summary>
-        internal static readonly PremiumTableRow AllZerosRow = new PremiumTableRow();
+        internal static PremiumTableRow AllZerosRow => new PremiumTableRow();
 
         #endregion
 

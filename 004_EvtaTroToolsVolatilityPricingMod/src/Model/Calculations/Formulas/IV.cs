@@ -27,12 +27,12 @@ namespace EvtaTro.Tools.VolatilityPricingModel.Model.Calculations.Formulas
 
             IFxBPricesRemote2 remote = evtaTroTraderService.GetPricesRemote();
 
-            ICompanyPrices companyPrices = new CCompanyPrices(remote);
+            ICompanyPrices companyPrices = new CCompanyPrices(ref remote);
             companyPrices.Prices.Symbol = symbol;
 
-            ICompanySettings companySettings = new CCompanySettings(companyPrices);
-            ICompanySettingsCollection companySettingsCollection = new CCompanySettingsCollection(companyPrices);
-            IPricesSettings pricesSettings = new CPricesSettings(companyPrices);
+            ICompanySettings companySettings = new CCompanySettings(ref companyPrices);
+            ICompanySettingsCollection companySettingsCollection = new CCompanySettingsCollection(ref companyPrices);
+            IPricesSettings pricesSettings = new CPricesSettings(ref companyPrices);
 
             // The settings are looked up by this date, so it must be set before the Add and before
             // the indexer writes below.
@@ -42,20 +42,21 @@ namespace EvtaTro.Tools.VolatilityPricingModel.Model.Calculations.Formulas
             companySettings.Add(pricesSettings);
 
             // Change Settings
-            companySettings.PricesSettings[ExpirationDateValue].SettingsData[SettingValueTypes.STDomesticInterest] = s.DomesticInterest;
-            companySettings.PricesSettings[ExpirationDateValue].SettingsData[SettingValueTypes.STForeignInterest] = s.ForeignInterest;
-            companySettings.PricesSettings[ExpirationDateValue].SettingsData[SettingValueTypes.STCrux] = s.Crux;
-            companySettings.PricesSettings[ExpirationDateValue].SettingsData[SettingValueTypes.STStrikeIncrement] = s.StrikeIncrement;
-            companySettings.PricesSettings[ExpirationDateValue].SettingsData[SettingValueTypes.STSpread] = s.Spread;
-            companySettings.PricesSettings[ExpirationDateValue].SettingsData[SettingValueTypes.STSlopeLower] = s.SlopeLower;
-            companySettings.PricesSettings[ExpirationDateValue].SettingsData[SettingValueTypes.STSlopeUpper] = s.SlopeUpper;
-            companySettings.PricesSettings[ExpirationDateValue].SettingsData[SettingValueTypes.STCurveLower] = s.CurveLower;
-            companySettings.PricesSettings[ExpirationDateValue].SettingsData[SettingValueTypes.STCurveUpper] = s.CurveUpper;
-            companySettings.PricesSettings[ExpirationDateValue].SettingsData[SettingValueTypes.MinimumSpread] = psS.GetMinimumSpread();
-            companySettings.PricesSettings[ExpirationDateValue].SettingsData[SettingValueTypes.ATMVolatility] = s.AtTheMoney;
-            companySettings.PricesSettings[ExpirationDateValue].SettingsData[SettingValueTypes.STAnalytics] = 0;
+            companySettings.get_PricesSettings(ExpirationDateValue).set_SettingsData(SettingValueTypes.STDomesticInterest, s.DomesticInterest);
+            companySettings.get_PricesSettings(ExpirationDateValue).set_SettingsData(SettingValueTypes.STForeignInterest, s.ForeignInterest);
+            companySettings.get_PricesSettings(ExpirationDateValue).set_SettingsData(SettingValueTypes.STCrux, s.Crux);
+            companySettings.get_PricesSettings(ExpirationDateValue).set_SettingsData(SettingValueTypes.STStrikeIncrement, s.StrikeIncrement);
+            companySettings.get_PricesSettings(ExpirationDateValue).set_SettingsData(SettingValueTypes.STSpread, s.Spread);
+            companySettings.get_PricesSettings(ExpirationDateValue).set_SettingsData(SettingValueTypes.STSlopeLower, s.SlopeLower);
+            companySettings.get_PricesSettings(ExpirationDateValue).set_SettingsData(SettingValueTypes.STSlopeUpper, s.SlopeUpper);
+            companySettings.get_PricesSettings(ExpirationDateValue).set_SettingsData(SettingValueTypes.STCurveLower, s.CurveLower);
+            companySettings.get_PricesSettings(ExpirationDateValue).set_SettingsData(SettingValueTypes.STCurveUpper, s.CurveUpper);
+            companySettings.get_PricesSettings(ExpirationDateValue).set_SettingsData(SettingValueTypes.MinimumSpread, psS.GetMinimumSpread());
+            companySettings.get_PricesSettings(ExpirationDateValue).set_SettingsData(SettingValueTypes.ATMVolatility, s.AtTheMoney);
+            companySettings.get_PricesSettings(ExpirationDateValue).set_SettingsData(SettingValueTypes.STAnalytics, 0);
+            companySettings.get_PricesSettings(ExpirationDateValue).set_SettingsData(SettingValueTypes.Enabled, 1);
 
-            companySettings.PricesSettings[ExpirationDateValue].ExpirationDate = psS.GetExpirationDate();
+            companySettings.get_PricesSettings(ExpirationDateValue).ExpirationDate = psS.GetExpirationDate();
             companySettingsCollection.Add(companySettings);
             // The settings collection is attached only after it is fully filled, so the quote
             // prices with the values from s.
@@ -66,12 +67,12 @@ namespace EvtaTro.Tools.VolatilityPricingModel.Model.Calculations.Formulas
             switch (type)
             {
                 case Types.CALL:
-                    option = evtaTroTraderService.GetOptionQuote(symbol, tenor, fxbOptionType.Call, strike);
+                    option = evtaTroTraderService.GetOptionQuote(ref companyPrices, ExpirationDateValue, fxbOptionType.Call, strike);
                     ((COptionQuote)option).OverrideUnderlyingValue = underlying;
                     break;
 
                 case Types.PUT:
-                    option = evtaTroTraderService.GetOptionQuote(symbol, tenor, fxbOptionType.Put, strike);
+                    option = evtaTroTraderService.GetOptionQuote(ref companyPrices, ExpirationDateValue, fxbOptionType.Put, strike);
                     ((COptionQuote)option).OverrideUnderlyingValue = underlying;
                     break;
 
@@ -99,7 +100,7 @@ namespace EvtaTro.Tools.VolatilityPricingModel.Model.Calculations.Formulas
             // -> get premium for IV = 1E-15
             try
             {
-                takeQuoteValue = k.PriceData[PriceValueTypes.TheoPrice];
+                takeQuoteValue = option.PriceData(PriceValueTypes.TheoPrice);
             }
             catch (Exception e)
             {
@@ -140,7 +141,7 @@ namespace EvtaTro.Tools.VolatilityPricingModel.Model.Calculations.Formulas
                     k.OverrideVolatility = xa;
                     try
                     {
-                        takeQuoteValue = k.PriceData[PriceValueTypes.TheoPrice];
+                        takeQuoteValue = option.PriceData(PriceValueTypes.TheoPrice);
                     }
                     catch (Exception e)
                     {
@@ -153,7 +154,7 @@ namespace EvtaTro.Tools.VolatilityPricingModel.Model.Calculations.Formulas
                     k.OverrideVolatility = xb;
                     try
                     {
-                        takeQuoteValue = k.PriceData[PriceValueTypes.TheoPrice];
+                        takeQuoteValue = option.PriceData(PriceValueTypes.TheoPrice);
                     }
                     catch (Exception e)
                     {
