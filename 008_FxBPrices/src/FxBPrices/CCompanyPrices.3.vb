@@ -256,14 +256,6 @@ Partial Public Class CCompanyPrices
             End If
         End If
 
-        Dim tmpCount As Integer = 0
-        ' Every entry is then renumbered, which overwrites the tenor names set above. For example,
-        ' three entries become "1.Data", "2.Data" and "3.Data".
-        For Each tmpPricesSettings As FxBPricesInterfaces.IPricesSettings In tmpConfiguredTenors
-            tmpCount += 1
-            CType(tmpPricesSettings, CPricesSettings).Tenor = CStr(tmpCount) & ".Data"
-        Next
-
         Return tmpConfiguredTenors
     End Function
     Public Property AccountNumber() As String Implements ICompanyPrices.AccountNumber

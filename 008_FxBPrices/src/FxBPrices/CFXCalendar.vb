@@ -74,11 +74,12 @@ Namespace FxBPrices
 
         ''' <summary>
         ''' Expiry of a tenor from today: TOD, TOM/ON, SP/SPOT, or a count with D, W, M or Y (1W, 3M...),
-        ''' moved on to a business day.
+        ''' also as the settings' fixed-expiry names (1MF), moved on to a business day.
         ''' </summary>
         Public Function ExpiryDate(ByVal todayUTC As Date, ByVal tenor As String, ByVal ccy1 As String, ByVal ccy2 As String) As Date Implements IFXCalendar.ExpiryDate
             Dim today As Date = CurrentBusinessDay(todayUTC, ccy1, ccy2, True)
             Dim t As String = UCase(Trim(tenor))
+            If t Like "#*[DWMY]F" Then t = Left(t, Len(t) - 1)
             Select Case t
                 Case "TOD", "" : Return today
                 Case "TOM", "ON" : Return AddBusinessDays(today, 1, ccy1, ccy2)

@@ -354,11 +354,11 @@ FinishUp:
         Select Case greekType
             Case GreekValueTypes.Delta
                 greekValue = ApplySign(CalculateVegaValue(internalOptionType, U, X, ts, vol, r, rf, daysInYear))
-            Case GreekValueTypes.Premium
-                greekValue = CalculateDigitalPremium(internalOptionType, U, X, ts, vol, r, rf, True, daysInYear)
             Case GreekValueTypes.Gamma
-                greekValue = BlackScholesPrice(internalOptionType, U, X, ts, vol, r, rf, daysInYear)
+                greekValue = CalculateDigitalPremium(internalOptionType, U, X, ts, vol, r, rf, True, daysInYear)
             Case GreekValueTypes.Theta
+                greekValue = BlackScholesPrice(internalOptionType, U, X, ts, vol, r, rf, daysInYear)
+            Case GreekValueTypes.Psi
                 greekValue = CalcOptionSensitivity(internalOptionType, U, X, ts, vol, r, rf, daysInYear)
             Case GreekValueTypes.Rho
                 greekValue = CalcRho(internalOptionType, U, X, ts, vol, r, rf, daysInYear)

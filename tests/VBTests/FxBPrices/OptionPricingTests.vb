@@ -64,4 +64,26 @@ Public Class OptionPricingTests
         Next
         Assert.Equal(0.123, (low + high) / 2, 5)
     End Sub
+
+    <Fact>
+    Public Sub GammaIsTheSlopeOfTheDeltaInTheSpot()
+        Dim h As Double = 0.0001
+        Dim slope As Double = (Quote(fxbOptionType.Call, 0.1, 1.1 + h).GreekDataRaw(GreekValueTypes.Delta) - Quote(fxbOptionType.Call, 0.1, 1.1 - h).GreekDataRaw(GreekValueTypes.Delta)) / (2 * h)
+        ' Gamma is given for a move of 100 pips.
+        Dim perMove As Double = CType(_prices.Symbol, CSymbol).GetPipSize(False) * 100
+        Assert.InRange(Quote(fxbOptionType.Call, 0.1).GreekDataRaw(GreekValueTypes.Gamma) / (slope * perMove), 0.999, 1.001)
+    End Sub
+
+    <Fact>
+    Public Sub ConfiguredTenorsKeepTheTenorNamesOfTheSettings()
+        Dim tenors As String() = _prices.ConfiguredTenors.Cast(Of IPricesSettings)().Select(Function(s) s.Tenor).ToArray()
+        Assert.Equal({"3M"}, tenors)
+        Assert.Equal(Expiry, _prices.Settings.PricesSettings(tenors(0), ValueDate).ExpirationDate)
+    End Sub
+
+    <Fact>
+    Public Sub AFixedExpiryTenorTheSettingsDoNotNameIsLookedUpByItsDate()
+        ' The tools ask for "1MF" (OptionQuoteHelper.GetATMStrike): with no entry of that name the calendar dates it a month on.
+        Assert.Equal(#1/22/2027#, _prices.Settings.PricesSettings("1MF", ValueDate).ExpirationDate.Date)
+    End Sub
 End Class
