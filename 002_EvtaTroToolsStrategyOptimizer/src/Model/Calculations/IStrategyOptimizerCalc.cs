@@ -1,7 +1,7 @@
 using System;
 using EvtaTro.Tools.Common.Calculations;
 using EvtaTro.Tools.Common.Services.Language;
-using EvtaTro.Tools.Common.Services.Log;
+using EvtaTro.Tools.Common.Services.Logging;
 
 namespace EvtaTro.Tools.StrategyOptimizer.Model.Calculations
 {

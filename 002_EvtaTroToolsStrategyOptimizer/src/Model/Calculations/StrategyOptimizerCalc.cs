@@ -124,6 +124,8 @@ namespace EvtaTro.Tools.StrategyOptimizer.Model.Calculations
 					Strategy = sor.Strategy,
 					ExpDate1 = sor.ExpDate1,
 					ExpDate2 = sor.ExpDate2,
+					Leg1Tenor = sor.Leg1Tenor,
+					Leg2Tenor = sor.Leg2Tenor,
 					Tenor = sor.TenorData,
 					Strike = sor.StrikeData,
 					Entry = sor.Entry,

@@ -12,6 +12,7 @@ namespace EvtaTro.Tools.StrategyOptimizer.Model.Data
 		Premium,
 		Intrinsic,
 		PL,
-		RoR
+		RoR,
+		ProfitLossValue = PL
 	}
 }

@@ -7,6 +7,8 @@ namespace EvtaTro.Tools.StrategyOptimizer.Model.Data
 	{
 		Single,
 		Composite,
-		CompositeWithSign
+		CompositeWithSign,
+		DOUBLE_PAIR = Composite,
+		PLUS_MINUS = CompositeWithSign
 	}
 }

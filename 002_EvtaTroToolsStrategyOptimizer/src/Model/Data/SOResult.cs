@@ -5,12 +5,12 @@ namespace EvtaTro.Tools.StrategyOptimizer.Model.Data
 	using System;
 	using System.Collections.Generic;
 
-	using MelneVioInterfaces;
+	using FxBPricesInterfaces;
 
 	using EvtaTro.Tools.Common.Services.EvtaTroTrader;
 	using EvtaTro.Tools.StrategyOptimizer.Model.Calculations.Analysis;
 	using EvtaTro.Tools.StrategyOptimizer.Model.Calculations.Strategies;
-	using MelneVio;
+	using FxBPrices;
 
 	#endregion
 

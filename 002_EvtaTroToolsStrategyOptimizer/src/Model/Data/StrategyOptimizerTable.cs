@@ -36,6 +36,11 @@ namespace EvtaTro.Tools.StrategyOptimizer.Model.Data
 		public double RoR { get; set; }
 		public DateTime ExpDate1 { get; set; }
 		public DateTime ExpDate2 { get; set; }
+		/// <summary>
+		/// The legs' tenor codes for orders; Tenor holds their display text.
+		/// </summary>
+		public string Leg1Tenor { get; set; }
+		public string Leg2Tenor { get; set; }
 		public double EntryLeg1 { get; set; }
 		public double EntryLeg2 { get; set; }
 	}

@@ -7,6 +7,8 @@ namespace EvtaTro.Tools.StrategyOptimizer.View.Data
 	{
 		Undefined,
 		Optimize,
-		Analysis
+		Analysis,
+		TableOptimize = Optimize,
+		TableAnalysis = Analysis
 	}
 }

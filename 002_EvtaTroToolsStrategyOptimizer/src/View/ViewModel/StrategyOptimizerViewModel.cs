@@ -961,8 +961,8 @@ namespace EvtaTro.Tools.StrategyOptimizer.View.ViewModel
 
         private void SetResultsFormat()
         {
-            // Gamma and Delta are shown as plain two-decimal numbers, RoR as signed pips, and
-            // every other type as a signed percentage.
+            // Gamma and Delta are shown as plain two-decimal numbers, RoR (a ratio) as a
+            // percentage, and every other type (in currency) as a whole number.
             switch (this.SelectedAnalysisType)
             {
                 case AnalysisType.Gamma:
@@ -972,10 +972,10 @@ namespace EvtaTro.Tools.StrategyOptimizer.View.ViewModel
                     this.ResultsFormat = DoubleFormat.Decimal2;
                     return;
                 case AnalysisType.RoR:
-                    this.ResultsFormat = DoubleFormat.Pips0AndSign;
+                    this.ResultsFormat = DoubleFormat.Percent;
                     return;
                 default:
-                    this.ResultsFormat = DoubleFormat.Percentage1AndSign;
+                    this.ResultsFormat = DoubleFormat.ZeroDecimalDigits;
                     return;
             }
         }
@@ -1243,7 +1243,7 @@ namespace EvtaTro.Tools.StrategyOptimizer.View.ViewModel
             }
             else
             {
-                this.DoubleFormat = DoubleFormat.Pip1;
+                this.DoubleFormat = DoubleFormat.Pip;
                 this.m_State.Factor = 10000;
             }
 

@@ -1,5 +1,5 @@
 using System.Collections.Generic;
-using EvtaTro.Tools.Common.Utilities;
+using EvtaTro.Tools.Common.Utils;
 using EvtaTro.Tools.StrategyOptimizer.Model.Calculations.Strategies;
 using EvtaTro.Tools.StrategyOptimizer.Model.Data;
 
