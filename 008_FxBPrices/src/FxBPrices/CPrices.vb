@@ -133,10 +133,11 @@ Namespace FxBPrices
             Return priceType
         End Function
 
-        ''' <summary>The price as quoted; a missing mid is the mean of bid and ask.</summary>
+        ''' <summary>The price as quoted; a missing mid is the mean of bid and ask, a missing last the mid.</summary>
         Friend Function GetPrice(ByVal priceType As PriceValueTypes) As Double
             priceType = SpotType(priceType)
             Dim p As Double = _snapshot(priceType)
+            If p = 0 AndAlso priceType = PriceValueTypes.Last Then Return GetPrice(PriceValueTypes.Mid)
             If p = 0 AndAlso priceType = PriceValueTypes.Mid Then p = (_snapshot(PriceValueTypes.Bid) + _snapshot(PriceValueTypes.Ask)) / 2
             Return p
         End Function

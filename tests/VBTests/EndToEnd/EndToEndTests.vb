@@ -61,6 +61,7 @@ Public Class EndToEndTests
         Dim prices As IPrices = remote.CompanyPrices("EURUSD").Prices
         Dim bid As Double = prices.PriceData(PriceValueTypes.Bid)
         Assert.InRange(bid, 0.5, prices.PriceData(PriceValueTypes.Ask) - 0.00001)
+        Assert.InRange(prices.PriceData(PriceValueTypes.Last), 0.5, 2.0)
         Dim deadline As Date = Date.UtcNow.AddSeconds(20)
         Do While remote.CompanyPrices("EURUSD").Prices.PriceData(PriceValueTypes.Bid) = bid AndAlso Date.UtcNow < deadline
             Threading.Thread.Sleep(100)
