@@ -1,7 +1,6 @@
 using System;
 using EvtaTro.Tools.Common.Calculations;
 using EvtaTro.Tools.Common.Data;
-using EvtaTro.Tools.Common.Logging;
 using EvtaTro.Tools.Common.Services.Common;
 using EvtaTro.Tools.Common.Services.EvtaTroTrader;
 using EvtaTro.Tools.Common.Services.Language;

@@ -1,6 +1,6 @@
 using System;
 using System.Collections.Generic;
-using ValviTiaInterfaces;
+using BridgeTraderInterfaces;
 using EvtaTro.Tools.Common.Calculations;
 using EvtaTro.Tools.Common.UI.Data;
 using EvtaTro.Tools.RiskManager.Model.Calculations.Data;

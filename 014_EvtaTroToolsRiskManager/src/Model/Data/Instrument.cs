@@ -11,6 +11,7 @@ namespace EvtaTro.Tools.RiskManager.Model.Data
     Calls,
     Puts,
     CashPlusCalls,
-    CashPlusPuts
+    CashPlusPuts,
+    All = AllTrades, CashAndCalls = CashPlusCalls, CashAndPuts = CashPlusPuts
   }
 }

@@ -16,6 +16,7 @@ namespace EvtaTro.Tools.RiskManager.Model.Data
     /// <summary>
     /// The simulated data type.
     /// </summary>
-    Simulated
+    Simulated,
+    Both = Combined
   }
 }

@@ -11,7 +11,8 @@ namespace EvtaTro.Tools.RiskManager.Model.Data
     Simulated,
     CombinedActual,
     CombinedSimulated,
-    ActualSimulated
+    ActualSimulated,
+    ActualAndSimulated = ActualSimulated
   }
 
 }

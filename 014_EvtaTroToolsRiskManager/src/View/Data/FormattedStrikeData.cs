@@ -25,10 +25,10 @@ namespace EvtaTro.Tools.RiskManager.View.Data
         {
             get
             {
-                // RawString bypasses the formatter and uses the plain ToString output.
-                return m_Format == DoubleFormat.RawString
+                // Undefined bypasses the formatter and uses the plain ToString output.
+                return m_Format == DoubleFormat.Undefined
                            ? Value.ToString()
-                           : Value.FormatDouble(m_Format);
+                           : FormatHelper.FormatDouble(Value, m_Format);
             }
         }
     }

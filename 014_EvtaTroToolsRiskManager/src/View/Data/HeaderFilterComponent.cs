@@ -14,7 +14,9 @@ namespace EvtaTro.Tools.RiskManager.View.Data
     CustomerCombo,
     OfficeCombo,
     PendingCheckBox,
-    RiskDataTypeCombo
+    RiskDataTypeCombo,
+    Volatility = VolatilityTextBox, Date = DateTimePicker, Last = LastCheckBox, Tenor = TenorCombo, Instrument = InstrumentCombo,
+    Trade = TradeCombo, Customer = CustomerCombo, Office = OfficeCombo, Pending = PendingCheckBox, RiskDataType = RiskDataTypeCombo
   }
 
 }

@@ -21,6 +21,8 @@ namespace EvtaTro.Tools.RiskManager.View.Data
     Vega,
     Premium,
     Intrinsic,
-    PL
+    PL,
+    BS = BuySell, BuyOrSell = BuySell, FilledPrice = Filled, ProductSysCode = Filled,
+    Header = Symbol, Expiration = Strike, NetQty = Quantity, Last = Filled, TheoValue = Offset, PremiumPaid = Premium, IntrVal = Intrinsic
   }
 }

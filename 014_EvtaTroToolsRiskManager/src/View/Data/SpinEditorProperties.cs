@@ -21,7 +21,7 @@ namespace EvtaTro.Tools.RiskManager.View.Data
         {
             Minimum = 0;
             Maximum = int.MaxValue;
-            Format = DoubleFormat.Generic;
+            Format = DoubleFormat.Undefined;
         }
     }
 }

@@ -16,12 +16,12 @@ namespace EvtaTro.Tools.RiskManager.View.Utils
         /// Greeks, premium, intrinsic and profit/loss use nine digits, while strike, filled price
         /// and offset use three and quantity is whole.
         /// </summary>
-        public static DoubleFormat DeltaFormat = DoubleFormat._9Digits;
-        public static DoubleFormat GammaFormat = DoubleFormat._9Digits;
-        public static DoubleFormat ThetaFormat = DoubleFormat._9Digits;
-        public static DoubleFormat VegaFormat = DoubleFormat._9Digits;
-        public static DoubleFormat PremiumFormat = DoubleFormat._9Digits;
-        public static DoubleFormat IntrinsicFormat = DoubleFormat._9Digits;
-        public static DoubleFormat PLFormat = DoubleFormat._9Digits;
+        public static DoubleFormat DeltaFormat = DoubleFormat.FiveDecimalDigits;
+        public static DoubleFormat GammaFormat = DoubleFormat.FiveDecimalDigits;
+        public static DoubleFormat ThetaFormat = DoubleFormat.FiveDecimalDigits;
+        public static DoubleFormat VegaFormat = DoubleFormat.FiveDecimalDigits;
+        public static DoubleFormat PremiumFormat = DoubleFormat.FiveDecimalDigits;
+        public static DoubleFormat IntrinsicFormat = DoubleFormat.FiveDecimalDigits;
+        public static DoubleFormat PLFormat = DoubleFormat.FiveDecimalDigits;
     }
 }

@@ -262,7 +262,7 @@ namespace EvtaTro.Tools.RiskManager.View.Utils
             var series = new ChartSeries<ChartSeriesPoint>();
             for (var i = 0; i < m_Scenarios.Underlying.Count; i++)
             {
-                double roundedValue = value(i).FormatDoubleToNumber(m_NearByCalculator.DoubleFormat);
+                double roundedValue = FormatHelper.FormatDoubleToNumber(value(i), m_NearByCalculator.DoubleFormat);
                 series.Add(new ChartSeriesPoint(m_Scenarios.Underlying[i], roundedValue));
             }
             return series;

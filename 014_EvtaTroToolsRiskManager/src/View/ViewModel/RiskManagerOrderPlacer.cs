@@ -126,7 +126,7 @@ namespace EvtaTro.Tools.RiskManager.View.ViewModel {
                 Symbol = position.Symbol,
                 BuySell = GetBuySell(position.BuySell),
                 Type = GetPositionType(position.PosType),
-                PriceFormat = DoubleFormat.ONE_TICK,
+                PriceFormat = DoubleFormat.Pip,
                 OrderNumber = (int) position.OrderNumber,
                 SourcePosition = position,
             };
@@ -142,7 +142,7 @@ namespace EvtaTro.Tools.RiskManager.View.ViewModel {
                 Symbol = position.Symbol,
                 BuySell = GetBuySell(position.BuySell),
                 Type = GetPositionType(position.PosType),
-                PriceFormat = DoubleFormat.ONE_TICK,
+                PriceFormat = DoubleFormat.Pip,
                 IsSpotOrder = true,
                 OrderNumber = (int) position.OrderNumber,
                 SourcePosition = position,
@@ -155,24 +155,19 @@ namespace EvtaTro.Tools.RiskManager.View.ViewModel {
         /// included, throws ArgumentException.
         /// </summary>
         private static Types GetPositionType(string posType) {
-            if (posType == Types.BID_BOOK.ToString()) {
-                return Types.BID_BOOK;
-            }
-            if (posType == Types.OFFERED_BOOK.ToString()) {
-                return Types.OFFERED_BOOK;
-            }
-            if (posType == Types.BID_CUST.ToString()) {
-                return Types.BID_CUST;
-            }
-            if (posType == Types.OFF_CUST.ToString()) {
-                return Types.OFF_CUST;
+            // Compared without case: positions carry "CALL"/"PUT"/"CASH", and the enum's aliases
+            // may print either spelling.
+            foreach (var type in new[] { Types.CALL, Types.PUT, Types.CASH, Types.FORWARD }) {
+                if (string.Equals(posType, type.ToString(), StringComparison.OrdinalIgnoreCase)) {
+                    return type;
+                }
             }
             throw new ArgumentException("Position type is not supported", posType);
         }
 
         private static BuySell GetBuySell(string buySell) {
-            // Anything other than exactly "Buy", null included, maps to Sell.
-            return buySell == BuySell.Buy.ToString() ? BuySell.Buy : BuySell.Sell;
+            // Anything other than "Buy" in any case, null included, maps to Sell.
+            return string.Equals(buySell, BuySell.Buy.ToString(), StringComparison.OrdinalIgnoreCase) ? BuySell.Buy : BuySell.Sell;
         }
 
         private void OnPropertyChanged(string propertyName) {
@@ -203,7 +198,7 @@ namespace EvtaTro.Tools.RiskManager.View.ViewModel {
                 // With no match, nothing is zeroed.
                 Position filledPosition = m_Info.Positions.AllSimulated.Where(p => p.OrderNumber == orderNumber).SingleOrDefault();
                 if (filledPosition != null) {
-                    filledPosition.SetZerosForPosition();
+                    PositionClearer.SetZerosForPosition(filledPosition);
                 }
 
                 // Takes the first row not yet reported whose FilledOrderNumber matches. Orders

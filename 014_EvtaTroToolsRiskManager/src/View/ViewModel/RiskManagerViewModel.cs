@@ -1,7 +1,5 @@
 namespace EvtaTro.Tools.RiskManager.View.ViewModel
 {
-    using BridgeTrader.BridgeTraderLink;
-
     using BridgeTraderInterfaces;
 
     using System;
@@ -21,9 +19,7 @@ namespace EvtaTro.Tools.RiskManager.View.ViewModel
     using EvtaTro.Tools.Common.Services.Style;
     using EvtaTro.Tools.Common.UI.Controls.Settings;
     using EvtaTro.Tools.Common.UI.Data;
-    using EvtaTro.Tools.Common.UI.Functions;
     using EvtaTro.Tools.Common.UI.Helpers;
-    using EvtaTro.Tools.Common.Utility;
     using EvtaTro.Tools.Common.ViewModel;
     using EvtaTro.Tools.RiskManager.Model.Calculations;
     using EvtaTro.Tools.RiskManager.Model.Calculations.Data;
@@ -1278,7 +1274,7 @@ namespace EvtaTro.Tools.RiskManager.View.ViewModel
                 // The display precision follows the price size. Above 10 it uses 2 decimals, for
                 // example 110.5. At or below 10 it uses 4, for example 1.0842. A price of 0 (no
                 // real symbol) uses 4.
-                DoubleFormat = last > 10 ? DoubleFormat.Fraction2 : DoubleFormat.Fraction4;
+                DoubleFormat = last > 10 ? DoubleFormat.TwoDecimalDigits : DoubleFormat.FourDecimalDigits;
                 HeaderLast = last;
                 // Settings are updated before FilterPositions, so that filtering and pricing use
                 // the current settings.
@@ -1410,7 +1406,7 @@ namespace EvtaTro.Tools.RiskManager.View.ViewModel
                 case RiskManagerGraphType.Vega:
                 case RiskManagerGraphType.VegaPercentage:
                 case RiskManagerGraphType.Gamma:
-                    GraphFormat = DoubleFormat.Fraction10;
+                    GraphFormat = DoubleFormat.FiveDecimalDigits;
                     break;
             }
         }
@@ -1798,7 +1794,7 @@ namespace EvtaTro.Tools.RiskManager.View.ViewModel
             // The underlying column uses the same threshold as the header: above 10 it shows 2
             // decimals, otherwise 4.
             var underlyingDoubleFormat = m_EvtaTroTraderService
-                .GetPricesService(SelectedSymbol.Symbol).GetLast() > 10 ? DoubleFormat.Fraction2 : DoubleFormat.Fraction4;
+                .GetPricesService(SelectedSymbol.Symbol).GetLast() > 10 ? DoubleFormat.TwoDecimalDigits : DoubleFormat.FourDecimalDigits;
 
             ResetRiskTable();
             m_RiskTable.UnderlyingFormat = underlyingDoubleFormat;
@@ -1970,6 +1966,7 @@ namespace EvtaTro.Tools.RiskManager.View.ViewModel
             PositionsTableViewFactory.LanguageService = LanguageService;
             PositionsTableViewFactory.ColorActual = ColorActual;
             PositionsTableViewFactory.ColorCombined = ColorCombined;
+            PositionsTableViewFactory.ColorSimulated = ColorSimulated;
 
             m_ActualPositionsTable = PositionsTableViewFactory.CreateActual(actualPositionsNumber);
             // Sort keys are applied in order: symbol, then strike, tenor, type and side.

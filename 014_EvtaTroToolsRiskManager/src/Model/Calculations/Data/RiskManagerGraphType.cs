@@ -12,6 +12,10 @@ namespace EvtaTro.Tools.RiskManager.Model.Calculations.Data
     Premium = 4,
     Intrinsic = 5,
     ProfitLoss = 6,
-    RequiredMargin = 7
+    RequiredMargin = 7,
+    DeltaPercentage = 8,
+    ThetaPercentage = 9,
+    VegaPercentage = 10,
+    DollarPremium = Premium, DollarIntrinsic = Intrinsic, DollarProfitLoss = ProfitLoss
   }
 }

@@ -8,11 +8,9 @@ using EvtaTro.Tools.Common.Calculations;
 using EvtaTro.Tools.Common.Data;
 using EvtaTro.Tools.Common.Services.EvtaTroTrader;
 using EvtaTro.Tools.Common.UI.Data;
-using EvtaTro.Tools.Common.UI.Utils;
 using EvtaTro.Tools.RiskManager.Model.Data;
 using EvtaTro.Tools.RiskManager.Model.Data.Positions;
 using EvtaTro.Tools.RiskManager.Model.Data.Scenario;
-using EvtaTro.Tools.RiskManager.Model.OrderEntry.Utils;
 using EvtaTro.Tools.RiskManager.View.Data;
 using BridgeTraderInterfaces;
 using EvtaTro.Tools.Common.UI.Controls.Settings;
@@ -42,6 +40,44 @@ namespace EvtaTro.Tools.RiskManager.Model.Calculations.Utils
             m_Service = service;
             m_PositionCalculator = calculator;
             m_LanguageService = LanguageService;
+        }
+
+        /// <summary>
+        /// Lays the scenario underlyings around the calculator's center, adds points at the position
+        /// strikes (kept in ascending order), then values a clone of the positions per scenario on the
+        /// thread pool and merges the results.
+        /// </summary>
+        public void CalculateRisk()
+        {
+            var bm = m_Service.GetDebugBenchmarker();
+            var scenarios = m_Info.Scenarios;
+            var symbol = m_Info.SelectedHeaderSymbol.Symbol;
+            Calculator = m_Info.GetCalculator();
+
+            scenarios.Reset();
+            for (int i = 0; i < scenarios.InitialScenarioCount; i++)
+            {
+                scenarios.Underlying[i] = OptionQuoteHelper.GetUnderlying(i, Calculator.PricingIncrement, Math.Round(Calculator.Center, Calculator.DecimalPlaces), scenarios.InitialScenarioCount);
+            }
+            var actual = m_Info.IncludeActual ? m_Info.Positions.Actual : new Position[0];
+            var simulated = m_Info.IncludeSimulated ? m_Info.Positions.Simulated.Where(p => !string.IsNullOrEmpty(p.Symbol)).ToArray() : new Position[0];
+            AddStrikePointsForPositions(actual.Concat(simulated).ToArray(), Calculator.DecimalPlaces, Calculator.PricingIncrement);
+            scenarios.Underlying.Sort();
+
+            var actualOrders = m_Info.RequiredMarginVisible ? GetIOrderOpenList(actual, bm) : new Dictionary<int, IOrderOpen>();
+            var newOrders = m_Info.RequiredMarginVisible
+                ? new ArrayList(simulated.Select(m_PositionCalculator.CreateOpenOrderFromPosition).Where(o => o != null).ToList()) : null;
+            var state = new RiskCalculatorState(scenarios.Underlying.Count, m_Info.BaseAccount, Calculator.Last,
+                m_Service.GetConversionLast(symbol, m_Service.BaseCurrency, Calculator.RunDate), m_Service.GetSAMDataContractSize(symbol),
+                newOrders, m_Info.RequiredMarginVisible ? new ArrayList(actualOrders.Values) : null, m_Info.HeaderDate);
+
+            for (int i = 0; i < scenarios.Underlying.Count; i++)
+            {
+                var scenario = new RiskScenarioState(i, scenarios.Underlying[i], simulated.Select(p => m_PositionCalculator.CopyPosition(p, null)).ToList(),
+                    ClonePositions(actual, actualOrders, bm), symbol);
+                ThreadPool.QueueUserWorkItem(CalculateScenarioCB, new object[] { scenario, state, bm });
+            }
+            state.EndProcessing(scenarios);
         }
 
         #region Protected
