@@ -17,7 +17,6 @@ using EvtaTro.Tools.Common.Services.Style.Data;
 using EvtaTro.Tools.Common.UI.Data;
 using EvtaTro.Tools.Common.Services.Logging;
 using EvtaTro.Tools.Common.Services.Language;
-using EvtaTro.Tools.Common.UI.DevEx.Model;
 
 namespace EvtaTro.Tools.VolatilityPricingModel.UI.DevEx.Controls
 {

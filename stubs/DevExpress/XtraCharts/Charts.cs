@@ -114,7 +114,7 @@ namespace DevExpress.XtraCharts
         public bool EnableAxisYZooming { get; set; }
     }
 
-    public class SeriesViewBase { public Color Color { get; set; } }
+    public class SeriesViewBase : ISupportInitialize { public Color Color { get; set; } public void BeginInit() { } public void EndInit() { } }
     public class MarkerOptions
     {
         public bool Visible { get; set; } = true;

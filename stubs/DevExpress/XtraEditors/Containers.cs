@@ -64,8 +64,10 @@ namespace DevExpress.XtraEditors
         protected override void OnResize(EventArgs e) { base.OnResize(e); FitHeight(); }
     }
 
-    public class PanelControl : Panel, ISupportLookAndFeel
+    public class PanelControl : Panel, ISupportLookAndFeel, ISupportInitialize
     {
+        void ISupportInitialize.BeginInit() { }
+        void ISupportInitialize.EndInit() { }
         BorderStyles borderStyle;
         public PanelControl() { Appearance.Changed += (s, e) => AppearanceApplier.Apply(this, Appearance); SetStyle(ControlStyles.ResizeRedraw, true); }
         public AppearanceObject Appearance { get; } = new AppearanceObject();
@@ -112,9 +114,17 @@ namespace DevExpress.XtraEditors
         public StyleController StyleController { get => styleController; set { styleController = value; if (value != null) AppearanceApplier.Apply(this, value.Appearance); } }
     }
 
-    public class BaseListBoxControl : ListBox
+    public class BaseListBoxControl : ListBox, ISupportInitialize
     {
+        void ISupportInitialize.BeginInit() { }
+        void ISupportInitialize.EndInit() { }
         public new SelectedItemCollection SelectedItems => new SelectedItemCollection(this);
+        // A bound list that shrank unannounced leaves Mono's CurrencyManager past its end, which throws on the next selection change; the vendor's list box doesn't.
+        protected override void OnSelectedIndexChanged(EventArgs e)
+        {
+            if (DataManager != null && DataManager.Position >= DataManager.Count) DataManager.Refresh();
+            base.OnSelectedIndexChanged(e);
+        }
 
         public class SelectedItemCollection
         {

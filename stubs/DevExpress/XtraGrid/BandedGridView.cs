@@ -153,6 +153,14 @@ namespace DevExpress.XtraGrid.Views.BandedGrid
         internal void BandChanged(GridBand band) => OnBandChanged(band);
         public int BandPanelRowHeight { get; set; } = -1;
 
+        // ColumnPanelRowHeight sizes the column row alone; the band rows above it add to the header.
+        internal override void RebuildTable()
+        {
+            base.RebuildTable();
+            var lines = ColumnsToShow().Select(c => HeaderText(c).Split('\n').Length).DefaultIfEmpty(1).Max();
+            if (ColumnPanelRowHeight > 0 && lines > 1) GridControl.Table.ColumnHeadersHeight = ColumnPanelRowHeight * lines;
+        }
+
         internal override IEnumerable<GridColumn> ColumnsToShow() =>
             Bands.Count == 0 ? base.ColumnsToShow() : Leaves(Bands).SelectMany(b => b.Columns.Where(c => c.Visible).OrderBy(c => c.RowIndex));
 

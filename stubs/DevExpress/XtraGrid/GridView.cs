@@ -183,6 +183,7 @@ namespace DevExpress.XtraGrid.Views.Grid
         public ScrollVisibility HorzScrollVisibility { get; set; } = ScrollVisibility.Auto;
         public int RowHeight { get; set; } = -1;
         public int ColumnPanelRowHeight { get; set; } = -1;
+        public int FooterPanelHeight { get; set; } = -1;
         public object Images { get; set; }
         public void UpdateTotalSummary() => Invalidate();
         public int BestFitMaxRowCount { get; set; } = -1;

@@ -63,8 +63,10 @@ namespace DevExpress.XtraTab
     }
 
     /// <summary>Tab control: SelectedPageChanging may cancel a switch, SelectedPageChanged follows it.</summary>
-    public class XtraTabControl : TabControl, ISupportLookAndFeel
+    public class XtraTabControl : TabControl, ISupportLookAndFeel, ISupportInitialize
     {
+        void ISupportInitialize.BeginInit() { }
+        void ISupportInitialize.EndInit() { }
         XtraTabPage current;
         bool syncing;
         public event TabPageChangedEventHandler SelectedPageChanged;

@@ -23,7 +23,7 @@ namespace EvtaTro.Tools.Common.UI.Data
         Precision3 = ThreeDecimalDigits, _3Digits = ThreeDecimalDigits, F3 = ThreeDecimalDigits,
         FourDecimalPlaces = FourDecimalDigits, FourDecimals = FourDecimalDigits, Precision4 = FourDecimalDigits, Decimal4 = FourDecimalDigits,
         Format4DecimalPlaces = FourDecimalDigits, Pip = FourDecimalDigits,
-        FiveDecimalPoints = FiveDecimalDigits, Fx5Digits = FiveDecimalDigits, NDigitsWithExponent = PricesInScientificNotation,
+        FiveDecimalPoints = FiveDecimalDigits, Fx5Digits = FiveDecimalDigits, NDigitsWithExponent = FourDecimalDigits,
         QtySize = ThousandSeparator, NoFormat = Undefined
     }
 }
