@@ -252,7 +252,7 @@
         End Get
     End Property
 
-    Public Overloads ReadOnly Property Change() As Double
+    Public Overloads ReadOnly Property Change() As Double Implements BridgeTraderInterfaces.IBTOpenPosition.Net
         Get
             Return Change(Offset)
         End Get

@@ -8,6 +8,7 @@ Imports BridgeTraderInterfaces
 Partial Public Class CBTPosition
     Public txn_type As String = ""
     Public trade_type As String = ""
+    Public orderTypeStr As String = ""
     Public buyInd As String = ""
     Public putInd As String = ""
     Public openind As String = ""

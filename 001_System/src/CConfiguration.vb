@@ -14,6 +14,21 @@ Public Class CConfiguration
         Public category As String
         Public tag As String
         Public value As String
+        Public ReadOnly Property personNumber As Integer
+            Get
+                Return CInt(Val(account))
+            End Get
+        End Property
+        Public ReadOnly Property symbolName As String
+            Get
+                Return symbol
+            End Get
+        End Property
+        Public ReadOnly Property displayConfigValue As String
+            Get
+                Return value
+            End Get
+        End Property
     End Class
 
     Private ReadOnly m_rows As New List(Of CConfigurationRow)

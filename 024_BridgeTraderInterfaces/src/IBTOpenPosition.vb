@@ -2,6 +2,7 @@ Namespace BridgeTraderInterfaces
     Public Interface IBTOpenPosition
         Inherits IBTPosition
         ReadOnly Property Offset As Double
+        ReadOnly Property Net As Double
         ReadOnly Property DayCashPnL As Double
         ReadOnly Property OptionQuote As IOptionQuote
         Property RolloverContribution As Double
