@@ -11,7 +11,7 @@ using DevExpress.XtraEditors.Controls;
 using DevExpress.XtraEditors.Repository;
 using DevExpress.XtraGrid.Views.Base;
 using DevExpress.XtraTab;
-using EvtaTro.Tools.Common.EvtaTroTraderService;
+using EvtaTro.Tools.Common.Services.EvtaTroTrader;
 using EvtaTro.Tools.Common.Services.Language;
 using EvtaTro.Tools.Common.Services.Logging;
 using EvtaTro.Tools.Common.Services.Style;
@@ -23,14 +23,14 @@ using EvtaTro.Tools.Common.UI.DevEx.Helpers;
 using EvtaTro.Tools.Common.UI.Helpers;
 using EvtaTro.Tools.Common.Utils;
 using EvtaTro.Tools.Common.ViewModel;
-using EvtaTro.Tools.Models;
-using EvtaTro.Tools.Models.Application;
+using Models.Application;
 using EvtaTro.Tools.StrategyOptimizer.Model.Data;
 using EvtaTro.Tools.StrategyOptimizer.UI.DevEx.Controls;
 using EvtaTro.Tools.StrategyOptimizer.View;
 using EvtaTro.Tools.StrategyOptimizer.View.Data;
 using EvtaTro.Tools.StrategyOptimizer.View.ViewModel;
 using ConstantLine = EvtaTro.Tools.Common.UI.Data.ConstantLine;
+using FormatHelper = EvtaTro.Tools.Common.UI.DevEx.Helpers.FormatHelper;
 
 #endregion Namespaces
 
@@ -789,7 +789,7 @@ namespace EvtaTro.Tools.StrategyOptimizer.UI.DevEx
 
         private void AddConstantLine(ConstantLine line, ConstantLineStyle style)
         {
-            (analysisChart.Diagram as XYDiagram).AddConstantLineForXAxis(line.Value.FormatDoubleToNumber(m_ViewModel.DoubleFormat), LanguageService.GetString(line.TitleToken), style, m_ViewModel.ConstantLineColor);
+            (analysisChart.Diagram as XYDiagram).AddConstantLineForXAxis(FormatHelper.FormatDoubleToNumber(line.Value, m_ViewModel.DoubleFormat), LanguageService.GetString(line.TitleToken), style, m_ViewModel.ConstantLineColor);
         }
 
         private void ClearDeviationStrips()

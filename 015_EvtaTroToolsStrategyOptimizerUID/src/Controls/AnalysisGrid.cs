@@ -96,9 +96,9 @@ namespace EvtaTro.Tools.StrategyOptimizer.UI.DevEx.Controls
 
                 this.m_GridHelper.FormatColCaption(gridColumnUnderlying, LanguageService.GetString("label.underlying.titlecase"));
 
-                // This runs after SetupColumns, so the underlying column gets the regular Price
+                // This runs after SetupColumns, so the underlying column gets the regular four-decimal
                 // setup on top of its caption setup.
-                this.m_GridHelper.SetupRegularGridColumn(gridColumnUnderlying, DoubleFormat.Price);
+                this.m_GridHelper.SetupRegularGridColumn(gridColumnUnderlying, DoubleFormat.FourDecimalDigits);
                 
             }
             catch (Exception ex)
@@ -159,16 +159,16 @@ namespace EvtaTro.Tools.StrategyOptimizer.UI.DevEx.Controls
         }
         private void SetupColumns()
         {
-            // Every column except the underlying one gets the regular Abs setup.
+            // Every column except the underlying one gets the regular Default setup.
             foreach (GridColumn col in this.gridView.Columns)
             {
                 if (col == gridColumnUnderlying)
                 {
-                    this.m_GridHelper.SetupCaptionGridColumn(col, DoubleFormat.Price);
+                    this.m_GridHelper.SetupCaptionGridColumn(col, DoubleFormat.FourDecimalDigits);
                     continue;
                 }
 
-                this.m_GridHelper.SetupRegularGridColumn(col, DoubleFormat.Abs);
+                this.m_GridHelper.SetupRegularGridColumn(col, DoubleFormat.Default);
 
             }
         }

@@ -10,6 +10,7 @@ using EvtaTro.Tools.Common.UI.Helpers;
 using EvtaTro.Tools.StrategyOptimizer.Model.Calculations.Strategies;
 using EvtaTro.Tools.StrategyOptimizer.Model.Data;
 using EvtaTro.Tools.StrategyOptimizer.View.Data;
+using FormatHelper = EvtaTro.Tools.Common.UI.DevEx.Helpers.FormatHelper;
 
 namespace EvtaTro.Tools.StrategyOptimizer.UI.DevEx.Controls
 {
@@ -93,13 +94,13 @@ namespace EvtaTro.Tools.StrategyOptimizer.UI.DevEx.Controls
                 // throws here and the exception is logged. The column setup that follows is then
                 // skipped.
                 m_GridHelper.FormatColCaption(gridColumnQty, languageService.GetString("col.quantity"));
-                m_GridHelper.SetupRegularGridColumn(gridColumnQty, DoubleFormat.Double);
+                m_GridHelper.SetupRegularGridColumn(gridColumnQty, DoubleFormat.Default);
                 m_GridHelper.FormatColCaption(gridColumnStrategy, languageService.GetString("label.strategy.titlecase"));
-                m_GridHelper.SetupRegularGridColumn(gridColumnStrategy, DoubleFormat.Double);
+                m_GridHelper.SetupRegularGridColumn(gridColumnStrategy, DoubleFormat.Default);
                 m_GridHelper.FormatColCaption(gridColumnStrike, languageService.GetString("label.strike.or.strikes.titlecase"));
-                m_GridHelper.SetupRegularGridColumn(gridColumnStrike, DoubleFormat.Volatility);
+                m_GridHelper.SetupRegularGridColumn(gridColumnStrike, DoubleFormat.TwoDecimalDigits);
                 m_GridHelper.FormatColCaption(gridColumnEntry, languageService.GetString("label.entry.titlecase"));
-                m_GridHelper.SetupRegularGridColumn(gridColumnEntry, DoubleFormat.Volatility);
+                m_GridHelper.SetupRegularGridColumn(gridColumnEntry, DoubleFormat.TwoDecimalDigits);
                 m_GridHelper.FormatColCaption(gridColumnEntryCurrency, languageService.GetString("label.usd.entry.titlecase"));
                 m_GridHelper.SetupRegularGridColumn(gridColumnEntryCurrency, DoubleFormat.Integer);
                 m_GridHelper.FormatColCaption(gridColumnRoR, languageService.GetString("label.percent.ror.abbr.titlecase"));
@@ -109,9 +110,9 @@ namespace EvtaTro.Tools.StrategyOptimizer.UI.DevEx.Controls
                 m_GridHelper.FormatColCaption(gridColumnExitCurrency, languageService.GetString("label.usd.exit.titlecase"));
                 m_GridHelper.SetupRegularGridColumn(gridColumnExitCurrency, DoubleFormat.Integer);
                 m_GridHelper.FormatColCaption(gridColumnExit, languageService.GetString("label.exit.titlecase"));
-                m_GridHelper.SetupRegularGridColumn(gridColumnExit, DoubleFormat.PipsExtended);
+                m_GridHelper.SetupRegularGridColumn(gridColumnExit, DoubleFormat.FiveDecimalDigits);
                 m_GridHelper.FormatColCaption(gridColumnPL, languageService.GetString("label.profit.and.loss.abbr.titlecase"));
-                m_GridHelper.SetupRegularGridColumn(gridColumnPL, DoubleFormat.Volatility);
+                m_GridHelper.SetupRegularGridColumn(gridColumnPL, DoubleFormat.TwoDecimalDigits);
                 m_GridHelper.FormatColCaption(gridColumnPLCurrency, languageService.GetString("label.usd.profit.and.loss.abbr.titlecase"));
                 m_GridHelper.SetupRegularGridColumn(gridColumnPLCurrency, DoubleFormat.Integer);
                 m_GridHelper.FormatColCaption(gridColumnRiskCurrency, languageService.GetString("label.usd.risk.titlecase"));

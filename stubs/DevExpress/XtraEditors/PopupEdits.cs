@@ -207,7 +207,7 @@ namespace DevExpress.XtraEditors
     /// <summary>Radio buttons for Properties.Items laid out in Columns; EditValue is the chosen item's Value.</summary>
     public class RadioGroup : BaseEdit
     {
-        bool building;
+        bool building, settingIndex;
         int lastIndex = -1;
         public event EventHandler SelectedIndexChanged;
         public RadioGroup() { Size = new Size(100, 96); }
@@ -215,7 +215,18 @@ namespace DevExpress.XtraEditors
         public override string EditorTypeName => "RadioGroup";
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
         public new RepositoryItemRadioGroup Properties => (RepositoryItemRadioGroup)base.Properties;
-        public int SelectedIndex { get => Properties.Items.GetItemIndexByValue(EditValue); set => EditValue = value >= 0 && value < Properties.Items.Count ? Properties.Items[value].Value : null; }
+        // The index is kept apart from EditValue, as the vendor's is: items may share one Value (null when only a description is given).
+        public int SelectedIndex
+        {
+            get => lastIndex >= 0 && lastIndex < Properties.Items.Count && Equals(Properties.Items[lastIndex].Value, EditValue) ? lastIndex : Properties.Items.GetItemIndexByValue(EditValue);
+            set
+            {
+                int i = value >= 0 && value < Properties.Items.Count ? value : -1;
+                settingIndex = true;
+                try { EditValue = i >= 0 ? Properties.Items[i].Value : null; } finally { settingIndex = false; }
+                if (i != lastIndex) { lastIndex = i; RefreshText(); SelectedIndexChanged?.Invoke(this, EventArgs.Empty); }
+            }
+        }
         protected override void RefreshText()
         {
             int i = SelectedIndex;
@@ -225,7 +236,8 @@ namespace DevExpress.XtraEditors
         protected override void OnEditValueChanged()
         {
             base.OnEditValueChanged();
-            int i = SelectedIndex;
+            if (settingIndex) return;
+            int i = Properties.Items.GetItemIndexByValue(EditValue);
             if (i != lastIndex) { lastIndex = i; SelectedIndexChanged?.Invoke(this, EventArgs.Empty); }
         }
         protected override void OnPropertiesChanged()
