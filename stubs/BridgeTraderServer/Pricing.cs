@@ -24,9 +24,10 @@ namespace BridgeTraderServer
             return x >= 0 ? p : 1 - p;
         }
 
-        /// <summary>Days of a tenor such as 1D, 2W, 3M, 1Y.</summary>
+        /// <summary>Days of a tenor such as 1D, 2W, 3M, 1Y; a fixed-expiry name (1MF) as its tenor.</summary>
         public static double TenorDays(string tenor)
         {
+            tenor = tenor?.TrimEnd('F', 'f');
             if (string.IsNullOrEmpty(tenor) || !int.TryParse(tenor.Substring(0, tenor.Length - 1), out var n)) return 30;
             switch (char.ToUpperInvariant(tenor[tenor.Length - 1]))
             {

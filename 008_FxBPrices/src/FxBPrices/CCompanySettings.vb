@@ -132,10 +132,14 @@ Partial Public Class CCompanySettings
                 End SyncLock
                 If x Is Nothing = False Then
                     ' The XML round trip gives an independent copy, so the retargeted date and
-                    ' flag below never touch the stored entry.
+                    ' flag below never touch the stored entry; the values its XML does not carry
+                    ' (volatility, rates, strike increment...) are copied over.
                     Dim tmp As String = x.ExportXml()
                     r = New CPricesSettings(mCompanyPrices, mCalendar)
                     r.ImportXml(tmp)
+                    For Each t As SettingValueTypes In [Enum].GetValues(GetType(SettingValueTypes))
+                        If r.SettingsData(t) = 0 Then r.SettingsData(t) = x.SettingsData(t)
+                    Next
                     r.ExpirationDate = ExpiryDate.Date + CType(x, CPricesSettings)(ExpiryDate.Date)
                     ' The value 2 marks this as a synthesized entry. Month and "_d" lookups only
                     ' accept entries where this setting is 0, so the copy is never picked there.

@@ -385,6 +385,8 @@ Partial Public Class COptionQuote
     Public Function IRUsed(ByVal priceType As PriceValueTypes) As InterestRates
         'end user value
         Dim s_accountdata As accountOptionDataCache
+        ' The level of the type (the mid one too) is built before it is read.
+        ResolvePrice(priceType, False, True)
         s_accountdata = Me.GetAccountCache(priceType)
 
         If Not s_accountdata Is Nothing Then

@@ -11,9 +11,11 @@ Friend Class FxBPricesTestRemote
 
     Private ReadOnly _calendar As IFXCalendar
     Private ReadOnly _symbols As ISymbolCollection
+    Private ReadOnly _link As IBridgeTrader
 
-    Public Sub New(calendar As IFXCalendar, symbolsXml As String)
+    Public Sub New(calendar As IFXCalendar, symbolsXml As String, Optional link As IBridgeTrader = Nothing)
         _calendar = calendar
+        _link = link
         _symbols = New CSymbolCollection
         _symbols.ImportXML(symbolsXml)
     End Sub
@@ -33,7 +35,7 @@ Friend Class FxBPricesTestRemote
     End Property
     Public ReadOnly Property BridgeTraderLink As IBridgeTrader Implements IFxBPricesRemote2.BridgeTraderLink
         Get
-            Return Nothing
+            Return _link
         End Get
     End Property
 
@@ -82,5 +84,29 @@ Friend Class FxBPricesTestRemote
     End Function
     Public Function GetOptionQuoteRange(symbol As String, expiry As Date, optionType As fxbOptionType) As IOptionQuoteRange Implements IFxBPricesRemote2.GetOptionQuoteRange
         Throw New NotSupportedException()
+    End Function
+End Class
+
+''' <summary>An interface answered by one function of the member name and arguments; else a default, or a fake for an interface.</summary>
+Friend Class Fake
+    Inherits System.Runtime.Remoting.Proxies.RealProxy
+
+    Private ReadOnly _answer As Func(Of String, Object(), Object)
+
+    Private Sub New(type As Type, answer As Func(Of String, Object(), Object))
+        MyBase.New(type)
+        _answer = answer
+    End Sub
+
+    Public Shared Function [Of](Of T)(answer As Func(Of String, Object(), Object)) As T
+        Return CType(New Fake(GetType(T), answer).GetTransparentProxy(), T)
+    End Function
+
+    Public Overrides Function Invoke(msg As System.Runtime.Remoting.Messaging.IMessage) As System.Runtime.Remoting.Messaging.IMessage
+        Dim c = CType(msg, System.Runtime.Remoting.Messaging.IMethodCallMessage)
+        Dim type As Type = CType(c.MethodBase, Reflection.MethodInfo).ReturnType
+        Dim r As Object = If(_answer(c.MethodName, c.Args), If(type.IsInterface, New Fake(type, _answer).GetTransparentProxy(),
+            If(type.IsValueType AndAlso type IsNot GetType(Void), Activator.CreateInstance(type), Nothing)))
+        Return New System.Runtime.Remoting.Messaging.ReturnMessage(r, Nothing, 0, c.LogicalCallContext, c)
     End Function
 End Class

@@ -1,3 +1,4 @@
+Imports BridgeTraderInterfaces
 Imports FxBPrices
 Imports FxBPricesInterfaces
 Imports Xunit
@@ -85,5 +86,27 @@ Public Class OptionPricingTests
     Public Sub AFixedExpiryTenorTheSettingsDoNotNameIsLookedUpByItsDate()
         ' The tools ask for "1MF" (OptionQuoteHelper.GetATMStrike): with no entry of that name the calendar dates it a month on.
         Assert.Equal(#1/22/2027#, _prices.Settings.PricesSettings("1MF", ValueDate).ExpirationDate.Date)
+    End Sub
+
+    <Fact>
+    Public Sub AnExpiryBetweenTwoTenorsPricesWithVolatilityAndRatesBetweenTheirs()
+        ' The bridge's configuration gives option prices from settings model 0 (feed 0) alone.
+        Dim link As IBridgeTrader = Fake.Of(Of IBridgeTrader)(Function(name, a) If(name = "get_UserID", "1001", If(name = "LiquidityProviders", New Hashtable(),
+            If(name = "GetConfigurationArrayList", New ArrayList(If(CStr(a(2)) = "MarketPrices", {"0"}, New String() {})), If(name.StartsWith("GetConfiguration"), a(4), Nothing)))))
+        Dim prices As ICompanyPrices = New CCompanyPrices(New FxBPricesTestRemote(New CFXCalendar(False, IO.Path.GetTempPath()), SymbolsXml, link))
+        Dim entry = Function(expiry As String, tenor As String, vol As Double, rd As Double, rf As Double) String.Format(System.Globalization.CultureInfo.InvariantCulture,
+            "<PricesSettingsEntry ExpirationDate=""{0}T00:00:00"" EntryDate=""2026-12-22T00:00:00"" VolatilityPercent=""{2}"" DOM_INTEREST=""{3}"" FOR_INTEREST=""{4}"" " &
+            "MinimumSpread=""0.0004"" SvtModel=""0"" Enabled=""1""><PS Tenor=""{1}""/></PricesSettingsEntry>", expiry, tenor, vol, rd, rf)
+        prices.ImportXml("<CompanyPrices><Price Symbol=""EURUSD"" Bid=""1.0999"" Offer=""1.1001""/><CompanySettings><SettingsModel Symbol=""EURUSD"">" &
+            entry("2027-01-22", "1M", 0.08, 0.02, 0.01) & entry("2027-03-22", "3M", 0.12, 0.04, 0.03) & "</SettingsModel></CompanySettings></CompanyPrices>")
+        Dim q As IOptionQuote = New COptionQuote(prices, Nothing)
+        q.ExpirationDate = #2/22/2027#
+        q.OptionType = fxbOptionType.Call
+        q.StrikePrice = Strike
+        Assert.Equal(PriceDataStatus.Active, q.Status())
+        Assert.InRange(q.OptionCalcData(OptionCalcValueTypes.Volatility), 0.081, 0.119)
+        Dim rates As COptionQuote.InterestRates = CType(q, COptionQuote).IRUsed(PriceValueTypes.Mid)
+        Assert.InRange(rates.Domestic, 0.021, 0.039)
+        Assert.InRange(rates.Foreign, 0.011, 0.029)
     End Sub
 End Class
