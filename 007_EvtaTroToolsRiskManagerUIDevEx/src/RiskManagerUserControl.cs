@@ -16,7 +16,6 @@ namespace EvtaTro.Tools.RiskManager.UI.DevEx
     using EvtaTro.Tools.Common.UI.DevEx.Controls.Settings;
     using EvtaTro.Tools.Common.UI.DevEx.Helpers;
     using EvtaTro.Tools.Common.UI.Helpers;
-    using EvtaTro.Tools.Common.UI.Messages;
     using EvtaTro.Tools.Common.Utils;
     using EvtaTro.Tools.Common.ViewModel;
     using EvtaTro.Tools.RiskManager.Model.Calculations.Data;
@@ -842,7 +841,7 @@ namespace EvtaTro.Tools.RiskManager.UI.DevEx
         {
             // The button shows the Greek capital sigma (U+03A3).
             btnSigma.Text = char.ConvertFromUtf32(0x03A3);
-            cboSymbol.SetupLookUpEdit(m_ViewModel.HeaderSymbols, m_ViewModel.SelectedHeaderSymbol);
+            cboSymbol.SetupLookUpEdit(m_ViewModel.HeaderSymbols, m_ViewModel.SelectedHeaderSymbol, null);
             txtLast.Enabled = m_ViewModel.Layout.TextBoxHeaderLastEnabled;
             UpdateLastText();
         }
@@ -1129,7 +1128,7 @@ namespace EvtaTro.Tools.RiskManager.UI.DevEx
                 if (m_ViewModel.SymbolRepository != null)
                 {
                     m_ViewModel.SymbolRepository.UpdateSymbolRepositoryLocalization(LanguageService);
-                    cboSymbol.SetupLookUpEdit(m_ViewModel.HeaderSymbols, m_ViewModel.SelectedHeaderSymbol);
+                    cboSymbol.SetupLookUpEdit(m_ViewModel.HeaderSymbols, m_ViewModel.SelectedHeaderSymbol, cboSymbol_EditValueChanged);
                 }
             }
         }

@@ -497,9 +497,9 @@ namespace EvtaTro.Tools.MarginCalculator.UI.DevEx
                     SetupLast();
                     break;
                 case "Margin":
-                    // The margin display always uses the ExtraLarge format, independent of
+                    // The margin display always uses the thousand-separator format, independent of
                     // DoubleFormat.
-                    memMargin.Text = FormatHelper.FormatDouble(m_ViewModel.Margin, Common.UI.Data.DoubleFormat.ExtraLarge);
+                    memMargin.Text = FormatHelper.FormatDouble(m_ViewModel.Margin, Common.UI.Data.DoubleFormat.ThousandSeparator);
                     break;
             }
         }

@@ -3,10 +3,10 @@ Option Infer On
 
 
 Imports ProTrader.Base
-Imports ProTrader.Models
+Imports Models
 Imports PTStrings
-Imports PTModels.Events
-Imports PTModels.Control.AccountPanel
+Imports Models.Events
+Imports Models.Control.AccountPanel
 Imports PTPresentation.ViewModels
 Imports PTPresentation.Logic
 Imports PTPresentation.Constants
@@ -16,12 +16,12 @@ Imports ProTrader.Strings
 Imports System.Windows.Forms
 Imports ProTrader.Data
 
-Partial Public Class PTTicketAccountsManager : Inherits PTAccountsManagerBase(Of PTListItem(Of String))
+Partial Public Class PTTicketAccountsManager : Inherits Utilities.PTAccountsManagerBase(Of PTListItem(Of String))
 
 #Region "Fields"
 
     Private tktViewModel As TicketViewModel
-    Protected formOrderTicketView As PTFormOrderTicketView
+    Protected formOrderTicketView As Forms.PTFormOrderTicketView
 
 #End Region
 
@@ -30,6 +30,14 @@ Partial Public Class PTTicketAccountsManager : Inherits PTAccountsManagerBase(Of
     Public Event AccountPanelUpdated As EventHandler
 
 #End Region
+
+    Public Sub New(ByVal viewModel As TicketViewModel, ByVal form As Forms.PTFormOrderTicketView)
+        MyBase.New(viewModel.AccountsSelector, form)
+        tktViewModel = viewModel
+        formOrderTicketView = form
+        AddHandler viewModel.AccountsSelector.OfficeSelectionChanged, AddressOf OnOfficeSelectionChanged
+        AddHandler viewModel.AccountsSelector.PersonNumberSelectionChanged, AddressOf OnPersonNumberSelectionChanged
+    End Sub
 
 #Region "Execution Methods"
 

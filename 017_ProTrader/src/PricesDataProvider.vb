@@ -191,7 +191,7 @@ Public Class PricesDataProvider
 
     Private Shared Function AreLocalSettingsDifferent(key As OptionQuoteRowKey, value As Base.PTOptionQuoteRow) As Boolean
         ' If this lookup yields Nothing, the row is treated as stale and removed.
-        Return AreLocalSettingsDifferent(Models.Application.ApplicationModel.MibevanRemoteCurrent.CompanyPrices(key.Symbol), key.Tenor, value)
+        Return AreLocalSettingsDifferent(Models.Application.ApplicationModel.FxbRemoteCurrent.CompanyPrices(key.Symbol), key.Tenor, value)
     End Function
 
 
@@ -258,12 +258,12 @@ Public Class PricesDataProvider
     ''' <summary>
     ''' Gets an Option Quote Range from the Option Quote Range collection. 
     ''' </summary>
-    ''' <param name="optionType">Must be a mibevanOptionType.Put, mibevanOptionType.Call, or mibevanOptionType.Straddle value.</param>
+    ''' <param name="optionType">Must be a fxbOptionType.Put, fxbOptionType.Call, or fxbOptionType.Straddle value.</param>
     ''' <param name="tenor"></param>
     ''' <param name="validCompanyPrice">Must be a valid ICompanyPrice object belonging to the current mibevanRemote collection.</param>
     ''' <returns>Returns an option quote range that can be subscribed and will receive updates when new prices arrive.</returns>
     ''' <remarks></remarks>
-    Public Shared Function CurrentOptionQuoteRange(optionType As MibeVanPricesInterfaces.mibevanOptionType, tenor As String, ByRef validCompanyPrice As MibeVanPricesInterfaces.ICompanyPrices) As MibeVanPricesInterfaces.IOptionQuoteRange
+    Public Shared Function CurrentOptionQuoteRange(optionType As fxbOptionType, tenor As String, ByRef validCompanyPrice As MibeVanPricesInterfaces.ICompanyPrices) As MibeVanPricesInterfaces.IOptionQuoteRange
 
         If (validCompanyPrice Is Nothing) Then Return Nothing
 
@@ -309,10 +309,10 @@ Public Class PricesDataProvider
                 Dim currentOptionQuoteRow As Base.PTOptionQuoteRow = CurrentPTOptionQuoteRow(tenor, validCompanyPrice)
                 If currentOptionQuoteRow Is Nothing Then Return Nothing
 
-                If optionType = mibevanOptionType.Straddle Then
-                    requestOptionQuoteRange = currentOptionQuoteRow.newUpdatedOptionQuoteRange(mibevanOptionType.Straddle, False, ProTrader.Main.Main.ptApplication.GetServerTime)
+                If optionType = fxbOptionType.Straddle Then
+                    requestOptionQuoteRange = currentOptionQuoteRow.newUpdatedOptionQuoteRange(fxbOptionType.Straddle, False, ProTrader.Main.Main.ptApplication.GetServerTime)
                 Else
-                    requestOptionQuoteRange = currentOptionQuoteRow.newUpdatedOptionQuoteRange(mibevanOptionType.Put, False, ProTrader.Main.Main.ptApplication.GetServerTime)
+                    requestOptionQuoteRange = currentOptionQuoteRow.newUpdatedOptionQuoteRange(fxbOptionType.Put, False, ProTrader.Main.Main.ptApplication.GetServerTime)
                 End If
 
                 optionQuoteRangeCollection(requestKey) = requestOptionQuoteRange
@@ -367,9 +367,9 @@ Public Class PricesDataProvider
 
         Public ReadOnly Tenor,
             Symbol As String,
-            OptionType As MibeVanPricesInterfaces.mibevanOptionType
+            OptionType As fxbOptionType
 
-        Public Sub New(tenor As String, symbol As String, optionType As MibeVanPricesInterfaces.mibevanOptionType)
+        Public Sub New(tenor As String, symbol As String, optionType As fxbOptionType)
             Me.Tenor = tenor
             Me.Symbol = symbol
             Me.OptionType = optionType

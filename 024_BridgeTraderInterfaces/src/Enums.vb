@@ -10,8 +10,8 @@ Namespace BridgeTraderInterfaces
     End Enum
     Public Enum BridgeTraderTimeInForce
         Unknown = -1 : NotSet = -1 : NA = -1 : None = -1 : btlOrderTIFNone = -1
-        Day = 0 : BTTIF_DAY = 0 : BT_TIME_IN_FORCE_Day = 0 : tifDay = 0 : Market = 0 : ExerciseMarket = 0
-        Good = 1 : GTC = 1 : GTCTimeInForce = 1 : GoodTilCancel = 1 : GoodTillCancel = 1 : GoodUntilCancel = 1 : btGTC = 1 : tifGTC = 1 : tifGoodUntilCancel = 1 : BridgeTraderGoodTillCanceled = 1
+        Day = 0 : BTTIF_DAY = 0 : BT_TIME_IN_FORCE_Day = 0 : tifDay = 0 : Market = 0 : ExerciseMarket = 0 : GoodTillCancel = 0
+        Good = 1 : GTC = 1 : GTCTimeInForce = 1 : GoodTilCancel = 1 : GoodUntilCancel = 1 : btGTC = 1 : tifGTC = 1 : tifGoodUntilCancel = 1 : BridgeTraderGoodTillCanceled = 1
         ImmediateOrCancel = 2 : EndOfDay = 2 : tifGoodDay = 2 : GFD = 2 : GoodForDay = 2 : GoodForSession = 2 : DayTimeInForce = 2 : BridgeTraderDayOrder = 2
         FillOrKill = 3 : GoodToWeek = 3 : tifGoodWeek = 3 : GoodTillDate = 3
     End Enum

@@ -30,7 +30,6 @@ using EvtaTro.Tools.Common.Services.Language;
 
 using GridHelper = EvtaTro.Tools.Common.UI.DevEx.Helpers.GridHelper;
 using FormatHelper = EvtaTro.Tools.Common.UI.Helpers.FormatHelper;
-using EvtaTro.Tools.Common.UI.DevEx.Data;
 
 namespace EvtaTro.Tools.RiskManager.UI.DevEx.Controls
 {
@@ -227,7 +226,7 @@ namespace EvtaTro.Tools.RiskManager.UI.DevEx.Controls
                 // the provider's array untouched.
                 if ( this is EditableRiskManagerGrid && dataSource is LookUpEditItem<Types>[] )
                 {
-                    dataSource = ((LookUpEditItem<Types>[])dataSource).Where( t => t.Value != Types.Spot ).ToList();
+                    dataSource = ((LookUpEditItem<Types>[])dataSource).Where( t => t.Value != Types.FORWARD ).ToList();
                 }
 
                 edit.DisplayMember = displayMember;
@@ -477,7 +476,7 @@ namespace EvtaTro.Tools.RiskManager.UI.DevEx.Controls
                             case Types.Put:
                                 item.DisplayText = this.LanguageService.GetString("lbl.order.type.put");
                                 break;
-                            case Types.Spot:
+                            case Types.FORWARD:
                                 item.DisplayText = this.LanguageService.GetString("lbl.order.type.forward");
                                 break;
                         }

@@ -2,7 +2,7 @@ Imports System.Text
 Imports System.IO
 Imports System.Net
 Imports System.Threading
-Imports ProTrader.Models.Application
+Imports Models.Application
 Imports ProTrader.Main
 Imports System.Runtime.CompilerServices
 
@@ -87,7 +87,7 @@ Public Class PTInternet
         Dim exp As Exception = Nothing
 
         Try
-            dateTime1 = ptApplication.GetServerTime()
+            dateTime1 = Main.ptApplication.GetServerTime()
             str = "[URL] "
             If strURL.IndexOf("/servlets") > 1 Then
                 ' The offset 10 is the length of "/servlets/", so only the servlet name is kept
@@ -152,7 +152,7 @@ Public Class PTInternet
             ' session", ignoring case.
             If Not returnString Is Nothing Then
                 If returnString.Length >= 15 AndAlso returnString.Substring(0, 15).ToLower() = "invalid session" Then
-                    ptApplication.RaiseOnInvalidSession()
+                    Main.ptApplication.RaiseOnInvalidSession()
                 End If
             End If
 
@@ -162,7 +162,7 @@ Public Class PTInternet
 
         End Try
 
-        dateTime2 = ptApplication.GetServerTime()
+        dateTime2 = Main.ptApplication.GetServerTime()
         ' Log line example: "[URL] ProTraderUpdateRoute (523b, 140ms)".
         str = str & " (" & Len(returnString) & "b, " & dateTime2.Subtract(dateTime1).TotalMilliseconds & "ms)"
         ApplicationModel.Logger.WriteToLog(str, EvtaTro.ProTrader.Model.Interfaces.LoggerConstants.LogLevel.webReq)
@@ -355,7 +355,7 @@ Public Class PTMouseHook
 
     Private Sub PTMouseHook_OnInvoke(ByVal Type As PTWindowsHook.PTHookType, ByVal wParam As System.IntPtr, ByVal lParam As System.IntPtr)
 
-        If Type = Base.PTWindowsHook.PTHookType.WH_GETMESSAGE Then
+        If Type = Base.PTWindowsHook.PTHookType.WH_MOUSE Then
 
             Select Case wParam.ToInt32()
                 Case PTMouseEvents.WM_LBUTTONDOWN, PTMouseEvents.WM_NCLBUTTONDOWN

@@ -4,9 +4,9 @@ Imports Microsoft.Web.WebView2.WinForms
 Imports ProTrader.config
 Imports ProTrader.Forms
 Imports System.IO
-Imports ProTrader.Models
-Imports ProTrader.Models.Application
-Imports ProTrader.Models.Application.ApplicationModel
+Imports Models
+Imports Models.Application
+Imports Models.Application.ApplicationModel
 Imports FxBPrices
 Imports EvtaTro.ProTrader.Model.Interfaces
 Imports System.Threading
@@ -52,7 +52,7 @@ Namespace Base
         Private m_hashSubscribeTimes As New Hashtable
 
 
-        Private mStrings As Strings.PTStrings = Main.Strings
+        Private mStrings As PTStrings = Main.Strings
 
         Private mPriceThread As Thread
         Private mPriceThreadMethod As ThreadStart
@@ -103,7 +103,7 @@ Namespace Base
         Private m_objBridgeTrader As BridgeTraderInterfaces.IBridgeTrader
         Private m_calendar As FxBPricesInterfaces.IFXCalendar 'calendar for application (an ugly but unavoidable hack)
         '----------------------------------------------------------------
-        Private mCurrentCulture As Globalization.CultureInfo
+        Private mCurrentCulture As System.Globalization.CultureInfo
         Public supportedCultures As New ArrayList
         Private mCurrentSupportedCulture As String
         '----------------------------------------------------------------
@@ -539,7 +539,7 @@ Namespace Base
         ''' <value></value>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        Public ReadOnly Property CurrentPTPCulture() As Globalization.CultureInfo
+        Public ReadOnly Property CurrentPTPCulture() As System.Globalization.CultureInfo
             Get
                 Return mCurrentCulture
             End Get
@@ -1786,7 +1786,7 @@ Namespace Base
         Private Sub Debug_CheckPriceObjects()
             If m_arrSymCompany.Count Then
                 For Each sym As PTListItem(Of String) In m_arrSymCompany
-                    ApplicationModel.FxbRemoteCurrent.CompanyPrices(sym.value)
+                    Dim prices As ICompanyPrices = ApplicationModel.FxbRemoteCurrent.CompanyPrices(sym.value)
                 Next
             End If
         End Sub
@@ -1819,7 +1819,7 @@ Namespace Base
                 Logger.WriteToLog("Updating culture (" & mCurrentCulture.ToString & ")", LoggerConstants.LogLevel.DEBUG_LEVEL)
                 ' Sets the default UI culture for the AppDomain's threads, not only the current
                 ' one. Reports are refetched only while a user is logged in.
-                Globalization.CultureInfo.DefaultThreadCurrentUICulture = mCurrentCulture
+                System.Globalization.CultureInfo.DefaultThreadCurrentUICulture = mCurrentCulture
                 UpdateBTLocale()
                 If Not String.IsNullOrEmpty(Me.bridgeTrader.UserID) Then
                     reportsInfo.FetchReports()
@@ -1857,7 +1857,7 @@ Namespace Base
             bridgeTrader.SetLocale(Me.LanguageCode(), Me.CountryCode())
         End Sub
 
-        Public Sub SetCulture(ByRef culture As Globalization.CultureInfo, supportedCultureName As String)
+        Public Sub SetCulture(ByRef culture As System.Globalization.CultureInfo, supportedCultureName As String)
             mCurrentCulture = culture
             mCurrentSupportedCulture = supportedCultureName
             UpdateCurrentCulture()
@@ -1961,7 +1961,7 @@ Namespace Base
             Dim tmpList As ICompanySettings = compPrices.ConfiguredTenors()
             Dim newList As New List(Of PTListItem(Of Application.ExpiryDisplay))
             For Each time As IPricesSettings In tmpList
-                Dim expiry As New ProTrader.Models.Application.ExpiryDisplay
+                Dim expiry As New Models.Application.ExpiryDisplay
                 expiry.tenor = time.Tenor()
                 expiry.expiryDate = time.ExpirationDate()
                 expiry.expiryDateString = Utilities.Conversion.DateTimeToStr(expiry.expiryDate, Main.Strings.GetValue("other.format.option.sheet.date.pattern"))

@@ -34,7 +34,7 @@ Namespace Base
                     ' Fractional calendar days from server time to the settings expiry, e.g. 1.5
                     ' for a day and a half. Stays 0 when there is no application or when
                     ' Initialize found no settings.
-                    r = FxbRemoteCurrent.Calendar.CalendarDaysFractional(mApplication.GetServerTime, mPriceSettings.ExpirationDate, "", "")
+                    r = ApplicationModel.FxbRemoteCurrent.Calendar.CalendarDaysFractional(mApplication.GetServerTime, mPriceSettings.ExpirationDate, "", "")
                 End If
                 Return r
             End Get
@@ -213,15 +213,15 @@ Namespace Base
                 ' A tenor that parses as a date is used directly as the expiry; otherwise it is
                 ' passed on as a tenor.
                 If IsDate(mTenor) Then
-                    r = FxbRemoteCurrent.GetOptionQuoteRange(mCompanyPrices.Prices.Symbol, CDate(mTenor), optType)
+                    r = ApplicationModel.FxbRemoteCurrent.GetOptionQuoteRange(mCompanyPrices.Prices.Symbol, CDate(mTenor), optType)
                 Else
-                    r = FxbRemoteCurrent.GetOptionQuoteRange(mCompanyPrices.Prices.Symbol, mTenor, optType)
+                    r = ApplicationModel.FxbRemoteCurrent.GetOptionQuoteRange(mCompanyPrices.Prices.Symbol, mTenor, optType)
                 End If
             Else
                 ' Historical ranges always resolve the expiry through the first settings model at
                 ' the history date, even when the tenor is itself a date.
                 Dim Touch As Date = mCompanyPrices.SettingsModels(0).PricesSettings(mTenor, DateHistory).ExpirationDate
-                r = FxbRemoteCurrent.GetHistoryOptionQuoteRange(mCompanyPrices.Prices.Symbol, Touch, optType, DateHistory)
+                r = ApplicationModel.FxbRemoteCurrent.GetHistoryOptionQuoteRange(mCompanyPrices.Prices.Symbol, Touch, optType, DateHistory)
             End If
             ' Ranges are cached for 500 ms.
             r.CacheTimeout_ms = 500
@@ -266,12 +266,12 @@ Namespace Base
             Dim r As IOptionQuote
 
             If Not Historical Then 'New
-                r = FxbRemoteCurrent.GetOptionQuote(mCompanyPrices.Prices.Symbol, expirationDate, optType, strike, strategy, barrier)
+                r = ApplicationModel.FxbRemoteCurrent.GetOptionQuote(mCompanyPrices.Prices.Symbol, expirationDate, optType, strike, strategy, barrier)
                 ' Live quotes get the requested expiry stamped back on them, so ExpDate reports
                 ' it. Historical quotes keep whatever the history call set.
                 r.ExpirationDate = expirationDate
             Else
-                r = FxbRemoteCurrent.GetHistoryOptionQuote(mCompanyPrices.Prices.Symbol, expirationDate, optType, strike, DateHistory, strategy, barrier)
+                r = ApplicationModel.FxbRemoteCurrent.GetHistoryOptionQuote(mCompanyPrices.Prices.Symbol, expirationDate, optType, strike, DateHistory, strategy, barrier)
             End If
 
             ' Quotes are cached for 500 ms.

@@ -126,6 +126,10 @@ Public Class PTOrder
         asUnknownResult = 77
         asTradingDisabled = 85
         asInvalidProductRoute = 95
+        SUCCESS = asSuccess
+        ErrorTradingIsDisabled = asTradingDisabled : STS_CURRENT_FUNCTIONALITY_DISABLED = asTradingDisabled
+        failed_price_change_alert = asInvalidPrice : LimitInvalidBothBuyAndSell = asInvalidPrice
+        MaxAccountsForAccountGroupHit = 96
 
 
     End Enum
@@ -481,7 +485,7 @@ Public Class PTOrder
 
 
 #Region "Translate Enum to human readable string."
-    Public Shared Function ResultToString(myResult As PTActivitySuccessEnum, strings As ProTrader.Strings.PTStrings) As String
+    Public Shared Function ResultToString(myResult As PTActivitySuccessEnum, strings As PTStrings) As String
         '     PTCL-170, should call PTString
 
         Select Case myResult

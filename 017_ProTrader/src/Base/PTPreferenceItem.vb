@@ -1,5 +1,5 @@
 Imports PTStrings
-Imports ProTrader.Models.Application
+Imports Models.Application
 Imports ProTrader.Forms
 
 

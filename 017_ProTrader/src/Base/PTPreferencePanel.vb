@@ -11,7 +11,7 @@ Public Class PTPreferencePanel
     ''' The bound of 5 gives six slots, 0 to 5; only slots 0 to 4 are laid out.
     ''' </summary>
     Public columns(5) As PTPreferencePanelColumn
-    Public Strings As ProTrader.Strings.PTStrings = Main.Strings
+    Public Strings As PTStrings = Main.Strings
     Public toolTip As ToolTip
     Public thereAreControls As Boolean
     Public Event OnSave As OnSaveEventHandler

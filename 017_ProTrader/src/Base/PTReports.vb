@@ -1,4 +1,4 @@
-Imports ProTrader.Models
+Imports Models
 Imports ProTrader.Interfaces
 Imports ProTrader.Utilities
 Imports ProTrader.Main
@@ -188,7 +188,7 @@ Namespace Base
         ''' </summary>
         Public Function GetCategory(ByVal categoryId As String) As PTReportCategory
             Dim category As PTReportCategory
-            For Each category In ptApplication.reportsInfo.categories
+            For Each category In Main.ptApplication.reportsInfo.categories
                 If category.id = categoryId Then
                     Return category
                 End If

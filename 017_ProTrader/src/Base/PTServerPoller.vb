@@ -1,4 +1,4 @@
-Imports ProTrader.Models.Application
+Imports Models.Application
 
 Namespace Base
     ''' <summary>

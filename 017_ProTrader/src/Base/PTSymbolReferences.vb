@@ -1,4 +1,4 @@
-Imports ProTrader.Models
+Imports Models
 
 Namespace Base
 

@@ -109,7 +109,7 @@ Namespace Controls
             End Set
         End Property
 
-        Public Property IsAccountOfficeComboBoxVisible() As Boolean
+        Public Property IsAccountOfficeComboBoxVisible() As Boolean Implements Models.Accounts.IAccountManagerDataProvider(Of String).IsAccountOfficeComboBoxVisible
             Get
                 Return cboOffices.Visible
             End Get
@@ -120,7 +120,7 @@ Namespace Controls
             End Set
         End Property
 
-        Public Property IsAccountOfficesComboBoxEnabled() As Boolean
+        Public Property IsAccountOfficesComboBoxEnabled() As Boolean Implements Models.Accounts.IAccountManagerDataProvider(Of String).IsAccountOfficesComboBoxEnabled
             Get
                 Return cboOffices.Enabled
             End Get
@@ -294,7 +294,7 @@ Namespace Controls
 
 #Region "Wrappers : Object access"
 
-        Public Property IgnorePersonComboText() As Boolean
+        Public Property IgnorePersonComboText() As Boolean Implements Models.Accounts.IAccountManagerDataProvider(Of String).IgnorePersonComboText
             Get
                 Return mIgnorePersonComboText
             End Get

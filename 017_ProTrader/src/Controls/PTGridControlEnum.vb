@@ -8,6 +8,7 @@ Public Enum ptGridColumnType
     RichEdit = 1
     ProductCombobox = 2
     NotShownInGrid = 3
+    NonDisplay = NotShownInGrid
     HigherLowerColorStyle = 4
     HigherLowerColorStyleAndLink = 5
     Link = 6

@@ -177,7 +177,7 @@ Namespace Controls
         ''' which drive colouring and formatting here. Get returns Nothing and Set does nothing when
         ''' there is no table or no such column.
         ''' </summary>
-        Default Public Property ColumnExtendedProperty(ByVal columnName As String, ByVal propertyName As String) As Object
+        Default Public Property Item(ByVal columnName As String, ByVal propertyName As String) As Object
             Get
                 Dim v As Object
                 If DataSourceDataTable IsNot Nothing Then
@@ -305,6 +305,24 @@ Namespace Controls
                 Return m_bands
             End Get
         End Property
+
+        ''' <summary>
+        ''' Rebuilds BandCollection from the band tree, keyed by each band's Tag (its caption path,
+        ''' such as "1col.bid"), and measures the band minimum widths again.
+        ''' </summary>
+        Protected Sub RefreshBandList()
+            m_bands.Clear()
+            AddToBandList(Bands)
+            setMinimumWidths()
+        End Sub
+
+        Private Sub AddToBandList(ByVal bnds As GridBandCollection)
+            For Each b As GridBand In bnds
+                Dim key As String = TryCast(b.Tag, String)
+                If Not String.IsNullOrEmpty(key) Then m_bands(key) = b
+                AddToBandList(b.Children)
+            Next
+        End Sub
 
 
 #Region "Menu Implementation"

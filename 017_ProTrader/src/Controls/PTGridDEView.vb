@@ -270,12 +270,143 @@ Public Class PTGridDEView
 
 #Region "ProtraderPlus - PTGridDEView - Band Handling"
     ''' <summary>
+    ''' Builds the bands, columns and header menu from the columns made by CreateDataColumn and binds
+    ''' the view to their table. A caption path such as Bid|Size gives band Bid with child band
+    ''' Size holding the column; each band's Tag is its path key (BidSize) and its Name the caption
+    ''' part, which UpdateLanguage localises. NotShownInGrid columns stay in the table only. Calling
+    ''' it again rebuilds the layout for the current columns.
+    ''' </summary>
+    Public Sub CreateLayout(ByVal dockStyle As System.Windows.Forms.DockStyle, Optional ByVal wordWrap As WordWrap = WordWrap.Default)
+        If GridControl Is Nothing Then Exit Sub
+        If GridControl.InvokeRequired Then
+            GridControl.Invoke(New dlgCreateLayout(AddressOf CreateLayout), dockStyle, wordWrap) : Exit Sub
+        End If
+        If m_dsUnderlying.Tables.Count = 0 Then m_dsUnderlying.Tables.Add()
+        Dim dtUnderlying As DataTable = m_dsUnderlying.Tables(0)
+
+        Me.BeginUpdate()
+        Try
+            Bands.Clear()
+            Columns.Clear()
+            HeaderContextMenu.MenuItems.Clear()
+            HeaderMenuItems.Clear()
+            Dim showFooter As Boolean = False
+            For Each dc As DataColumn In dtUnderlying.Columns
+                Dim bandKey As String = TryCast(dc.ExtendedProperties("bandDepthKey"), String)
+                If String.IsNullOrEmpty(bandKey) Then Continue For
+                Dim captions As String() = dc.Caption.Split("|"c)
+                Dim band As GridBand = LayoutBand(captions, wordWrap)
+
+                Dim col As New BandedGridColumn
+                col.Name = dc.ColumnName
+                col.FieldName = dc.ColumnName
+                col.Caption = dc.ColumnName
+                col.AppearanceCell.TextOptions.HAlignment = CType(dc.ExtendedProperties("hAlignment"), HorzAlignment)
+                col.AppearanceCell.TextOptions.WordWrap = wordWrap
+                col.AppearanceCell.Options.UseTextOptions = True
+                col.DisplayFormat.FormatType = CType(dc.ExtendedProperties("formatType"), FormatType)
+                col.DisplayFormat.FormatString = CStr(dc.ExtendedProperties("formatString"))
+                col.ColumnEdit = CellEditor(CType(dc.ExtendedProperties("cellType"), ptGridColumnType))
+                col.OptionsColumn.AllowEdit = col.ColumnEdit IsNot Nothing
+                band.Columns.Add(col)
+                col.Visible = True
+                If dc.ExtendedProperties("summaryInfo") IsNot Nothing Then showFooter = True
+
+                If Not HeaderMenuItems.ContainsKey(bandKey) Then
+                    ' The Tag lists the caption keys, so the item reads "Expiry > Bid" once localised.
+                    Dim menuItem As New System.Windows.Forms.MenuItem(dc.Caption.Replace("|", " > "), AddressOf MenuItemBandItem_Click)
+                    menuItem.Name = bandKey
+                    menuItem.Tag = String.Join(" ", captions)
+                    menuItem.Checked = True
+                    HeaderContextMenu.MenuItems.Add(menuItem)
+                    HeaderMenuItems(bandKey) = menuItem
+                End If
+            Next
+            OptionsView.ShowFooter = showFooter
+            RefreshBandList()
+        Finally
+            Me.EndUpdate()
+        End Try
+
+        ' The table events feed the up/down colouring and drop cached matches after a clear.
+        Dim previous As DataTable = DataSourceDataTable
+        If previous IsNot Nothing Then
+            RemoveHandler previous.ColumnChanging, AddressOf Table_ColumnChanging
+            RemoveHandler previous.TableCleared, AddressOf Table_TableCleared
+        End If
+        AddHandler dtUnderlying.ColumnChanging, AddressOf Table_ColumnChanging
+        AddHandler dtUnderlying.TableCleared, AddressOf Table_TableCleared
+        GridControl.DataSource = New BindingSource(dtUnderlying, "")
+        GridControl.Dock = dockStyle
+
+        UpdateLanguage()
+        CType(GridControl, PTGridDE).SetColumnAutoWidthBasedOnGridWidth()
+    End Sub
+
+    ''' <summary>
+    ''' Finds or adds the band for each caption level in turn and returns the innermost one.
+    ''' </summary>
+    Private Function LayoutBand(ByVal captions As String(), ByVal wordWrap As WordWrap) As GridBand
+        Dim level As GridBandCollection = Bands
+        Dim band As GridBand = Nothing
+        Dim key As String = ""
+        For Each caption As String In captions
+            key &= caption
+            band = Nothing
+            For Each b As GridBand In level
+                If CStr(b.Tag) = key Then band = b : Exit For
+            Next
+            If band Is Nothing Then
+                band = New GridBand
+                band.Name = caption
+                band.Caption = caption
+                band.Tag = key
+                band.AppearanceHeader.TextOptions.WordWrap = wordWrap
+                band.AppearanceHeader.Options.UseTextOptions = True
+                level.Add(band)
+            End If
+            level = band.Children
+        Next
+        Return band
+    End Function
+
+    ''' <summary>
+    ''' The in-place editor of each special cell type, made once per view; other cells show text
+    ''' only.
+    ''' </summary>
+    Private Function CellEditor(ByVal cellType As ptGridColumnType) As DevExpress.XtraEditors.Repository.RepositoryItem
+        Select Case cellType
+            Case ptGridColumnType.RichEdit
+                If ptGridRichEdit Is Nothing Then ptGridRichEdit = New DevExpress.XtraEditors.Repository.RepositoryItemRichTextEdit
+                Return ptGridRichEdit
+            Case ptGridColumnType.ProductCombobox
+                If ptGridSymbolCombo Is Nothing Then
+                    ptGridSymbolCombo = New DevExpress.XtraEditors.Repository.RepositoryItemComboBox
+                    ptGridSymbolCombo.Items.AddRange(Models.Instrument.CashInstrumentList.Select(Function(i) i.Name).ToArray())
+                End If
+                Return ptGridSymbolCombo
+            Case ptGridColumnType.Checkbox
+                If ptGridCheckEdit Is Nothing Then ptGridCheckEdit = New DevExpress.XtraEditors.Repository.RepositoryItemCheckEdit
+                Return ptGridCheckEdit
+            Case ptGridColumnType.NumericUpDown
+                If ptGridNumericUpDown Is Nothing Then
+                    ' One spin button, hidden until the cell is clicked (see ptGridNumericUpDown_Click).
+                    ptGridNumericUpDown = New DevExpress.XtraEditors.Repository.RepositoryItemSpinEdit
+                    ptGridNumericUpDown.Buttons.Clear()
+                    ptGridNumericUpDown.Buttons.Add(New DevExpress.XtraEditors.Controls.EditorButton(DevExpress.XtraEditors.Controls.ButtonPredefines.SpinUp) With {.Visible = False})
+                End If
+                Return ptGridNumericUpDown
+        End Select
+        Return Nothing
+    End Function
+
+    ''' <summary>
     ''' Whether the band of the column is visible
     ''' </summary>
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Default Public ReadOnly Property BandVisible(ByVal columnName As String) As Boolean
+    Default Public Overloads ReadOnly Property Item(ByVal columnName As String) As Boolean
         Get
             Dim aBand As GridBand
             BandCollection.TryGetValue(columnName, aBand)
@@ -589,7 +720,7 @@ Public Class PTGridDEView
     ''' <summary>
     ''' There is no match row, so no lookup runs and a new row is always added.
     ''' </summary>
-    Public Sub AddData(ByVal newData As PTGridRow, ByVal forceBestFit As Boolean)
+    Public Sub AddData(ByVal newData As PTGridRow, Optional ByVal forceBestFit As Boolean = False)
         Dim data As New List(Of bulkMatchUpdateData)
         data.Add(New bulkMatchUpdateData(Nothing, newData, True))
         MergeData(data, forceBestFit)
@@ -924,7 +1055,7 @@ Public Class PTGridDEView
         End Sub
 
         Public Sub New(ByVal colMatch As PTGridRow, ByVal newData As PTGridRow, ByVal createNewRowIfNoMatch As Boolean)
-            Me.New(colMatch, newData, Nothing)
+            Me.New(colMatch, newData, CType(Nothing, PTGridRow))
             Me.createNewRowIfNoMatch = createNewRowIfNoMatch
         End Sub
 
@@ -1318,7 +1449,7 @@ Public Class PTGridDEView
     End Sub
 #End Region
 
-    Private Delegate Sub dlgCreateLayout(ByVal dockStyle As System.Windows.Forms.DockStyle)
+    Private Delegate Sub dlgCreateLayout(ByVal dockStyle As System.Windows.Forms.DockStyle, ByVal wordWrap As WordWrap)
     ''' <summary>
     ''' ByRef does not carry back through BeginInvoke, so a re-posted Load or Save cannot hand a
     ''' different object back to its caller.

@@ -13,7 +13,7 @@ Namespace Controls
 ''' </summary>
 Public Class PTRadDock
     Inherits Telerik.WinControls.UI.Docking.RadDock
-    Implements ProTrader.Models.Workspace.IPersistence
+    Implements Models.Workspace.IPersistence
 
     Shared ReadOnly mPTRadDockLocalizationProvider As New PTRadDockLocalizationProvider
 

@@ -10,9 +10,9 @@ Namespace Controls
 ''' </summary>
 Public Class PTRadTabStrip
     Inherits Telerik.WinControls.UI.RadTabStrip
-    Implements ProTrader.Models.Workspace.IPersistence
+    Implements Models.Workspace.IPersistence
 
-    Public Event Changed(ByVal obj As Object, ByVal e As System.EventArgs) Implements ProTrader.Models.Workspace.IPersistence.Changed
+    Public Event Changed(ByVal obj As Object, ByVal e As System.EventArgs) Implements Models.Workspace.IPersistence.Changed
 
     Protected Overrides Sub OnLoad(ByVal desiredSize As System.Drawing.Size)
         MyBase.OnLoad(desiredSize)

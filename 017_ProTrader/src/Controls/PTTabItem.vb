@@ -26,7 +26,7 @@ Public Class PTTabItem
         ' back per state.
         If m_tabDisplayStyle Is Nothing Then m_tabDisplayStyle = ProTrader.Main.Main.workspace.styles.radItem
         ' This must precede ApplyTabStyle, which paints through this primitive.
-        m_fillPrimitive = GetChildByTypeAndClass(Of FillPrimitive)(Me, "TabFill")
+        m_fillPrimitive = Me.GetChildByTypeAndClass(Of FillPrimitive)("TabFill")
         ApplyTabStyle(tabLayoutObject.IsSelectedTab)
     End Sub
 

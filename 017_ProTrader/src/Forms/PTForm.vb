@@ -1,16 +1,14 @@
 Imports System.Runtime.InteropServices
 Imports EvtaTro.ProTrader.Model.Interfaces
-Imports PT.Models
-Imports ProTrader.Models.Workspace
+Imports Models
+Imports Models.Workspace
 Imports ProTrader.Strings
 Imports ProTrader.Utilities
 Imports ProTrader.config
-Imports ProTrader.Models.Application
+Imports Models.Application
 Imports EvtaTro.Tools.Common.UI.DevEx.Controls
 Imports EvtaTro.Tools.Common
-Imports PT.Models.Workspace
-Imports PT.Models.User
-Imports PT.Models.Application
+Imports Models.User
 
 
 Namespace Forms
@@ -68,6 +66,7 @@ Namespace Forms
             nonNegative = numeric Or 4 '6
             positive = nonNegative Or 8 '14
             maxValue = numeric Or 16 '18
+            PT_NOT_EMPTY = required : PT_NUMBER = numeric : PT_DEZIMAL = numeric : PT_POSITIVE_NUMBER = positive : PT_MAX_VALUE = maxValue
         End Enum
 
         Public Const UNASSIGNED As Integer = -99999
@@ -92,7 +91,7 @@ Namespace Forms
         ' maintain the list here for loading to other windows
         Protected mAccountList As Dictionary(Of Integer, accountInfoStruct)
 
-        Public Event Changed As EventHandler
+        Public Event Changed As EventHandler Implements IPersistence.Changed
         ''' <summary>
         ''' The invoker is created once and reused for every account update that is posted.
         ''' </summary>
@@ -328,7 +327,7 @@ Namespace Forms
             mWindowStyle = style
         End Sub
 
-        Public Overridable Sub UpdateStyle() Implements IPersistence.UpdateStyle
+        Public Overridable Sub UpdateStyle()
             mWindowStyle = Main.workspace.styles.window
             If Not mWindowStyle Is Nothing Then
                 ' Changing FormBorderStyle can change the outer size of the window. The current
@@ -616,7 +615,7 @@ Namespace Forms
         ''' <summary>
         ''' reload all fixed text, etc. from string collection
         ''' </summary>
-        Public Overridable Sub UpdateLanguage() Implements IPersistence.UpdateLanguage
+        Public Overridable Sub UpdateLanguage()
             SetWindowTitle()
         End Sub
 
@@ -873,7 +872,7 @@ Namespace Forms
         Private Sub SetDockWindowTitle()
             If (Me.Tag IsNot Nothing AndAlso (TypeOf Me.Tag Is FormSettings) AndAlso CType(Me.Tag, FormSettings).AssociatedDockWindow IsNot Nothing) Then
                 Dim fs As FormSettings = CType(Me.Tag, FormSettings)
-                fs.AssociatedDockWindow.SetCaption(Me.Text)
+                ProTrader.Controls.ControlExtensions.SetCaption(fs.AssociatedDockWindow, Me.Text)
             End If
         End Sub
 
@@ -944,7 +943,7 @@ Namespace Forms
             Return lbl.Text
         End Function
 
-        Public Overridable Function GetToolTipText(rowID As Integer, colIndex As Integer) As String Implements IPersistence.GetToolTipText
+        Public Overridable Function GetToolTipText(rowID As Integer, colIndex As Integer) As String
             Return ""
         End Function
 

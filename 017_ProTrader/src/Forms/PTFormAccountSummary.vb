@@ -8,8 +8,8 @@ Imports DevExpress.Utils
 
 Imports ProTrader.Base
 Imports ProTrader.Utilities
-Imports ProTrader.Models.Application
-Imports ProTrader.Models.Application.ApplicationModel
+Imports Models.Application
+Imports Models.Application.ApplicationModel
 Imports ProTrader.Workspace
 
 

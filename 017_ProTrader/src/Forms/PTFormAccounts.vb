@@ -9,7 +9,7 @@ Imports ProTrader.Utilities
 Imports ProTrader.Base
 Imports ProTrader.Strings
 Imports ProTrader.workspace
-Imports ProTrader.Models.Application
+Imports Models.Application
 Imports FxBPricesInterfaces
 Imports DevExpress.XtraGrid.Views.Grid
 Imports DevExpress.XtraGrid.Views.Base
@@ -606,7 +606,7 @@ Public Class PTFormAccounts
             If Not percentValue.HasValue Then
                 e.DisplayText = mStrings.GetValue("lbl.no.applicable")
             ElseIf Not Double.IsNaN(percentValue.Value) Then
-                e.DisplayText = Format(percentValue.GetValueOrDefault(0), "0.00 %")
+                e.DisplayText = Microsoft.VisualBasic.Strings.Format(percentValue.GetValueOrDefault(0), "0.00 %")
             Else
                 e.DisplayText = String.Empty
             End If

@@ -1,4 +1,3 @@
-Imports ProTrader.Base
 Imports ProTrader.Util
 Imports ProTrader.Utilities
 Imports ProTrader.VBUtil

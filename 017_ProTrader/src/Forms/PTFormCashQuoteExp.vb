@@ -260,7 +260,7 @@ Public Class PTFormCashQuoteExp
     Private Sub LoadPricesAsync(ByVal listSymbols As List(Of String))
 
         Dim d As PTPricesAsync.PricesLoadedDelegate = AddressOf PricesLoaded
-        Dim ptPrices As New PTPricesAsync(ApplicationModel.MibevanRemoteCurrent, listSymbols, d)
+        Dim ptPrices As New PTPricesAsync(ApplicationModel.FxbRemoteCurrent, listSymbols, d)
         ptPrices.Start()
     End Sub
     Private Sub PricesLoaded(ByVal listSymbols As List(Of ICompanyPrices))

@@ -193,7 +193,7 @@ Partial Public Class PTFormCashQuoteNew
                         Dim instrument As Models.Instrument = pricesViewModel.Instruments.ToList.Find(AddressOf FindName)
                         If (instrument IsNot Nothing) Then
                             ' i2203- to load the Option default panel/request the option on the front month only. ST.
-                            Dim nearestMaturity As Models.Application.ExpiryDisplay = Main.Main.ptApplication.get_ExpiryList(instrument.ID)(0).valueObject
+                            Dim nearestMaturity As Models.Application.ExpiryDisplay = Main.Main.ptApplication.ExpiryList(instrument.ID)(0).valueObject
                             Dim optionI As Models.Instrument = Models.OptionBuilder.ToBuilder(nearestMaturity.Tenor, nearestMaturity.ShortTitle, nearestMaturity.ExpiryDate).Build(instrument)
 
                             Dim quoteRequest As Models.IQuoteRequest = Models.QuoteRequestFactory.ToBuilder(1).Build(optionI)
@@ -262,7 +262,7 @@ Partial Public Class PTFormCashQuoteNew
                                 instrumentO = Models.OptionBuilder.ToBuilder(xmlCashControl.tenorPeriod, xmlCashControl.tenorPeriod, exp).Build(instrument)
 
                             Else
-                                Dim nearestMaturity As Models.Application.ExpiryDisplay = Main.Main.ptApplication.get_ExpiryList(instrument.ID)(0).valueObject
+                                Dim nearestMaturity As Models.Application.ExpiryDisplay = Main.Main.ptApplication.ExpiryList(instrument.ID)(0).valueObject
                                 instrumentO = Models.OptionBuilder.ToBuilder(nearestMaturity.Tenor, nearestMaturity.ShortTitle, nearestMaturity.ExpiryDate).Build(instrument)
                             End If
                             Dim quoteRequest As Models.IQuoteRequest = Models.QuoteRequestFactory.ToBuilder(xmlCashControl.amount).Build(instrumentO)

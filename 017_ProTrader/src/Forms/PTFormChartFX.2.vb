@@ -1,9 +1,7 @@
 #Region "Imports"
 
-Imports PTModels
+Imports Models
 Imports ProTrader.Config
-Imports BridgeTraderInterfaces = BridgeTraderInterfaces
-Imports Models = PTModels
 Imports PTPresentation
 Imports PTPresentation.Utilities
 Imports FxBPricesInterfaces

@@ -8,8 +8,8 @@ Imports ChartFX.WinForms
 Imports ChartFX.WinForms.Adornments
 Imports ChartFX.WinForms.Annotation
 Imports ProTrader.Utilities
-Imports ProTrader.Models
-Imports ProTrader.Models.Application
+Imports Models
+Imports Models.Application
 Imports FxbPricesInterfaces
 Imports BridgeTraderInterfaces
 Imports EvtaTro.Tools.Common.UI.DevEx
@@ -659,7 +659,7 @@ Partial Public Class PTFormChartFX
         ' Selection changes made while the form is loading do not reload history.
         If Not mLoading Then
 
-            Dim selectedProduct As ProTrader.Models.Instrument
+            Dim selectedProduct As Models.Instrument
 
             selectedProduct = CType(Me.InstrumentToolStripComboBox.SelectedItem, Models.Instrument)
 
@@ -724,6 +724,25 @@ Partial Public Class PTFormChartFX
 
     End Sub
 
+    ''' <summary>
+    ''' Draws a grid line, with its balloon, at the fill price of each open spot position and at the
+    ''' requested price of each pending order on the charted product.
+    ''' </summary>
+    Private Sub DisplayOpenPositions()
+        ClearOpenPositionGridLines()
+        If mOpenPositions Is Nothing Then Return
+        For Each position As IBTOpenPosition In mOpenPositions
+            If position.isSpot AndAlso position.Product = mSymbol Then
+                Dim price As Double = If(position.isPending, position.RequestedPrice.GetValueOrDefault(), position.Filled)
+                Dim description As String = mStrings.GetValue(If(position.isBuy, "lbl.buy", "lbl.sell")) & " " & position.Quantity & " @ " & Utilities.Format.FormatPrice(price, mSymbol, False)
+                Dim gridLine As New OpenPosPendingOrderGridLine(price, position.OrderNumber, description, position)
+                Me.ChartFXChart.AxisY.CustomGridLines.Add(gridLine)
+                Me.ChartFXChart.ChartAnnotations.List.Add(gridLine.LableBallon)
+            End If
+        Next
+        SetOpenPositionsPendingOrdersVisibility()
+    End Sub
+
     Private Sub ClearOpenPositionGridLines()
 
         ' this is necessary 
@@ -756,56 +775,56 @@ Partial Public Class PTFormChartFX
 
         Select Case commandID
 
-            Case PriceBarDurationTTMenuCommandIDs.Daily
+            Case PriceBarDurationCommandIDs.Daily
                 mPriceBarDurationID = PriceBarDurationCommandIDs.Daily
                 Me.ChartFXChart.AxisX.LabelsFormat.Format = AxisFormat.Date
                 SetPriceAvailabilityFlag()
                 If currentPriceAvailable Then
                     GetHistory()
                 End If
-            Case PriceBarDurationTTMenuCommandIDs.FifteenMinutes
+            Case PriceBarDurationCommandIDs.FifteenMinutes
                 mPriceBarDurationID = PriceBarDurationCommandIDs.FifteenMinutes
                 Me.ChartFXChart.AxisX.LabelsFormat.Format = AxisFormat.DateTime
                 SetPriceAvailabilityFlag()
                 If currentPriceAvailable Then
                     GetHistory()
                 End If
-            Case PriceBarDurationTTMenuCommandIDs.FiveMinutes
+            Case PriceBarDurationCommandIDs.FiveMinutes
                 mPriceBarDurationID = PriceBarDurationCommandIDs.FiveMinutes
                 Me.ChartFXChart.AxisX.LabelsFormat.Format = AxisFormat.DateTime
                 SetPriceAvailabilityFlag()
                 If currentPriceAvailable Then
                     GetHistory()
                 End If
-            Case PriceBarDurationTTMenuCommandIDs.Monthly
+            Case PriceBarDurationCommandIDs.Monthly
                 mPriceBarDurationID = PriceBarDurationCommandIDs.Monthly
                 Me.ChartFXChart.AxisX.LabelsFormat.Format = AxisFormat.Date
                 SetPriceAvailabilityFlag()
                 If currentPriceAvailable Then
                     GetHistory()
                 End If
-            Case PriceBarDurationTTMenuCommandIDs.OneMinute
+            Case PriceBarDurationCommandIDs.OneMinute
                 mPriceBarDurationID = PriceBarDurationCommandIDs.OneMinute
                 Me.ChartFXChart.AxisX.LabelsFormat.Format = AxisFormat.DateTime
                 SetPriceAvailabilityFlag()
                 If currentPriceAvailable Then
                     GetHistory()
                 End If
-            Case PriceBarDurationTTMenuCommandIDs.SixtyMinutes
+            Case PriceBarDurationCommandIDs.SixtyMinutes
                 mPriceBarDurationID = PriceBarDurationCommandIDs.SixtyMinutes
                 Me.ChartFXChart.AxisX.LabelsFormat.Format = AxisFormat.DateTime
                 SetPriceAvailabilityFlag()
                 If currentPriceAvailable Then
                     GetHistory()
                 End If
-            Case PriceBarDurationTTMenuCommandIDs.ThirtyMinutes
+            Case PriceBarDurationCommandIDs.ThirtyMinutes
                 mPriceBarDurationID = PriceBarDurationCommandIDs.ThirtyMinutes
                 Me.ChartFXChart.AxisX.LabelsFormat.Format = AxisFormat.DateTime
                 SetPriceAvailabilityFlag()
                 If currentPriceAvailable Then
                     GetHistory()
                 End If
-            Case PriceBarDurationTTMenuCommandIDs.Ticks
+            Case PriceBarDurationCommandIDs.Ticks
                 ' The Line type is chosen before the items are disabled, because PerformClick on a
                 ' disabled item raises no Click.
                 Me.ChartTypeLineMenuItem.PerformClick()
@@ -818,7 +837,7 @@ Partial Public Class PTFormChartFX
                 If currentPriceAvailable Then
                     GetHistory()
                 End If
-            Case PriceBarDurationTTMenuCommandIDs.TwoMinutes
+            Case PriceBarDurationCommandIDs.TwoMinutes
                 mPriceBarDurationID = PriceBarDurationCommandIDs.TwoMinutes
                 Me.ChartFXChart.AxisX.LabelsFormat.Format = AxisFormat.DateTime
                 SetPriceAvailabilityFlag()

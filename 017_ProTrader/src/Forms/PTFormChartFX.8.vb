@@ -28,49 +28,49 @@ Namespace Forms
             EditTimeScaleOneMinuteMenuItem.Checked = True
             ' ProcessTimeScaleMenuCommands runs after the check mark is set, so it sees the menu
             ' already showing the new scale.
-            ProcessTimeScaleMenuCommands(EMenuCommands.TimeScaleOneMinute)
+            ProcessTimeScaleMenuCommands(Models.PriceBarDurationCommandIDs.OneMinute)
         End Sub
         Private Sub EditTimeScaleTwoMinutesMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles EditTimeScaleTwoMinutesMenuItem.Click
             ' Same order as the one minute handler: clear, check, then process.
             UncheckAllTimeScaleMenuItems()
             EditTimeScaleTwoMinutesMenuItem.Checked = True
-            ProcessTimeScaleMenuCommands(EMenuCommands.TimeScaleTwoMinutes)
+            ProcessTimeScaleMenuCommands(Models.PriceBarDurationCommandIDs.TwoMinutes)
         End Sub
         Private Sub EditTimeScaleFiveMinutesMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles EditTimeScaleFiveMinutesMenuItem.Click
             ' Same order as the one minute handler: clear, check, then process.
             UncheckAllTimeScaleMenuItems()
             EditTimeScaleFiveMinutesMenuItem.Checked = True
-            ProcessTimeScaleMenuCommands(EMenuCommands.TimeScaleFiveMinutes)
+            ProcessTimeScaleMenuCommands(Models.PriceBarDurationCommandIDs.FiveMinutes)
         End Sub
         Private Sub EditTimeScale15MinutesMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles EditTimeScale15MinutesMenuItem.Click
             ' Same order as the one minute handler: clear, check, then process.
             UncheckAllTimeScaleMenuItems()
             EditTimeScale15MinutesMenuItem.Checked = True
-            ProcessTimeScaleMenuCommands(EMenuCommands.TimeScale15Minutes)
+            ProcessTimeScaleMenuCommands(Models.PriceBarDurationCommandIDs.FifteenMinutes)
         End Sub
         Private Sub EditTimeScale30MinutesMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles EditTimeScale30MinutesMenuItem.Click
             ' Same order as the one minute handler: clear, check, then process.
             UncheckAllTimeScaleMenuItems()
             EditTimeScale30MinutesMenuItem.Checked = True
-            ProcessTimeScaleMenuCommands(EMenuCommands.TimeScale30Minutes)
+            ProcessTimeScaleMenuCommands(Models.PriceBarDurationCommandIDs.ThirtyMinutes)
         End Sub
         Private Sub EditTimeScale60MinutesMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles EditTimeScale60MinutesMenuItem.Click
             ' Same order as the one minute handler: clear, check, then process.
             UncheckAllTimeScaleMenuItems()
             EditTimeScale60MinutesMenuItem.Checked = True
-            ProcessTimeScaleMenuCommands(EMenuCommands.TimeScale60Minutes)
+            ProcessTimeScaleMenuCommands(Models.PriceBarDurationCommandIDs.SixtyMinutes)
         End Sub
         Private Sub EditTimeScaleDailyMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles EditTimeScaleDailyMenuItem.Click
             ' Same order as the one minute handler: clear, check, then process.
             UncheckAllTimeScaleMenuItems()
             EditTimeScaleDailyMenuItem.Checked = True
-            ProcessTimeScaleMenuCommands(EMenuCommands.TimeScaleDaily)
+            ProcessTimeScaleMenuCommands(Models.PriceBarDurationCommandIDs.Daily)
         End Sub
         Private Sub EditTimeScaleMonthlyMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles EditTimeScaleMonthlyMenuItem.Click
             ' Same order as the one minute handler: clear, check, then process.
             UncheckAllTimeScaleMenuItems()
             EditTimeScaleMonthlyMenuItem.Checked = True
-            ProcessTimeScaleMenuCommands(EMenuCommands.TimeScaleMonthly)
+            ProcessTimeScaleMenuCommands(Models.PriceBarDurationCommandIDs.Monthly)
         End Sub
 #End Region
 

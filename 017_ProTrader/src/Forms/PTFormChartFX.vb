@@ -1,6 +1,6 @@
 Imports System.Drawing.Printing
 Imports ChartFX.WinForms
-Imports PTModels.PriceBar
+Imports Models.PriceBar
 Imports System.Timers
 Imports BridgeTraderInterfaces
 Imports FxBPricesInterfaces

@@ -55,7 +55,7 @@ Public Class PTFormClosedCancelledPositions
     DoOnCreate()
 
     ' The first account is the one with the current user's ID, until the selector picks another.
-    mAccount = ptApplication.bridgeTrader.Accounts.GetAccount(PTUser.currentUser.ID)
+    mAccount = Main.ptApplication.bridgeTrader.Accounts.GetAccount(PTUser.currentUser.ID)
     AddHandler mAccount.Update, AddressOf Account_OnUpdate
   End Sub
 
@@ -100,7 +100,7 @@ Public Class PTFormClosedCancelledPositions
     With PTClosedPositionsGridView
       .CreateDataColumn("col.order.number", GetType(Integer), , DevExpress.Utils.HorzAlignment.Far, ptGridColumnType.Normal, , False, 0)
       'Check if ClientOrderID is enabled
-      If ptApplication.ShowClientOrderID Then
+      If Main.ptApplication.ShowClientOrderID Then
         ' This column exists only when ShowClientOrderID is set, and createRows writes it under
         ' the same condition. The two checks must stay in step.
         .CreateDataColumn("col.client.order.id", GetType(String), , DevExpress.Utils.HorzAlignment.Near, ptGridColumnType.Normal, , False, 17)
@@ -190,7 +190,7 @@ Public Class PTFormClosedCancelledPositions
               nRow("col.order.number") = CStr(Position.OrderNumber)
               nDataRow("pos") = Position
               'Check if ClientOrderID is enabled
-              If ptApplication.ShowClientOrderID Then
+              If Main.ptApplication.ShowClientOrderID Then
                 nDataRow("col.client.order.id") = Position.ClientOrderID
               End If
 
@@ -324,7 +324,7 @@ Public Class PTFormClosedCancelledPositions
 
     ' The picker cannot move past the server time taken at load, which is also the value All uses
     ' as its anchor.
-    DateTimePicker.MaxDate = ptApplication.GetServerTime()
+    DateTimePicker.MaxDate = Main.ptApplication.GetServerTime()
 
     LabelAcc.Visible = AccountSelector.Visible
     AdjustControlPositions()
@@ -449,7 +449,7 @@ Public Class PTFormClosedCancelledPositions
         If AccountSelector.Validateperson(False) = False Then Return
         ' Changing the account moves the Update handler to the new account and fetches at once.
         If mAccount Is Nothing OrElse (AccountSelector.Visible AndAlso mAccount.AccountNumber <> mAccountManager.SelectedPerson) Then
-          newAccount = ptApplication.bridgeTrader.Accounts.GetAccount(mAccountManager.SelectedPerson)
+          newAccount = Main.ptApplication.bridgeTrader.Accounts.GetAccount(mAccountManager.SelectedPerson)
         End If
 
       End If
@@ -540,7 +540,7 @@ Public Class PTFormClosedCancelledPositions
 
   Private Function ServerTimeIsNotInSelectedRange() As Boolean
     Try
-      Dim dtServerTime As Date = ptApplication.GetServerTime()
+      Dim dtServerTime As Date = Main.ptApplication.GetServerTime()
 
       Select Case mByDateSelection
         Case dtSelections.All

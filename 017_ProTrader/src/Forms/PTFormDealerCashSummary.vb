@@ -1,8 +1,8 @@
 Imports System.ComponentModel
 Imports System.Windows.Forms
 Imports EvtaTro.ProTrader.Model.Interfaces
-Imports ProTrader.Models
-Imports ProTrader.Models.Application
+Imports Models
+Imports Models.Application
 
 Namespace Forms
 Public Class PTFormDealerCashSummary
@@ -36,7 +36,7 @@ Public Class PTFormDealerCashSummary
         ' Columns are created only when the strings are available. The layout, footer and sort
         ' below depend on these columns existing.
         If mStrings IsNot Nothing Then
-            PTDealerCashSummaryGridView.CreateDataColumn("col.product", GetType(String), Nothing, DevExpress.Utils.HorzAlignment.Near, ProTrader.Controls.ptGridColumnType.Normal, ProTrader.Controls.ptGridFormatType.Normal, False, 0, DevExpress.Utils.FormatType.None, Nothing, -1, New ProTrader.Controls.PTGridDEView.SummaryInfo(DevExpress.Data.SummaryItemType.Custom, "col.product", ProTrader.Strings.PTStrings.TokenizeResource("col.total")), Nothing, Nothing, Nothing)
+            PTDealerCashSummaryGridView.CreateDataColumn("col.product", GetType(String), Nothing, DevExpress.Utils.HorzAlignment.Near, ProTrader.Controls.ptGridColumnType.Normal, ProTrader.Controls.ptGridFormatType.Normal, False, 0, DevExpress.Utils.FormatType.None, Nothing, -1, New ProTrader.Controls.PTGridDEView.SummaryInfo(DevExpress.Data.SummaryItemType.Custom, "col.product", PTStrings.TokenizeResource("col.total")), Nothing, Nothing, Nothing)
             PTDealerCashSummaryGridView.CreateDataColumn("col.currency", GetType(String), Nothing, DevExpress.Utils.HorzAlignment.Center, ProTrader.Controls.ptGridColumnType.Normal, ProTrader.Controls.ptGridFormatType.Normal, False, 1, DevExpress.Utils.FormatType.None, Nothing, -1, Nothing, Nothing, Nothing, Nothing)
             PTDealerCashSummaryGridView.CreateDataColumn("col.long.total.qty", GetType(Decimal), Nothing, DevExpress.Utils.HorzAlignment.Far, ProTrader.Controls.ptGridColumnType.Normal, ProTrader.Controls.ptGridFormatType.Normal, False, 5, DevExpress.Utils.FormatType.None, "N0", -1, Nothing, Nothing, Nothing, Nothing)
             PTDealerCashSummaryGridView.CreateDataColumn("col.short.total.qty", GetType(Decimal), Nothing, DevExpress.Utils.HorzAlignment.Far, ProTrader.Controls.ptGridColumnType.Normal, ProTrader.Controls.ptGridFormatType.Normal, False, 9, DevExpress.Utils.FormatType.None, "N0", -1, Nothing, Nothing, Nothing, Nothing)

@@ -4,8 +4,8 @@ Imports PTPresentation.UI
 Imports ProTrader.Main
 Imports ProTrader.Controls
 Imports ProTrader.Strings
-Imports ProTrader.Models
-Imports ProTrader.Models.Application
+Imports Models
+Imports Models.Application
 Imports ProTrader.Enums
 Imports ProTrader.Config
 Imports EvtaTro.ProTrader.Model.Interfaces

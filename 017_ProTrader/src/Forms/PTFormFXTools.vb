@@ -109,7 +109,7 @@ Partial Public Class PTFormFXTools
     ''' </summary>
     Private Sub LoadControl()
         If m_EvtaTroTraderService Is Nothing Then
-            m_EvtaTroTraderService = m_application.GetMibeVanTraderService()
+            m_EvtaTroTraderService = m_application.GetFxBTraderService()
             ' Execute fires when the tool places an order; its sender is the order shown in the
             ' result window.
             AddHandler m_EvtaTroTraderService.Execute, AddressOf ExecuteHandler

@@ -34,7 +34,7 @@ Public MustInherit Class PTFormFilterDetail
         MyBase.New(LoadedByWorkspace, dockableWindow, False)
 
         ' This call is required by the Windows Form Designer.
-        Category = workspace.MibevanCategory.Blotter
+        Category = workspace.FxbCategory.Blotter
         InitializeComponent()
 
         ' Add any initialization after the InitializeComponent() call.

@@ -6,7 +6,7 @@ Imports System.Data
 Imports System.Windows
 Imports System.Windows.Forms
 Imports ProTrader.Base
-Imports ProTrader.Models
+Imports Models
 Imports PTPresentation.ViewModels
 Imports PTPresentation.Views
 

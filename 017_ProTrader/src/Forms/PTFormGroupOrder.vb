@@ -272,7 +272,7 @@ Public Class PTFormGroupOrder
         PtGridView.RemoveAllDataColumns()
 
         PtGridView.CreateDataColumn("col.order.number", GetType(String), Nothing, DevExpress.Utils.HorzAlignment.Far, PTGridColumnType.NotShownInGrid, PTGridFormatType.Normal, False, -1, DevExpress.Utils.FormatType.None, Nothing, -1, Nothing, Nothing, Nothing, Nothing)
-        PtGridView.CreateDataColumn("col.account", GetType(String), Nothing, DevExpress.Utils.HorzAlignment.Far, PTGridColumnType.Normal, PTGridFormatType.Normal, False, -1, DevExpress.Utils.FormatType.None, Nothing, -1, New PTGridDEView.SummaryInfo(DevExpress.Data.SummaryItemType.Count, "col.account", "{0} " & ProTrader.Strings.PTStrings.TokenizeResource("col.total")), Nothing, Nothing, Nothing)
+        PtGridView.CreateDataColumn("col.account", GetType(String), Nothing, DevExpress.Utils.HorzAlignment.Far, PTGridColumnType.Normal, PTGridFormatType.Normal, False, -1, DevExpress.Utils.FormatType.None, Nothing, -1, New PTGridDEView.SummaryInfo(DevExpress.Data.SummaryItemType.Count, "col.account", "{0} " & PTStrings.TokenizeResource("col.total")), Nothing, Nothing, Nothing)
 
         PtGridView.CreateDataColumn("col.cash.excess", GetType(Double), Nothing, DevExpress.Utils.HorzAlignment.Far, PTGridColumnType.Normal, PTGridFormatType.NonPriceValueString, False, -1, DevExpress.Utils.FormatType.None, Nothing, -1, Nothing, Nothing, Nothing, Nothing)
         PtGridView.CreateDataColumn("col.buy.quantity", GetType(Integer), Nothing, DevExpress.Utils.HorzAlignment.Far, PTGridColumnType.Normal, PTGridFormatType.Normal, False, -1, DevExpress.Utils.FormatType.None, Nothing, -1, New PTGridDEView.SummaryInfo(DevExpress.Data.SummaryItemType.Sum, "col.buy.quantity", "{0}"), Nothing, Nothing, Nothing)

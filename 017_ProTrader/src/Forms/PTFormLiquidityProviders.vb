@@ -84,7 +84,7 @@ Public Class PTFormLiquidityProviders
 
             End Try
 
-            For Each data As DictionaryEntry In ptApplication.BTRemotingClient.LiquidityProviders
+            For Each data As DictionaryEntry In Main.ptApplication.BTRemotingClient.LiquidityProviders
                 Dim lp As lpRowStruct = DirectCast(data.Value, lpRowStruct)
                 If lp.lpID = thisID Then
                     For Each menu As MenuItem In contextMenus
@@ -112,7 +112,7 @@ Public Class PTFormLiquidityProviders
     End Sub
 
     Public Sub MenuItemToggleEnabled_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        Dim updater As New PTUpdateRoute(ptApplication)
+        Dim updater As New PTUpdateRoute(Main.ptApplication)
         Dim rowHandle As Int32
         Dim lpRow As lpRowStruct
         Try
@@ -126,7 +126,7 @@ Public Class PTFormLiquidityProviders
 
             End Try
 
-            Dim LPRoutes As Hashtable = ptApplication.BTRemotingClient.LiquidityProviders
+            Dim LPRoutes As Hashtable = Main.ptApplication.BTRemotingClient.LiquidityProviders
 
             ' lpRow keeps the last visited entry even when nothing matched, so the flag stops a
             ' toggle being sent for the wrong route.
@@ -153,7 +153,7 @@ Public Class PTFormLiquidityProviders
     End Sub
 
     Public Sub MenuItemToggleShowConfiguration_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        Dim updater As New PTUpdateRoute(ptApplication)
+        Dim updater As New PTUpdateRoute(Main.ptApplication)
         Dim rowHandle As Int32
         Dim lpRow As lpRowStruct
         Try
@@ -169,7 +169,7 @@ Public Class PTFormLiquidityProviders
 
             ' The loop does not stop at the first match, so one configuration form opens for every
             ' entry with this ID.
-            For Each data As DictionaryEntry In ptApplication.BTRemotingClient.LiquidityProviders
+            For Each data As DictionaryEntry In Main.ptApplication.BTRemotingClient.LiquidityProviders
                 lpRow = DirectCast(data.Value, lpRowStruct)
                 If lpRow.lpID = thisID Then
                     Dim formConfig As New PTFormConfiguration(False, True, lpRow.lpID)
@@ -212,7 +212,7 @@ Public Class PTFormLiquidityProviders
             newBulkMatchUpdates(matchID) = New PTGridDEView.bulkMatchUpdateData(newRow)
         Next
 
-        m_hashLPs = ptApplication.BTRemotingClient.LiquidityProviders
+        m_hashLPs = Main.ptApplication.BTRemotingClient.LiquidityProviders
         For Each data As DictionaryEntry In m_hashLPs
             Dim lp As lpRowStruct = DirectCast(data.Value, lpRowStruct)
 
@@ -271,7 +271,7 @@ Public Class PTFormLiquidityProviders
         row("LPID") = lpRow.lpID
         row("col.lp.name") = lpRow.lpName
         '2018-02-05 Added the type FIX/API
-        row("col.lp.type") = mStrings.GetValue(ptApplication.getLPTxnTypeString(lpRow.txnType))
+        row("col.lp.type") = mStrings.GetValue(Main.ptApplication.getLPTxnTypeString(lpRow.txnType))
         row("service_ready") = lpRow.serviceReady
         If lpRow.serviceReady = 0 Then
             row("col.lp.connection.status") = mStrings.GetValue("status.lp.down")
@@ -311,7 +311,7 @@ Public Class PTFormLiquidityProviders
         PtGridView.ContextMenu.MenuItems.Add(mMenuShowConfiguration)
         ' Dispose removes this handler. Without that, the application event would keep the closed
         ' form reachable.
-        AddHandler ptApplication.OnLPConfigurationUpdate, AddressOf LiquidityProvider_OnRouteUpdate
+        AddHandler Main.ptApplication.OnLPConfigurationUpdate, AddressOf LiquidityProvider_OnRouteUpdate
         Me.Cursor = Cursors.Default
         Me.Height = 300
     End Sub

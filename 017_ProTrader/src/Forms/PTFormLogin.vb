@@ -1,5 +1,5 @@
 Imports BridgeTraderInterfaces
-Imports ProTrader.Models
+Imports Models
 Imports ProTrader.Strings
 Imports PTPresentation.ViewModels
 Imports PTPresentation.Controls
@@ -16,6 +16,8 @@ Namespace Forms
 Public Class PTFormLogin
     Inherits System.Windows.Forms.Form
 
+    Private Const LOG_INFO As EvtaTro.ProTrader.Model.Interfaces.LoggerConstants.LogLevel = EvtaTro.ProTrader.Model.Interfaces.LoggerConstants.LogLevel.Info
+    Private Const LOG_TRACE As EvtaTro.ProTrader.Model.Interfaces.LoggerConstants.LogLevel = EvtaTro.ProTrader.Model.Interfaces.LoggerConstants.LogLevel.TRACE
     Public bUserWasLoggedOn As Boolean
 
     Private Delegate Sub dlgLogin(ByVal user As String, ByVal password As String)

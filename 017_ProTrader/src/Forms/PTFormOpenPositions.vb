@@ -671,6 +671,52 @@ Public Class PTFormOpenPositions
     End Function
 
     ''' <summary>
+    ''' Builds the position's own cells, everything but the price cells that rowPriceData fills.
+    ''' </summary>
+    Private Function rowData(ByRef pos As IBTOpenPosition) As PTGridRow
+        Dim row As New PTGridRow
+        row("pos_number") = pos.PositionNumber
+        row("col.account") = pos.AccountNumber
+        row("col.order.number") = pos.OrderNumber
+        row("col.client.order.id") = pos.ClientOrderID
+        row("col.order.date") = pos.OrderDate
+        row("col.product") = pos.Product
+        row("col.buy.or.sell") = If(pos.isBuy, "lbl.order.buy", "lbl.order.sell")
+        If pos.isOption Then
+            row("strike_precision") = Models.Application.ApplicationModel.GetStrikeDecimalPlaces(pos.Product, pos.ExpirationDate)
+            row("col.strike") = pos.Strike
+            row("col.expiry") = pos.ExpirationDate
+            row("col.type") = If(pos.Strategy = OptionStrategies.KnockOutOption, If(pos.isPut, "lbl.order.type.knockoutput", "lbl.order.type.knockoutcall"), If(pos.isPut, "lbl.order.type.put", "lbl.order.type.call"))
+        Else
+            row("col.type") = If(pos.isSpot, "lbl.order.type.cash", "lbl.order.type.forward")
+        End If
+        row("col.order.type") = Utilities.Format.FormatOrderType(pos)
+        row("col.quantity") = pos.Quantity
+        row("col.total.qty") = pos.TotalQuantity.ToString()
+        row("col.currency") = pos.BaseCurrency
+        row("col.contract.size") = pos.ContractSize
+        row("lbl.lp.order.id.titlecase") = pos.LPOrderId
+        If pos.isPending Then
+            row("col.status") = "lbl.pending"
+            row("col.lmt.requested.price") = FormatPendingRequestedPrice(pos.OrderType.ToString(), pos.RequestedPrice.GetValueOrDefault(), pos.Product)
+        Else
+            row("col.status") = "lbl.open"
+            row("col.filled") = pos.Filled
+            row("col.filled.exchange.rate") = pos.OpenExchangeRate
+            row("col.cost") = pos.Cost
+            If pos.StopOrderNumber <> 0 Then
+                row("col.stp.number") = pos.StopOrderNumber.ToString()
+                row("col.stp.requested.price") = Utilities.Format.FormatPrice(pos.StopRequestedPrice, pos.Product, False)
+            End If
+            If pos.LimitOrderNumber <> 0 Then
+                row("col.lmt.number") = pos.LimitOrderNumber.ToString()
+                row("col.lmt.requested.price") = Utilities.Format.FormatPrice(pos.LimitRequestedPrice, pos.Product, False)
+            End If
+        End If
+        Return row
+    End Function
+
+    ''' <summary>
     ''' Builds only the four price cells. Pending positions return an empty row, so merging it
     ''' changes nothing. A getter that throws leaves DBNull in its cell, which blanks the cell
     ''' rather than keeping a stale price.

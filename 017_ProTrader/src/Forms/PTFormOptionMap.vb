@@ -134,7 +134,7 @@ Namespace Forms
         Public Sub New(ByVal LoadedByWorkspace As Boolean, ByVal dockableWindow As Boolean)
 
             MyBase.New(LoadedByWorkspace, dockableWindow)
-            Category = workspace.MibevanCategory.Unknown
+            Category = workspace.FxbCategory.Unknown
             Me.Visible = False
             ' Add any initialization after the InitializeComponent() call.
             InitializeComponent()
@@ -268,7 +268,7 @@ Namespace Forms
         ''' Only product is applied here. mIsFormInitialized is set only when building the rows does
         ''' not throw, and exceptions are logged, not rethrown.
         ''' </summary>
-        Public Sub InitializeForm(ByVal operationType As Models.PTOrderOperationType, Optional ByVal product As String = "", Optional ByVal customOrderSize As Integer = 0, Optional ByRef position As BridgeTraderInterfaces.IBTOpenPosition = Nothing, Optional ByVal optionType As MibeVanPricesInterfaces.mibevanOptionType = mibevanOptionType.Call, Optional ByVal strike As Double = 0, Optional ByVal tenor As String = "") Implements IOrderForm.InitializeForm
+        Public Sub InitializeForm(ByVal operationType As Models.PTOrderOperationType, Optional ByVal product As String = "", Optional ByVal customOrderSize As Integer = 0, Optional ByRef position As BridgeTraderInterfaces.IBTOpenPosition = Nothing, Optional ByVal optionType As FxBPricesInterfaces.fxbOptionType = mibevanOptionType.Call, Optional ByVal strike As Double = 0, Optional ByVal tenor As String = "") Implements IOrderForm.InitializeForm
             Try
                 Cursor = Cursors.WaitCursor
                 'if these are set here, then they will override any values from the profile.
@@ -610,7 +610,7 @@ Namespace Forms
                 Dim instrumentName = Models.Application.ApplicationModel.SymbolShortName(newOption.SymbolLongName)
                 Dim optionType As mibevanOptionType
                 ' Only Put maps to Put. Any other option type opens a Call ticket.
-                If newOption.OptionType = MibeVanPricesInterfaces.mibevanOptionType.Put Then
+                If newOption.OptionType = FxBPricesInterfaces.fxbOptionType.Put Then
                     optionType = mibevanOptionType.Put
                 Else
                     optionType = mibevanOptionType.Call

@@ -121,7 +121,7 @@ Public Class PTFormOptionQuant
                 End If
 
             Catch ex As Exception
-                LogErrorMsg("optionQuant.UpdatePrice", ex)
+                Models.Application.ApplicationModel.AppMsgBox.LogErrorMsg("optionQuant.UpdatePrice", ex)
             End Try
 
         End SyncLock
@@ -188,7 +188,7 @@ Public Class PTFormOptionQuant
     End Function
 
     Public Shared Function GetQuantXML() As Xml.XmlDocument
-        Dim strReportXML As String = CType(ptApplication.BTRemotingClient, BTRemotingClient).RunReport("optionquantfx", ptApplication.bridgeTrader.UserID, ptApplication.bridgeTrader.ServerDateTime().ToString, "dtd", BridgeTraderInterfaces.BridgeTraderReportFormats.XML)
+        Dim strReportXML As String = CType(Main.ptApplication.BTRemotingClient, BTRemotingClient).RunReport("optionquantfx", Main.ptApplication.bridgeTrader.UserID, Main.ptApplication.bridgeTrader.ServerDateTime().ToString, "dtd", BridgeTraderInterfaces.BridgeTraderReportFormats.XML)
 
         Dim xml As New Xml.XmlDocument
         xml.LoadXml(strReportXML)
@@ -232,7 +232,7 @@ Public Class PTFormOptionQuant
                     Next
 
                 Catch ex As Exception
-                    LogErrorMsg(ex)
+                    Models.Application.ApplicationModel.AppMsgBox.LogErrorMsg(ex)
                 Finally
                     PTOptionQuantGridView.EndDataUpdate()
                 End Try
@@ -417,7 +417,7 @@ Public Class PTFormOptionQuant
 
             ' An empty path means no icon was found. CustomDrawCell then leaves the cell to
             ' default drawing.
-            spotTrendIcon = config.imageFileName(spotTrendIcon, False)
+            spotTrendIcon = Main.config.imageFileName(spotTrendIcon, False)
             If spotTrendIcon.Length > 0 Then
                 spotTrendIcon = New System.IO.FileInfo(spotTrendIcon).FullName
             End If
@@ -498,7 +498,7 @@ Public Class PTFormOptionQuant
                 End If
             End If
 
-            optionTrendDir = config.imageFileName(optionTrendDir, False)
+            optionTrendDir = Main.config.imageFileName(optionTrendDir, False)
             If optionTrendDir.Length > 0 Then
                 optionTrendDir = New System.IO.FileInfo(optionTrendDir).FullName
             End If
@@ -556,7 +556,7 @@ Public Class PTFormOptionQuant
 
             ' Live prices are applied as soon as the row is built. When no current price exists,
             ' cp is Nothing and the report values are kept.
-            Dim cp As ICompanyPrices = ptApplication.GetCurrentPrice(productSymbol)
+            Dim cp As ICompanyPrices = Main.ptApplication.GetCurrentPrice(productSymbol)
             Dim currentPricedRows As PTGridRow = currentPrices(row, cp)
 
             For Each pair In currentPricedRows
@@ -564,7 +564,7 @@ Public Class PTFormOptionQuant
             Next
 
         Catch ex As Exception
-            LogErrorMsg(ex)
+            Models.Application.ApplicationModel.AppMsgBox.LogErrorMsg(ex)
         End Try
 
         Return row
@@ -629,9 +629,9 @@ Public Class PTFormOptionQuant
     Private Function CanTradeInstrument(ByVal orderType As BridgeTraderInterfaces.BridgeTraderTxnTypes) As Boolean
         ' Only the trader person type can trade. Every other type sees "not applicable" and clicks
         ' do nothing.
-        If ptApplication.bridgeTrader.PersonType = BridgeTraderInterfaces.BridgeTraderPersonTypes.btPersonTrader Then
-            If orderType = BridgeTraderInterfaces.BridgeTraderTxnTypes.btTxnCash AndAlso ptApplication.bridgeTrader.CanTradeCash Then Return True
-            If orderType = BridgeTraderInterfaces.BridgeTraderTxnTypes.btTxnOptions AndAlso ptApplication.bridgeTrader.CanTradeOptions Then Return True
+        If Main.ptApplication.bridgeTrader.PersonType = BridgeTraderInterfaces.BridgeTraderPersonTypes.btPersonTrader Then
+            If orderType = BridgeTraderInterfaces.BridgeTraderTxnTypes.btTxnCash AndAlso Main.ptApplication.bridgeTrader.CanTradeCash Then Return True
+            If orderType = BridgeTraderInterfaces.BridgeTraderTxnTypes.btTxnOptions AndAlso Main.ptApplication.bridgeTrader.CanTradeOptions Then Return True
         End If
 
         Return False
@@ -686,7 +686,7 @@ Public Class PTFormOptionQuant
                 ' When no quote is available it returns Nothing, and the report's own option
                 ' values stay in place.
                 Dim orders As BridgeTraderInterfaces.IOrdersIndependent = createIndependantOrders(1, "OptionTrade", row, True)
-                Dim conversionRate As Double = ptApplication.GetExchangeRate(cp.Prices.Symbol, ptApplication.BaseCurrency, ptApplication.GetServerTime, False)
+                Dim conversionRate As Double = Main.ptApplication.GetExchangeRate(cp.Prices.Symbol, Main.ptApplication.BaseCurrency, Main.ptApplication.GetServerTime, False)
 
                 If Not orders Is Nothing AndAlso orders.Count > 0 Then
 
@@ -713,7 +713,7 @@ Public Class PTFormOptionQuant
                     ' This is the money value of one price unit: contract size times the rate into
                     ' the base currency. For example, 100000 × 1 = 100000, so a 0.0120 premium
                     ' shows as 1,200.
-                    Dim targetValue As Double = ptApplication.ContractSize(cp.Prices.SymbolLongName, Nothing) * conversionRate
+                    Dim targetValue As Double = Main.ptApplication.ContractSize(cp.Prices.SymbolLongName, Nothing) * conversionRate
                     resultRow("OptionEntryPricePips") = getPipsAsString(optionATM, cp.Prices.SymbolLongName)
                     resultRow("OptionEntryPriceNet") = getCashAmount(optionATM * targetValue)
 
@@ -951,7 +951,7 @@ Public Class PTFormOptionQuant
 
             ' This uses the real default lot size with errors shown, unlike the silent pricing
             ' call in currentPrices.
-            Dim orders As BridgeTraderInterfaces.IOrdersIndependent = createIndependantOrders(ptApplication.GetDefaultLotSize, hitInfo.Column.FieldName, r, False)
+            Dim orders As BridgeTraderInterfaces.IOrdersIndependent = createIndependantOrders(Main.ptApplication.GetDefaultLotSize, hitInfo.Column.FieldName, r, False)
 
             Dim orderType As String = ""
             If hitInfo.Column.FieldName = "SpotTrade" Then

@@ -102,7 +102,7 @@ Public Class PTFormOptionQuotes
         ' The live form needs a symbol, its short name and loaded prices, and otherwise leaves the
         ' existing tabs untouched.
         If TypeOf Me Is PTFormHistoricalOptionQuotes Then
-            tabs = ptApplication.GetSymbolExpiries(mCurrentCompanyPrices)
+            tabs = Main.ptApplication.GetSymbolExpiries(mCurrentCompanyPrices)
         Else
             If String.IsNullOrEmpty(Symbol) Then
                 ' With no symbol given, the product in quote grid row 0 is used.
@@ -114,7 +114,7 @@ Public Class PTFormOptionQuotes
             Dim strShortName As String = ApplicationModel.SymbolShortName(Symbol)
             If strShortName Is Nothing Then Exit Sub
             If mCurrentCompanyPrices Is Nothing Then Exit Sub
-            tabs = ptApplication.ExpiryList(strShortName)
+            tabs = Main.ptApplication.ExpiryList(strShortName)
         End If
         If tabs Is Nothing Then
             Exit Sub
@@ -248,12 +248,12 @@ Public Class PTFormOptionQuotes
 
         ' Dealer and PriceInVol decide at construction which columns exist; a later change does
         ' not add them.
-        If ptApplication.bridgeTrader.IsDealer Then
+        If Main.ptApplication.bridgeTrader.IsDealer Then
             PtGridOptionView.CreateDataColumn("col.bid.source", GetType(System.String), Nothing, DevExpress.Utils.HorzAlignment.Far, ptGridColumnType.Normal, ptGridFormatType.Normal, False, 22, DevExpress.Utils.FormatType.None, Nothing, -1, Nothing, Nothing, "lbl.no.applicable", Nothing)
             PtGridOptionView.CreateDataColumn("col.ask.source", GetType(System.String), Nothing, DevExpress.Utils.HorzAlignment.Far, ptGridColumnType.Normal, ptGridFormatType.Normal, False, 23, DevExpress.Utils.FormatType.None, Nothing, -1, Nothing, Nothing, "lbl.no.applicable", Nothing)
         End If
 
-        If ptApplication.bridgeTrader.IsDealer Or ptApplication.PriceInVol Then
+        If Main.ptApplication.bridgeTrader.IsDealer Or Main.ptApplication.PriceInVol Then
             PtGridOptionView.CreateDataColumn("col.bid.vol", GetType(System.String), Nothing, DevExpress.Utils.HorzAlignment.Far, ptGridColumnType.Normal, ptGridFormatType.Normal, False, 24, DevExpress.Utils.FormatType.None, Nothing, -1, Nothing, Nothing, "lbl.no.applicable", Nothing)
             PtGridOptionView.CreateDataColumn("col.ask.vol", GetType(System.String), Nothing, DevExpress.Utils.HorzAlignment.Far, ptGridColumnType.Normal, ptGridFormatType.Normal, False, 25, DevExpress.Utils.FormatType.None, Nothing, -1, Nothing, Nothing, "lbl.no.applicable", Nothing)
         End If
@@ -323,7 +323,7 @@ Public Class PTFormOptionQuotes
 
         ' ByRef, so a price looked up here is handed back to the caller.
         If companyPrice Is Nothing Then
-            companyPrice = ptApplication.GetCurrentPrice(longname)
+            companyPrice = Main.ptApplication.GetCurrentPrice(longname)
             If companyPrice Is Nothing Then
                 Exit Sub
             End If
@@ -365,7 +365,7 @@ Public Class PTFormOptionQuotes
 
         Catch ex As Exception
             ' Errors are logged only while the application runs and the form is not closing.
-            If ptApplication.running And Not mClosing Then mMsgBox.LogErrorMsg(ex)
+            If Main.ptApplication.running And Not mClosing Then mMsgBox.LogErrorMsg(ex)
         End Try
 
     End Sub
@@ -391,7 +391,7 @@ Public Class PTFormOptionQuotes
     Private Function CreateDepthString(ByRef optionQuoteRow As IOptionQuote) As String
 
         Dim sb As New System.Text.StringBuilder
-        If ptApplication.bridgeTrader.IsDealer Then
+        If Main.ptApplication.bridgeTrader.IsDealer Then
             ' The casts require the concrete COptionQuote; the hover handler catches and logs a
             ' failure here.
             Dim bidDepths As List(Of COptionQuote.accountOptionDataCache) = CType(optionQuoteRow, COptionQuote).OptionDepth(PriceValueTypes.RequestedPriceBidType)
@@ -463,9 +463,9 @@ Public Class PTFormOptionQuotes
                 ' Tab index is used directly as the index into the expiry list. This works because
                 ' createTabPages_UIWork adds one page per list item in list order. Filtering or
                 ' reordering the pages would break this lookup.
-                itm = ptApplication.GetSymbolExpiries(Me.mCurrentCompanyPrices)(TabSelectedIndex)
+                itm = Main.ptApplication.GetSymbolExpiries(Me.mCurrentCompanyPrices)(TabSelectedIndex)
             Else
-                itm = ptApplication.ExpiryList(sn)(TabSelectedIndex)
+                itm = Main.ptApplication.ExpiryList(sn)(TabSelectedIndex)
             End If
         Catch ex As Exception
             ' Errors are logged and Nothing is returned, so callers treat them as no selection.
@@ -493,9 +493,9 @@ Public Class PTFormOptionQuotes
         End If
         Dim itm As PTListItem(Of ExpiryDisplay)
         If TypeOf Me Is PTFormHistoricalOptionQuotes Then
-            itm = ptApplication.GetSymbolExpiries(Me.mCurrentCompanyPrices)(Me.mPrevTabIndex)
+            itm = Main.ptApplication.GetSymbolExpiries(Me.mCurrentCompanyPrices)(Me.mPrevTabIndex)
         Else
-            itm = ptApplication.ExpiryList(sn)(Me.mPrevTabIndex)
+            itm = Main.ptApplication.ExpiryList(sn)(Me.mPrevTabIndex)
         End If
 
         Return itm
@@ -701,7 +701,7 @@ Public Class PTFormOptionQuotes
             SetWindowTitle()
             If forceBestFit Then PTQuoteGridView.BestFitColumns(True)
         Catch ex As Exception
-            If ptApplication.running And Not mClosing Then mMsgBox.LogErrorMsg(ex)
+            If Main.ptApplication.running And Not mClosing Then mMsgBox.LogErrorMsg(ex)
         End Try
     End Sub
 
@@ -736,7 +736,7 @@ Public Class PTFormOptionQuotes
             ' Errors are swallowed and selection falls back to the first tab.
             If mCurrentCompanyPrices Is Nothing Then
                 Try
-                    mCurrentCompanyPrices = ptApplication.GetCurrentPrice(PTQuoteGridView.GetRowCellDisplayText(0, "col.cross.rate"))
+                    mCurrentCompanyPrices = Main.ptApplication.GetCurrentPrice(PTQuoteGridView.GetRowCellDisplayText(0, "col.cross.rate"))
                     CreateTabPages()
                 Catch ex As Exception
                 End Try
@@ -831,7 +831,7 @@ Public Class PTFormOptionQuotes
             If mCurrentCompanyPrices IsNot Nothing Then
                 ' Dealer depth tooltip on the source and vol columns. Bid and ask hover show the
                 ' per-side quote tooltip instead.
-                If ptApplication.bridgeTrader.IsDealer AndAlso (e.Column.FieldName = "col.bid.source" Or e.Column.FieldName = "col.ask.source" _
+                If Main.ptApplication.bridgeTrader.IsDealer AndAlso (e.Column.FieldName = "col.bid.source" Or e.Column.FieldName = "col.ask.source" _
                     Or e.Column.FieldName = "col.bid.vol" Or e.Column.FieldName = "col.ask.vol") Then
                     Dim mXPP As IOptionQuote = TryCast(Me.PtGridOptionView.GetRowCellValue(e.rowHandle, "optionquote"), IOptionQuote)
                     If mXPP IsNot Nothing Then
@@ -925,7 +925,7 @@ Public Class PTFormOptionQuotes
     ''' The base form asks for server time. Only the historical branch of UpdateGrid uses this date.
     ''' </summary>
     Protected Overridable Function GetRequestedDate() As Date
-        Return ptApplication.GetServerTime
+        Return Main.ptApplication.GetServerTime
     End Function
 
     Public Overrides Sub UpdateLanguage()
@@ -969,7 +969,7 @@ Public Class PTFormOptionQuotes
                     If mCurrentCompanyPrices IsNot Nothing Then
                         ' The expiry is set only once prices are loaded; otherwise it stays as the
                         ' alert had it.
-                        .expiry = mCurrentCompanyPrices.Settings.PricesSettings(selectedExpiry, ptApplication.bridgeTrader.ServerDateTime).ExpirationDate
+                        .expiry = mCurrentCompanyPrices.Settings.PricesSettings(selectedExpiry, Main.ptApplication.bridgeTrader.ServerDateTime).ExpirationDate
                     End If
                 End With
             End If

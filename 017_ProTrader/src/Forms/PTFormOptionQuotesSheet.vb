@@ -1,5 +1,5 @@
 Imports PTStrings
-Imports PTModels
+Imports Models
 Imports PTPresentation
 Imports MelneVioInterfaces
 Imports System.Threading
@@ -386,9 +386,9 @@ Partial Public Class PTFormOptionQuotesSheet
             Me.PtGridOptionView.CreateDataColumn($"oq-{i}", GetType(Object), {CStr(i), "oq"},
                                       HorzAlignment.Far, ptGridColumnType.NotShownInGrid, ptGridFormatType.Normal, False, -1, FormatType.None, Nothing, -1, Nothing, Nothing, Nothing, Nothing)
             Me.PtGridOptionView.CreateDataColumn(CStr(2 * i - 1), GetType(Decimal), {CStr(i), "col.bid"},
-                                          HorzAlignment.Far, ptGridColumnType.Link, Controls.ptGridFormatType.ProductPriceString, False, 2 * i - 1, FormatType.None, Nothing, -1, Nothing, "col.cross.rate", "lbl.no.bid", 21)
+                                          HorzAlignment.Far, ptGridColumnType.Link, ptGridFormatType.ProductPriceString, False, 2 * i - 1, FormatType.None, Nothing, -1, Nothing, "col.cross.rate", "lbl.no.bid", 21)
             Me.PtGridOptionView.CreateDataColumn(CStr(2 * i), GetType(Decimal), {CStr(i), "col.ask"},
-                                          HorzAlignment.Far, ptGridColumnType.Link, Controls.ptGridFormatType.ProductPriceString, False, 2 * i, FormatType.None, Nothing, -1, Nothing, "col.cross.rate", "lbl.no.offer", 3)
+                                          HorzAlignment.Far, ptGridColumnType.Link, ptGridFormatType.ProductPriceString, False, 2 * i, FormatType.None, Nothing, -1, Nothing, "col.cross.rate", "lbl.no.offer", 3)
         Next
 
         Me.PtGridOptionView.CreateLayout(DockStyle.Fill, WordWrap.NoWrap)

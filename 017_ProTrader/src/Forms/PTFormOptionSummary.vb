@@ -6,7 +6,7 @@ Imports ProTrader.Config
 Imports ProTrader.Main
 Imports ProTrader.Base
 Imports ProTrader.Strings
-Imports ProTrader.Models.Application
+Imports Models.Application
 Imports DevExpress.XtraGrid.Views.Grid
 Imports DevExpress.XtraGrid.Columns
 Imports DevExpress.XtraEditors
@@ -133,7 +133,7 @@ Namespace Forms
                 ' The product column's footer shows the translated "col.total" label rather than a
                 ' computed value, marking the footer row as totals.
                 PTOptionSummaryGridView.CreateDataColumn("col.product", GetType(String), Nothing, HorzAlignment.Near, ptGridColumnType.Normal, ptGridFormatType.Normal, False, 0,
-                                                   FormatType.None, Nothing, -1, New PTGridDEView.SummaryInfo(SummaryItemType.Custom, "col.product", Strings.PTStrings.TokenizeResource("col.total")), Nothing, Nothing, Nothing)
+                                                   FormatType.None, Nothing, -1, New PTGridDEView.SummaryInfo(SummaryItemType.Custom, "col.product", PTStrings.TokenizeResource("col.total")), Nothing, Nothing, Nothing)
 
                 PTOptionSummaryGridView.CreateDataColumn("col.currency", GetType(String), Nothing, HorzAlignment.Center, ptGridColumnType.Normal, ptGridFormatType.Normal, False, 1, FormatType.None, Nothing, -1, Nothing, Nothing, Nothing, Nothing)
 

@@ -1,6 +1,6 @@
 Imports ProTrader.Base
 Imports PTStrings.Lib.PTCultures
-Imports ProTrader.Models
+Imports Models
 Imports BridgeTraderInterfaces
 
 Namespace Forms

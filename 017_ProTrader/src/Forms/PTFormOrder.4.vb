@@ -6,7 +6,6 @@ Imports ProTrader.config
 Imports Models
 Imports BridgeTraderInterfaces.Order
 Imports FxBPricesInterfaces
-Imports ProTrader.Models
 Imports PTStrings
 Imports ProTrader.Forms
 
@@ -472,6 +471,17 @@ Namespace Forms
                 End Try
             End Get
         End Property
+
+        ''' <summary>
+        ''' Fits the window height to the account panel, the visible order parameters, the buttons and the
+        ''' status line.
+        ''' </summary>
+        Private Sub InitializeFormSize()
+            Dim height As Integer = Math.Max(ButtonDismiss.Bottom, Math.Max(ButtonSell.Bottom, ButtonBuy.Bottom)) + ControlVerticalMargin
+            If PanelAccount.Visible Then height += PanelAccount.Height
+            If LabelStatus.Visible Then height += LabelStatus.Height
+            Me.ClientSize = New Size(Me.ClientSize.Width, height)
+        End Sub
 
         Protected Overrides Sub OnLoadCore()
             InitializeControls()

@@ -1,5 +1,5 @@
 Imports Models.Application
-Imports ProTrader.Models.Services
+Imports Models.Services
 Imports ProTrader.Utilities
 Imports ProTrader.Trading
 Imports ProTrader.ExtractField
@@ -13,7 +13,7 @@ Imports BridgeTraderInterfaces
 Imports FxBPricesInterfaces
 Imports FxBPricesInterfaces.Extensions.FxBPricesInterfaceHelpers
 
-Imports PTModels.Models.Extensions
+Imports Models.Models.Extensions
 
 Imports ProTrader.Base
 
@@ -83,7 +83,7 @@ Partial Public Class PTFormOrder
                     bestPrice = GetStopLimitValue(bestPrice, product, CType(cboOrderType.SelectedItem, PTListItem(Of BridgeTraderOrderType)).valueObject, mOperation)
                 End If
 
-                SetLimitIncrement(GetSymbolDecimalPlaces(product), NumericUpDownLimit)
+                SetLimitIncrement(Models.Application.ApplicationModel.GetSymbolDecimalPlaces(product), NumericUpDownLimit)
 
                 ' For exercise orders the increment is still applied, but the value is left
                 ' untouched.
@@ -381,7 +381,7 @@ Partial Public Class PTFormOrder
             Dim cp As FxBPricesInterfaces.ICompanyPrices = mApplication.GetCurrentPrice(product)
             mOptionQuoteRow.Initialize(strDate, cp, mApplication.GetServerTime())
             NumericUpDownStrike.Increment = mOptionQuoteRow.strikeIncrement
-            NumericUpDownStrike.DecimalPlaces = GetSymbolDecimalPlaces(price.Symbol)
+            NumericUpDownStrike.DecimalPlaces = Models.Application.ApplicationModel.GetSymbolDecimalPlaces(price.Symbol)
 
             ' Close orders get no strike limits and no range tooltip.
             If mOperation = PTOrderOperationType.PTOrderOperationClose Then

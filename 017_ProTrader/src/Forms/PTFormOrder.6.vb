@@ -3,7 +3,7 @@ Imports BridgeTraderInterfaces.BridgeTraderOrderType
 Imports FxBPricesInterfaces
 Imports ProTrader.Base
 Imports ProTrader.Utilities
-Imports ProTrader.Models
+Imports Models
 Imports ProTrader.config
 Imports PTMain = ProTrader.Main.Main
 
@@ -535,8 +535,8 @@ Partial Public Class PTFormOrder
         ' GetStopLimitValue return the fill price.
         mUserAcc = Nothing
         If mAccount Is Nothing Then Exit Sub
-        For Each block As config.PTConfiguration.PTAccount In PTMain.mConfig.GetConfig.Accounts
-            If block.Name = mAccount.Name Then
+        For Each block As config.PTConfiguration.PTAccount In PTMain.config.Accounts
+            If block.Name = mAccount.AccountNumber Then
                 ' When an account has several workspaces, the last one wins.
                 For Each acc In block.Workspaces
                     mUserAcc = acc
@@ -549,7 +549,7 @@ Partial Public Class PTFormOrder
         ' With one, its workspace replaces whatever the account loop found, and gotOne only
         ' decides whether autoStopLimit is forced on.
         If PTMain.LiquidityManager Is Nothing Then Exit Sub
-        mUserAcc = PTMain.mConfig.GetWorkspace(PTMain.LiquidityManager.Name)
+        mUserAcc = PTMain.config.GetWorkspace(PTMain.LiquidityManager.Name)
         If Not gotOne Then
             If mUserAcc IsNot Nothing Then
                 mUserAcc.tradingDefaults.autoStopLimit = True

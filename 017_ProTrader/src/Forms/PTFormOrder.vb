@@ -3,7 +3,7 @@ Imports ProTrader.Base
 Imports ProTrader.config
 Imports ProTrader.BLL
 Imports ProTrader.CommonEnums
-Imports ProTrader.Models
+Imports Models
 Imports PTJabber
 Imports System.ComponentModel
 Imports ProTrader.Utilities
@@ -160,7 +160,7 @@ Partial Public Class PTFormOrder
 
     Public Sub New(ByVal LoadedByWorkspace As Boolean, ByVal dockableWindow As Boolean)
         MyBase.New(LoadedByWorkspace, dockableWindow, True)
-        Category = ProTrader.workspace.MibevanCategory.Unknown
+        Category = ProTrader.workspace.FxbCategory.Unknown
 
         ' The option quote row is only created at run time, so in the designer it stays Nothing
         ' and code reached there must tolerate that.

@@ -2,7 +2,7 @@ Imports System.Windows.Forms
 Imports System.ComponentModel
 
 Imports ProTrader.Controls
-Imports ProTrader.Models
+Imports Models
 Imports PTPresentation.ViewModels
 Imports PTPresentation.Views
 

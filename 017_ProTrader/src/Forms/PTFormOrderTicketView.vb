@@ -1,6 +1,6 @@
 Imports ProTrader.Config
-Imports ProTrader.Models
-Imports ProTrader.Models.Application
+Imports Models
+Imports Models.Application
 Imports ProTrader.Base
 Imports ProTrader.Controls
 Imports ProTrader.Utilities
@@ -193,7 +193,7 @@ Partial Public Class PTFormOrderTicketView
     Public Sub New(ByVal LoadedByWorkspace As Boolean, ByVal dockableWindow As Boolean)
         MyBase.New(LoadedByWorkspace, dockableWindow, True)
 
-        Category = ProTrader.workspace.MibevanCategory.Unknown
+        Category = ProTrader.workspace.FxbCategory.Unknown
         Me.Visible = False
 
         ' This call is required by the Windows Form Designer.
@@ -609,7 +609,7 @@ Partial Public Class PTFormOrderTicketView
                 Try
                     EnableOrderInProgressFlag(True)
                     EnableOrderButtons(False)
-                    validOrder = ValidOrder((buyOrSell = BridgeTraderBuyIndicator.BUY), False)
+                    validOrder = Me.ValidOrder((buyOrSell = BridgeTraderBuyIndicator.BUY), False)
 
                     If validOrder Then
                         Me.Refresh()
@@ -1265,7 +1265,7 @@ Partial Public Class PTFormOrderTicketView
     Public Function GetIntConfigurationValue(ByVal personNumber As Integer, ByVal category As String, ByVal tag As String, ByVal defaultValue As Integer) As Integer
         ' Configuration is looked up per person and per product long name, so the same tag can
         ' differ between accounts and products.
-        Return (CType(Main.Main.ptApplication.BTRemotingClient, BridgeTrader.BridgeTraderLink.BTRemotingClient)).Configuration().GetConfigurationInt(personNumber, ApplicationModel.SymbolLongName(Me.mProduct), category, tag, defaultValue)
+        Return (CType(Main.Main.ptApplication.BTRemotingClient, BTRemotingClient)).Configuration().GetConfigurationInt(personNumber, ApplicationModel.SymbolLongName(Me.mProduct), category, tag, defaultValue)
     End Function
 
     Public Sub SetCommission()
@@ -2689,14 +2689,23 @@ Partial Public Class PTFormOrderTicketView
     Public Enum StatusIds
         ServerIsNotResponding
         Empty
+        ProcessingRequest
+        OrderFailed
+        OrderSuccessProcessed
     End Enum
 
-    Public Sub UpdateStatus(ByVal statusId As StatusIds)
+    Public Sub UpdateStatus(ByVal statusId As StatusIds, Optional ByVal detail As String = "")
         Select Case statusId
             Case StatusIds.ServerIsNotResponding
                 orderTicketViewModel.Status = mStrings.GetValue("error.server.is.not.responding")
             Case StatusIds.Empty
                 orderTicketViewModel.Status = String.Empty
+            Case StatusIds.ProcessingRequest
+                orderTicketViewModel.Status = mStrings.GetValue("status.processing.request")
+            Case StatusIds.OrderFailed
+                orderTicketViewModel.Status = mStrings.GetValue("error.order.failed") & " " & detail
+            Case StatusIds.OrderSuccessProcessed
+                orderTicketViewModel.Status = mStrings.GetValue("status.order.sucess.processed") & detail
         End Select
     End Sub
 

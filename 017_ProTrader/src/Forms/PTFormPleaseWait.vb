@@ -6,7 +6,7 @@ Imports ProTrader.Constants
 Namespace Forms
 Public Class PTFormPleaseWait
 
-    Private mResStr As ProTrader.Strings.PTStrings
+    Private mResStr As PTStrings
 
     Public Sub New()
         MyBase.New()

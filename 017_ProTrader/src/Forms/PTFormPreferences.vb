@@ -924,7 +924,7 @@ Public Class PTFormPreferences
         ''' Off at Left 0 and 40 px wide puts Background at 45; if Background is 90 px wide,
         ''' Foreground goes to 140.
         ''' </summary>
-        Public Sub UpdateButtonText(ByVal strings As ProTrader.Strings.PTStrings)
+        Public Sub UpdateButtonText(ByVal strings As PTStrings)
             flashOffSelectButton.Text = strings.GetValue(CStr(flashOffSelectButton.Tag))
             backgroundFlashSelectButton.Text = strings.GetValue(CStr(backgroundFlashSelectButton.Tag))
             foregroundFlashSelectButton.Text = strings.GetValue(CStr(foregroundFlashSelectButton.Tag))

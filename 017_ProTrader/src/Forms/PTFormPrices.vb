@@ -16,7 +16,7 @@ Partial Public MustInherit Class PTFormPrices
     Public Sub New(ByVal LoadedByWorkspace As Boolean, ByVal dockableWindow As Boolean, Optional ByVal handleConfigurationEvents As Boolean = False)
         MyBase.New(LoadedByWorkspace, dockableWindow)
 
-        Category = workspace.MibevanCategory.Quote
+        Category = workspace.FxbCategory.Quote
 
         'This call is required by the Windows Form Designer.
         InitializeComponent()

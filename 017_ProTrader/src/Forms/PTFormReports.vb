@@ -2,7 +2,7 @@
 
 Imports BridgeTraderInterfaces
 Imports FxBPricesInterfaces
-Imports ProTrader.Models
+Imports Models
 Imports Microsoft.Web.WebView2.Core
 
 #End Region

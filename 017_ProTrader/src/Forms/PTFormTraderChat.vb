@@ -184,7 +184,7 @@ Namespace Forms
                 Me.TraderChat1.UpdateLanguage()
             Catch ex As Exception
                 ' Language errors are logged and not raised, so the caller goes on.
-                ApplicationModel.AppMsgBox.LogErrorMsg(ex)
+                Models.Application.ApplicationModel.AppMsgBox.LogErrorMsg(ex)
             End Try
         End Sub
 
@@ -194,28 +194,28 @@ Namespace Forms
                 ' set.
                 MyBase.UpdateStyle()
 
-                Me.TraderChat1.ReceivedTextFont = workspace.styles.chartCntrl.receivedTextFont.ToFont
-                Me.TraderChat1.ReceivedTextColor = workspace.styles.chartCntrl.receivedTextFont.foreColor.ToColor
+                Me.TraderChat1.ReceivedTextFont = Main.workspace.styles.chartCntrl.receivedTextFont.ToFont
+                Me.TraderChat1.ReceivedTextColor = Main.workspace.styles.chartCntrl.receivedTextFont.foreColor.ToColor
 
-                Me.TraderChat1.SentTextFont = workspace.styles.chartCntrl.sentTextFont.ToFont
-                Me.TraderChat1.SentTextColor = workspace.styles.chartCntrl.sentTextFont.foreColor.ToColor
+                Me.TraderChat1.SentTextFont = Main.workspace.styles.chartCntrl.sentTextFont.ToFont
+                Me.TraderChat1.SentTextColor = Main.workspace.styles.chartCntrl.sentTextFont.foreColor.ToColor
 
-                Me.TraderChat1.DateTimeFont = workspace.styles.chartCntrl.dateTimeFont.ToFont
-                Me.TraderChat1.DateTimeColor = workspace.styles.chartCntrl.dateTimeFont.foreColor.ToColor
+                Me.TraderChat1.DateTimeFont = Main.workspace.styles.chartCntrl.dateTimeFont.ToFont
+                Me.TraderChat1.DateTimeColor = Main.workspace.styles.chartCntrl.dateTimeFont.foreColor.ToColor
 
-                Me.TraderChat1.DealerIdTextFont = workspace.styles.chartCntrl.dealerIdFont.ToFont
-                Me.TraderChat1.DealerIdTextColor = workspace.styles.chartCntrl.dealerIdFont.foreColor.ToColor
+                Me.TraderChat1.DealerIdTextFont = Main.workspace.styles.chartCntrl.dealerIdFont.ToFont
+                Me.TraderChat1.DealerIdTextColor = Main.workspace.styles.chartCntrl.dealerIdFont.foreColor.ToColor
 
-                Me.TraderChat1.ClientIdTextFont = workspace.styles.chartCntrl.clientIdFont.ToFont
-                Me.TraderChat1.ClientIdTextColor = workspace.styles.chartCntrl.clientIdFont.foreColor.ToColor
+                Me.TraderChat1.ClientIdTextFont = Main.workspace.styles.chartCntrl.clientIdFont.ToFont
+                Me.TraderChat1.ClientIdTextColor = Main.workspace.styles.chartCntrl.clientIdFont.foreColor.ToColor
 
-                Me.TraderChat1.EnteredTextFont = workspace.styles.chartCntrl.enteredTextFont.ToFont
-                Me.TraderChat1.EnteredTextColor = workspace.styles.chartCntrl.enteredTextFont.foreColor.ToColor
+                Me.TraderChat1.EnteredTextFont = Main.workspace.styles.chartCntrl.enteredTextFont.ToFont
+                Me.TraderChat1.EnteredTextColor = Main.workspace.styles.chartCntrl.enteredTextFont.foreColor.ToColor
 
                 Me.TraderChat1.ApplyStyle()
             Catch ex As Exception
                 ' If a style value fails, the error is logged and ApplyStyle is skipped.
-                ApplicationModel.AppMsgBox.LogErrorMsg(ex)
+                Models.Application.ApplicationModel.AppMsgBox.LogErrorMsg(ex)
             End Try
         End Sub
 

@@ -8,9 +8,8 @@ Imports ProTrader.Base.Application
 Imports ProTrader.Controls
 Imports ProTrader.Converter
 Imports ProTrader.Main
-Imports ProTrader.Models
-Imports ProTrader.workspace
 Imports Models
+Imports ProTrader.workspace
 Imports Models.Application
 Namespace Forms
 Partial Public Class PTFormTransListing

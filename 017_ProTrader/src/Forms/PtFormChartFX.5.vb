@@ -148,14 +148,14 @@ Partial Public Class PTFormChartFX
     ''' </summary>
     Private Sub PTFormChartFX_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         mClosing = True
-        PTLockHelper.TryEnter("PTFormChartFX.FormClosing_Lock", mMonitorLock, -1)
+        Base.PTLockHelper.TryEnter("PTFormChartFX.FormClosing_Lock", mMonitorLock, -1)
 
         Try
             If (mAccount IsNot Nothing) Then
                 RemoveHandler mAccount.Update, AddressOf Account_OnUpdate
             End If
         Finally
-            PTLockHelper.Release("OptionQuoteAdapter.FormClosing_Release", mMonitorLock)
+            Base.PTLockHelper.Release("OptionQuoteAdapter.FormClosing_Release", mMonitorLock)
         End Try
     End Sub
 
@@ -219,7 +219,7 @@ Partial Public Class PTFormChartFX
         If mNoHistoryData Then Return
 
         If readyForRealTimeUpdates AndAlso viewRealtimeDataUpdates AndAlso companyPrice IsNot Nothing AndAlso mSymbol.Equals(companyPrice.Prices.Symbol) Then
-            Dim updatedSpotPrice As FxBPricesInterfaces.IPriceTicks = PricesDataProvider.GetUpdatedSpotPrice(companyPrice)
+            Dim updatedSpotPrice As SpotPriceData = PricesDataProvider.GetUpdatedSpotPrice(companyPrice)
             Dim price As Double = updatedSpotPrice.Bid
 
             'New bar?
@@ -294,9 +294,9 @@ Partial Public Class PTFormChartFX
     ''' </summary>
     Private Sub AccountUpdate(ByVal e As BridgeTraderInterfaces.accountUpdateEventArgs)
         Try
-            PTLockHelper.TryEnter("PTFormChartFX.Account_OnUpdate_Lock", mMonitorLock, mMaxNoOfBars)
+            Base.PTLockHelper.TryEnter("PTFormChartFX.Account_OnUpdate_Lock", mMonitorLock, mMaxNoOfBars)
 
-            Models.Application.ApplicationModel.Logger.WriteToLog(String.Format("PTFormChartFX_Account_OnUpdate{0}", If(Not String.IsNullOrEmpty(e.ReloadReason), String.Format("({0})", e.ReloadReason), "")))
+            Models.Application.ApplicationModel.Logger.WriteToLog(String.Format("PTFormChartFX_Account_OnUpdate{0}", If(Not String.IsNullOrEmpty(e.ReloadReason), String.Format("({0})", e.ReloadReason), "")), EvtaTro.ProTrader.Model.Interfaces.LoggerConstants.LogLevel.Debug)
             ' An error reported by the account is turned into an exception here, so it goes
             ' through the same logging path. mOpenPositions then keeps its previous collection.
             If (e.Exception IsNot Nothing) Then
@@ -314,7 +314,7 @@ Partial Public Class PTFormChartFX
         Catch ex As Exception
             Models.Application.ApplicationModel.AppMsgBox.LogErrorMsg("PTFormChartFX_AccountUpdate", ex)
         Finally
-            PTLockHelper.Release(NameOf(PTFormChartFX) & ".Account_OnUpdate_Release", mMonitorLock)
+            Base.PTLockHelper.Release(NameOf(PTFormChartFX) & ".Account_OnUpdate_Release", mMonitorLock)
         End Try
 
         'Reload data

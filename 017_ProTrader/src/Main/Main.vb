@@ -31,6 +31,8 @@ Module Main
     ''' </summary>
     Public systemCulture As New CultureInfo(CultureInfo.CurrentCulture.Name)
     Public mainForm As PTFormMain
+    ''' <summary>The account whose trading defaults order tickets use instead of the ordering account's, when set.</summary>
+    Public LiquidityManager As PTConfiguration.PTAccount
     Private mDownloadApplication As Boolean = False
     Private mDownloadApplicationAsked As Boolean = False
     Private mDownloadUrl As String

@@ -35,7 +35,7 @@ Module Format
 
         ' Commas between # placeholders turn on culture grouping rather than limiting digits. With
         ' only # before the decimals, a zero integer part prints no leading digit.
-        intRoundingLength = ptApplication.CashRoundingLength
+        intRoundingLength = Main.ptApplication.CashRoundingLength
 
         strFormat = strFormat & ApplicationModel.FinancialDataFormatsInstance.GetDecimalFormatString(intRoundingLength)
 
@@ -79,7 +79,7 @@ Module Format
     End Function
 
     Public Function DoubleToStr(ByVal varValue As Double, ByVal strFormat As String) As String
-        Return DoubleToStr(varValue, strFormat, ptApplication.CurrentPTPCulture)
+        Return DoubleToStr(varValue, strFormat, Main.ptApplication.CurrentPTPCulture)
     End Function
 
 
@@ -206,7 +206,7 @@ Module Format
     ' to format a value based on amount of decimal places; rounded to specified amount of decimal places
     ' to be used instead of FormatPrice(); does not have market limits but are based on the number of decimal digits to be formatted
     Public Function FormatValueWithDecimals(ByVal varValue As Double, ByVal decimalPlaces As Integer) As String
-        Return FormatValueWithDecimals(varValue, decimalPlaces, ptApplication.CurrentPTPCulture)
+        Return FormatValueWithDecimals(varValue, decimalPlaces, Main.ptApplication.CurrentPTPCulture)
     End Function
 
     ' to format a value based on amount of decimal places; rounded to specified amount of decimal places
@@ -252,13 +252,13 @@ Module Format
             ' The OrEqual modes are tested first. Equal prices under the other three modes fall
             ' through to failColor.
             If dblCurrent >= dblPrevious And changeWhenCurrentIs = MoneyColorEnum.mceHigherOrEqual Then
-                Return workspace.styles.priceChange.foreColorPriceIncreased.ToColor
+                Return Main.workspace.styles.priceChange.foreColorPriceIncreased.ToColor
             ElseIf dblCurrent <= dblPrevious And changeWhenCurrentIs = MoneyColorEnum.mceLowerOrEqual Then
-                Return workspace.styles.priceChange.foreColorPriceDecreased.ToColor
+                Return Main.workspace.styles.priceChange.foreColorPriceDecreased.ToColor
             ElseIf dblCurrent > dblPrevious And (changeWhenCurrentIs = MoneyColorEnum.mceHigherOrLower Or changeWhenCurrentIs = MoneyColorEnum.mceHigher) Then
-                Return workspace.styles.priceChange.foreColorPriceIncreased.ToColor
+                Return Main.workspace.styles.priceChange.foreColorPriceIncreased.ToColor
             ElseIf dblCurrent < dblPrevious And (changeWhenCurrentIs = MoneyColorEnum.mceHigherOrLower Or changeWhenCurrentIs = MoneyColorEnum.mceLower) Then
-                Return workspace.styles.priceChange.foreColorPriceDecreased.ToColor
+                Return Main.workspace.styles.priceChange.foreColorPriceDecreased.ToColor
             Else
                 Return failColor
             End If

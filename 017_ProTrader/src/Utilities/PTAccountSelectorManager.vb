@@ -13,6 +13,11 @@ Public Class PTAccountSelectorManager
 
     Protected mAcctSelector As Controls.PTAccountSelector
 
+    Public Sub New(ByVal selector As Controls.PTAccountSelector, ByVal hostForm As ProTrader.Forms.PTForm)
+        MyBase.New(selector, hostForm)
+        mAcctSelector = selector
+    End Sub
+
     Protected Overrides Function GetPersonObject(ByVal cust As String) As String
         Return cust
     End Function

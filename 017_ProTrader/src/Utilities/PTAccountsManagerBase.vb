@@ -1,7 +1,7 @@
 Imports BridgeTraderInterfaces
 Imports ProTrader.Base
-Imports ProTrader.Models
-Imports ProTrader.Models.Accounts
+Imports Models
+Imports Models.Accounts
 Imports ProTrader.Utilities
 Imports ProTrader.workspace
 Imports System.Windows.Forms
@@ -67,7 +67,7 @@ Public MustInherit Class PTAccountsManagerBase(Of TPerson) : Implements IDisposa
     ''' <summary>
     ''' May be Nothing; UpdateLanguage then does nothing at all.
     ''' </summary>
-    Protected ReadOnly Property mStrings As ProTrader.Strings.PTStrings
+    Protected ReadOnly Property mStrings As PTStrings
         Get
             Return Main.Main.Strings
         End Get

@@ -1,5 +1,5 @@
-Imports ProTrader.Models
-Imports ProTrader.Models.Events
+Imports Models
+Imports Models.Events
 Imports ProTrader.Main
 Imports ProTrader.Forms
 Imports ProTrader.Workspace

@@ -1473,18 +1473,18 @@ Namespace Utilities
             End Function
 
 
-            Public Function visit(ByVal visitee As Models.CFD) As UInt32
+            Public Overrides Function visit(ByVal visitee As Models.CFD) As UInt32
                 Return GetLotSize(visitee)
             End Function
 
-            Public Function visit(ByVal visitee As Models.FX) As UInt32
+            Public Overrides Function visit(ByVal visitee As Models.FX) As UInt32
                 Return GetLotSize(visitee)
             End Function
 
             ''' <summary>
             ''' Options look up their own ID, the same path cash instruments use.
             ''' </summary>
-            Public Function visit(Of U As Models.Underlying)(ByVal visitee As Models.Option(Of U)) As UInt32
+            Public Overrides Function visit(Of U As Models.Underlying)(ByVal visitee As Models.Option(Of U)) As UInt32
                 Return GetLotSize(visitee)
             End Function
         End Class

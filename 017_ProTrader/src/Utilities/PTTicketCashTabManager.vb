@@ -1,7 +1,7 @@
 Imports BridgeTraderInterfaces
 Imports PTPresentation
 Imports FxBPricesInterfaces
-Imports ProTrader.Models
+Imports Models
 Imports ProTrader.Forms
 Namespace Utilities
 Public Class PTTicketCashTabManager
@@ -170,7 +170,7 @@ Public Class PTTicketCashTabManager
             If prices IsNot Nothing Then
                 qtyCurrency = prices.Prices.SymbolLongName
                 Try
-                    costCurrency = ProTrader.Models.Application.ApplicationModel.SymbolsCompany(prices.Prices.Symbol).BaseCurrency
+                    costCurrency = Models.Application.ApplicationModel.SymbolsCompany(prices.Prices.Symbol).BaseCurrency
                 Catch ex As Exception
                     costCurrency = String.Empty
                 End Try

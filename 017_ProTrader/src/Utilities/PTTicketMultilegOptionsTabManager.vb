@@ -88,14 +88,14 @@ Public Class PTTicketMultilegOptionsTabManager
         AddHandler tktViewModel.MultilegDepthBuyClick, AddressOf DepthBuyClick
         AddHandler tktViewModel.MultilegDepthSellClick, AddressOf DepthSellClick
         AddHandler tktViewModel.MultilegDepthBuySellClick, AddressOf DepthBuySellClick
-        AddHandler ptApplication.bridgeTrader.QuoteResponse, AddressOf QuoteResponseReceived
-        AddHandler ptApplication.bridgeTrader.QuoteRequestStatus, AddressOf QuoteRequestStatusReceived
-        AddHandler ptApplication.bridgeTrader.ExecutionStatus, AddressOf ExecutionStatusReceived
+        AddHandler Main.ptApplication.bridgeTrader.QuoteResponse, AddressOf QuoteResponseReceived
+        AddHandler Main.ptApplication.bridgeTrader.QuoteRequestStatus, AddressOf QuoteRequestStatusReceived
+        AddHandler Main.ptApplication.bridgeTrader.ExecutionStatus, AddressOf ExecutionStatusReceived
 
     End Sub
 
     Private Sub UpdateDepthVisibilities()
-        multilegViewModel.IsDepthShown = ptApplication.ShowDepth
+        multilegViewModel.IsDepthShown = Main.ptApplication.ShowDepth
     End Sub
 
     Protected Overrides Sub InitializeCore()
@@ -131,9 +131,9 @@ Public Class PTTicketMultilegOptionsTabManager
         RemoveHandler tktViewModel.MultilegDepthBuyClick, AddressOf DepthBuyClick
         RemoveHandler tktViewModel.MultilegDepthSellClick, AddressOf DepthSellClick
         RemoveHandler tktViewModel.MultilegDepthBuySellClick, AddressOf DepthBuySellClick
-        RemoveHandler ptApplication.bridgeTrader.QuoteResponse, AddressOf QuoteResponseReceived
-        RemoveHandler ptApplication.bridgeTrader.QuoteRequestStatus, AddressOf QuoteRequestStatusReceived
-        RemoveHandler ptApplication.bridgeTrader.ExecutionStatus, AddressOf ExecutionStatusReceived
+        RemoveHandler Main.ptApplication.bridgeTrader.QuoteResponse, AddressOf QuoteResponseReceived
+        RemoveHandler Main.ptApplication.bridgeTrader.QuoteRequestStatus, AddressOf QuoteRequestStatusReceived
+        RemoveHandler Main.ptApplication.bridgeTrader.ExecutionStatus, AddressOf ExecutionStatusReceived
 
     End Sub
 
@@ -324,7 +324,7 @@ Public Class PTTicketMultilegOptionsTabManager
                 ' The flag is cleared before the bridge call, so a throwing cancel still leaves
                 ' the request marked inactive, and repeated calls do not cancel again.
                 multilegViewModel.QuoteRequestActive = False
-                ptApplication.bridgeTrader.QuoteCancel(multilegViewModel.ClientOrdersIdGuid)
+                Main.ptApplication.bridgeTrader.QuoteCancel(multilegViewModel.ClientOrdersIdGuid)
             Catch ex As Exception
             End Try
         End If
@@ -727,7 +727,7 @@ Public Class PTTicketMultilegOptionsTabManager
                     oVM.PriceValueType = PriceValueTypes.Bid
                 End If
 
-                oVM.IsBankShown = ptApplication.ShowBankNames
+                oVM.IsBankShown = Main.ptApplication.ShowBankNames
                 oVM.QuoteType = quote.BuyIndicator
                 oVM.QuoteId = quoteList.QuoteAttributes.QuoteIdentifier
                 oVM.OpenOrderOptions = quoteList
@@ -747,7 +747,7 @@ Public Class PTTicketMultilegOptionsTabManager
     Public Overrides Sub StrategyChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
             ' only update the view model if we are actually using the multileg ticket
-            If Not ptApplication.UseMultiLegTicket Then Exit Sub
+            If Not Main.ptApplication.UseMultiLegTicket Then Exit Sub
 
             ' make sure we have a valid pricing product, if not nothing to load.
             If String.IsNullOrEmpty(formOrderTicketView.Product) Then Exit Sub
@@ -770,7 +770,7 @@ Public Class PTTicketMultilegOptionsTabManager
 
             formOrderTicketView.UpdateStatus(PTFormOrderTicketView.StatusIds.Empty)
 
-            Dim updatedPrice As ICompanyPrices = ptApplication.GetCurrentPrice(formOrderTicketView.Product)
+            Dim updatedPrice As ICompanyPrices = Main.ptApplication.GetCurrentPrice(formOrderTicketView.Product)
 
             ClearDepthCollections()
             ' Because this rebuilds all variable length sections of the form along with their buttons everything on the
@@ -847,7 +847,7 @@ Public Class PTTicketMultilegOptionsTabManager
     Public Overrides Sub OrderTicketChanged(ByVal sender As Object, ByVal e As EventArgs)
         Try
 
-            Dim prices As ICompanyPrices = ptApplication.GetCurrentPrice(formOrderTicketView.Product)
+            Dim prices As ICompanyPrices = Main.ptApplication.GetCurrentPrice(formOrderTicketView.Product)
             SetDealable(False)
             multilegViewModel.IsManualDeltaHedge = False
 
@@ -892,7 +892,7 @@ Public Class PTTicketMultilegOptionsTabManager
                         ' handlers can match this request's events.
                         multilegViewModel.ClientOrdersIdGuid = quoteOrder.ClientOrdersID
                         multilegViewModel.ClientOrdersId = quoteOrder.ClientOrdersID.ToString()
-                        ptApplication.bridgeTrader.QuoteRequest(quoteOrder)
+                        Main.ptApplication.bridgeTrader.QuoteRequest(quoteOrder)
                         multilegViewModel.QuoteRequestActive = True
                         'Reseting to the original names since they are not being passed back in the fix engine.
                         multilegViewModel.SellButtonText = mSellText
@@ -913,7 +913,7 @@ Public Class PTTicketMultilegOptionsTabManager
                 QuoteCancel()
                 'Update the data since the buttons have no values.
                 Try
-                    Dim prices As ICompanyPrices = ptApplication.GetCurrentPrice(formOrderTicketView.Product)
+                    Dim prices As ICompanyPrices = Main.ptApplication.GetCurrentPrice(formOrderTicketView.Product)
                     UpdateData(prices, False, New System.Diagnostics.StackFrame(0).GetMethod().Name)
                 Catch ex As Exception
                     ApplicationModel.AppMsgBox.DebugMsg(ex, New StackFrame(0).GetMethod().Name)
@@ -926,7 +926,7 @@ Public Class PTTicketMultilegOptionsTabManager
 
     Public Overrides Sub PriceInTypeChanged(ByVal sender As Object, ByVal e As EventArgs)
         Try
-            Dim prices As ICompanyPrices = ptApplication.GetCurrentPrice(formOrderTicketView.Product)
+            Dim prices As ICompanyPrices = Main.ptApplication.GetCurrentPrice(formOrderTicketView.Product)
             ' Dealable is turned off first, because UpdateData skips all work while dealable.
             SetDealable(False)
             multilegViewModel.IsManualDeltaHedge = False
@@ -968,7 +968,7 @@ Public Class PTTicketMultilegOptionsTabManager
                 forceStrikeReset = True
             End If
 
-            prices = ptApplication.GetCurrentPrice(formOrderTicketView.Product)
+            prices = Main.ptApplication.GetCurrentPrice(formOrderTicketView.Product)
             UpdateData(prices, True, New System.Diagnostics.StackFrame(0).GetMethod().Name)
 
             Dim retStrategyType As PTMultiLegStrategyType = multilegViewModel.SelectedStrategyType
@@ -1043,7 +1043,7 @@ Public Class PTTicketMultilegOptionsTabManager
     Public Overrides Sub UpdateOptionsTabQuote()
         Try
             ' only update the view model if we are actually using the multileg ticket
-            If Not ptApplication.UseMultiLegTicket Then Exit Sub
+            If Not Main.ptApplication.UseMultiLegTicket Then Exit Sub
 
             ' exit if the selected tab is not the options tab
             If tktViewModel.SelectedTab <> TicketViewModel.Tabs.MultiLeg Then Exit Sub
@@ -1053,7 +1053,7 @@ Public Class PTTicketMultilegOptionsTabManager
             ' always refresh this
             UpdateDepthVisibilities()
 
-            Dim prices As ICompanyPrices = ptApplication.GetCurrentPrice(formOrderTicketView.Product)
+            Dim prices As ICompanyPrices = Main.ptApplication.GetCurrentPrice(formOrderTicketView.Product)
 
             If mOptionQuote IsNot Nothing Then
                 multilegViewModel.OptionQuote = mOptionQuote
@@ -1104,7 +1104,7 @@ Public Class PTTicketMultilegOptionsTabManager
             ' companyPrice is ByRef, so a caller that passed Nothing gets the current price back
             ' in its own variable.
             If companyPrice Is Nothing Then
-                companyPrice = ptApplication.GetCurrentPrice(formOrderTicketView.Product)
+                companyPrice = Main.ptApplication.GetCurrentPrice(formOrderTicketView.Product)
             End If
 
             If companyPrice IsNot Nothing AndAlso companyPrice.Prices.Symbol.Equals(formOrderTicketView.Product) Then
@@ -1324,7 +1324,7 @@ Public Class PTTicketMultilegOptionsTabManager
 
                     'Retrieve properties
                     Dim leg1 As LegViewModel = multilegViewModel.Legs(0)
-                    Dim prices As ICompanyPrices = ptApplication.GetCurrentPrice(formOrderTicketView.Product)
+                    Dim prices As ICompanyPrices = Main.ptApplication.GetCurrentPrice(formOrderTicketView.Product)
                     Dim decimalPlaces As Integer = ApplicationModel.GetSymbolDecimalPlaces(prices.Prices.Symbol)
                     Dim ccy1 As String = leg1.Curr1
                     Dim ccy2 As String = leg1.Curr2
@@ -2226,10 +2226,10 @@ Public Class PTTicketMultilegOptionsTabManager
                 Catch ex As Exception
                     ApplicationModel.AppMsgBox.LogErrorMsg(New StackFrame(0).GetMethod().Name & "(" & ApplicationModel.SymbolLongName(formOrderTicketView.Product) & "): Could not set strike from delta, falling back to ATM strike", ex)
                     'Use the ATM Strike
-                    Dim updatedPrice As ICompanyPrices = ptApplication.GetCurrentPrice(formOrderTicketView.Product)
+                    Dim updatedPrice As ICompanyPrices = Main.ptApplication.GetCurrentPrice(formOrderTicketView.Product)
                     ' The fallback uses the ATM strike of the tab's option side for leg 1's
                     ' expiry.
-                    Dim currentOptionQuoteRange As IOptionQuoteRange = PricesDataProvider.CurrentOptionQuoteRange(multilegViewModel.PTOptionSide, leg.ExpiryText, updatedPrice)
+                    Dim currentOptionQuoteRange As IOptionQuoteRange = PricesDataProvider.CurrentOptionQuoteRange(CType(multilegViewModel.PTOptionSide, fxbOptionType), leg.ExpiryText, updatedPrice)
                     leg.OptionsStrike = CDec(currentOptionQuoteRange(currentOptionQuoteRange.AtTheMoneyIndex).StrikePrice)
                 End Try
             End If
@@ -2562,7 +2562,7 @@ Public Class PTTicketMultilegOptionsTabManager
                                 oVM.QuoteStatus = String.Empty
                             ElseIf oDC.settingsDateStale Then
                                 oVM.QuoteStatus = "S"
-                            ElseIf oDC.volatility.Status <> COptionQuote.genericStatus.Good Then
+                            ElseIf oDC.volatility.Status <> COptionQuote.genericStatus.Success Then
                                 oVM.QuoteStatus = "I"
                             ElseIf oDC.FilteredOut Then
                                 oVM.QuoteStatus = "F"
@@ -2631,7 +2631,7 @@ Public Class PTTicketMultilegOptionsTabManager
                                 End If
                                 oVM.QuotePrice = Format.FormatValueWithDecimals(oVM.QuotePriceDouble, 5)
                             End If
-                            oVM.IsBankShown = ptApplication.ShowBankNames
+                            oVM.IsBankShown = Main.ptApplication.ShowBankNames
                             ' Sort keys count up from 0 for each side in the order the entries are
                             ' shown.
                             If PriceType = PriceValueTypes.Offer Then

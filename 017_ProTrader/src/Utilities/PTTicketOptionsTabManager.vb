@@ -97,7 +97,7 @@ Public Class PTTicketOptionsTabManager
             ' real change, even when that index is the same as before.
             viewModel.OptionsExpirySelectedIndex = -1
 
-            viewModel.UpdateExpiries(ptApplication.ExpiryList(formOrderTicketView.Product))
+            viewModel.UpdateExpiries(Main.ptApplication.ExpiryList(formOrderTicketView.Product))
 
             viewModel.OptionsExpirySelectedIndex = optionExpirySelectedIndex
 
@@ -255,7 +255,7 @@ Public Class PTTicketOptionsTabManager
         Dim multiLegEnabled As Boolean = True
 
         If tktViewModel.SelectedTab <> TicketViewModel.Tabs.OPTIONS_TAB Then Return False
-        If ptApplication.UseMultiLegTicket And multiLegEnabled Then Return False
+        If Main.ptApplication.UseMultiLegTicket And multiLegEnabled Then Return False
 
         Return True
     End Function
@@ -264,7 +264,7 @@ Public Class PTTicketOptionsTabManager
     Protected Overrides Sub UpdateCostSummaryHeader(ByVal lotSize As Long, ByVal bidCost As Decimal, ByVal askCost As Decimal)
 
 
-        viewModel.CostSummarySymbolName = ptApplication.GetSymbolName(Nothing, formOrderTicketView.Product)
+        viewModel.CostSummarySymbolName = Main.ptApplication.GetSymbolName(Nothing, formOrderTicketView.Product)
 
         viewModel.CostSummaryLotSize = viewModel.LotSize.ToString
 
@@ -416,9 +416,9 @@ Public Class PTTicketOptionsTabManager
             'else we get many expiries for cancel & close options orders.
         End If
         ' Without current prices the existing expiry list and selection are left unchanged.
-        If ptApplication.GetCurrentPrice(formOrderTicketView.Product) Is Nothing Then Exit Sub
+        If Main.ptApplication.GetCurrentPrice(formOrderTicketView.Product) Is Nothing Then Exit Sub
 
-        Dim expiryList As List(Of PTListItem(Of ExpiryDisplay)) = ptApplication.ExpiryList(formOrderTicketView.Product)
+        Dim expiryList As List(Of PTListItem(Of ExpiryDisplay)) = Main.ptApplication.ExpiryList(formOrderTicketView.Product)
 
         viewModel.UpdateExpiries(expiryList)
 
@@ -435,11 +435,11 @@ Public Class PTTicketOptionsTabManager
         Dim multiLegEnabled As Boolean = True
         Try
 
-            If ptApplication.UseMultiLegTicket And multiLegEnabled Then Exit Sub
+            If Main.ptApplication.UseMultiLegTicket And multiLegEnabled Then Exit Sub
             If tktViewModel.SelectedTab <> TicketViewModel.Tabs.OPTIONS_TAB Then Exit Sub
             If Not ValidateOptionSupport() Then Exit Sub
 
-            Dim compPrices As ICompanyPrices = ptApplication.GetCurrentPrice(formOrderTicketView.Product)
+            Dim compPrices As ICompanyPrices = Main.ptApplication.GetCurrentPrice(formOrderTicketView.Product)
 
             If compPrices IsNot Nothing Then
 
@@ -513,7 +513,7 @@ Public Class PTTicketOptionsTabManager
                     If Models.BaseQuote.IsBidAskValid(bidPrice) Then
                         ' In volatility mode prices are shown as percentages, otherwise formatted
                         ' with the product's price format.
-                        If ptApplication.PriceInVol Then
+                        If Main.ptApplication.PriceInVol Then
                             viewModel.SellPrice = Format.FormatPercentage(bidPrice)
                         Else
                             viewModel.SellPrice = Format.FormatPrice(bidPrice, formOrderTicketView.Product, False)
@@ -523,7 +523,7 @@ Public Class PTTicketOptionsTabManager
                     End If
 
                     If Models.BaseQuote.IsBidAskValid(askPrice) Then
-                        If ptApplication.PriceInVol Then
+                        If Main.ptApplication.PriceInVol Then
                             viewModel.BuyPrice = Format.FormatPercentage(askPrice)
                         Else
                             viewModel.BuyPrice = Format.FormatPrice(askPrice, formOrderTicketView.Product, False)
@@ -604,8 +604,8 @@ Public Class PTTicketOptionsTabManager
 
         Dim quoteRow As ProTrader.Base.PTOptionQuoteRow = GetCurrentQuoteRow(tenor, compPrices, showErrorMsg)
         If tenor = "" Then
-            tenor = ptApplication.ExpiryList(formOrderTicketView.Product)(0).valueObject.tenor
-            viewModel.ExpiryText = ptApplication.ExpiryList(formOrderTicketView.Product)(0).display
+            tenor = Main.ptApplication.ExpiryList(formOrderTicketView.Product)(0).valueObject.tenor
+            viewModel.ExpiryText = Main.ptApplication.ExpiryList(formOrderTicketView.Product)(0).display
         End If
         If quoteRow Is Nothing Then Exit Sub
 
@@ -681,7 +681,7 @@ Public Class PTTicketOptionsTabManager
             If IsNumeric(formOrderTicketView.PersonNumber) Then
                 accNum = CInt(formOrderTicketView.PersonNumber)
             Else
-                accNum = CInt(ptApplication.bridgeTrader.UserID)
+                accNum = CInt(Main.ptApplication.bridgeTrader.UserID)
             End If
 
             Dim anyStrikeValid As Integer = formOrderTicketView.GetIntConfigurationValue(accNum, "PRODUCT_SETTINGS", "ANY_STRIKE_PRICE_VALID", 0)
@@ -715,7 +715,7 @@ Public Class PTTicketOptionsTabManager
         tenor = Me.GetSelectedExpiryDate
         If Not String.IsNullOrEmpty(tenor) Then
             ' Under a multi-leg ticket bid and ask are left as the caller passed them.
-            If ptApplication.UseMultiLegTicket Then Exit Sub
+            If Main.ptApplication.UseMultiLegTicket Then Exit Sub
 
             Dim optionType As fxbOptionType
 
@@ -754,7 +754,7 @@ Public Class PTTicketOptionsTabManager
                         viewModel.ExpiryText = DateTimeToStr(optionQuote.ExpirationDate, ProTrader.Main.Main.Strings.GetValue("other.format.option.sheet.date.pattern"))
                         viewModel.DatePickerText = viewModel.ExpiryText
                     End If
-                    If ptApplication.PriceInVol Then
+                    If Main.ptApplication.PriceInVol Then
                         ' In volatility mode the prices are replaced by the trader volatility of
                         ' the first depth level. Any failure here, including a failed cast, yields
                         ' NaN for both sides.
@@ -767,6 +767,12 @@ Public Class PTTicketOptionsTabManager
                 End Try
             End If
         End If
+    End Sub
+
+    ''' <summary>The option's bid and ask for the selected expiry, side and strike.</summary>
+    Private Sub GetCurrentPrice(ByVal orderType As BridgeTraderOrderType, ByRef bidPrice As Double, ByRef askPrice As Double)
+        Dim compPrices As ICompanyPrices = Main.ptApplication.GetCurrentPrice(formOrderTicketView.Product)
+        If compPrices IsNot Nothing Then GetBidAndAskFromStrike(compPrices, bidPrice, askPrice)
     End Sub
 
     Private Sub GetCurrentPrice(ByRef bidPrice As Double, ByRef askPrice As Double)
@@ -788,8 +794,8 @@ Public Class PTTicketOptionsTabManager
 
         quoteRow = GetCurrentQuoteRow(tenor, compPrices, True)
         If quoteRow Is Nothing Then
-            tenor = ptApplication.ExpiryList(formOrderTicketView.Product)(0).valueObject.tenor
-            viewModel.ExpiryText = ptApplication.ExpiryList(formOrderTicketView.Product)(0).display
+            tenor = Main.ptApplication.ExpiryList(formOrderTicketView.Product)(0).valueObject.tenor
+            viewModel.ExpiryText = Main.ptApplication.ExpiryList(formOrderTicketView.Product)(0).display
         End If
         mOptionQuoteRow = quoteRow
 
@@ -899,7 +905,7 @@ Public Class PTTicketOptionsTabManager
         mOptionQuoteRow = quoteRow
 
         ' Under a multi-leg ticket the tab stays hidden, yet the check still returns True.
-        If Not ptApplication.UseMultiLegTicket Then
+        If Not Main.ptApplication.UseMultiLegTicket Then
             tktViewModel.IsOptionsTabVisible = True
         Else
             tktViewModel.IsOptionsTabVisible = False
@@ -919,7 +925,7 @@ Public Class PTTicketOptionsTabManager
 
         If String.IsNullOrEmpty(tenor) Then Return Nothing
 
-        compPrices = ptApplication.GetCurrentPrice(formOrderTicketView.Product)
+        compPrices = Main.ptApplication.GetCurrentPrice(formOrderTicketView.Product)
 
         Try
             quoteRow = PricesDataProvider.CurrentPTOptionQuoteRow(tenor, compPrices)
@@ -1040,7 +1046,7 @@ Public Class PTTicketOptionsTabManager
         Get
             If mOrderAccount Is Nothing Then
                 ' Without an order account the logged-in user ID is used.
-                Return ptApplication.bridgeTrader.UserID
+                Return Main.ptApplication.bridgeTrader.UserID
             Else
                 Return mOrderAccount.AccountNumber
             End If

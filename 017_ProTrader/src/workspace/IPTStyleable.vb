@@ -11,9 +11,9 @@ Namespace workspace
     Public Class PTWindowStyle
         Implements IPTStyle
 
-        Public font As PTPresentation.PTXmlFont
-        Public backColor As PTPresentation.PTXmlColor
-        Public buttonBackColor As PTPresentation.PTXmlColor
+        Public font As PTXmlFont
+        Public backColor As PTXmlColor
+        Public buttonBackColor As PTXmlColor
         Public minimizeBox As Boolean
         Public maximizeBox As Boolean
         Public useLookAndFeel As Boolean
@@ -26,15 +26,15 @@ Namespace workspace
         Sub Initialize() Implements IPTStyle.Initialize
 
             If font Is Nothing Then
-                font = New PTPresentation.PTXmlFont
+                font = New PTXmlFont
                 font.SetFrom(New Font("Microsoft Sans Serif", 8.25F))
             End If
 
             ' The fore colour is checked on its own because a font loaded without a colour still
             ' needs one.
-            If font.foreColor Is Nothing Then font.foreColor = New PTPresentation.PTXmlColor(SystemColors.ControlText)
-            If backColor Is Nothing Then backColor = New PTPresentation.PTXmlColor(SystemColors.Control)
-            If buttonBackColor Is Nothing Then buttonBackColor = New PTPresentation.PTXmlColor(SystemColors.Control)
+            If font.foreColor Is Nothing Then font.foreColor = New PTXmlColor(SystemColors.ControlText)
+            If backColor Is Nothing Then backColor = New PTXmlColor(SystemColors.Control)
+            If buttonBackColor Is Nothing Then buttonBackColor = New PTXmlColor(SystemColors.Control)
 
         End Sub
 
@@ -65,20 +65,20 @@ Namespace workspace
     Public Class PTGridStyle
         Implements IPTStyle
 
-        Public fontHeader As PTPresentation.PTXmlFont
-        Public fontRow As PTPresentation.PTXmlFont
-        Public backColorHeaderTop As PTPresentation.PTXmlColor
-        Public backColorHeaderMiddle As PTPresentation.PTXmlColor
-        Public backColorHeaderBottom As PTPresentation.PTXmlColor
-        Public backColorEvenRowTop As PTPresentation.PTXmlColor
-        Public backColorEvenRowBottom As PTPresentation.PTXmlColor
-        Public backColorOddRowTop As PTPresentation.PTXmlColor
-        Public backColorOddRowBottom As PTPresentation.PTXmlColor
-        Public mouseOverHighlightColorTop As PTPresentation.PTXmlColor
-        Public mouseOverHighlightColorMiddle As PTPresentation.PTXmlColor
-        Public mouseOverHighlightColorBottom As PTPresentation.PTXmlColor
-        Public ATMRowColor As PTPresentation.PTXmlColor
-        Public backColorEmpty As PTPresentation.PTXmlColor
+        Public fontHeader As PTXmlFont
+        Public fontRow As PTXmlFont
+        Public backColorHeaderTop As PTXmlColor
+        Public backColorHeaderMiddle As PTXmlColor
+        Public backColorHeaderBottom As PTXmlColor
+        Public backColorEvenRowTop As PTXmlColor
+        Public backColorEvenRowBottom As PTXmlColor
+        Public backColorOddRowTop As PTXmlColor
+        Public backColorOddRowBottom As PTXmlColor
+        Public mouseOverHighlightColorTop As PTXmlColor
+        Public mouseOverHighlightColorMiddle As PTXmlColor
+        Public mouseOverHighlightColorBottom As PTXmlColor
+        Public ATMRowColor As PTXmlColor
+        Public backColorEmpty As PTXmlColor
 
         ''' <summary>
         ''' One size serves both fonts and is used by Initialize and Reset alike.
@@ -98,7 +98,7 @@ Namespace workspace
         Sub Initialize() Implements IPTStyle.Initialize
 
             If fontHeader Is Nothing Then
-                fontHeader = New PTPresentation.PTXmlFont
+                fontHeader = New PTXmlFont
                 fontHeader.SetFrom(New Font("Arial", mDefaultFontSize))
                 ' The fore colour is set only when the font is created here, so a loaded font
                 ' keeps whatever colour it came with.
@@ -106,25 +106,25 @@ Namespace workspace
             End If
 
             If fontRow Is Nothing Then
-                fontRow = New PTPresentation.PTXmlFont
+                fontRow = New PTXmlFont
                 fontRow.SetFrom(New Font("Arial", mDefaultFontSize))
                 fontRow.foreColor = New PTXmlColor(Color.Black)
             End If
 
             ' Every default here is repeated in Reset, so a changed default has to be changed in
             ' both.
-            If backColorHeaderTop Is Nothing Then backColorHeaderTop = New PTPresentation.PTXmlColor(255, 211, 211, 211)
-            If backColorHeaderMiddle Is Nothing Then backColorHeaderMiddle = New PTPresentation.PTXmlColor(Color.White)
-            If backColorHeaderBottom Is Nothing Then backColorHeaderBottom = New PTPresentation.PTXmlColor(255, 211, 211, 211)
-            If backColorEvenRowTop Is Nothing Then backColorEvenRowTop = New PTPresentation.PTXmlColor(255, 225, 225, 225)
-            If backColorEvenRowBottom Is Nothing Then backColorEvenRowBottom = New PTPresentation.PTXmlColor(Color.White)
-            If backColorOddRowTop Is Nothing Then backColorOddRowTop = New PTPresentation.PTXmlColor(255, 216, 230, 216)
-            If backColorOddRowBottom Is Nothing Then backColorOddRowBottom = New PTPresentation.PTXmlColor(255, 240, 255, 240)
-            If mouseOverHighlightColorTop Is Nothing Then mouseOverHighlightColorTop = New PTPresentation.PTXmlColor(255, 253, 248, 225)
-            If mouseOverHighlightColorMiddle Is Nothing Then mouseOverHighlightColorMiddle = New PTPresentation.PTXmlColor(255, 253, 248, 225)
-            If mouseOverHighlightColorBottom Is Nothing Then mouseOverHighlightColorBottom = New PTPresentation.PTXmlColor(255, 253, 232, 172)
-            If ATMRowColor Is Nothing Then ATMRowColor = New PTPresentation.PTXmlColor(Color.Blue)
-            If backColorEmpty Is Nothing Then backColorEmpty = New PTPresentation.PTXmlColor(Color.White)
+            If backColorHeaderTop Is Nothing Then backColorHeaderTop = New PTXmlColor(255, 211, 211, 211)
+            If backColorHeaderMiddle Is Nothing Then backColorHeaderMiddle = New PTXmlColor(Color.White)
+            If backColorHeaderBottom Is Nothing Then backColorHeaderBottom = New PTXmlColor(255, 211, 211, 211)
+            If backColorEvenRowTop Is Nothing Then backColorEvenRowTop = New PTXmlColor(255, 225, 225, 225)
+            If backColorEvenRowBottom Is Nothing Then backColorEvenRowBottom = New PTXmlColor(Color.White)
+            If backColorOddRowTop Is Nothing Then backColorOddRowTop = New PTXmlColor(255, 216, 230, 216)
+            If backColorOddRowBottom Is Nothing Then backColorOddRowBottom = New PTXmlColor(255, 240, 255, 240)
+            If mouseOverHighlightColorTop Is Nothing Then mouseOverHighlightColorTop = New PTXmlColor(255, 253, 248, 225)
+            If mouseOverHighlightColorMiddle Is Nothing Then mouseOverHighlightColorMiddle = New PTXmlColor(255, 253, 248, 225)
+            If mouseOverHighlightColorBottom Is Nothing Then mouseOverHighlightColorBottom = New PTXmlColor(255, 253, 232, 172)
+            If ATMRowColor Is Nothing Then ATMRowColor = New PTXmlColor(Color.Blue)
+            If backColorEmpty Is Nothing Then backColorEmpty = New PTXmlColor(Color.White)
 
         End Sub
 
@@ -161,37 +161,37 @@ Namespace workspace
     Public Class PTPricesViewStyle
         Implements IPTStyle
 
-        Public instrumentLabelFont As PTPresentation.PTXmlFont
-        Public instrumentItemFont As PTPresentation.PTXmlFont
-        Public overlayTextFont As PTPresentation.PTXmlFont
-        Public quoteViewBackgroundColor As PTPresentation.PTXmlColor
-        Public instrumentFinderBackgroundColor As PTPresentation.PTXmlColor
-        Public expanderBackgroundColor As PTPresentation.PTXmlColor
-        Public instrumentBackgroundColor As PTPresentation.PTXmlColor
-        Public overlayGlowColor As PTPresentation.PTXmlColor
+        Public instrumentLabelFont As PTXmlFont
+        Public instrumentItemFont As PTXmlFont
+        Public overlayTextFont As PTXmlFont
+        Public quoteViewBackgroundColor As PTXmlColor
+        Public instrumentFinderBackgroundColor As PTXmlColor
+        Public expanderBackgroundColor As PTXmlColor
+        Public instrumentBackgroundColor As PTXmlColor
+        Public overlayGlowColor As PTXmlColor
 
         Sub Initialize() Implements IPTStyle.Initialize
 
-            If quoteViewBackgroundColor Is Nothing Then quoteViewBackgroundColor = New PTPresentation.PTXmlColor(Color.AliceBlue)
-            If instrumentFinderBackgroundColor Is Nothing Then instrumentFinderBackgroundColor = New PTPresentation.PTXmlColor(Color.LightGray)
-            If expanderBackgroundColor Is Nothing Then expanderBackgroundColor = New PTPresentation.PTXmlColor(SystemColors.Control)
-            If instrumentBackgroundColor Is Nothing Then instrumentBackgroundColor = New PTPresentation.PTXmlColor(Color.White)
-            If overlayGlowColor Is Nothing Then overlayGlowColor = New PTPresentation.PTXmlColor(Color.Yellow)
+            If quoteViewBackgroundColor Is Nothing Then quoteViewBackgroundColor = New PTXmlColor(Color.AliceBlue)
+            If instrumentFinderBackgroundColor Is Nothing Then instrumentFinderBackgroundColor = New PTXmlColor(Color.LightGray)
+            If expanderBackgroundColor Is Nothing Then expanderBackgroundColor = New PTXmlColor(SystemColors.Control)
+            If instrumentBackgroundColor Is Nothing Then instrumentBackgroundColor = New PTXmlColor(Color.White)
+            If overlayGlowColor Is Nothing Then overlayGlowColor = New PTXmlColor(Color.Yellow)
 
             If instrumentLabelFont Is Nothing Then
-                instrumentLabelFont = New PTPresentation.PTXmlFont
+                instrumentLabelFont = New PTXmlFont
                 instrumentLabelFont.fontFamily = "Tahoma"
                 instrumentLabelFont.foreColor = New PTXmlColor(Color.Black)
             End If
 
             If instrumentItemFont Is Nothing Then
-                instrumentItemFont = New PTPresentation.PTXmlFont
+                instrumentItemFont = New PTXmlFont
                 instrumentItemFont.fontFamily = "Tahoma"
                 instrumentItemFont.foreColor = New PTXmlColor(Color.Black)
             End If
 
             If overlayTextFont Is Nothing Then
-                overlayTextFont = New PTPresentation.PTXmlFont
+                overlayTextFont = New PTXmlFont
                 overlayTextFont.fontFamily = "Tahoma"
                 overlayTextFont.foreColor = New PTXmlColor(Color.Black)
             End If

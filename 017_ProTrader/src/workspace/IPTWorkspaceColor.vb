@@ -5,6 +5,6 @@ Public Interface IPTWorkspaceColor
     ''' <summary>
     ''' Byte parameters keep each channel within 0 to 255, with alpha first as in Color.FromArgb.
     ''' </summary>
-    Sub SetFrom(alpha As Byte, red As Byte, green As Byte, blue As Byte)
+    Overloads Sub SetFrom(alpha As Byte, red As Byte, green As Byte, blue As Byte)
 End Interface
 End Namespace

@@ -352,7 +352,7 @@ Namespace workspace
         ''' These defaults apply to a new window and to any field a template does not contain.
         ''' </summary>
         Public Symbol As String = "EC"
-        Public PriceBarDurationID As ProTrader.Models.PriceBarDurationCommandIDs = ProTrader.Models.PriceBarDurationCommandIDs.Weekly
+        Public PriceBarDurationID As Models.PriceBarDurationCommandIDs = Models.PriceBarDurationCommandIDs.Weekly
         Public ChartOptionsXML As String = ""
         Public ShowOpenPositions As Boolean = False
         Public ShowLegend As Boolean = False

@@ -12,7 +12,7 @@ Namespace workspace
 
         Public Overrides ReadOnly Property IsWindowEnabled As Boolean
             Get
-                Return Main.Main.ptApplication.isFXToolHidden(fxToolType)
+                Return Main.Main.ptApplication.ShowTool(fxToolType)
             End Get
         End Property
 

@@ -246,7 +246,7 @@ namespace DevExpress.XtraEditors
             SuspendLayout();
             Controls.Clear();
             var items = Properties.Items;
-            int cols = Properties.Columns > 0 ? Properties.Columns : 1, rows = Math.Max(1, (items.Count + cols - 1) / cols);
+            int cols = Columns(items.Count), rows = Math.Max(1, (items.Count + cols - 1) / cols);
             for (int k = 0; k < items.Count; k++)
             {
                 int index = k;
@@ -258,6 +258,8 @@ namespace DevExpress.XtraEditors
             ResumeLayout();
             RefreshText();
         }
+        // Columns 0 is automatic: as many rows as the height holds (about 17 px each), the rest in further columns.
+        int Columns(int count) { int fit = Math.Max(1, (ClientSize.Height - 4) / 17); return Properties.Columns > 0 ? Properties.Columns : Math.Max(1, (count + fit - 1) / fit); }
         void LayoutItems(int cols, int rows)
         {
             int w = Math.Max(1, (ClientSize.Width - 4) / cols), h = Math.Max(1, (ClientSize.Height - 4) / rows);
@@ -266,7 +268,7 @@ namespace DevExpress.XtraEditors
         protected override void OnResize(EventArgs e)
         {
             base.OnResize(e);
-            int cols = Properties.Columns > 0 ? Properties.Columns : 1;
+            int cols = Columns(Controls.Count);
             LayoutItems(cols, Math.Max(1, (Controls.Count + cols - 1) / cols));
         }
         protected override void OnEnabledChanged(EventArgs e) { base.OnEnabledChanged(e); foreach (Control c in Controls) c.Enabled = Enabled; }
