@@ -36,7 +36,8 @@ namespace BridgeTraderServer
                 new XElement("MarginPercentMaintenance", 50), new XElement("MarginPercentMinimum", 100), new XElement("MaxCommission", 100),
                 new XElement("UseExchangeRate", 1), new XElement("AskAboveBidIsMinimumSpread", 0),
                 new XElement("PricingServer", "127.0.0.1:" + m.RemotingPort), new XElement("DirectRatesKey", m.DirectRatesKey),
-                new XElement("RemotingPort", m.RemotingPort), new XElement("FxCalendar", "17H00M00S"), new XElement("FxZoneOffset", 0));
+                new XElement("RemotingPort", m.RemotingPort), new XElement("FxCalendar", "17H00M00S"), new XElement("FxZoneOffset", 0),
+                new XElement("ChatURL", "127.0.0.1"), new XElement("ChatSupportID", "support"));
             return new XElement("login", cfg).ToString(SaveOptions.DisableFormatting);
         }
 
