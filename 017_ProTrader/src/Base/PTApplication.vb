@@ -1845,10 +1845,9 @@ Namespace Base
                     Return "ZZ"
                 End If
 
-                ' Takes the two characters after "ll-", so "en-US" gives "US". SetCulture must
-                ' first have stored a name of at least five characters; a shorter name or Nothing
-                ' throws here.
-                Return mCurrentSupportedCulture.Substring(3, 2)
+                ' Takes the two characters after "ll-", so "en-US" gives "US" and a bare language
+                ' code such as "en" gives "".
+                Return Mid(mCurrentSupportedCulture, 4, 2)
             End Get
         End Property
 

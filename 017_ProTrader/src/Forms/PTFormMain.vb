@@ -260,6 +260,7 @@ Public Class PTFormMain
         AddItem(QuotesToolStrip, "menu.cash.quote.condensed.spot", Sub() OpenWindow(New PTFormCashQuoteNew(False, True, PTDefaultQuotes.QuoteTypes.Spot), GetType(PTWorkspaceWinCashQuote)))
         AddItem(QuotesToolStrip, "menu.cash.quote.condensed.cfd", Sub() OpenWindow(New PTFormCashQuoteNew(False, True, PTDefaultQuotes.QuoteTypes.CFD), GetType(PTWorkspaceWinCashQuote)))
         AddItem(QuotesToolStrip, "menu.cash.quote.condensed.options", Sub() OpenWindow(New PTFormCashQuoteNew(False, True, PTDefaultQuotes.QuoteTypes.Options), GetType(PTWorkspaceWinCashQuote)))
+        AddItem(QuotesToolStrip, "menu.cash.quote.condensed.new", Sub() OpenWindow(New PTFormCashQuoteNew(False, True, PTDefaultQuotes.QuoteTypes.CreateNew), GetType(PTWorkspaceWinCashQuote)))
         AddItem(QuotesToolStrip, "menu.cash.quote.expanded", Sub() OpenWindow(New PTFormCashQuoteExp(False, True, PTDefaultQuotes.QuoteGridTypes.Spot), GetType(PTWorkspaceWinCashQuoteExp)))
         AddItem(QuotesToolStrip, "menu.option.quotes", Sub() OpenWindow(New PTFormOptionQuotes(False, True), GetType(PTWorkspaceWinOptionQuotes))).Visible = user.AllowOptionTrading
         AddItem(QuotesToolStrip, "menu.option.quotes.sheet", Sub() OpenWindow(New PTFormOptionQuotesSheet(False, True), GetType(PTWorkspaceWinOptionQuotesSheet))).Visible = user.AllowOptionTrading
@@ -279,7 +280,7 @@ Public Class PTFormMain
         DealFlowToolStrip.Visible = user.isDealer AndAlso app.reportsInfo.transactionListingIsAvailable
 
         AddItem(SettingsToolStrip, "menu.preferences", AddressOf Preferences_Click)
-        AddItem(SettingsToolStrip, "title.trading.defaults", Sub() ShowDialogForm(New PTFormTradingDefaults(False, False)))
+        AddItem(SettingsToolStrip, "title.trading.defaults", Sub() If ShowDialogForm(New PTFormTradingDefaults(False, False)) = DialogResult.OK Then Main.config.Save())
         AddItem(SettingsToolStrip, "title.alerts", Sub() OpenWindow(New PTFormAlerts(False, True), GetType(PTWorkspaceWindow)))
         AddItem(SettingsToolStrip, "title.about", Sub() ShowDialogForm(New PTFormAbout(False, False)))
 
@@ -343,11 +344,11 @@ Public Class PTFormMain
         End Try
     End Sub
 
-    Private Sub ShowDialogForm(form As Form)
+    Private Function ShowDialogForm(form As Form) As DialogResult
         Using form
-            form.ShowDialog(Me)
+            Return form.ShowDialog(Me)
         End Using
-    End Sub
+    End Function
 
     Private Sub CloseMain(result As DialogResult)
         DialogResult = result

@@ -141,7 +141,7 @@ Public Class PTWorkspacePriceAlerts
         ' Compares a fresh snapshot of the form's grid with the saved one.
         CType(source, Forms.PTFormAlerts).PtGridView.Save(grid)
 
-        If Not Me.xmlGrid.Equals(grid) Then Return False
+        If Not Me.xmlGrid.IsEqual(grid) Then Return False
 
         Return True
 

@@ -93,7 +93,7 @@ Public Class PTWorkspaceWinOptionQuotes
         ' grid.
         Dim newXmlGrid As New PTXmlGrid
         psource.PtGridOptionView.Save(newXmlGrid)
-        Return xmlGrid.Equals(newXmlGrid)
+        Return xmlGrid.IsEqual(newXmlGrid)
 
     End Function
 

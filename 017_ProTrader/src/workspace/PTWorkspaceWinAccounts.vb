@@ -77,7 +77,7 @@ Namespace workspace
             ' now compare the window specific objects
             '
             Dim frm As PTFormAccounts = CType(source, PTFormAccounts)
-            If Not Me.xmlGrid.Equals(frm.SavedGridView) Then
+            If Not Me.xmlGrid.IsEqual(frm.SavedGridView) Then
                 Return False
             End If
             ' The local shadows the field of the same name, so Me.xmlAccount is needed to reach
@@ -85,7 +85,7 @@ Namespace workspace
             ' state.
             Dim xmlAccount As New PTXmlAccount
             frm.AccountManager.Save(xmlAccount)
-            Return Me.xmlAccount.Equals(xmlAccount)
+            Return Me.xmlAccount.IsEqual(xmlAccount)
         End Function
 
     End Class
@@ -142,12 +142,12 @@ Namespace workspace
             ' fields must already be set.
             Dim xmlGrid As New PTXmlGrid
             frm.PTOptionSummaryGridView.Save(xmlGrid)
-            If Not Me.xmlGrid.Equals(xmlGrid) Then
+            If Not Me.xmlGrid.IsEqual(xmlGrid) Then
                 Return False
             End If
             Dim xmlAccount As New PTXmlAccount
             frm.AccountManager.Save(xmlAccount)
-            Return Me.xmlAccount.Equals(xmlAccount)
+            Return Me.xmlAccount.IsEqual(xmlAccount)
         End Function
 
     End Class
@@ -199,12 +199,12 @@ Namespace workspace
             ' Me. reaches the stored one.
             Dim xmlGrid As New PTXmlGrid
             frm.PTAccountSummaryGridView.Save(xmlGrid)
-            If Not Me.xmlGrid.Equals(xmlGrid) Then
+            If Not Me.xmlGrid.IsEqual(xmlGrid) Then
                 Return False
             End If
             Dim xmlAccount As New PTXmlAccount
             frm.AccountManager.Save(xmlAccount)
-            Return Me.xmlAccount.Equals(xmlAccount)
+            Return Me.xmlAccount.IsEqual(xmlAccount)
         End Function
 
     End Class
@@ -340,7 +340,7 @@ Namespace workspace
             ' xmlGrid to be set.
             Dim xmlGrid As New PTXmlGrid
             frm.PTQuoteGridView.Save(xmlGrid)
-            Return Me.xmlGrid.Equals(xmlGrid)
+            Return Me.xmlGrid.IsEqual(xmlGrid)
         End Function
 
     End Class
@@ -489,12 +489,12 @@ Namespace workspace
             ' already be set.
             Dim xmlGrid As New PTXmlGrid
             frm.PTClosedPositionsGridView.Save(xmlGrid)
-            If Not Me.xmlGrid.Equals(xmlGrid) Then
+            If Not Me.xmlGrid.IsEqual(xmlGrid) Then
                 Return False
             End If
             Dim xmlAccount As New PTXmlAccount
             frm.AccountManager.Save(xmlAccount)
-            Return Me.xmlAccount.Equals(xmlAccount)
+            Return Me.xmlAccount.IsEqual(xmlAccount)
         End Function
     End Class
     ''' <summary>
@@ -533,7 +533,7 @@ Namespace workspace
             Dim frm As PTFormConfiguration = CType(source, PTFormConfiguration)
             Dim xmlGrid As New PTXmlGrid
             frm.PtGridView.Save(xmlGrid)
-            If Not Me.xmlGrid.Equals(xmlGrid) Then
+            If Not Me.xmlGrid.IsEqual(xmlGrid) Then
                 Return False
             End If
             Return True
@@ -576,7 +576,7 @@ Namespace workspace
             Dim frm As PTFormDealerCashSummary = CType(source, PTFormDealerCashSummary)
             Dim xmlGrid As New PTXmlGrid
             frm.PTDealerCashSummaryGridView.Save(xmlGrid)
-            If Not Me.xmlGrid.Equals(xmlGrid) Then
+            If Not Me.xmlGrid.IsEqual(xmlGrid) Then
                 Return False
             End If
             Return True
@@ -622,7 +622,7 @@ Namespace workspace
             Dim frm As PTFormDealerOptionSummary = CType(source, PTFormDealerOptionSummary)
             Dim xmlGrid As New PTXmlGrid
             frm.PTDealerOptionSummaryGridView.Save(xmlGrid)
-            If Not Me.xmlGrid.Equals(xmlGrid) Then
+            If Not Me.xmlGrid.IsEqual(xmlGrid) Then
                 Return False
             End If
             Return True
@@ -666,7 +666,7 @@ Namespace workspace
             Dim frm As PTFormTransListing = CType(source, PTFormTransListing)
             Dim xmlGrid As New PTXmlGrid
             frm.PtGridView.Save(xmlGrid)
-            If Not Me.xmlGrid.Equals(xmlGrid) Then
+            If Not Me.xmlGrid.IsEqual(xmlGrid) Then
                 Return False
             End If
             Return True

@@ -39,10 +39,10 @@ Namespace workspace
 
             With DirectCast(source, PTFormHistoricalCashQuote)
                 ' Captures the live grid into a fresh object and compares it with the stored one,
-                ' so the result depends on PTXmlGrid.Equals.
+                ' so the result depends on PTXmlGrid.IsEqual.
                 Dim gd As New PTXmlGrid
                 .PTQuoteGridView.Save(gd)
-                If Not xmlGrid.Equals(gd) Then Return False
+                If Not xmlGrid.IsEqual(gd) Then Return False
 
             End With
 

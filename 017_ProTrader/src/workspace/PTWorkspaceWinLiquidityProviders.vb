@@ -37,10 +37,10 @@ Namespace workspace
             If Not MyBase.IsEqual(source) Then Return False
             With DirectCast(source, PTFormLiquidityProviders)
                 ' Captures the live grid into a fresh object, so the comparison rests on
-                ' PTXmlGrid.Equals.
+                ' PTXmlGrid.IsEqual.
                 Dim gd As New PTXmlGrid
                 .PtGridView.Save(gd)
-                If Not xmlGrid.Equals(gd) Then Return False
+                If Not xmlGrid.IsEqual(gd) Then Return False
             End With
 
             Return True

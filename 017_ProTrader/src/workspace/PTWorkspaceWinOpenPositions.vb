@@ -50,11 +50,11 @@ Namespace workspace
             With DirectCast(source, PTFormOpenPositions)
                 Dim gd As New PTXmlGrid
                 .PTOpenPositionsGridView.Save(gd)
-                If Not xmlGrid.Equals(gd) Then Return False
+                If Not xmlGrid.IsEqual(gd) Then Return False
 
                 Dim acct As New PTXmlAccount
                 .AccountManager.Save(acct)
-                If Not xmlAccount.Equals(acct) Then Return False
+                If Not xmlAccount.IsEqual(acct) Then Return False
             End With
 
             Return True
