@@ -31,9 +31,16 @@ namespace BridgeTraderServer
                 System.Threading.ThreadPool.QueueUserWorkItem(_ =>
                 {
                     try { call(s); }
-                    catch (Exception) { lock (sinks) sinks.Remove(s); }
+                    catch (Exception) { lock (sinks) sinks.RemoveAll(x => ReferenceEquals(x, s)); }
                 });
         }
+    }
+
+    // A client's callback proxy is compared by reference: Equals and GetHashCode on a proxy call the client, which may be gone.
+    sealed class ByReference<T> : IEqualityComparer<T> where T : class
+    {
+        public bool Equals(T a, T b) => ReferenceEquals(a, b);
+        public int GetHashCode(T o) => System.Runtime.CompilerServices.RuntimeHelpers.GetHashCode(o);
     }
 
     public abstract class Service : MarshalByRefObject
@@ -47,7 +54,7 @@ namespace BridgeTraderServer
 
     public class BridgeTraderService : Service, IBridgeTraderService
     {
-        readonly Dictionary<IBridgeTraderCallback, User> mSinks = new Dictionary<IBridgeTraderCallback, User>();
+        readonly Dictionary<IBridgeTraderCallback, User> mSinks = new Dictionary<IBridgeTraderCallback, User>(new ByReference<IBridgeTraderCallback>());
 
         public BridgeTraderService(Market m) : base(m)
         {
@@ -198,13 +205,13 @@ namespace BridgeTraderServer
             lock (mSinks)
             {
                 if (!mSinks.TryGetValue(symbol, out var list)) mSinks[symbol] = list = new List<IFxBPricesCallback>();
-                lock (list) if (!list.Contains(sink)) list.Add(sink);
+                lock (list) if (!list.Exists(x => ReferenceEquals(x, sink))) list.Add(sink);
             }
         }
 
         public void Unsubscribe(string sessionId, string symbol, IFxBPricesCallback sink)
         {
-            lock (mSinks) if (mSinks.TryGetValue(symbol, out var list)) lock (list) list.Remove(sink);
+            lock (mSinks) if (mSinks.TryGetValue(symbol, out var list)) lock (list) list.RemoveAll(x => ReferenceEquals(x, sink));
         }
     }
 }
