@@ -225,6 +225,7 @@ Partial Public Class CBTAccount
 
     Protected Overridable Sub OnUpdate(ByVal args As accountUpdateEventArgs)
         ProcessDelegate(AccountUpdateEvent, args)
+        ProcessDelegate(UpdateEvent, args)
     End Sub
 
     Public Function ImportXml(ByVal opXml As String, ByVal reloadAllAccounts As Boolean, ByVal bm As Benchmarker) As HashSet(Of String)

@@ -48,8 +48,8 @@ Namespace BridgeTraderInterfaces
         CashGoodtoWeek = 12
     End Enum
     Public Enum BridgeTraderPersonTypes
-        Customer = 1 : ptCustomer = 1 : BridgeTraderPersonCustomer = 1 : PersonTypeCustomer = 1
-        Trader = 2 : btPersonTrader = 2 : btlPersonTrader = 2 : User = 2 : MIBEVANUser = 2
+        Customer = 1 : ptCustomer = 1 : BridgeTraderPersonCustomer = 1 : PersonTypeCustomer = 1 : Trader = 1 : btPersonTrader = 1 : btlPersonTrader = 1
+        User = 2 : MIBEVANUser = 2
         IRUser = 3 : btlPersonAdvisor = 3
         Office = 4 : OfficeEmployee = 4 : ptOfficeEmployee = 4 : BridgeTraderPersonTypesOFFICE_ADMINISTRATOR = 4
         MIB = 5

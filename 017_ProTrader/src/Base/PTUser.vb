@@ -72,7 +72,7 @@ Namespace Base
         ''' <summary>Offices are the persons of type 2 (see PTReports.buildOfficeListing).</summary>
         Public ReadOnly Property isOffice As Boolean
             Get
-                Return personType = BridgeTraderPersonTypes.Trader
+                Return personType = 2
             End Get
         End Property
 

@@ -23,14 +23,14 @@ Public Class EndToEndTests
         Return mTrader
     End Function
 
-    ''' <summary>Reloads the account's positions in the background and waits for its AccountUpdate.</summary>
+    ''' <summary>Reloads the account's positions in the background and waits for its Update, the event the account windows handle.</summary>
     Private Shared Sub ReloadAndWait(account As IBTAccount)
         Using done As New Threading.ManualResetEvent(False)
             Dim handler As AccountUpdateHandler = Sub(e) done.Set()
-            AddHandler account.AccountUpdate, handler
+            AddHandler account.Update, handler
             account.Reload()
             Assert.True(done.WaitOne(20000))
-            RemoveHandler account.AccountUpdate, handler
+            RemoveHandler account.Update, handler
         End Using
     End Sub
 
