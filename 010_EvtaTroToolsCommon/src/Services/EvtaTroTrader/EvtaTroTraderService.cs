@@ -494,7 +494,7 @@ namespace EvtaTro.Tools.Common.Services.EvtaTroTrader
             DateTime ServerTime = GetServerTime();
             // Removes the time of day, so for example 14:30:15.250 becomes midnight on the same
             // server date.
-            return ServerTime.Subtract(new TimeSpan(0, ServerTime.Hour, ServerTime.Minute, ServerTime.Second, ServerTime.Millisecond));
+            return ServerTime.Date;
         }
 
         private ICompanySettings GetSettings(string symbol)
