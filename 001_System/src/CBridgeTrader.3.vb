@@ -232,4 +232,17 @@ Partial Public Class CBridgeTrader
         End Try
         Return l_result
     End Function
+
+    ''' <summary>
+    ''' The session's tabs, id and name, in the order the tab list gives them; empty before sign-in.
+    ''' </summary>
+    Private Function TabNames() As Dictionary(Of Integer, String) Implements IBridgeTrader.TabNames
+        Dim l_result As New Dictionary(Of Integer, String)
+        Dim l_id As Integer
+        If m_xmlTabs Is Nothing Then Return l_result
+        For Each l_xnode As XmlNode In m_xmlTabs.SelectNodes("//*[@" & BTRTabID & "]")
+            If Integer.TryParse(l_xnode.Attributes(BTRTabID).Value, l_id) Then l_result(l_id) = XmlHelperSimpleGetValue(l_xnode, BTRTabName, "")
+        Next
+        Return l_result
+    End Function
 End Class

@@ -1035,6 +1035,7 @@ Public Module modBridgeTraderHelper
     Friend Const BTRSessionKey As String = "SessionKey"
     Friend Const BTRTabID As String = "id"
     Friend Const BTRTabUrl As String = "url"
+    Friend Const BTRTabName As String = "name"
     Friend Const BTRConfigDLL As String = "BTLNET"
     Friend Const REMOTING_PORT_KEY As String = "RemotingPort"
     Friend Const FX_CALENDAR As String = "FxCalendar"

@@ -903,10 +903,10 @@ namespace EvtaTro.Tools.RiskManager.UI.DevEx
             switch (m_ViewModel.PersonType)
             {
                 case PersonType.Dealer:
-                    rgpDealerCustomer.Properties.Items.GetItemIndexByValue(PersonType.Dealer);
+                    rgpDealerCustomer.SelectedIndex = rgpDealerCustomer.Properties.Items.GetItemIndexByValue(PersonType.Dealer);
                     break;
                 case PersonType.Customer:
-                    rgpDealerCustomer.Properties.Items.GetItemIndexByValue(PersonType.Customer);
+                    rgpDealerCustomer.SelectedIndex = rgpDealerCustomer.Properties.Items.GetItemIndexByValue(PersonType.Customer);
                     break;
             }
             // The handler is reattached only after the group is fully populated.

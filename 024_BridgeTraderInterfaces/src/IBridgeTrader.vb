@@ -74,5 +74,6 @@ Namespace BridgeTraderInterfaces
         Sub RefreshSession()
         Sub SetLocale(ByVal Language As String, ByVal Country As String)
         Function TabURL(ByVal tab_id As Integer) As String
+        Function TabNames() As Dictionary(Of Integer, String)
     End Interface
 End Namespace

@@ -306,7 +306,13 @@ Public Class PTFormMain
 
         AddItem(OrdersToolStrip, "menu.order", AddressOf Order_Click).Visible = user.AllowCashTrading OrElse user.AllowOptionTrading
         AddItem(OrdersToolStrip, "title.create.group.order", Sub() OpenWindow(New PTFormGroupOrder(False, True), GetType(PTWorkspaceWinGroupOrder))).Visible = GroupItemsVisible
-        AdjustmentsToolStrip.Visible = False
+        ' Adjustments holds the site pages the session's tab list offers (CanViewTab: the tab has a URL).
+        For Each tab As KeyValuePair(Of Integer, String) In app.bridgeTrader.TabNames()
+            Dim tabId As Integer = tab.Key
+            Dim title As String = tab.Value
+            If app.CanViewTab(tabId) Then AdjustmentsToolStrip.Items.Add(New ToolStripButton(title, Nothing, Sub() OpenBTPage(tabId, title)))
+        Next
+        AdjustmentsToolStrip.Visible = AdjustmentsToolStrip.Items.Count > 0
     End Sub
 
     Private Function AddItem(strip As ToolStrip, textKey As String, onClick As EventHandler) As ToolStripButton
@@ -342,6 +348,16 @@ Public Class PTFormMain
         Finally
             Cursor = Cursors.Default
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' A site page of the session's tab list, titled with the tab's name; its pop-ups open the same way.
+    ''' </summary>
+    Private Sub OpenBTPage(tabId As Integer, title As String)
+        Dim page As New PTFormBTPages(False, True)
+        page.tab_id = tabId
+        page.Text = title
+        OpenWindow(page, GetType(PTWorkspaceWinBTPages))
     End Sub
 
     Private Function ShowDialogForm(form As Form) As DialogResult
