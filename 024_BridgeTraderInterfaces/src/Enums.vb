@@ -113,7 +113,7 @@ Namespace BridgeTraderInterfaces
         lpTxnVersNative = 0
     End Enum
     Public Enum BridgeTraderActivitySuccess
-        asSuccess = 0
+        asSuccess = 1
     End Enum
     Public Enum BridgeTraderCommissionType
         [Default] = 0

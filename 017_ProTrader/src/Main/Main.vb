@@ -16,6 +16,8 @@ Imports DevExpress.UserSkins
 Imports PTPresentation
 Imports System.Windows.Forms
 
+<Assembly: Runtime.CompilerServices.InternalsVisibleTo("VBTests")>
+
 Namespace Main
 Module Main
 

@@ -1,0 +1,73 @@
+Imports System.Reflection
+Imports System.Xml.Serialization
+Imports ProTrader.workspace
+Imports Xunit
+
+''' <summary>
+''' A workspace saved by PTWorkspace.Save and read back as PTWorkspace.Load reads it. Load and the constructor push the
+''' styles into the WPF views, which can't run under Mono, so the workspace is left unconstructed and given its content;
+''' the restore is Load's deserialization, without the WPF push.
+''' </summary>
+Public Class PTWorkspaceTests
+    Private Shared ReadOnly WorkspaceField As FieldInfo = GetType(PTWorkspace).GetField("mPersistentWorkSpace", BindingFlags.Instance Or BindingFlags.NonPublic)
+
+    Private Shared Function Workspace(content As PTWorkspace.PersistentWorkspace) As PTWorkspace
+        Dim ws As PTWorkspace = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(PTWorkspace)), PTWorkspace)
+        WorkspaceField.SetValue(ws, content)
+        Return ws
+    End Function
+
+    <Fact>
+    Public Sub EveryKindOfWindowAndTheStylesComeBack()
+        ' Every kind the group's XML holds but the WPF price board's (its entry names PTFormCashQuoteNew, a WPF host Mono can't load).
+        Dim kinds = GetType(PTWorkspaceWindowGroup).GetField("Items").GetCustomAttributes(Of XmlArrayItemAttribute)().
+            Where(Function(k) k.Type IsNot GetType(PTWorkspaceWinCashQuote)).ToList()
+        Dim saved As New PTWorkspace.PersistentWorkspace With {.version = 2, .revision = 1, .mainGroup = New PTWorkspaceWindowGroup,
+            .styles = New PTWorkspaceStyles, .preferencesForm = New PTWorkspaceWindow,
+            .priceAlert = New PTWorkspacePriceAlerts, .workspaceDockLayout = New PTWorkspaceDockLayout}
+        For i As Integer = 0 To kinds.Count - 1
+            ' As PTWorkspaceWindowGroup.AddForm makes the entry; the values are what SetFrom copies from the window.
+            Dim win As PTWorkspaceWindow = CType(Activator.CreateInstance(kinds(i).Type), PTWorkspaceWindow)
+            win.id = i : win.name = kinds(i).ElementName : win.text = "Window " & i
+            win.top = 10 + i : win.left = 20 + i : win.width = 300 + i : win.height = 200 + i
+            saved.mainGroup.Items.Add(win)
+        Next
+        ' Each style section at its defaults, as PTWorkspaceStyles.Reset leaves them before pushing them into the WPF views.
+        For Each section As FieldInfo In GetType(PTWorkspaceStyles).GetFields().Where(Function(f) GetType(IPTStyle).IsAssignableFrom(f.FieldType))
+            If section.GetValue(saved.styles) Is Nothing Then section.SetValue(saved.styles, Activator.CreateInstance(section.FieldType))
+            CType(section.GetValue(saved.styles), IPTStyle).Reset()
+        Next
+        saved.styles.radTabStrip.backColor.SetFrom(255, 10, 20, 30)
+        Dim tabStyle As New PTRadItemStyle
+        tabStyle.Reset()
+        saved.workspaceDockLayout.AddTabLayout("Spot Trading", True, False, "<RadDock />", tabStyle)
+
+        Dim file As String = IO.Path.GetTempFileName()
+        Try
+            Dim ws As PTWorkspace = Workspace(saved)
+            ws.changed = True
+            ws.Save(file)
+            Assert.False(ws.changed)
+
+            Dim restored As PTWorkspace
+            Using fs As New IO.FileStream(file, IO.FileMode.Open, IO.FileAccess.Read)
+                restored = Workspace(CType(New XmlSerializer(GetType(PTWorkspace.PersistentWorkspace)).Deserialize(fs), PTWorkspace.PersistentWorkspace))
+            End Using
+            Assert.Equal(ws.SaveToString(), restored.SaveToString())
+            For i As Integer = 0 To kinds.Count - 1
+                Dim win As PTWorkspaceWindow = CType(restored.mainGroup.Items(i), PTWorkspaceWindow)
+                Assert.IsType(kinds(i).Type, win)
+                Assert.Equal({kinds(i).ElementName, "Window " & i}, {win.name, win.text})
+                Dim before As PTWorkspaceWindow = CType(saved.mainGroup.Items(i), PTWorkspaceWindow)
+                Assert.Equal({before.top, before.left, before.width, before.height}, {win.top, win.left, win.width, win.height})
+                Assert.Equal(before.dockWorkspaceWindowMapperId, win.dockWorkspaceWindowMapperId)
+            Next
+            Assert.Equal(Drawing.Color.FromArgb(255, 10, 20, 30), restored.styles.radTabStrip.backColor.ToColor)
+            Dim tab As PTWorkspaceDockLayout.TabLayout = Assert.Single(restored.DockLayout.TabLayoutList)
+            Assert.Equal("Spot Trading", tab.TabTitle)
+            Assert.True(tab.IsSelectedTab)
+        Finally
+            IO.File.Delete(file)
+        End Try
+    End Sub
+End Class
