@@ -691,8 +691,8 @@ namespace EvtaTro.Tools.RiskManager.UI.DevEx
         }
 
         /// <summary>
-        /// Setup runs through AsyncHelper. Work that touches controls goes through
-        /// OnAfterViewModelCreated, which marshals to the UI thread.
+        /// Setup runs through AsyncHelper. Work that touches controls goes through Invoke or
+        /// OnAfterViewModelCreated, which marshal to the UI thread.
         /// </summary>
         private void Setup()
         {
@@ -708,7 +708,7 @@ namespace EvtaTro.Tools.RiskManager.UI.DevEx
                 upperPaneRiskTable.EvtaTroTraderService = EvtaTroTraderService;
 
                 // Main controls stay disabled until a customer or office selection enables them.
-                EnableMainControls(false);
+                Invoke(new Action<bool>(EnableMainControls), false);
 
                 LanguageService.ApplyCulture();
                 m_ViewModel = new RiskManagerViewModel(EvtaTroTraderService, LanguageService, StyleService);
@@ -730,7 +730,7 @@ namespace EvtaTro.Tools.RiskManager.UI.DevEx
 
                 OnAfterViewModelCreated();
 
-                OnLoaded();
+                Invoke(new MethodInvoker(OnLoaded));
 
             }
             catch (Exception ex)
