@@ -98,8 +98,8 @@ Namespace BridgeTraderInterfaces
         BBook = 1 : btbtB = 1
     End Enum
     Public Enum BridgeTraderTraderTypes
-        CashTrader = 0 : CASH = 0 : BridgeTraderTraderTypesCashTrader = 0
-        futuresTrader = 1
+        futuresTrader = 0
+        CashTrader = 1 : CASH = 1 : BridgeTraderTraderTypesCashTrader = 1
     End Enum
     Public Enum BridgeTraderErrorCodes
         AuthenticationFailed = 0

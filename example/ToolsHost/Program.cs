@@ -45,6 +45,9 @@ namespace ToolsHost
             ApplicationModel.BridgeTraderInstance = login.BridgeTrader;
             ApplicationModel.SetPricesRemote(ref remote);
             ApplicationModel.InitializeSymbols();
+            // Prices move only for subscribed symbols; ProTrader's price thread subscribes each company symbol.
+            for (int i = 1; i <= ApplicationModel.SymbolsCompany.Count(); i++)
+                remote.Subscribe(ApplicationModel.SymbolsCompany[i].Symbol);
             // The tools read the order builder, accounts and formats from the service, so they get one built as ProTrader builds it.
             var service = new EvtaTroTraderService(login.BridgeTrader, ref remote, ApplicationModel.SymbolsCompany, ApplicationModel.Logger,
                 ApplicationModel.OrderBuilderInstance, ApplicationModel.AccountsManagerInstance, ApplicationModel.FinancialDataFormatsInstance);

@@ -5,7 +5,7 @@ Imports FxBPrices
 ''' <summary>The login response of the site read into CBridgeTrader's session properties.</summary>
 Public Class SessionTests
     Friend Const LoginXml As String = "<BTResponse><login><UserKey>1001</UserKey><SessionKey>S-0123456789</SessionKey>" &
-        "<BaseCurrency>USD</BaseCurrency><CompanyID>7</CompanyID><PersonType>1</PersonType><TraderType>0</TraderType>" &
+        "<BaseCurrency>USD</BaseCurrency><CompanyID>7</CompanyID><PersonType>1</PersonType><TraderType>1</TraderType>" &
         "<TradeCash>1</TradeCash><TradeOptions>1</TradeOptions><TradeForOthers>1</TradeForOthers><CashRoundingLength>2</CashRoundingLength>" &
         "<PricingServer>127.0.0.1:9101</PricingServer><DirectRatesKey>k1</DirectRatesKey><Tabs>&lt;tabs/&gt;</Tabs></login></BTResponse>"
 
