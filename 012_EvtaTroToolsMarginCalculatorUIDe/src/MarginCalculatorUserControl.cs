@@ -405,9 +405,11 @@ namespace EvtaTro.Tools.MarginCalculator.UI.DevEx
                 }
                 else
                 {
+                    // The height is read while the row is still in the group: once removed, the row
+                    // rescales to the default font, which differs from a styled window font.
                     var positionControl = m_PositionControls[i];
-                    grpPosInput.Controls.Remove(positionControl);
                     grpPosInput.Size = new System.Drawing.Size(grpPosInput.Width, grpPosInput.Height - positionControl.Height);
+                    grpPosInput.Controls.Remove(positionControl);
                 }
             }
 
