@@ -215,14 +215,12 @@ namespace EvtaTro.Tools.VolatilityPricingModel.UI.DevEx
             // 
             this.settingsCurrent.Location = new System.Drawing.Point(6, 0);
             this.settingsCurrent.Name = "settingsCurrent";
-            this.settingsCurrent.Size = new System.Drawing.Size(387, 148);
             this.settingsCurrent.TabIndex = 0;
             // 
             // settingsModified
             // 
             this.settingsModified.Location = new System.Drawing.Point(405, 0);
             this.settingsModified.Name = "settingsModified";
-            this.settingsModified.Size = new System.Drawing.Size(387, 148);
             this.settingsModified.TabIndex = 1;
             // 
             // tabControl

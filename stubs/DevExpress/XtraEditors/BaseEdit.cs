@@ -47,7 +47,18 @@ namespace DevExpress.XtraEditors
         public event InvalidValueExceptionEventHandler InvalidValue;
         public event EventHandler Modified;
 
-        public BaseEdit() { Size = new Size(100, 20); }
+        public BaseEdit() { Size = new Size(100, 20); DataBindings.CollectionChanged += OnBindingAdded; }
+
+        /// <summary>Mono's Binding ignores INotifyPropertyChanged of a plain object source: a bound editor rereads its member when the source names it.</summary>
+        void OnBindingAdded(object sender, CollectionChangeEventArgs e)
+        {
+            if (e.Action != CollectionChangeAction.Add || !(e.Element is Binding b) || !(b.DataSource is INotifyPropertyChanged n)) return;
+            n.PropertyChanged += (s, a) =>
+            {
+                if (a.PropertyName != b.BindingMemberInfo.BindingField || DataBindings[b.PropertyName] != b || IsDisposed) return;
+                if (IsHandleCreated && InvokeRequired) BeginInvoke(new Action(b.ReadValue)); else b.ReadValue();
+            };
+        }
 
         public virtual string EditorTypeName => "BaseEdit";
 
@@ -277,7 +288,7 @@ namespace DevExpress.XtraEditors
         protected virtual void OnSpinStep(bool isUp) { }
     }
 
-    /// <summary>Numeric editor: EditValue and Value are decimals kept within MinValue..MaxValue.</summary>
+    /// <summary>Numeric editor: EditValue and Value are decimals; what the user types or spins is kept within MinValue..MaxValue, values set in code are kept as set.</summary>
     public class SpinEdit : BaseSpinEdit
     {
         public event EventHandler ValueChanged;
@@ -288,10 +299,10 @@ namespace DevExpress.XtraEditors
         public override object EditValue
         {
             get => base.EditValue;
-            set => base.EditValue = value == null || value is DBNull ? value : (object)Properties.CheckMinMax(ToDecimal(value));
+            set => base.EditValue = value == null || value is DBNull ? value : (object)ToDecimal(value);
         }
         static decimal ToDecimal(object v) => v is string s ? decimal.Parse(s, CultureInfo.CurrentCulture) : Convert.ToDecimal(v, CultureInfo.CurrentCulture);
-        protected override void OnSpinStep(bool isUp) => Value = Value + (isUp ? Properties.Increment : -Properties.Increment);
+        protected override void OnSpinStep(bool isUp) => Value = Properties.CheckMinMax(Value + (isUp ? Properties.Increment : -Properties.Increment));
         protected override bool TryParse(string text, out object value)
         {
             value = null;

@@ -175,6 +175,7 @@ namespace DevExpress.XtraGrid.Views.Base
         public int DataRowCount => order.Length;
         public bool IsValidRowHandle(int rowHandle) => rowHandle >= 0 && rowHandle < order.Length;
         public int GetRowHandle(int dataSourceIndex) => Array.IndexOf(order, dataSourceIndex) is int i && i >= 0 ? i : GridControl_InvalidRowHandle;
+        public int GetDataSourceRowIndex(int rowHandle) => IsValidRowHandle(rowHandle) ? order[rowHandle] : GridControl_InvalidRowHandle;
         public int GetVisibleRowHandle(int visibleIndex) => IsValidRowHandle(visibleIndex) ? visibleIndex : GridControl_InvalidRowHandle;
         public int GetVisibleIndex(int rowHandle) => rowHandle;
 
@@ -278,8 +279,8 @@ namespace DevExpress.XtraGrid.Views.Base
 
         public int TopRowIndex
         {
-            get => Shows && GridControl.Table.RowCount > 0 ? HandleAt(GridControl.Table.FirstDisplayedScrollingRowIndex, out _) : 0;
-            set { int i = RowIndexOf(value); if (Shows && i >= 0 && i < GridControl.Table.RowCount) GridControl.Table.FirstDisplayedScrollingRowIndex = i; }
+            get => Shows && GridControl.Table.RowCount > 0 ? HandleAt(GridControl.TopRow, out _) : 0;
+            set { int i = RowIndexOf(value); if (Shows && i >= 0 && i < GridControl.Table.RowCount) GridControl.TopRow = i; }
         }
 
         public ShowButtonModeEnum ShowButtonMode { get; set; }

@@ -42,9 +42,37 @@ namespace DevExpress.XtraGrid
             Table.CellBeginEdit += (s, e) => View?.OnCellBeginEdit(e);
             Table.RowPostPaint += (s, e) => View?.OnRowPostPaint(e);
             Table.ColumnWidthChanged += (s, e) => View?.OnTableColumnWidthChanged(e.Column.Index);
-            Table.Scroll += (s, e) => View?.OnScroll(e);
+            // Mono's scroll bars give no orientation: a scroll that moved the vertical offset is the vertical one.
+            Table.Scroll += (s, e) => View?.OnScroll(MonoBar == null ? e : new ScrollEventArgs(e.Type, e.OldValue, e.NewValue,
+                Table.VerticalScrollingOffset == e.NewValue ? ScrollOrientation.VerticalScroll : ScrollOrientation.HorizontalScroll));
             Table.DataError += (s, e) => e.ThrowException = false;
+            Table.Paint += (s, e) => { if (pendingTop >= 0 && pendingTop < Table.RowCount) TopRow = pendingTop; };
         }
+
+        /// <summary>
+        /// The first row shown. Mono's DataGridView keeps FirstDisplayedScrollingRowIndex apart from the row it shows (first_row_index,
+        /// moved only through its scroll bar), so there the bar is moved, at the next paint while the table or bar is hidden.
+        /// </summary>
+        internal int TopRow
+        {
+            get => pendingTop >= 0 ? pendingTop : MonoFirstRow?.GetValue(Table) is int i ? i : Table.FirstDisplayedScrollingRowIndex;
+            set
+            {
+                Table.FirstDisplayedScrollingRowIndex = value;
+                var bar = MonoBar?.GetValue(Table) as ScrollBar;
+                pendingTop = bar == null || bar.Visible && Table.Visible ? -1 : value;
+                if (bar == null || pendingTop >= 0) return;
+                int offset = 0;
+                for (int r = 0; r < value; r++) offset += Table.Rows.SharedRow(r).Height;
+                if (bar.Value == Math.Min(bar.Maximum, offset)) return;
+                bar.Value = Math.Min(bar.Maximum, offset);
+                MonoScroll.Invoke(Table, new object[] { bar, new ScrollEventArgs(ScrollEventType.ThumbPosition, bar.Value) });
+            }
+        }
+        int pendingTop = -1;
+        static readonly System.Reflection.FieldInfo MonoFirstRow = typeof(DataGridView).GetField("first_row_index", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance);
+        static readonly System.Reflection.FieldInfo MonoBar = typeof(DataGridView).GetField("verticalScrollBar", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance);
+        static readonly System.Reflection.MethodInfo MonoScroll = typeof(DataGridView).GetMethod("OnVScrollBarScroll", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance);
 
         ColumnView View => MainView as ColumnView;
 
