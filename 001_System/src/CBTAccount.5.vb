@@ -143,7 +143,7 @@ Partial Public Class CBTAccount
             Else
                 markPrice = GetMidPrice(pairProduct, prices.Prices, midPrices)
             End If
-            Dim profit As Double = CalculateProductProfit(currency, pairPositions, prices, markPrice)
+            Dim profit As Double = CalculateMargin(currency, pairPositions, prices, markPrice)
             totalProfit += profit
             productProfits(pairProduct) = profit
         Next

@@ -264,10 +264,6 @@ Partial Public Class CBTAccount
         Return modBridgeTraderHelper.ParseDouble(configValue, 1)
     End Function
 
-    Private Shared Function CalculateProductProfit(ByVal currency As String, ByVal positions As IEnumerable(Of IBTOpenPosition), ByVal prices As ICompanyPrices, ByVal markPrice As Double) As Double
-        Return positions.Sum(Function(p) p.HypotheticalPnL(markPrice))
-    End Function
-
     Private Sub LogMessage(ByVal message As String)
         DirectCast(m_btl, CBridgeTrader).LogState(message, ElsymLogger.LogLevel.Information)
     End Sub
@@ -282,11 +278,11 @@ Partial Public Class CBTAccount
 
     Partial Private Class AccountBalanceInfo
         ''' <summary>
-        ''' What-if snapshot: the new orders' cost moves the balance and their value the liquidity;
-        ''' the per-product profits are listed as collateral.
+        ''' What-if snapshot: the new orders' cost moves the balance, their value the liquidity and
+        ''' their margin the initial margin; the per-product margins are listed as collateral.
         ''' </summary>
-        Friend Function WithTotals(ByVal cost As Double, ByVal value As Double, ByVal profit As Double, ByVal productProfits As Dictionary(Of String, Double)) As IBTAccountBalanceInfo
-            Return WithAdjustments(cost, value, 0, productProfits)
+        Friend Function WithTotals(ByVal cost As Double, ByVal value As Double, ByVal margin As Double, ByVal productMargins As Dictionary(Of String, Double)) As IBTAccountBalanceInfo
+            Return WithAdjustments(cost, value, margin, productMargins)
         End Function
     End Class
 End Class

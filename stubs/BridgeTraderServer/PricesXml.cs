@@ -15,12 +15,14 @@ namespace BridgeTraderServer
 
         /// <summary>
         /// Company prices: the price (attribute layout) and one settings model whose entries are the symbol's tenors,
-        /// expiring that many days from now; volatility and rates go as fractions, SAM values on the model.
+        /// expiring that many days from now; volatility and rates go as fractions, SAM values on the model
+        /// (ContractMultiplier is the margin percent, PointValue the contract size).
         /// </summary>
         public static string CompanyPrices(Market m, Symbol s, double bid, double ask, DateTime time)
         {
             var model = new XElement("SettingsModel", new XAttribute("Symbol", s.Name),
                 new XAttribute("ContractSize", Xml.N(s.Settings.ContractSize)), new XAttribute("UnderlyingBasisMargin", Xml.N(s.Settings.SamMargin)),
+                new XAttribute("ContractMultiplier", Xml.N(s.Settings.SamMargin)), new XAttribute("PointValue", Xml.N(s.Settings.ContractSize)),
                 s.Tenors.Select(t => new XElement("PricesSettingsEntry",
                     new XAttribute("ExpirationDate", time.Date.AddDays(Math.Round(Pricing.TenorDays(t.Name))).ToString("o")), new XAttribute("EntryDate", time.Date.ToString("o")),
                     new XAttribute("VolatilityPercent", Xml.N(t.Volatility / 100)), new XAttribute("DOM_INTEREST", Xml.N(t.DomesticRate / 100)),

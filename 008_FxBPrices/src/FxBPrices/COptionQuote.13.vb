@@ -86,8 +86,12 @@ Namespace FxBPrices
             Return PriceDataStatus.Active
         End Function
 
-        ''' <summary>The price of a type after (re)computing the quote: with increments and spread (incs) or as priced.</summary>
+        ''' <summary>
+        ''' The price of a type after (re)computing the quote: with increments and spread (incs) or as priced.
+        ''' HighestBuyHighestSell is the higher of the bid and ask.
+        ''' </summary>
         Private Function ResolvePrice(ByVal priceType As PriceValueTypes, ByVal gr As Boolean, ByVal incs As Boolean) As Double
+            If priceType = PriceValueTypes.HighestBuyHighestSell Then Return Math.Max(ResolvePrice(PriceValueTypes.Bid, gr, incs), ResolvePrice(PriceValueTypes.Ask, gr, incs))
             Dim depth As FxOptionCache.OptionCacheEntry = getSortedPriceDepth
             SyncLock depth.SyncRoot
                 UpdateOptionQuote(priceType, _cacheTimeoutMs)

@@ -60,3 +60,46 @@ Public Class AccountTests
         Return position
     End Function
 End Class
+
+''' <summary>The what-if margin of new orders (as the margin calculator asks it) against the server stand-in.</summary>
+Public Class AccountMarginTests
+    Implements IClassFixture(Of ServerStandIn)
+
+    Private ReadOnly mServer As ServerStandIn
+
+    Public Sub New(server As ServerStandIn)
+        mServer = server
+    End Sub
+
+    <Fact>
+    Public Sub NewOrdersGiveTheMarginOfTheWorstScenario()
+        Using calendar As New CFXCalendar(False, IO.Path.GetTempPath())
+            Dim bt As IBridgeTrader = New CBridgeTrader(calendar)
+            bt.Login(mServer.SiteUrl, "customer", "customer1")
+            Try
+                bt.ConfigureFxBRemote()
+                Dim spot As IOrderOpenSpot = New COrderOpenSpot
+                spot.Symbol = "EURUSD"
+                spot.PersonNumber = "1001"
+                spot.Quantity = 1
+                spot.BuyIndicator = BridgeTraderBuyIndicator.Buy
+                Dim account As IBTAccount = bt.Accounts.GetAccount("1001")
+                ' 1 lot of 100000 bought at 1.1 loses 2200 when the price falls by the 2% margin percent.
+                Assert.Equal(2200.0, account.EstimatedBalanceInfo("1001", New ArrayList From {spot}, True, 1.1).MarginAdjustment, 2)
+
+                ' A sold put at 1.1 loses with the spot when the price falls, less its premium.
+                Dim put As IOrderOpenOption = New COrderOpenOption
+                put.Symbol = "EURUSD"
+                put.PersonNumber = "1001"
+                put.Quantity = 1
+                put.BuyIndicator = BridgeTraderBuyIndicator.Sell
+                put.OptionType = BridgeTraderOptionType.Put
+                put.Strike = 1.1
+                put.ExpireDate = Date.UtcNow.Date.AddDays(30)
+                Assert.InRange(account.EstimatedBalanceInfo("1001", New ArrayList From {spot, put}, True, 1.1).MarginAdjustment, 3000.0, 4400.0)
+            Finally
+                bt.Logout()
+            End Try
+        End Using
+    End Sub
+End Class
