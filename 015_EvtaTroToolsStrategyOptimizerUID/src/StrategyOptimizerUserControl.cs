@@ -303,7 +303,7 @@ namespace EvtaTro.Tools.StrategyOptimizer.UI.DevEx
 
         private void gridAnalysis_FocusedRowChanged(object sender, FocusedRowChangedEventArgs e)
         {
-            m_ViewModel.OnAnalysisGridSelectedRowChanged(e.FocusedRowHandle);
+            m_ViewModel.OnAnalysisGridSelectedRowChanged(gridOptimizeTabAnalysis.FocusedRowIndex);
         }
 
         private void AnalysisRadioGroup_SelectedIndexChanged(object sender, EventArgs e)

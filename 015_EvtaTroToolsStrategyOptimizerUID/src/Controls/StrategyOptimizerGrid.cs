@@ -147,14 +147,14 @@ namespace EvtaTro.Tools.StrategyOptimizer.UI.DevEx.Controls
         }
 
         /// <summary>
-        /// Works with GridView row handles rather than data source indexes, so negative handles
-        /// such as group rows can appear here.
+        /// A data source index: the focused row handle is mapped through the view, so a sorted grid
+        /// still names the same result.
         /// </summary>
         public int FocusedRowIndex
         {
             get
             {
-                return resultGridView.FocusedRowHandle;
+                return resultGridView.GetDataSourceRowIndex(resultGridView.FocusedRowHandle);
             }
 
             set
@@ -164,7 +164,7 @@ namespace EvtaTro.Tools.StrategyOptimizer.UI.DevEx.Controls
                     // BeginUpdate and EndUpdate wrap the focus change so the view redraws only
                     // once, even if setting the handle throws.
                     resultGridView.BeginUpdate();
-                    resultGridView.FocusedRowHandle = value;
+                    resultGridView.FocusedRowHandle = resultGridView.GetRowHandle(value);
                 }
                 finally
                 {

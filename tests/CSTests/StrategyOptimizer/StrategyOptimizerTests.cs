@@ -117,5 +117,45 @@ namespace CSTests.StrategyOptimizer
                 File.Delete(styles);
             }
         }
+
+        [Fact]
+        public void AFarTargetValuesEachSpreadAtItsOwnStrikes()
+        {
+            var config = Path.GetTempFileName();
+            var styles = Path.GetTempFileName();
+            File.WriteAllText(config, "<PTConfiguration><language>en-US</language></PTConfiguration>");
+            File.WriteAllText(styles, "<PTWorkspace><styles/></PTWorkspace>");
+            try
+            {
+                var service = CreateService();
+                var model = new StrategyOptimizerViewModel(service, new LanguageService(new DirectFilePathProvider(config)), new StyleService(styles));
+                model.Setup();
+                model.SelectedAvailableStrategy = model.AvailableStrategies.Where(s => s.StrategyType == StrategyType.ShortPutSpread).ToArray();
+                model.AddSelectedStrategy();
+                // Target 1.0751, the bottom of the ladder: the highest strikes around the last price lie above the target's strikes.
+                model.OnPriceSelected(model.Prices[0]);
+                model.OnDateSelected(Now.AddDays(20));
+                model.OnRiskSelected(new RiskData(-1, 10000, DoubleFormat.Currency, true));
+
+                model.OnOkayClick();
+
+                double Close(string tenor, double strike, PriceValueTypes side)
+                {
+                    var quote = (COptionQuote)service.GetOptionQuote(Symbol, tenor, fxbOptionType.fxbPut, strike);
+                    quote.OverrideUnderlyingValue = model.Prices[0].Value;
+                    quote.OverrideDateOfOption = Now.AddDays(20);
+                    return ((IOptionQuote)quote).PriceData(side);
+                }
+                // Exit closes the spread at the target: the bought (lower) put sold at its bid, the sold one bought back at its ask.
+                Assert.NotEmpty(model.TableOptimize.Rows);
+                Assert.All(model.TableOptimize.Rows, r => Assert.Equal(
+                    Close(r.Leg1Tenor, r.Strike.PlusValue, PriceValueTypes.Bid) - Close(r.Leg2Tenor, r.Strike.MinusValue, PriceValueTypes.Ask), r.Exit, 9));
+            }
+            finally
+            {
+                File.Delete(config);
+                File.Delete(styles);
+            }
+        }
     }
 }

@@ -447,9 +447,9 @@ namespace EvtaTro.Tools.StrategyOptimizer.Model.Calculations.Strategies
             }
 
             /// <summary>
-            /// Linear scan for the smallest absolute strike distance. On a tie the earlier entry
-            /// wins because the comparison is strict. For strikes 1.10, 1.20 and request 1.15, both
-            /// are 0.05 away and 1.10 is returned.
+            /// Linear scan for the smallest absolute strike distance; the strikes lie on a 6-decimal
+            /// grid, so a request the list does not hold (beyond its ends, e.g. at a far target)
+            /// gives Zero, which the strategies take as "no quote".
             /// </summary>
             public PremiumBidAsk GetClosestBidAsk(double requestedStrike, string Tenor)
             {
@@ -473,7 +473,7 @@ namespace EvtaTro.Tools.StrategyOptimizer.Model.Calculations.Strategies
                     }
                 }
 
-                return premiumsByTenor[premiumsIndex];
+                return previousDelta < 0.0000005 ? premiumsByTenor[premiumsIndex] : PremiumBidAsk.Zero;
             }
         }
 
