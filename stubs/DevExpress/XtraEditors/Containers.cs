@@ -57,7 +57,7 @@ namespace DevExpress.XtraEditors
         }
         void FitHeight()
         {
-            if (autoSizeMode == LabelAutoSizeMode.Vertical && Width > 0)
+            if (autoSizeMode == LabelAutoSizeMode.Vertical && Width > 0 && Dock != DockStyle.Fill && Dock != DockStyle.Left && Dock != DockStyle.Right)
                 Height = TextRenderer.MeasureText(Text ?? "", Font, new Size(Width, int.MaxValue), TextFormatFlags.WordBreak).Height + Padding.Vertical;
         }
         protected override void OnTextChanged(EventArgs e) { base.OnTextChanged(e); FitHeight(); }

@@ -135,6 +135,18 @@ namespace CSTests.RiskManager
         }
 
         [Fact]
+        public void SimulatedRowIsPricedBeforeItsQuantityIsEntered()
+        {
+            // A grid row as OnTypeChanged leaves it before the quantity is typed: its offset becomes the filled price that the quantity then keeps.
+            var row = new Position { OrderNumber = 1, Symbol = "EURUSD", BuySell = "Buy", PosType = "CALL", Strike = 1.085, Expiry = Expiry };
+            var positions = new PositionsContainer();
+            positions.InitializeAllSimulated(new[] { row });
+            var info = Answering.With<IRiskManagerInfoProvider>((name, a) => name == "get_Positions" ? positions : null);
+            new RiskManagerCalculationsFacade(info, Service(), null).CalculateSimulatedPosition(0, row);
+            Assert.True(row.Offset > 0);
+        }
+
+        [Fact]
         public void ExecuteOrdersKeepTheSideAndTypeInEitherSpelling()
         {
             // Rows as positions carry them: "BUY"/"CALL" from the account, or the enum's name in either spelling from the grid.

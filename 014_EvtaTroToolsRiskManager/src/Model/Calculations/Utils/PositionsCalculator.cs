@@ -186,7 +186,7 @@ namespace EvtaTro.Tools.RiskManager.Model.Calculations.Utils
 
         private static bool IsCalculable(Position position)
         {
-            return !string.IsNullOrEmpty(position.Symbol) && position.Qty != 0 && position.IsBuySellConvertable() && position.IsPosTypeConvertable();
+            return !string.IsNullOrEmpty(position.Symbol) && position.IsBuySellConvertable() && position.IsPosTypeConvertable();
         }
 
         private double GetLast(string symbol)
