@@ -320,5 +320,9 @@ namespace BridgeTraderServer
             if (p.IsOption && !p.Sell) return 0;
             return Math.Abs(ToAccountCurrency(s, s.Mid * p.Quantity * p.ContractSize, Account(p.Account).Currency)) * s.Settings.SamMargin / 100;
         }
+
+        /// <summary>Margin in use on an account's open positions, or on those of one symbol.</summary>
+        public double MarginInUse(int account, string symbol = null) =>
+            Math.Round(Positions.Where(x => x.Account == account && x.ProcessInd == 1 && (symbol == null || x.Symbol == symbol)).Sum(Margin), 2);
     }
 }

@@ -112,10 +112,10 @@ namespace BridgeTraderServer
                 new XElement("openind", isClose ? 2 : 1), new XElement("processedind", p.ProcessInd == 0 ? 0 : cancelled ? 3 : 2),
                 new XElement("opening_value_raw", N(Math.Round(rate * price * p.Quantity * p.ContractSize * (p.Sell ? 1 : -1), 2))),
                 new XElement("expireDateStr", p.IsOption ? D(p.Expiry) : ""), new XElement("orderDateStr", D(isClose ? p.CloseDate : p.OrderDate)),
-                new XElement("value_currency", acc.Currency), new XElement("product_margin", N(Math.Round(m.Positions.Where(x => x.Account == p.Account && x.Symbol == p.Symbol && x.ProcessInd == 1).Sum(m.Margin), 2))),
+                new XElement("value_currency", acc.Currency), new XElement("product_margin", N(m.MarginInUse(p.Account, p.Symbol))),
                 new XElement("isDemoInt", 1), new XElement("underlying_spot_price", N(s.Mid)), new XElement("CreditLine", N(acc.CreditLine)),
                 new XElement("EndBalance", N(acc.Balance)),
-                new XElement("TotalInitialMargin", N(Math.Round(m.Positions.Where(x => x.Account == p.Account && x.ProcessInd == 1).Sum(m.Margin), 2))), new XElement("OriginalOpenQuantity", (long)Math.Max(1, p.Quantity)));
+                new XElement("TotalInitialMargin", N(m.MarginInUse(p.Account))), new XElement("OriginalOpenQuantity", (long)Math.Max(1, p.Quantity)));
         }
 
         /// <summary>Balance report: per account the balance, open PnL, margin in use and what is free.</summary>
