@@ -16,13 +16,17 @@ Public Class SignedInProTrader
     Public ReadOnly App As PTApplication
 
     Public Sub New()
+        Me.New("customer", "customer1")
+    End Sub
+
+    Protected Sub New(user As String, password As String)
         Try
             ApplicationModel.CreateLogger("ProTraderTests")
             ApplicationModel.CreateMsgBox(False)
             App = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(PTApplication)), PTApplication)
             Dim bt As IBridgeTrader = New CBridgeTrader(New FxBPrices.CFXCalendar(False, IO.Path.GetTempPath()))
             SetField("m_objBridgeTrader", bt)
-            bt.Login(Server.SiteUrl, "customer", "customer1")
+            bt.Login(Server.SiteUrl, user, password)
             ApplicationModel.BridgeTraderInstance = bt
             ApplicationModel.DisposePricesRemote()
             ApplicationModel.SetPricesRemote(bt.ConfigureFxBRemote())
@@ -50,4 +54,18 @@ End Class
 <CollectionDefinition("ProTrader signed in")>
 Public Class SignedInProTraderCollection
     Implements ICollectionFixture(Of SignedInProTrader)
+End Class
+
+''' <summary>The same, signed in as the stand-in's dealer (person 2001, type 8), who sees every account.</summary>
+Public Class SignedInDealer
+    Inherits SignedInProTrader
+
+    Public Sub New()
+        MyBase.New("dealer", "dealer1")
+    End Sub
+End Class
+
+<CollectionDefinition("ProTrader dealer signed in")>
+Public Class SignedInDealerCollection
+    Implements ICollectionFixture(Of SignedInDealer)
 End Class
