@@ -307,7 +307,10 @@ namespace DevExpress.XtraEditors
         {
             value = null;
             if (text.Trim().Length == 0) return true;
-            if (!decimal.TryParse(text, NumberStyles.Any, Properties.Mask.Culture ?? CultureInfo.CurrentCulture, out decimal d)) return false;
+            var culture = Properties.Mask.Culture ?? CultureInfo.CurrentCulture;
+            bool percent = Properties.Mask.EditMask.StartsWith("p", StringComparison.OrdinalIgnoreCase); // a percent mask: 10 typed is 10 %, the value 0.1
+            if (!decimal.TryParse(percent ? text.Replace(culture.NumberFormat.PercentSymbol, "") : text, NumberStyles.Any, culture, out decimal d)) return false;
+            if (percent) d /= 100m;
             if (!Properties.IsFloatValue) d = Math.Round(d);
             value = Properties.CheckMinMax(d);
             return true;
