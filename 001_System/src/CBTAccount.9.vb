@@ -200,11 +200,6 @@ Partial Public Class CBTAccount
             If String.IsNullOrEmpty(p.expireDateStr) Then
                 p.expireDateStr = p.alt_expireDateStr
             End If
-            p.multiplierStr = String.Empty
-            p.isDemoInt = 0
-            p.TotalInitialMargin = Nothing
-            p.CreditLine = Nothing
-            p.EndBalance = Nothing
             If position.OrderNumber <> 0 Then
                 ' product_margin is read again below when the per-product margin entry is first
                 ' added, so for non-zero order numbers that entry is built from an empty string.
@@ -226,6 +221,11 @@ Partial Public Class CBTAccount
                     OavruEeNaNcjQFvFztTMHhOjToce.Add(position.AccountNumber)
                 End If
             End If
+            p.multiplierStr = String.Empty
+            p.isDemoInt = 0
+            p.TotalInitialMargin = Nothing
+            p.CreditLine = Nothing
+            p.EndBalance = Nothing
 
             dHWFmzPlbMWysvjfZHNtjkwTqlzJ.Add(position.AccountNumber)
 
