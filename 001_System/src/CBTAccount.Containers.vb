@@ -93,13 +93,16 @@ Partial Public Class CBTAccount
             Return XkDZmzIaPgBtTkkaLsRzBByjCAaQc.Keys
         End Function
 
+        ''' <summary>
+        ''' The keys the balance summaries go by (the ISOCode keys of the position and balance indexes): one per
+        ''' account, whose report rows (an order-number-0 row alone for an account without positions) carry its totals.
+        ''' </summary>
         Public Function Currencies() As IEnumerable(Of String)
-            Return SlucFRgbGPACBytQvhqnXyNsEzVl.Select(Function(p) p.BaseCurrency).Distinct()
+            Return kfORVIotHZbgTEdIkAoSKIRnceUQ.Keys
         End Function
 
         Public Function CurrencyBalance(ByVal currencyCode As String) As IBTAccountBalanceInfo
-            Dim positions = SlucFRgbGPACBytQvhqnXyNsEzVl.Where(Function(p) p.BaseCurrency = currencyCode).ToList()
-            Return New AccountBalanceInfo(m_bridgeTrader, positions, If(positions.Count > 0, GetBalanceTotals(positions(0).AccountNumber), Nothing))
+            Return GetBalanceInfo(currencyCode)
         End Function
 
         Public Function BookedProfits() As Dictionary(Of CAccountProductKey, Double)
