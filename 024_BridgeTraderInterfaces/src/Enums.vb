@@ -75,8 +75,8 @@ Namespace BridgeTraderInterfaces
     Public Enum BridgeTraderTxnTypes
         Spot = 0 : LPTxnTypeSpot = 0 : SpotMode = 0 : btTxnCash = 0
         [Option] = 1 : BT_TXN_FX_OPTION = 1 : BridgeTraderTxn_Option = 1 : OptionsMode = 1 : btTxnOptions = 1
-        bttMatch = 2
-        bttTrades = 3
+        bttMatch = 0
+        bttTrades = 0
     End Enum
     Public Enum BridgeTraderProcessIndicator
         Pending = 0
