@@ -63,8 +63,8 @@ Namespace BridgeTraderInterfaces
         btlReportCoverageDaily = 1 : DTD = 1 : DayToDate = 1 : SpecificDate = 1 : Stopped = 1
         btlReportCoverageMonthly = 2 : MTD = 2 : MonthToDate = 2 : Managed = 2
         btlReportCoverageYearly = 3 : YTD = 3 : YearToDate = 3
-        btlReportCoverageCurrent = 4 : Completed = 4
-        InceptionToDate = 5 : ITD = 5 : Immediate = 5
+        btlReportCoverageCurrent = 4 : Completed = 4 : InceptionToDate = 4 : ITD = 4
+        Immediate = 5
         AllNewerThanDate = 6
         AllOlderThanDate = 7
         BridgeTraderReportCoveragesCustomer = 8
