@@ -78,7 +78,7 @@ namespace BridgeTraderServer
                     var sid = mMarket.Login(Get(f, "uid"), Get(f, "pwd"), Get(f, "ssid"));
                     return sid == null ? "ERROR: invalid user, password or session" : Xml.Login(mMarket, sid);
                 case "logoff":
-                    mMarket.Logoff(bareSid);
+                    mMarket.Logoff(Get(f, "ssid") ?? bareSid);
                     return "<logoff>OK</logoff>";
                 case "version":
                     return "<bridgetrader><version>" + mMarket.Version + "</version></bridgetrader>";
@@ -87,7 +87,7 @@ namespace BridgeTraderServer
                 case "tabprivs":
                     return Xml.Tabs();
                 case "reports":
-                    return Xml.Reports();
+                    return Xml.Reports(mMarket.Person(mMarket.Session(Get(f, "ssid"))?.Person ?? 0));
                 case "person":
                     if (mMarket.Session(Get(f, "ssid")) == null) return "ERROR: session expired";
                     var p = mMarket.Person(int.TryParse(Get(f, "p0"), out var n) ? n : 0);

@@ -37,14 +37,19 @@ namespace BridgeTraderServer
                 new XElement("UseExchangeRate", 1), new XElement("AskAboveBidIsMinimumSpread", 0),
                 new XElement("PricingServer", "127.0.0.1:" + m.RemotingPort), new XElement("DirectRatesKey", m.DirectRatesKey),
                 new XElement("RemotingPort", m.RemotingPort), new XElement("FxCalendar", "17H00M00S"), new XElement("FxZoneOffset", 0),
-                new XElement("ChatURL", "127.0.0.1"), new XElement("ChatSupportID", "support"));
+                new XElement("ChatURL", "127.0.0.1"), new XElement("ChatSupportID", "support"),
+                new XElement("PremiumChartsDownloadURL", "http://127.0.0.1:" + m.HttpPort + "/127.0.0.1"));
             return new XElement("login", cfg).ToString(SaveOptions.DisableFormatting);
         }
 
-        public static string Reports() => new XElement("reports",
+        /// <summary>The report categories; a dealer also gets the category named by its person type (8) with the dealer summary (39) and transaction listing (38).</summary>
+        public static string Reports(Person p) => new XElement("reports",
             Report("1", "Positions", "POSIT", "Open positions"),
             Report("1", "Positions", "POSSTMT", "Closed and cancelled positions"),
-            Report("2", "Account", "BALANCE", "Account balance")).ToString(SaveOptions.DisableFormatting);
+            Report("1", "Positions", "8", "Contract specification"),
+            Report("2", "Account", "BALANCE", "Account balance"),
+            p?.Type == 8 ? Report("8", "Dealer", "39", "Dealer summary") : null,
+            p?.Type == 8 ? Report("8", "Dealer", "38", "Transaction listing") : null).ToString(SaveOptions.DisableFormatting);
 
         static XElement Report(string cat, string catName, string id, string name) =>
             new XElement("category", new XAttribute("id", cat), new XAttribute("name", catName), new XAttribute("reportid", id), new XAttribute("reportname", name),
