@@ -110,7 +110,7 @@ namespace BridgeTraderServer
             a.TryGetValue("personnumber", out var person);
             var id = a.TryGetValue("reportid", out var r) ? r : "POSIT";
             DateTime.TryParse(a.TryGetValue("date", out var d) ? d : "", CultureInfo.InvariantCulture, DateTimeStyles.None, out var date);
-            return id == "BALANCE" ? Xml.Balances(mMarket, user, person) : Xml.Positions(mMarket, user, person, id, date == default ? DateTime.UtcNow : date);
+            return id == "BALANCE" ? Xml.Balances(mMarket, user, person) : Xml.Positions(mMarket, user, person, id, date == default ? DateTime.UtcNow : date, "");
         }
     }
 }

@@ -92,7 +92,7 @@ namespace BridgeTraderServer
         {
             var u = Check(sessionId);
             var date = DateTime.TryParse(reportDate, System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, out var d) ? d : DateTime.UtcNow;
-            return reportName == "BALANCE" ? Xml.Balances(M, u, accountNumber) : Xml.Positions(M, u, accountNumber, reportName ?? "POSIT", date);
+            return reportName == "BALANCE" ? Xml.Balances(M, u, accountNumber) : Xml.Positions(M, u, accountNumber, reportName ?? "POSIT", date, coverage);
         }
 
         public string Execute(string sessionId, string ordersXml) => Xml.Results(OrderSet.Execute(M, Check(sessionId), ordersXml));

@@ -79,21 +79,33 @@ namespace BridgeTraderServer
             string.IsNullOrEmpty(r.ClientOrderId) ? null : new XElement("client_order_id", r.ClientOrderId),
             new XElement("buyind", r.Buy)));
 
-        /// <summary>POSIT (open positions and pending orders) or POSSTMT (closed and cancelled on the date) as queryresults rows.</summary>
-        public static string Positions(Market m, User u, string account, string report, DateTime date)
+        /// <summary>
+        /// POSIT (open positions and pending orders, each account led by its balance row) or POSSTMT (closed and cancelled in the coverage) as queryresults rows.
+        /// A dealer asking for its own account gets every account it sees (the dealer summaries read the customers' book).
+        /// Coverage as ReportCoverages_To_String sends it: "S" that day, "M" the month up to the date, "I" on or before the date, any other all.
+        /// </summary>
+        public static string Positions(Market m, User u, string account, string report, DateTime date, string coverage)
         {
             var accounts = m.AccountsOf(u).Select(a => a.Number).ToList();
-            if (int.TryParse(account, out var only) && accounts.Contains(only)) accounts = new System.Collections.Generic.List<int> { only };
+            if (int.TryParse(account, out var only) && accounts.Contains(only) && !(m.Person(u.Person)?.Dealer == true && m.Account(only).Person == u.Person))
+                accounts = new System.Collections.Generic.List<int> { only };
             var closed = report.ToUpperInvariant() == "POSSTMT";
+            bool Covered(DateTime d) => coverage == "S" ? d.Date == date.Date : coverage == "M" ? d.Date <= date.Date && d.Year == date.Year && d.Month == date.Month : coverage != "I" || d.Date <= date.Date;
             lock (m.Lock)
             {
-                var rows = m.Positions.Where(p => accounts.Contains(p.Account) && (closed ? p.ProcessInd == 2 && p.CloseDate.Date <= date.Date : p.ProcessInd < 2)).ToList();
-                return new XElement("queryresults", rows.Select(p => Row(m, p))).ToString(SaveOptions.DisableFormatting);
+                if (closed)
+                    return new XElement("queryresults", m.Positions.Where(p => accounts.Contains(p.Account) && p.ProcessInd == 2 && Covered(p.CloseDate)).Select(p => Row(m, p))).ToString(SaveOptions.DisableFormatting);
+                return new XElement("queryresults", accounts.Select(m.Account).SelectMany(a => new[] { BalanceRow(m, a) }.Concat(m.Positions.Where(p => p.Account == a.Number && p.ProcessInd < 2).Select(p => Row(m, p))))).ToString(SaveOptions.DisableFormatting);
             }
         }
 
+        /// <summary>An account's balance as 001 reads it: a row with order number 0 and no product, which no window lists or sums.</summary>
+        static XElement BalanceRow(Market m, Account a) => new XElement("row",
+            new XElement("AccountNumber", a.Number), new XElement("OrderNumber", 0), new XElement("Product", ""), new XElement("value_currency", a.Currency), new XElement("isDemoInt", 1),
+            new XElement("CreditLine", N(a.CreditLine)), new XElement("EndBalance", N(a.Balance)), new XElement("TotalInitialMargin", N(m.MarginInUse(a.Number))));
+
         /// <summary>
-        /// One row in the raw columns of 001's CBTPosition: buyInd BUY/SELL, putInd CALL/PUT, txn_type 0 spot / 1 option,
+        /// One row in the raw columns of 001's CBTPosition: Product the long name (the windows compare it with a price's SymbolLongName), buyInd BUY/SELL, putInd CALL/PUT, txn_type 0 spot / 1 option,
         /// processedind 0 pending / 2 filled / 3 cancelled, openind 1 open / 2 close, trade_type = position type - 1,
         /// Filled = the deal's price, OpenFilled = the opening price.
         /// </summary>
@@ -110,7 +122,7 @@ namespace BridgeTraderServer
                 new XElement("OpenExchangeRate", N(rate)), new XElement("CloseExchangeRate", N(rate)),
                 new XElement("GroupOrderNumber", p.GroupNumber), new XElement("Filled", N(price)), new XElement("OpenFilled", N(isClose ? p.RequestedPrice : price)),
                 new XElement("OrderNumber", p.TransactionNumber), new XElement("ClientOrderID", p.ClientOrderId), new XElement("PositionNumber", p.OpenTransactionNumber),
-                new XElement("Product", s.Name), new XElement("Quantity", (long)p.Quantity), new XElement("RequestedPrice", N(p.RequestedPrice)),
+                new XElement("Product", s.LongName), new XElement("Quantity", (long)p.Quantity), new XElement("RequestedPrice", N(p.RequestedPrice)),
                 new XElement("Strike", N(p.Strike)), new XElement("barrier", 0),
                 new XElement("txn_type", p.IsOption ? 1 : 0), new XElement("trade_type", p.OrderType == 1 ? 1 : p.OrderType == 2 ? 3 : 0),
                 new XElement("buyInd", p.Sell ? "SELL" : "BUY"), new XElement("putInd", p.IsOption ? (p.IsPut ? "PUT" : "CALL") : ""),
