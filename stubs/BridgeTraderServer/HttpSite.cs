@@ -68,8 +68,10 @@ namespace BridgeTraderServer
 
         public string Answer(string path, string query, string body)
         {
-            if (!path.EndsWith("/t6")) return "<html><body><h1>" + SecurityElement.Escape(mMarket.SiteName) + "</h1><p>" + SecurityElement.Escape(path) + "</p></body></html>";
             var f = Fields(query, body);
+            if (path.EndsWith("/servlets/ProTraderUpdateRoute"))
+                return Remoting.Service.UpdateRoute(Get(f, "sessID"), int.TryParse(Get(f, "lp_id"), out var lp) ? lp : -1, Get(f, "dealer_enabled") == "1" ? 1 : 0);
+            if (!path.EndsWith("/t6")) return "<html><body><h1>" + SecurityElement.Escape(mMarket.SiteName) + "</h1><p>" + SecurityElement.Escape(path) + "</p></body></html>";
             var page = f.Count > 0 ? f[0].Key.TrimStart('/') : "";
             var bareSid = f.Skip(1).Select(x => x.Key).FirstOrDefault(k => mMarket.Session(k) != null);
             switch (page)
@@ -94,7 +96,10 @@ namespace BridgeTraderServer
                     return p == null ? "ERROR: unknown person" : Xml.Person(p);
                 case "order":
                     var u = mMarket.Session(Get(f, "SessionID"));
-                    return u == null ? "ERROR: session expired" : Xml.Results(Orders.FromForm(mMarket, u, f));
+                    if (u == null) return "ERROR: session expired";
+                    var results = Orders.FromForm(mMarket, u, f);
+                    Remoting.Service?.Deals(results);
+                    return Xml.Results(results);
                 default:
                     return Report(query + " " + body);
             }

@@ -16,7 +16,7 @@ namespace BridgeTraderServer
             if (Arg("--http-port") != null) market.HttpPort = int.Parse(Arg("--http-port"));
             if (Arg("--remoting-port") != null) market.RemotingPort = int.Parse(Arg("--remoting-port"));
             new HttpSite(market).Start();
-            Remoting.Start(market);
+            Remoting.Start(market, System.Xml.Linq.XDocument.Load(data).Root.Elements("lp"));
             market.Start();
             market.Watch(data);
             Console.WriteLine("BridgeTraderServer ready: http://127.0.0.1:" + market.HttpPort + "/ remoting tcp://127.0.0.1:" + market.RemotingPort + "/");

@@ -7,18 +7,23 @@ using System.Runtime.Remoting;
 using System.Runtime.Remoting.Channels;
 using System.Runtime.Remoting.Channels.Tcp;
 using System.Runtime.Serialization.Formatters;
+using System.Xml.Linq;
 using FxBRemotingClient;
 
 namespace BridgeTraderServer
 {
     public static class Remoting
     {
-        public static void Start(Market m)
+        /// <summary>The BridgeTrader service, which the site's pages tell of deals and route toggles.</summary>
+        public static BridgeTraderService Service;
+
+        public static void Start(Market m, IEnumerable<XElement> liquidityProviders)
         {
             var props = new Hashtable { { "name", "BridgeTraderServer" }, { "port", m.RemotingPort }, { "bindTo", "127.0.0.1" }, { "machineName", "127.0.0.1" } };
             var server = new BinaryServerFormatterSinkProvider { TypeFilterLevel = TypeFilterLevel.Full };
             ChannelServices.RegisterChannel(new TcpChannel(props, new BinaryClientFormatterSinkProvider(), server), false);
-            RemotingServices.Marshal(new BridgeTraderService(m), "BridgeTrader");
+            Service = new BridgeTraderService(m, liquidityProviders);
+            RemotingServices.Marshal(Service, "BridgeTrader");
             RemotingServices.Marshal(new PricesService(m), "scripts/fxb/" + m.DirectRatesKey + "/fxbprices");
         }
 
@@ -52,12 +57,20 @@ namespace BridgeTraderServer
         protected User Check(string sid) => M.Session(sid) ?? throw new RemotingException("Session expired");
     }
 
+    /// <summary>A liquidity provider of the data file; DealerEnabled is what the dealer's route toggle switches.</summary>
+    public class LiquidityProvider { public int Id, Active, ServiceReady, Type, PrefSettingsFeed, DealerEnabled; public string Name; }
+
     public class BridgeTraderService : Service, IBridgeTraderService
     {
         readonly Dictionary<IBridgeTraderCallback, User> mSinks = new Dictionary<IBridgeTraderCallback, User>(new ByReference<IBridgeTraderCallback>());
+        readonly List<LiquidityProvider> mProviders;
 
-        public BridgeTraderService(Market m) : base(m)
+        public BridgeTraderService(Market m, IEnumerable<XElement> liquidityProviders) : base(m)
         {
+            int I(XElement e, string a) => (int?)e.Attribute(a) ?? 0;
+            mProviders = liquidityProviders.Select(e => new LiquidityProvider { Id = I(e, "id"), Name = (string)e.Attribute("name"), Active = I(e, "active"), ServiceReady = I(e, "serviceReady"),
+                Type = I(e, "type"), PrefSettingsFeed = I(e, "prefSettingsFeed"), DealerEnabled = I(e, "dealerEnabled") }).ToList();
+            m.SettingsChanged += () => Remoting.Push(SinksOf(), s => s.ConfigurationChanged());
             m.PositionsChanged += (accounts, reason, deal) =>
             {
                 List<KeyValuePair<IBridgeTraderCallback, User>> sinks;
@@ -85,6 +98,25 @@ namespace BridgeTraderServer
 
         List<IBridgeTraderCallback> SinksOf(User u = null) { lock (mSinks) return mSinks.Where(x => u == null || x.Value == u).Select(x => x.Key).ToList(); }
 
+        /// <summary>The sinks of the users who see an account.</summary>
+        List<IBridgeTraderCallback> SinksSeeing(int account) { lock (mSinks) return mSinks.Where(x => M.AccountsOf(x.Value).Any(a => a.Number == account)).Select(x => x.Key).ToList(); }
+
+        /// <summary>
+        /// DealCreated for the orders of a result that the market's own event carries no deal for: a new pending order (processInd 0) and a cancel (2).
+        /// Fills and closes come with the market's PositionsChanged.
+        /// </summary>
+        public void Deals(IEnumerable<OrderResult> results)
+        {
+            foreach (var r in results.Where(r => r.Success == 1 && (r.ProcessInd == 0 || r.ProcessInd == 2)))
+            {
+                Position p;
+                lock (M.Lock) p = M.Positions.FirstOrDefault(x => x.TransactionNumber == r.TransactionNumber);
+                if (p == null) continue;
+                var xml = Xml.Deal(M, p);
+                Remoting.Push(SinksSeeing(p.Account), s => s.DealCreated(xml));
+            }
+        }
+
         public void Logoff(string sessionId) => M.Logoff(sessionId);
         public void RefreshCalendar(string sessionId) { }
 
@@ -95,7 +127,12 @@ namespace BridgeTraderServer
             return reportName == "BALANCE" ? Xml.Balances(M, u, accountNumber) : Xml.Positions(M, u, accountNumber, reportName ?? "POSIT", date, coverage);
         }
 
-        public string Execute(string sessionId, string ordersXml) => Xml.Results(OrderSet.Execute(M, Check(sessionId), ordersXml));
+        public string Execute(string sessionId, string ordersXml)
+        {
+            var results = OrderSet.Execute(M, Check(sessionId), ordersXml);
+            Deals(results);
+            return Xml.Results(results);
+        }
 
         public void RequestQuote(string sessionId, string ordersXml, Hashtable options)
         {
@@ -122,7 +159,24 @@ namespace BridgeTraderServer
         public string GetLiquidityProviders(string sessionId)
         {
             Check(sessionId);
-            return "<lps><row><lpid>1</lpid><lpname>Stand-in LP</lpname><active>1</active><ServiceReady>1</ServiceReady><type>0</type><prefsettingsfeed>1</prefsettingsfeed><dealerenabled>1</dealerenabled></row></lps>";
+            lock (mProviders)
+                return new XElement("lps", mProviders.Select(p => new XElement("row", new XElement("lpid", p.Id), new XElement("lpname", p.Name),
+                    new XElement("active", p.Active), new XElement("ServiceReady", p.ServiceReady), new XElement("type", p.Type),
+                    new XElement("prefsettingsfeed", p.PrefSettingsFeed), new XElement("dealerenabled", p.DealerEnabled)))).ToString(SaveOptions.DisableFormatting);
+        }
+
+        /// <summary>The route toggle a dealer posts (ProTraderUpdateRoute): sets the provider's dealer-enabled state and tells every client.</summary>
+        public string UpdateRoute(string sessionId, int lpId, int dealerEnabled)
+        {
+            if (M.Person(Check(sessionId).Person)?.Dealer != true) return "<error>not a dealer</error>";
+            lock (mProviders)
+            {
+                var p = mProviders.FirstOrDefault(x => x.Id == lpId);
+                if (p == null) return "<error>unknown liquidity provider " + lpId + "</error>";
+                p.DealerEnabled = dealerEnabled;
+            }
+            Remoting.Push(SinksOf(), s => s.LPConfigurationChanged());
+            return GetLiquidityProviders(sessionId);
         }
 
         public void Subscribe(string sessionId, IBridgeTraderCallback sink) { var u = Check(sessionId); lock (mSinks) mSinks[sink] = u; }

@@ -162,7 +162,33 @@ namespace BridgeTraderServer
         /// <summary>Per account and symbol: spot (type 0) with no increment, options (type 1) priced in steps of 0.0001.</summary>
         public static string Spreads(Market m, User u) { lock (m.Lock) return new XElement("SpreadList", from a in m.AccountsOf(u) from s in m.Symbols from t in new[] { 0, 1 } select new XElement("Spread", new XElement("Account", a.Number), new XElement("BridgeTransactionType", t), new XElement("Symbol", s.LongName), new XElement("Id", s.Id), new XElement("Ask", t * 0.0001), new XElement("Bid", t * 0.0001))).ToString(SaveOptions.DisableFormatting); }
 
-        /// <summary>What DealCreated carries: the deal as one queryresults row.</summary>
-        public static string Deal(Market m, Position p) { lock (m.Lock) return new XElement("queryresults", Row(m, p)).ToString(SaveOptions.DisableFormatting); }
+        /// <summary>
+        /// What DealCreated carries: the deal (fill, close, new pending order or cancel) as one queryresults row, in the position columns that 001's CBTAccount
+        /// reads and the transaction listing columns of 017's PTTransListingItem (order and position type codes MARKET / LMTGTC / STPGTC, putind CASH / CALL / PUT,
+        /// processedind 0 pending / 2 processed / 3 cancelled, openind_numeric 1 open / 2 close, N/A where a date does not apply).
+        /// </summary>
+        public static string Deal(Market m, Position p)
+        {
+            lock (m.Lock)
+            {
+                var acc = m.Account(p.Account);
+                var who = m.Person(acc.Person);
+                string A(string name) => string.IsNullOrEmpty((string)who?.Data.Attribute(name)) ? "N/A" : (string)who.Data.Attribute(name);
+                var isClose = p.OpenTransactionNumber != p.TransactionNumber;
+                var cancelled = !isClose && p.ProcessInd == 2 && p.Price == 0;
+                var code = isClose || p.OrderType == 0 ? "MARKET" : p.OrderType == 1 ? "LMTGTC" : "STPGTC";
+                var settled = p.ProcessInd == 0 || cancelled ? "N/A" : D(isClose ? p.CloseDate : p.OrderDate);
+                var row = Row(m, p);
+                row.Add(new XElement("order_number", p.TransactionNumber), new XElement("bkr", A("broker")), new XElement("clerk", A("clerk")), new XElement("person_number", acc.Person),
+                    new XElement("title", ""), new XElement("first_name", (string)who?.Data.Attribute("firstName") ?? ""), new XElement("middle_name", ""),
+                    new XElement("last_name", (string)who?.Data.Attribute("lastName") ?? ""), new XElement("suffix", ""),
+                    new XElement("date", D(isClose || cancelled ? p.CloseDate : p.OrderDate)), new XElement("currency", m.Symbol(p.Symbol).LongName), new XElement("buyind", p.Sell ? "SELL" : "BUY"),
+                    new XElement("month", p.IsOption ? D(p.Expiry) : "N/A"), new XElement("putind", p.IsOption ? (p.IsPut ? "PUT" : "CALL") : "CASH"), new XElement("quantity", (long)p.Quantity),
+                    new XElement("order_type", code), new XElement("position_type", code), new XElement("requested_price", N(isClose ? 0 : p.RequestedPrice)), new XElement("strike", N(p.Strike)),
+                    new XElement("filled", N(p.Price)), new XElement("settled_date", settled), new XElement("settleddate_datetime", settled), new XElement("comm", 0),
+                    new XElement("office_number", who?.Office ?? 0), new XElement("openind_numeric", isClose ? 2 : 1), new XElement("activity_success", 1));
+                return new XElement("queryresults", row).ToString(SaveOptions.DisableFormatting);
+            }
+        }
     }
 }
