@@ -68,8 +68,10 @@ namespace BridgeTraderServer
 
         public string Answer(string path, string query, string body)
         {
-            if (!path.EndsWith("/t6")) return "<html><body><h1>" + SecurityElement.Escape(mMarket.SiteName) + "</h1><p>" + SecurityElement.Escape(path) + "</p></body></html>";
             var f = Fields(query, body);
+            if (path.EndsWith("/servlets/ProTraderUpdateRoute"))
+                return Remoting.Service.UpdateRoute(Get(f, "sessID"), int.TryParse(Get(f, "lp_id"), out var lp) ? lp : -1, Get(f, "dealer_enabled") == "1" ? 1 : 0);
+            if (!path.EndsWith("/t6")) return "<html><body><h1>" + SecurityElement.Escape(mMarket.SiteName) + "</h1><p>" + SecurityElement.Escape(path) + "</p></body></html>";
             var page = f.Count > 0 ? f[0].Key.TrimStart('/') : "";
             var bareSid = f.Skip(1).Select(x => x.Key).FirstOrDefault(k => mMarket.Session(k) != null);
             switch (page)
@@ -78,7 +80,7 @@ namespace BridgeTraderServer
                     var sid = mMarket.Login(Get(f, "uid"), Get(f, "pwd"), Get(f, "ssid"));
                     return sid == null ? "ERROR: invalid user, password or session" : Xml.Login(mMarket, sid);
                 case "logoff":
-                    mMarket.Logoff(bareSid);
+                    mMarket.Logoff(Get(f, "ssid") ?? bareSid);
                     return "<logoff>OK</logoff>";
                 case "version":
                     return "<bridgetrader><version>" + mMarket.Version + "</version></bridgetrader>";
@@ -87,14 +89,17 @@ namespace BridgeTraderServer
                 case "tabprivs":
                     return Xml.Tabs();
                 case "reports":
-                    return Xml.Reports();
+                    return Xml.Reports(mMarket.Person(mMarket.Session(Get(f, "ssid"))?.Person ?? 0));
                 case "person":
                     if (mMarket.Session(Get(f, "ssid")) == null) return "ERROR: session expired";
                     var p = mMarket.Person(int.TryParse(Get(f, "p0"), out var n) ? n : 0);
                     return p == null ? "ERROR: unknown person" : Xml.Person(p);
                 case "order":
                     var u = mMarket.Session(Get(f, "SessionID"));
-                    return u == null ? "ERROR: session expired" : Xml.Results(Orders.FromForm(mMarket, u, f));
+                    if (u == null) return "ERROR: session expired";
+                    var results = Orders.FromForm(mMarket, u, f);
+                    Remoting.Service?.Deals(results);
+                    return Xml.Results(results);
                 default:
                     return Report(query + " " + body);
             }
@@ -110,7 +115,7 @@ namespace BridgeTraderServer
             a.TryGetValue("personnumber", out var person);
             var id = a.TryGetValue("reportid", out var r) ? r : "POSIT";
             DateTime.TryParse(a.TryGetValue("date", out var d) ? d : "", CultureInfo.InvariantCulture, DateTimeStyles.None, out var date);
-            return id == "BALANCE" ? Xml.Balances(mMarket, user, person) : Xml.Positions(mMarket, user, person, id, date == default ? DateTime.UtcNow : date);
+            return id == "BALANCE" ? Xml.Balances(mMarket, user, person) : Xml.Positions(mMarket, user, person, id, date == default ? DateTime.UtcNow : date, "");
         }
     }
 }
