@@ -62,6 +62,7 @@ Module Main
 
         Strings = New PTStrings(config.parameters.language)
         ApplicationModel.ResourceStrings = Strings
+        Models.MainReferences.Strings = Strings
         Application.CurrentCulture = currentCulture
         ' Skipped when ptApplication has not been created yet.
         If Not ptApplication Is Nothing Then

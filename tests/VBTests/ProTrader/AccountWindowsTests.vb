@@ -20,6 +20,7 @@ Public MustInherit Class AccountWindows
         ProTrader.Main.Main.currentCulture = Globalization.CultureInfo.InvariantCulture
         ProTrader.Main.Main.Strings = New CybeBex.Strings.PTStrings(ProTrader.Main.Main.config.parameters.language)
         Models.Application.ApplicationModel.ResourceStrings = ProTrader.Main.Main.Strings
+        Models.MainReferences.Strings = ProTrader.Main.Main.Strings
         Dim content As New PTWorkspace.PersistentWorkspace With {.version = 2, .revision = 1, .mainGroup = New PTWorkspaceWindowGroup,
             .styles = New PTWorkspaceStyles, .preferencesForm = New PTWorkspaceWindow, .priceAlert = New PTWorkspacePriceAlerts, .workspaceDockLayout = New PTWorkspaceDockLayout}
         For Each section As FieldInfo In GetType(PTWorkspaceStyles).GetFields().Where(Function(f) GetType(IPTStyle).IsAssignableFrom(f.FieldType))

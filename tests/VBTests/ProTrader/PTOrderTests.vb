@@ -63,7 +63,7 @@ Public Class PTOrderTests
         Dim opt As IOrderResult = Place(strike, BridgeTraderOptionType.Put, expiry, 2)
 
         Dim spotPosition As IBTOpenPosition = Position(CLng(spot.TransactionNumber))
-        Assert.Equal("EURUSD", spotPosition.Product)
+        Assert.Equal("EUR/USD", spotPosition.Product)
         Assert.Equal(3L, spotPosition.Quantity)
         Assert.True(spotPosition.isBuy)
         Assert.Equal(0.0, spotPosition.Strike)
