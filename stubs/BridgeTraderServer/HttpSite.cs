@@ -1,4 +1,5 @@
-// Server stand-in for the BridgeTrader site: the HTTP pages that 001's CBridgeTrader asks for ("/t6?<page>&<query>").
+// Server stand-in for the BridgeTrader site: the HTTP pages that 001's CBridgeTrader asks for ("/t6?<page>&<query>"), the report page
+// (html/common/Report.jsp), the session's tab pages and the dealer's route toggle (servlets/ProTraderUpdateRoute) that 017's windows open.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -9,6 +10,7 @@ using System.Security;
 using System.Text;
 using System.Text.RegularExpressions;
 using System.Web;
+using System.Xml.Linq;
 
 namespace BridgeTraderServer
 {
@@ -71,6 +73,9 @@ namespace BridgeTraderServer
             var f = Fields(query, body);
             if (path.EndsWith("/servlets/ProTraderUpdateRoute"))
                 return Remoting.Service.UpdateRoute(Get(f, "sessID"), int.TryParse(Get(f, "lp_id"), out var lp) ? lp : -1, Get(f, "dealer_enabled") == "1" ? 1 : 0);
+            if (path.EndsWith("/html/common/Report.jsp")) return Report(query, true);
+            var tab = XElement.Parse(Xml.Tabs()).Elements("tab").FirstOrDefault(t => path.EndsWith((string)t.Element("url")));
+            if (tab != null) return TabPage((string)tab.Attribute("id"), (string)tab.Element("name"), Get(f, "sessID"));
             if (!path.EndsWith("/t6")) return "<html><body><h1>" + SecurityElement.Escape(mMarket.SiteName) + "</h1><p>" + SecurityElement.Escape(path) + "</p></body></html>";
             var page = f.Count > 0 ? f[0].Key.TrimStart('/') : "";
             var bareSid = f.Skip(1).Select(x => x.Key).FirstOrDefault(k => mMarket.Session(k) != null);
@@ -101,12 +106,32 @@ namespace BridgeTraderServer
                     Remoting.Service?.Deals(results);
                     return Xml.Results(results);
                 default:
-                    return Report(query + " " + body);
+                    return Report(query + " " + body, false);
             }
         }
 
-        /// <summary>A report request: attributes key="value"; the report id picks POSIT / POSSTMT or a listing.</summary>
-        string Report(string text)
+        /// <summary>
+        /// A session tab's page (Xml.Tabs): Account the balances of the user's accounts, Reports links to the report page for each report the user has,
+        /// News the market's current quotes.
+        /// </summary>
+        string TabPage(string id, string name, string sid)
+        {
+            var user = mMarket.Session(sid);
+            if (user == null) return "ERROR: session expired";
+            if (id == "1") return Xml.Html(name, Xml.Balances(mMarket, user, ""));
+            if (id == "2")
+                return "<html><head><title>" + SecurityElement.Escape(name) + "</title></head><body><h1>" + SecurityElement.Escape(name) + "</h1><ul>" + string.Concat(XElement.Parse(Xml.Reports(mMarket.Person(user.Person))).Elements().Select(r =>
+                    "<li><a href=\"../html/common/Report.jsp?reportid=&quot;" + (string)r.Attribute("reportid") + "&quot; sessionid=&quot;" + sid + "&quot;\">" + SecurityElement.Escape((string)r.Attribute("name") + ": " + (string)r.Attribute("reportname")) + "</a></li>")) + "</ul></body></html>";
+            lock (mMarket.Lock)
+                return Xml.Html(name, new XElement("queryresults", mMarket.Symbols.Select(s => new XElement("row", new XElement("Product", s.LongName),
+                    new XElement("Bid", Xml.N(s.Bid)), new XElement("Ask", Xml.N(s.Ask)), new XElement("Time", DateTime.UtcNow.ToString("u"))))).ToString());
+        }
+
+        /// <summary>
+        /// A report request: attributes key="value" (the report servlet's XML rows, or Report.jsp's HTML page of them); the report id picks the report (Xml.Report),
+        /// the coverage day / month / year a day, month or year up to the date.
+        /// </summary>
+        string Report(string text, bool html)
         {
             text = HttpUtility.UrlDecode(text);
             var a = Regex.Matches(text, "(\\w+)=\"([^\"]*)\"").Cast<Match>().ToDictionary(m => m.Groups[1].Value.ToLowerInvariant(), m => m.Groups[2].Value, StringComparer.OrdinalIgnoreCase);
@@ -115,7 +140,10 @@ namespace BridgeTraderServer
             a.TryGetValue("personnumber", out var person);
             var id = a.TryGetValue("reportid", out var r) ? r : "POSIT";
             DateTime.TryParse(a.TryGetValue("date", out var d) ? d : "", CultureInfo.InvariantCulture, DateTimeStyles.None, out var date);
-            return id == "BALANCE" ? Xml.Balances(mMarket, user, person) : Xml.Positions(mMarket, user, person, id, date == default ? DateTime.UtcNow : date, "");
+            a.TryGetValue("reportcoverage", out var coverage);
+            var rows = Xml.Report(mMarket, user, id, person, date == default ? DateTime.UtcNow : date, coverage == "day" ? "S" : coverage == "month" ? "M" : coverage == "year" ? "Y" : "");
+            if (rows == null) return "ERROR: unknown report " + id;
+            return html ? Xml.Html(XElement.Parse(Xml.Reports(mMarket.Person(user.Person))).Elements().Where(x => (string)x.Attribute("reportid") == id).Select(x => (string)x.Attribute("reportname")).FirstOrDefault() ?? id, rows) : rows;
         }
     }
 }

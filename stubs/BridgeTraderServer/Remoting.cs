@@ -124,7 +124,7 @@ namespace BridgeTraderServer
         {
             var u = Check(sessionId);
             var date = DateTime.TryParse(reportDate, System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, out var d) ? d : DateTime.UtcNow;
-            return reportName == "BALANCE" ? Xml.Balances(M, u, accountNumber) : Xml.Positions(M, u, accountNumber, reportName ?? "POSIT", date, coverage);
+            return Xml.Report(M, u, reportName, accountNumber, date, coverage) ?? throw new RemotingException("Unknown report " + reportName);
         }
 
         public string Execute(string sessionId, string ordersXml)

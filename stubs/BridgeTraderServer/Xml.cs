@@ -82,7 +82,7 @@ namespace BridgeTraderServer
         /// <summary>
         /// POSIT (open positions and pending orders, each account led by its balance row) or POSSTMT (closed and cancelled in the coverage) as queryresults rows.
         /// A dealer asking for its own account gets every account it sees (the dealer summaries read the customers' book).
-        /// Coverage as ReportCoverages_To_String sends it: "S" that day, "M" the month up to the date, "I" on or before the date, any other all.
+        /// Coverage as ReportCoverages_To_String sends it: "S" that day, "M" the month up to the date, "I" on or before the date, any other all (and "Y" the year up to the date, for the site's report page).
         /// </summary>
         public static string Positions(Market m, User u, string account, string report, DateTime date, string coverage)
         {
@@ -90,7 +90,8 @@ namespace BridgeTraderServer
             if (int.TryParse(account, out var only) && accounts.Contains(only) && !(m.Person(u.Person)?.Dealer == true && m.Account(only).Person == u.Person))
                 accounts = new System.Collections.Generic.List<int> { only };
             var closed = report.ToUpperInvariant() == "POSSTMT";
-            bool Covered(DateTime d) => coverage == "S" ? d.Date == date.Date : coverage == "M" ? d.Date <= date.Date && d.Year == date.Year && d.Month == date.Month : coverage != "I" || d.Date <= date.Date;
+            bool Covered(DateTime d) => coverage == "S" ? d.Date == date.Date : coverage == "M" ? d.Date <= date.Date && d.Year == date.Year && d.Month == date.Month
+                : coverage == "Y" ? d.Date <= date.Date && d.Year == date.Year : coverage != "I" || d.Date <= date.Date;
             lock (m.Lock)
             {
                 if (closed)
@@ -147,6 +148,88 @@ namespace BridgeTraderServer
                         new XElement("OpenPnL", N(pnl)), new XElement("Equity", N(Math.Round(a.Balance + pnl, 2))), new XElement("TotalInitialMargin", N(margin)),
                         new XElement("FreeMargin", N(Math.Round(a.Balance + pnl + a.CreditLine - margin, 2))), new XElement("CreditLine", N(a.CreditLine)));
                 })).ToString(SaveOptions.DisableFormatting);
+        }
+
+        /// <summary>
+        /// Report optionquantfx as PTFormOptionQuant reads it: a document whose text is the FXpairs document, one FXpair per currency pair, computed from the market:
+        /// the trend is where the mid sits in the range of the recorded ticks (buy above 60, sell below 40, "!" beyond 80/20), risk one day's move at the 1M volatility and target twice that,
+        /// historical volatility the recorded ticks' annualised, the volatility indicator the 1M implied against it (rich above 60, cheap below 40), and the option a 1M at-the-money
+        /// call or put that follows the trend, bought when cheap and sold when rich (wait when neither). Pips are price units, nets one contract in the base currency, dates OLE days.
+        /// </summary>
+        public static string OptionQuant(Market m)
+        {
+            lock (m.Lock)
+            {
+                var today = DateTime.UtcNow.Date;
+                var pairs = m.Symbols.Where(s => !s.Cfd).Select(s =>
+                {
+                    var set = m.TenorFor(s, today.AddDays(Pricing.TenorDays("1M")));
+                    var expiry = today.AddDays(Pricing.TenorDays(set.Name));
+                    double Round(double v) => Math.Round(v, s.Decimals);
+                    double Net(double price) => Math.Round(m.ToAccountCurrency(s, price * set.ContractSize, m.BaseCurrency), 2);
+                    double low = s.History.Min(t => t.Bid), high = s.History.Max(t => t.Ask);
+                    var trend = high > low ? Math.Round(100 * (s.Mid - low) / (high - low)) : 50;
+                    var spot = trend > 80 ? "buy!" : trend > 60 ? "buy" : trend < 20 ? "sell!" : trend < 40 ? "sell" : "wait";
+                    var risk = Round(s.Mid * set.Volatility / 100 * Math.Sqrt(1 / 365.0));
+                    var returns = s.History.Skip(1).Zip(s.History, (b, a) => Math.Log((b.Bid + b.Ask) / (a.Bid + a.Ask))).ToList();
+                    var seconds = s.History.Count > 1 ? (s.History.Last().Time - s.History[0].Time).TotalSeconds : 0;
+                    var hv = seconds > 0 ? Math.Sqrt(returns.Sum(r => r * r) / seconds * 365 * 86400) : 0;
+                    var iv = set.Volatility / 100;
+                    var vi = Math.Round(Math.Max(iv, hv) > 0 ? 50 + 50 * (iv - hv) / Math.Max(iv, hv) : 50);
+                    var viText = vi > 80 ? "rich!" : vi > 60 ? "rich" : vi < 20 ? "cheap!" : vi < 40 ? "cheap" : "fair";
+                    var put = spot.StartsWith("sell") == viText.StartsWith("cheap");
+                    var sell = viText.StartsWith("rich");
+                    var trade = spot != "wait" && viText != "fair";
+                    var strike = Math.Round(s.Mid / set.StrikeIncrement) * set.StrikeIncrement;
+                    var premium = trade ? Math.Round(m.OptionPremium(s, put, strike, expiry, sell), s.Decimals + 1) : 0;
+                    return new XElement("FXpair", new XElement("Symbol", s.LongName), new XElement("Last", N(Round(s.Mid))), new XElement("SpotTrade", spot), new XElement("TrendIndicator", trend),
+                        new XElement("SpotRiskPips", N(risk)), new XElement("SpotRiskCurrency", N(-Net(risk))), new XElement("SpotTargetPips", N(2 * risk)), new XElement("SpotTargetCurrency", N(Net(2 * risk))),
+                        new XElement("Option1Expiration", expiry.ToString("yyyyMMdd", CultureInfo.InvariantCulture)), new XElement("AtMImpliedVolatility", N(iv)), new XElement("HistoricalVolatility", N(Math.Round(hv, 4))),
+                        new XElement("VolatilityIndicator", vi), new XElement("VItext", viText), new XElement("OptionTrade", trade ? (sell ? "sell " : "buy ") + (put ? "put" : "call") : "wait"),
+                        trade ? new XElement("Option1PC", put ? "put" : "call") : null, trade ? new XElement("Option1BS", sell ? "sell" : "buy") : null, trade ? new XElement("Option1Strike", N(strike)) : null,
+                        new XElement("OptionEntryPips", N(premium)), new XElement("OptionEntryNet", N(sell ? Net(premium) : -Net(premium))),
+                        new XElement("OptionRiskPips", N(sell ? 2 * premium : premium)), new XElement("OptionRiskCurrency", N(-Net(sell ? 2 * premium : premium))),
+                        new XElement("OptionTargetPips", N(sell ? premium : 2 * premium)), new XElement("OptionTargetCurrency", N(Net(sell ? premium : 2 * premium))),
+                        new XElement("ReportTimeStamp", N(DateTime.UtcNow.ToOADate())), new XElement("ReportDate", N(today.ToOADate())));
+                });
+                return new XElement("queryresults", new XElement("FXpairs", pairs).ToString(SaveOptions.DisableFormatting)).ToString(SaveOptions.DisableFormatting);
+            }
+        }
+
+        /// <summary>
+        /// A report's rows by id: POSIT, POSSTMT, BALANCE, 8 contract specification, 38 transaction listing (the deals of every account seen),
+        /// 39 dealer summary (every account's balance), optionquantfx; null for an id the site doesn't offer.
+        /// </summary>
+        public static string Report(Market m, User u, string id, string account, DateTime date, string coverage)
+        {
+            switch (id)
+            {
+                case "POSIT": case "POSSTMT": return Positions(m, u, account, id, date, coverage);
+                case "BALANCE": return Balances(m, u, account);
+                case "39": return Balances(m, u, "");
+                case "38":
+                    return new XElement("queryresults", new[] { "POSIT", "POSSTMT" }.SelectMany(r => XElement.Parse(Positions(m, u, "", r, date, coverage)).Elements())
+                        .Where(r => (string)r.Element("OrderNumber") != "0")).ToString(SaveOptions.DisableFormatting);
+                case "8":
+                    lock (m.Lock)
+                        return new XElement("queryresults", m.Symbols.Select(s => new XElement("row", new XElement("Symbol", s.Name), new XElement("Product", s.LongName),
+                            new XElement("Currency1", s.Ccy1), new XElement("Currency2", s.Ccy2), new XElement("Decimals", s.Decimals), new XElement("ContractSize", N(s.Settings.ContractSize)),
+                            new XElement("StrikeIncrement", N(s.Settings.StrikeIncrement)), new XElement("MarginPercent", N(s.Settings.SamMargin)),
+                            new XElement("Tenors", string.Join(" ", s.Tenors.Select(t => t.Name)))))).ToString(SaveOptions.DisableFormatting);
+                case "optionquantfx": return OptionQuant(m);
+                default: return null;
+            }
+        }
+
+        /// <summary>A report's rows (queryresults rows but the balance rows, or the FXpair rows of optionquantfx) as an HTML page: one column per field.</summary>
+        public static string Html(string title, string rowsXml)
+        {
+            var root = XElement.Parse(rowsXml);
+            var rows = (root.Value.TrimStart().StartsWith("<") ? XElement.Parse(root.Value).Elements() : root.Elements("row").Where(r => (string)r.Element("OrderNumber") != "0")).ToList();
+            var columns = rows.SelectMany(r => r.Elements().Select(e => e.Name.LocalName)).Distinct().ToList();
+            var table = new XElement("table", new XAttribute("border", 1), new XElement("tr", columns.Select(c => new XElement("th", c))),
+                rows.Select(r => new XElement("tr", columns.Select(c => new XElement("td", (string)r.Element(c) ?? "")))));
+            return new XElement("html", new XElement("head", new XElement("title", title)), new XElement("body", new XElement("h1", title), table)).ToString(SaveOptions.DisableFormatting);
         }
 
         /// <summary>The accounts a user may see, one element per account with its person's details.</summary>
