@@ -30,7 +30,7 @@ namespace EvtaTro.Tools.RiskManager.Model.Calculations.Utils
             var account = m_Info.BaseAccount;
             if (account != null)
             {
-                m_Service.ActualPositions.Load((account.OpenPositions() ?? new ArrayList()).Cast<IBTOpenPosition>().Select(CreatePosition).ToArray());
+                m_Service.ActualPositions.Load((account.OpenPositions() ?? new ArrayList()).Cast<IBTOpenPosition>().Where(p => p.OrderNumber != 0).Select(CreatePosition).ToArray());
             }
             var positions = m_Service.ActualPositions.Ready ? new PositionsArrayEnumerator(m_Service).ToArray() : new Position[0];
             m_Info.Positions.InitializeAllActual(positions);
@@ -41,14 +41,16 @@ namespace EvtaTro.Tools.RiskManager.Model.Calculations.Utils
         {
             long customer;
             long.TryParse(open.AccountNumber, out customer);
-            var decimals = m_Service.GetDecimalPlaces(open.Product);
+            // Rows carry the product's long name; the risk manager goes by the short symbol.
+            var symbol = m_Service.GetCompanySymbols().FirstOrDefault(s => s.LongSymbol == open.Product)?.ShortSymbol ?? open.Product;
+            var decimals = m_Service.GetDecimalPlaces(symbol);
             return new Position
             {
                 OrderNumber = open.OrderNumber,
                 OrderDate = open.OrderDate,
                 CustomerNumber = customer,
                 Product = open.Product,
-                Symbol = open.Product,
+                Symbol = symbol,
                 Expiry = open.ExpirationDate,
                 BuySell = open.isBuy ? "BUY" : "SELL",
                 PosType = open.isCall ? "CALL" : open.isPut ? "PUT" : open.isForward ? "FORWARD" : "CASH",
