@@ -671,10 +671,12 @@ Public Class PTFormOpenPositions
     End Function
 
     ''' <summary>
-    ''' Builds the position's own cells, everything but the price cells that rowPriceData fills.
+    ''' Builds the position's own cells, the position itself in the hidden pos column that the menus,
+    ''' tooltip and cost and P&amp;L formats read, and everything but the price cells that rowPriceData fills.
     ''' </summary>
     Private Function rowData(ByRef pos As IBTOpenPosition) As PTGridRow
         Dim row As New PTGridRow
+        row("pos") = pos
         row("pos_number") = pos.PositionNumber
         row("col.account") = pos.AccountNumber
         row("col.order.number") = pos.OrderNumber
