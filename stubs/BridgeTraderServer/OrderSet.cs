@@ -30,7 +30,9 @@ namespace BridgeTraderServer
         public static List<OrderResult> Execute(Market m, User u, string ordersXml)
         {
             var results = new List<OrderResult>();
-            foreach (var o in Orders(XDocument.Parse(ordersXml)))
+            var doc = XDocument.Parse(ordersXml);
+            var group = (int)Dbl(F(doc.Root, "group_number"));
+            foreach (var o in Orders(doc))
             {
                 var type = Type(o);
                 var client = F(o, "client_order_id") ?? "";
@@ -48,7 +50,7 @@ namespace BridgeTraderServer
                     var orderType = kind == 1 ? 2 : kind == 2 ? 4 : 1;
                     r = m.Open(BridgeTraderServer.Orders.AccountFor(m, u, F(o, "person_number")), F(o, "symbol"), orderType,
                         En<BridgeTraderBuyIndicator>(F(o, "buyind"), 0) == 1, Dbl(F(o, "qty")), Dbl(F(o, "requested_price")), Dbl(F(o, "contract_size_override"), -1),
-                        isOption, En<BridgeTraderOptionType>(F(o, "option_type"), 0) == 1, Dbl(F(o, "strike")), expiry, client, 0);
+                        isOption, En<BridgeTraderOptionType>(F(o, "option_type"), 0) == 1, Dbl(F(o, "strike")), expiry, client, group);
                 }
                 if (string.IsNullOrEmpty(r.ClientOrderId)) r.ClientOrderId = client;
                 results.Add(r);
@@ -60,7 +62,11 @@ namespace BridgeTraderServer
         static bool Orders_Owns(Market m, User u, int txn) => BridgeTraderServer.Orders.Owns(m, u, txn);
         static OrderResult Refused(int txn) => new OrderResult { Success = 0, TransactionNumber = txn, OpenOrderNumber = txn, Text = "Not your position " + txn };
 
-        /// <summary>A quote: the order set back with each open order's requested price set to the current price or premium.</summary>
+        /// <summary>
+        /// A quote: the order set back with each open order's requested price set to the current price or premium, and the quote's
+        /// attributes as COrders reads them: dealable and tradeable from this market (its company as the provider), a new identifier,
+        /// valid until the market's next price step.
+        /// </summary>
         public static string Quote(Market m, string ordersXml, out string clientOrdersId)
         {
             var doc = XDocument.Parse(ordersXml);
@@ -80,6 +86,16 @@ namespace BridgeTraderServer
                 if (rp != null) rp.Value = Xml.N(price);
                 else o.Elements().FirstOrDefault(x => x.Name.LocalName == "qty")?.AddAfterSelf(new XElement(o.Name.Namespace + "requested_price", Xml.N(price)));
             }
+            XNamespace q = "http://schemas.datacontract.org/2004/07/BridgeTraderInterfaces";
+            XNamespace i = "http://www.w3.org/2001/XMLSchema-instance";
+            var attributes = new XElement(doc.Root.Name.Namespace + "quoteattributes", new XAttribute(XNamespace.Xmlns + "q", q),
+                new XElement(q + "Hedge", new XAttribute(i + "nil", true)), new XElement(q + "QuoteIdentifier", Guid.NewGuid()), new XElement(q + "Status", "Dealable"), new XElement(q + "StatusText", ""),
+                new XElement(q + "Tradeable", true), new XElement(q + "feedID", m.CompanyId), new XElement(q + "feedName", m.SiteName),
+                new XElement(q + "lpID", m.CompanyId), new XElement(q + "lpName", m.SiteName), new XElement(q + "validUntil", DateTime.UtcNow.AddMilliseconds(m.TickMs)));
+            // In place of the request's own, else in DataContract order: after the set's members that sort before it.
+            var own = doc.Root.Elements().FirstOrDefault(x => x.Name.LocalName == "quoteattributes");
+            if (own != null) own.ReplaceWith(attributes);
+            else doc.Root.Elements().Last(x => new[] { "clientordersid", "orders", "perflabel", "perfstart" }.Contains(x.Name.LocalName)).AddAfterSelf(attributes);
             return doc.ToString(SaveOptions.DisableFormatting);
         }
     }
