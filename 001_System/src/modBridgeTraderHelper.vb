@@ -1029,7 +1029,7 @@ Public Module modBridgeTraderHelper
     Friend Const DefMinimumServerVersion As String = "0.0.0"
 
     Friend Const BTRErrorSource As String = "BTLNET.CBridgeTrader"
-    Friend Const BTRLoginFailedDescr As String = "Login failed"
+    Friend Const BTRLoginFailedDescr As String = "InvalidSession"
     Friend Const BTRInternalErrorDescr As String = "Internal server error"
     Friend Const BTRUserKey As String = "UserKey"
     Friend Const BTRSessionKey As String = "SessionKey"
