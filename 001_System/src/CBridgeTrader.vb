@@ -265,7 +265,7 @@ Partial Public Class CBridgeTrader
 
   Private ReadOnly Property CanTradeForOthers() As Boolean Implements IBridgeTrader.CanTradeForOthers
     Get
-      If GetBoolConfValue(m_xmlResponses, TradeForOtherstag, False) Then
+      If GetBoolConfValue(m_xmlResponses, TradeCashtag, False) Then
         If PersonType <> BridgeTraderInterfaces.BridgeTraderPersonTypes.PersonTypeCustomer Then
           Return True
         End If
@@ -288,7 +288,7 @@ Partial Public Class CBridgeTrader
 
   Private ReadOnly Property CanTradeOptions() As Boolean Implements IBridgeTrader.CanTradeOptions
     Get
-      If GetBoolConfValue(m_xmlResponses, TradeOptionstag, False) Then
+      If GetBoolConfValue(m_xmlResponses, TradeCashtag, False) Then
         If TraderType = BridgeTraderInterfaces.BridgeTraderTraderTypes.futuresTrader Then
           Return True
         End If

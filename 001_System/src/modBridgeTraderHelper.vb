@@ -1050,8 +1050,6 @@ Public Module modBridgeTraderHelper
     Friend Const CanGroupTradestag As String = "CanGroupTrade"
     Friend Const canOverrideComm As String = "CanOverrideCommission"
     Friend Const TradeCashtag As String = "TradeCash"
-    Friend Const TradeOptionstag As String = "TradeOptions"
-    Friend Const TradeForOtherstag As String = "TradeForOthers"
     Friend Const LongFormstag As String = "LongForm"
     Friend Const CashRoundingLengthTag As String = "CashRoundingLength"
     Friend Const DisableOpenSellOptionsTag As String = "DisableOpenSellOptions"
