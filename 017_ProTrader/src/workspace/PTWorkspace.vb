@@ -337,6 +337,7 @@ Public Class PTWorkspace
     ''' </summary>
     Public Sub Reset()
         If Not mainGroup Is Nothing Then mainGroup.Items.Clear()
+        If Not Me.DockLayout Is Nothing Then Me.DockLayout.TabLayoutList.Clear()
         If Not Me.styles Is Nothing Then Me.styles.Reset()
         mFileName = ""
         If Not Me.priceAlerts Is Nothing Then Me.priceAlerts.Reset()
