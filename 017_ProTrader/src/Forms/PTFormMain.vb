@@ -129,8 +129,13 @@ Public Class PTFormMain
     Protected Overrides Sub OnLoad(e As EventArgs)
         MyBase.OnLoad(e)
         mApplication = Main.ptApplication
+        UpdateToolStrips()
         mAlertManager = Main.ptApplication.priceAlertMger
         mAlertManager.Update(Main.workspace.priceAlerts.items)
+        ' The product list and, through InstrumentAdapter's shared constructor, the instrument lists
+        ' that quote, chart and ticket windows read: filled before the workspace opens any window.
+        Runtime.CompilerServices.RuntimeHelpers.RunClassConstructor(GetType(Utilities.PTPresentationAdapters.InstrumentAdapter).TypeHandle)
+        Utilities.PTPresentationAdapters.UpdateProductList()
         normalWindowRect = Bounds
         Main.workspace.mainGroup.Show(ApplicationModel.GetBenchmarker())
         UpdateStyle()
@@ -240,7 +245,42 @@ Public Class PTFormMain
     Private Sub ShowAlertNotification(alert As PTPriceAlert)
         Dim notification As New PTFormAlertNotification(False, False)
         notification.alert = alert
+        AddHandler notification.FormClosed, AddressOf AlertNotification_FormClosed
         notification.ShowNonModalOnTop()
+    End Sub
+
+    ''' <summary>
+    ''' A reset alert is checked again; a dismissed one, which the notification removed from the
+    ''' workspace, leaves the manager too. Cancelled keeps it shown.
+    ''' </summary>
+    Private Sub AlertNotification_FormClosed(sender As Object, e As FormClosedEventArgs)
+        Dim notification As PTFormAlertNotification = CType(sender, PTFormAlertNotification)
+        Select Case notification.result
+            Case PTFormAlertNotification.PTAlertNotificationResult.reset
+                notification.alert.popupShown = False
+            Case PTFormAlertNotification.PTAlertNotificationResult.dismissed
+                mAlertManager.RemoveAlert(notification.alert)
+        End Select
+    End Sub
+
+    ''' <summary>
+    ''' What the toolstrips show depends on the configuration and the report flags, which arrive
+    ''' after login: on a configuration update and when the price initialisation completes.
+    ''' </summary>
+    Private Sub Application_OnConfigurationUpdate() Handles mApplication.OnConfigurationUpdate
+        Application_OnPriceInitializationProgress("", 100)
+    End Sub
+
+    Private Sub Application_OnPriceInitializationProgress(ptStrCaption As String, progress As Integer) Handles mApplication.OnPriceInitializationProgress
+        If progress < 100 OrElse mIsClosing Then Return
+        BeginInvoke(New MethodInvoker(AddressOf UpdateToolStrips))
+    End Sub
+
+    Private Sub UpdateToolStrips()
+        For Each strip As ToolStrip In AllToolStrips
+            strip.Items.Clear()
+        Next
+        BuildToolStrips()
     End Sub
 #Region " Toolstrips "
     ''' <summary>
@@ -254,6 +294,11 @@ Public Class PTFormMain
         AddItem(FileToolStrip, "menu.file.open", AddressOf OpenWorkspace_Click)
         AddItem(FileToolStrip, "menu.file.save", AddressOf SaveWorkspace_Click)
         AddItem(FileToolStrip, "menu.file.save.as", AddressOf SaveWorkspaceAs_Click)
+        AddItem(FileToolStrip, "menu.new.tab", Sub() Main.workspace.mainGroup.AddNewRadDockHostedTab())
+        AddItem(FileToolStrip, "menu.edit.active.tab.title", Sub() If MainTabStrip.SelectedTab IsNot Nothing Then Main.workspace.mainGroup.EditActiveTabCaption())
+        AddItem(FileToolStrip, "menu.close.active.tab", Sub() Main.workspace.mainGroup.RemoveSelectedTab())
+        AddItem(FileToolStrip, "menu.window.close.active.window", Sub() Main.workspace.mainGroup.CloseActiveWindow())
+        AddItem(FileToolStrip, "menu.window.close.all", Sub() Main.workspace.mainGroup.CloseAllActiveTabWindows())
         AddItem(FileToolStrip, "menu.file.logout", Sub() CloseMain(DialogResult.Retry))
         AddItem(FileToolStrip, "menu.file.exit", Sub() CloseMain(DialogResult.Cancel))
 
@@ -326,8 +371,14 @@ Public Class PTFormMain
         AddItem(ToolsToolStrip, textKey, Sub() OpenWindow(New PTFormFXTools(False, True, toolType, ""), GetType(PTWorkspaceWinFXTools))).Visible = Main.ptApplication.ShowTool(toolType)
     End Sub
 
+    Private ReadOnly Property AllToolStrips As ToolStrip()
+        Get
+            Return New ToolStrip() {FileToolStrip, QuotesToolStrip, HistoryToolStrip, DealerToolStrip, DealFlowToolStrip, SettingsToolStrip, AccountsToolStrip, AdjustmentsToolStrip, ReportsToolStrip, ChartsToolStrip, ToolsToolStrip, ContractSpecToolStrip, OrdersToolStrip}
+        End Get
+    End Property
+
     Private Sub Workspace_OnLanguageUpdate()
-        For Each strip As ToolStrip In New ToolStrip() {FileToolStrip, QuotesToolStrip, HistoryToolStrip, DealerToolStrip, DealFlowToolStrip, SettingsToolStrip, AccountsToolStrip, AdjustmentsToolStrip, ReportsToolStrip, ChartsToolStrip, ToolsToolStrip, ContractSpecToolStrip, OrdersToolStrip}
+        For Each strip As ToolStrip In AllToolStrips
             For Each item As ToolStripItem In strip.Items
                 If TypeOf item.Tag Is String Then item.Text = Main.Strings.GetValue(CStr(item.Tag))
             Next
@@ -366,7 +417,12 @@ Public Class PTFormMain
         End Using
     End Function
 
+    ''' <summary>
+    ''' Log off restarts the program: the trader chat lets its window close only then; both modes
+    ''' keep message boxes from showing while the program ends.
+    ''' </summary>
     Private Sub CloseMain(result As DialogResult)
+        ApplicationModel.ExitMode = If(result = DialogResult.Retry, ApplicationModel.ApplicationExitModes.Restart, ApplicationModel.ApplicationExitModes.ApplicationExit)
         DialogResult = result
         Close()
     End Sub
@@ -455,6 +511,7 @@ Public Class PTFormMain
 
     Private Sub ShowWorkspace()
         Main.workspace.ApplyStyles()
+        mAlertManager.Update(Main.workspace.priceAlerts.items)
         Main.workspace.mainGroup.Show(ApplicationModel.GetBenchmarker())
         UpdateStyle()
     End Sub
