@@ -1,5 +1,6 @@
 Imports System.Reflection
 Imports System.Windows.Forms
+Imports BridgeTraderInterfaces
 Imports Models.Application
 Imports ProTrader.Base
 Imports ProTrader.Forms
@@ -218,6 +219,36 @@ Public Class MainWindowTests
             Assert.Empty(AppMain.workspace.priceAlerts.items)
         Finally
             StopPrices(mApp, form)
+        End Try
+    End Sub
+End Class
+
+''' <summary>Sign-in refused and log-off (job 1), on a session of its own since log-off ends it.</summary>
+Public Class SignInAndLogOffTests
+    <Fact>
+    Public Sub WrongPasswordReadsAsInvalidAndLogOffEndsTheSession()
+        Dim signedIn As New SignedInProTrader
+        Try
+            ' PTFormLogin's worker calls PTApplication.Login, which calls the session's Login (PTApplication.Login holds a PTListItem,
+            ' whose WPF field Mono can't load); PTFormLogin (WPF) shows error.invalid.user.name.password for "invalidsession".
+            Dim refused As IBridgeTrader = New CBridgeTrader(New FxBPrices.CFXCalendar(False, IO.Path.GetTempPath()))
+            Dim ex As Exception = Assert.ThrowsAny(Of Exception)(Sub() refused.Login(signedIn.Server.SiteUrl, "customer", "wrong"))
+            Assert.Contains("invalidsession", ex.Message.ToLower())
+
+            Dim person As String = signedIn.Server.SiteUrl & "/t6?person&ssid=" & signedIn.App.bridgeTrader.SessionID & "&p0=1001"
+            Using web As New Net.WebClient
+                Assert.DoesNotContain("ERROR", web.DownloadString(person))
+                Dim form As PTFormMain = MainWindow.Open(signedIn)
+                Click(form, "menu.file.logout")
+                Assert.Equal(DialogResult.Retry, form.DialogResult)
+                Assert.Equal(ApplicationModel.ApplicationExitModes.Restart, ApplicationModel.ExitMode)
+                ' Main.Main's next step once the main window has closed.
+                signedIn.App.Dispose()
+                Assert.Equal("ERROR: session expired", web.DownloadString(person))
+            End Using
+        Finally
+            ApplicationModel.ExitMode = ApplicationModel.ApplicationExitModes.None
+            signedIn.Server.Dispose()
         End Try
     End Sub
 End Class
