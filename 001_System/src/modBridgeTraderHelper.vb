@@ -1029,7 +1029,7 @@ Public Module modBridgeTraderHelper
     Friend Const DefMinimumServerVersion As String = "0.0.0"
 
     Friend Const BTRErrorSource As String = "BTLNET.CBridgeTrader"
-    Friend Const BTRLoginFailedDescr As String = "Login failed"
+    Friend Const BTRLoginFailedDescr As String = "InvalidSession"
     Friend Const BTRInternalErrorDescr As String = "Internal server error"
     Friend Const BTRUserKey As String = "UserKey"
     Friend Const BTRSessionKey As String = "SessionKey"
@@ -1050,8 +1050,6 @@ Public Module modBridgeTraderHelper
     Friend Const CanGroupTradestag As String = "CanGroupTrade"
     Friend Const canOverrideComm As String = "CanOverrideCommission"
     Friend Const TradeCashtag As String = "TradeCash"
-    Friend Const TradeOptionstag As String = "TradeOptions"
-    Friend Const TradeForOtherstag As String = "TradeForOthers"
     Friend Const LongFormstag As String = "LongForm"
     Friend Const CashRoundingLengthTag As String = "CashRoundingLength"
     Friend Const DisableOpenSellOptionsTag As String = "DisableOpenSellOptions"
