@@ -295,7 +295,7 @@ Public Class PTFormMain
         AddItem(FileToolStrip, "menu.file.save", AddressOf SaveWorkspace_Click)
         AddItem(FileToolStrip, "menu.file.save.as", AddressOf SaveWorkspaceAs_Click)
         AddItem(FileToolStrip, "menu.new.tab", Sub() Main.workspace.mainGroup.AddNewRadDockHostedTab())
-        AddItem(FileToolStrip, "menu.edit.active.tab.title", Sub() If MainTabStrip.SelectedTab IsNot Nothing Then Main.workspace.mainGroup.EditActiveTabCaption())
+        AddItem(FileToolStrip, "menu.edit.active.tab.title", Sub() Main.workspace.mainGroup.EditActiveTabCaption())
         AddItem(FileToolStrip, "menu.close.active.tab", Sub() Main.workspace.mainGroup.RemoveSelectedTab())
         AddItem(FileToolStrip, "menu.window.close.active.window", Sub() Main.workspace.mainGroup.CloseActiveWindow())
         AddItem(FileToolStrip, "menu.window.close.all", Sub() Main.workspace.mainGroup.CloseAllActiveTabWindows())

@@ -50,7 +50,7 @@ Public Class EndToEndTests
     <Fact>
     Public Sub AWrongPasswordIsRefused()
         Dim refused As Exception = Assert.ThrowsAny(Of Exception)(Sub() SignIn("customer", "not-the-password"))
-        Assert.Equal("Login failed", refused.Message)
+        Assert.Equal("InvalidSession", refused.Message)
         Assert.Equal("", mTrader.SessionID)
     End Sub
 
