@@ -80,7 +80,7 @@ namespace BridgeTraderServer
             new XElement("buyind", r.Buy)));
 
         /// <summary>
-        /// POSIT (open positions and pending orders, each account led by its balance row) or POSSTMT (closed and cancelled in the coverage) as queryresults rows.
+        /// POSIT (open positions and pending orders, each account led by its balance row and a margin row per product it holds) or POSSTMT (closed and cancelled in the coverage) as queryresults rows.
         /// A dealer asking for its own account gets every account it sees (the dealer summaries read the customers' book).
         /// Coverage as ReportCoverages_To_String sends it: "S" that day, "M" the month up to the date, "I" on or before the date, any other all (and "Y" the year up to the date, for the site's report page).
         /// </summary>
@@ -96,7 +96,9 @@ namespace BridgeTraderServer
             {
                 if (closed)
                     return new XElement("queryresults", m.Positions.Where(p => accounts.Contains(p.Account) && p.ProcessInd == 2 && Covered(p.CloseDate)).Select(p => Row(m, p))).ToString(SaveOptions.DisableFormatting);
-                return new XElement("queryresults", accounts.Select(m.Account).SelectMany(a => new[] { BalanceRow(m, a) }.Concat(m.Positions.Where(p => p.Account == a.Number && p.ProcessInd < 2).Select(p => Row(m, p))))).ToString(SaveOptions.DisableFormatting);
+                return new XElement("queryresults", accounts.Select(m.Account).SelectMany(a => new[] { BalanceRow(m, a) }
+                    .Concat(m.Positions.Where(p => p.Account == a.Number && p.ProcessInd == 1).Select(p => p.Symbol).Distinct().Select(s => MarginRow(m, a, s)))
+                    .Concat(m.Positions.Where(p => p.Account == a.Number && p.ProcessInd < 2).Select(p => Row(m, p))))).ToString(SaveOptions.DisableFormatting);
             }
         }
 
@@ -104,6 +106,10 @@ namespace BridgeTraderServer
         static XElement BalanceRow(Market m, Account a) => new XElement("row",
             new XElement("AccountNumber", a.Number), new XElement("OrderNumber", 0), new XElement("Product", ""), new XElement("value_currency", a.Currency), new XElement("isDemoInt", 1),
             new XElement("CreditLine", N(a.CreditLine)), new XElement("EndBalance", N(a.Balance)), new XElement("TotalInitialMargin", N(m.MarginInUse(a.Number))));
+
+        /// <summary>An account's margin in use for a product it holds positions in, as 001 books it: an order-number-0 row of that product, the first of the product's rows.</summary>
+        static XElement MarginRow(Market m, Account a, string symbol) => new XElement("row", new XElement("AccountNumber", a.Number), new XElement("OrderNumber", 0),
+            new XElement("Product", m.Symbol(symbol).LongName), new XElement("value_currency", a.Currency), new XElement("product_margin", N(m.MarginInUse(a.Number, symbol))));
 
         /// <summary>
         /// One row in the raw columns of 001's CBTPosition: Product the long name (the windows compare it with a price's SymbolLongName), buyInd BUY/SELL, putInd CALL/PUT, txn_type 0 spot / 1 option,
