@@ -44,7 +44,7 @@ Partial Public Class CBTAccount
         End Function
 
         Public Function GetPositions() As IEnumerable(Of IBTOpenPosition)
-            Return SlucFRgbGPACBytQvhqnXyNsEzVl.OfType(Of IBTOpenPosition)()
+            Return SlucFRgbGPACBytQvhqnXyNsEzVl.OfType(Of IBTOpenPosition)().Where(Function(p) p.OrderNumber <> 0)
         End Function
 
         Public Function GetPositions(ByVal accountNumber As String) As IEnumerable(Of IBTPosition)
