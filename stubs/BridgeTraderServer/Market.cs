@@ -6,6 +6,7 @@ using System.IO;
 using System.Linq;
 using System.Threading;
 using System.Xml.Linq;
+using FxBRemotingClient;
 
 namespace BridgeTraderServer
 {
@@ -21,6 +22,8 @@ namespace BridgeTraderServer
         public double Start, Mid, Spread;
         public List<Tenor> Tenors = new List<Tenor>();
         public List<Tick> History = new List<Tick>();
+        /// <summary>The live walk's bar of each minute since the stand-in started (the first is Market.Started's minute); all are kept.</summary>
+        public List<TimeSeriesBar> Minutes = new List<TimeSeriesBar>();
         public double Bid => Math.Round(Mid - Spread / 2, Decimals);
         public double Ask => Math.Round(Mid + Spread / 2, Decimals);
         public Tenor Settings => Tenors.FirstOrDefault() ?? new Tenor { Name = "1M", Volatility = 10, StrikeIncrement = Math.Pow(10, -Decimals), SamMargin = 2, ContractSize = 1 };
@@ -50,6 +53,7 @@ namespace BridgeTraderServer
         public int HttpPort, RemotingPort, CompanyId, TickMs;
         public string Version, SiteName, DirectRatesKey, BaseCurrency;
         public double MaxMove;
+        public readonly DateTime Started = DateTime.UtcNow;
         public List<User> Users = new List<User>();
         public List<Person> Persons = new List<Person>();
         public List<Account> Accounts = new List<Account>();
@@ -170,8 +174,64 @@ namespace BridgeTraderServer
 
         void Record(Symbol s)
         {
-            s.History.Add(new Tick { Time = DateTime.UtcNow, Bid = s.Bid, Ask = s.Ask });
+            var now = DateTime.UtcNow;
+            s.History.Add(new Tick { Time = now, Bid = s.Bid, Ask = s.Ask });
             if (s.History.Count > 20000) s.History.RemoveAt(0);
+            var last = s.Minutes.Count > 0 ? s.Minutes[s.Minutes.Count - 1].Close : s.Mid;
+            while (s.Minutes.Count <= MinuteOf(now))
+                s.Minutes.Add(new TimeSeriesBar { Open = last, High = last, Low = last, Close = last });
+            var bar = s.Minutes[s.Minutes.Count - 1];
+            bar.High = Math.Max(bar.High, s.Mid);
+            bar.Low = Math.Min(bar.Low, s.Mid);
+            bar.Close = s.Mid;
+            s.Minutes[s.Minutes.Count - 1] = bar;
+        }
+
+        /// <summary>The number of a time's minute in Symbol.Minutes (negative before the start).</summary>
+        long MinuteOf(DateTime t) => t.Ticks / TimeSpan.TicksPerMinute - Started.Ticks / TimeSpan.TicksPerMinute;
+
+        /// <summary>
+        /// The price model of the stand-in's past: the mid before the start is noise of the time over scales of 1 minute to
+        /// 2 years (4^j minutes), each scale's values drawn from a fixed seed (symbol, scale, step) and joined linearly, swinging
+        /// as a random walk at the symbol's volatility would over that scale; shifted to meet the start price at the start.
+        /// The same time always gives the same price.
+        /// </summary>
+        public double PastMid(Symbol s, DateTime t) => s.Start * Math.Exp(Noise(s, t) - Noise(s, Started));
+
+        static double Noise(Symbol s, DateTime t)
+        {
+            double x = 0, perMinute = s.Settings.Volatility / 100 / Math.Sqrt(365 * 1440.0);
+            for (var j = 0; j < 11; j++)
+            {
+                long span = TimeSpan.TicksPerMinute << (2 * j), step = t.Ticks / span;
+                double f = (double)(t.Ticks % span) / span;
+                x += perMinute * (1 << j) * (Seeded(s.Id, j, step) * (1 - f) + Seeded(s.Id, j, step + 1) * f);
+            }
+            return x;
+        }
+
+        /// <summary>A number in [-1, 1) fixed by its arguments (splitmix64).</summary>
+        static double Seeded(int id, int scale, long step)
+        {
+            var z = (ulong)step * 0x9E3779B97F4A7C15UL + (ulong)(id * 64 + scale) * 0xBF58476D1CE4E5B9UL;
+            z = (z ^ (z >> 30)) * 0xBF58476D1CE4E5B9UL;
+            z = (z ^ (z >> 27)) * 0x94D049BB133111EBUL;
+            return ((z ^ (z >> 31)) >> 11) * (2.0 / (1UL << 53)) - 1;
+        }
+
+        /// <summary>The mid at a time: the model's before the start, after it the close of that minute of the live walk.</summary>
+        public double MidAt(Symbol s, DateTime t) => t < Started ? PastMid(s, t) : s.Minutes[(int)Math.Min(MinuteOf(t), s.Minutes.Count - 1)].Close;
+
+        /// <summary>Open, high, low and close of the mids from a to b: the model's at up to 240 points before the start, the live minutes' after.</summary>
+        public TimeSeriesBar Bar(Symbol s, DateTime a, DateTime b)
+        {
+            var mids = new List<double>();
+            var step = Math.Max(TimeSpan.TicksPerMinute, (b - a).Ticks / 240);
+            for (var t = a; t < b && t < Started; t = t.AddTicks(step)) mids.Add(PastMid(s, t));
+            for (var m = Math.Max(0, MinuteOf(a)); b > Started && m <= MinuteOf(b.AddTicks(-1)) && m < s.Minutes.Count; m++)
+                mids.AddRange(new[] { s.Minutes[(int)m].Open, s.Minutes[(int)m].High, s.Minutes[(int)m].Low, s.Minutes[(int)m].Close });
+            if (mids.Count == 0) mids.Add(MidAt(s, a));
+            return new TimeSeriesBar { Time = a, Open = mids[0], High = mids.Max(), Low = mids.Min(), Close = mids[mids.Count - 1] };
         }
 
         bool Reached(Position p)

@@ -1,7 +1,9 @@
 // Server stand-in for the prices service: symbols and company prices in the XML shapes 008's CSymbolCollection and CCompanyPrices import.
 using System;
+using System.Globalization;
 using System.Linq;
 using System.Xml.Linq;
+using FxBRemotingClient;
 
 namespace BridgeTraderServer
 {
@@ -14,7 +16,7 @@ namespace BridgeTraderServer
             new XElement("BaseCurrency", s.Ccy2)))).ToString(SaveOptions.DisableFormatting);
 
         /// <summary>
-        /// Company prices: the price (attribute layout) and one settings model whose entries are the symbol's tenors,
+        /// Company prices at a time: the price (attribute layout) with that day's prices until then, and one settings model whose entries are the symbol's tenors,
         /// expiring that many days from now; volatility and rates go as fractions, SAM values on the model
         /// (ContractMultiplier is the margin percent, PointValue the contract size).
         /// </summary>
@@ -30,12 +32,24 @@ namespace BridgeTraderServer
                     new XAttribute("MinimumStrike", Xml.N(s.Start * 0.5)), new XAttribute("MaximumStrike", Xml.N(s.Start * 1.5)),
                     new XAttribute("OptionExpirationHour", 10), new XAttribute("SvtModel", 0), new XAttribute("Enabled", 1),
                     new XElement("PS", new XAttribute("Tenor", t.Name)))));
-            return new XElement("CompanyPrices", Price(s.Name, s.Decimals, bid, ask), new XElement("CompanySettings", model)).ToString(SaveOptions.DisableFormatting);
+            return new XElement("CompanyPrices", Price(s.Name, s.Decimals, bid, ask, time, m.Bar(s, time.Date, time)), new XElement("CompanySettings", model)).ToString(SaveOptions.DisableFormatting);
         }
 
-        /// <summary>A price in the attribute layout of 008's PriceSnapshot.</summary>
-        public static XElement Price(string symbol, int digits, double bid, double ask) =>
-            new XElement("Price", new XAttribute("Symbol", symbol), new XAttribute("Digits", digits),
-                new XAttribute("Bid", Xml.N(bid)), new XAttribute("Offer", Xml.N(ask)), new XAttribute("Mid", Xml.N(Math.Round((bid + ask) / 2, digits + 1))));
+        /// <summary>
+        /// A price in the attribute layout of 008's PriceSnapshot; with a time, its quote time (in the layout of 008's
+        /// ParseDateString: month day year, '+', 24-hour time, '-') and the day's open, high and low until then, and the previous
+        /// close, which is the price at midnight and so the day's open.
+        /// </summary>
+        public static XElement Price(string symbol, int digits, double bid, double ask, DateTime? time = null, TimeSeriesBar day = default)
+        {
+            var mid = Math.Round((bid + ask) / 2, digits + 1);
+            var price = new XElement("Price", new XAttribute("Symbol", symbol), new XAttribute("Digits", digits),
+                new XAttribute("Bid", Xml.N(bid)), new XAttribute("Offer", Xml.N(ask)), new XAttribute("Mid", Xml.N(mid)));
+            if (time != null)
+                price.Add(new XAttribute("QuoteTime", time.Value.ToString("M d yyyy +H:mm:ss -", CultureInfo.InvariantCulture)),
+                    new XAttribute("Open", Xml.N(Math.Round(day.Open, digits + 1))), new XAttribute("High", Xml.N(Math.Round(Math.Max(day.High, mid), digits + 1))),
+                    new XAttribute("Low", Xml.N(Math.Round(Math.Min(day.Low, mid), digits + 1))), new XAttribute("Close", Xml.N(Math.Round(day.Open, digits + 1))));
+            return price;
+        }
     }
 }

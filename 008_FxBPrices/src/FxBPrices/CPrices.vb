@@ -112,7 +112,10 @@ Namespace FxBPrices
         ''' <summary>Change, range, spread and mid of the day's prices.</summary>
         Public Function CalcData(ByVal calcType As CalcValueTypes) As Double Implements IPrices.CalcData
             Select Case calcType
-                Case CalcValueTypes.Change : Return GetPrice(PriceValueTypes.Last) - GetPrice(PriceValueTypes.Close)
+                Case CalcValueTypes.Change
+                    ' A price without the day's prices has no close and so no change.
+                    Dim close As Double = GetPrice(PriceValueTypes.Close)
+                    Return If(close = 0, 0, GetPrice(PriceValueTypes.Last) - close)
                 Case CalcValueTypes.ChangePercent
                     Dim close As Double = GetPrice(PriceValueTypes.Close)
                     Return If(close = 0, 0, (GetPrice(PriceValueTypes.Last) - close) / close)

@@ -180,11 +180,11 @@ Public Module modSharedFunctions
 
             If Len(s) > 0 Then
 
-                If InStr(UCase(s), "") > 0 Then
+                If InStr(UCase(s), "PM") > 0 Then
                     isPM = True
                 End If
 
-                If InStr(UCase(s), "") > 0 Then
+                If InStr(UCase(s), "AM") > 0 Then
                     isAM = True
                 End If
 

@@ -576,6 +576,10 @@ Friend Class PriceSnapshot
                             Case modSharedFunctions.AttrDeltaPcBid : Me.Price(PriceValueTypes.deltapc_bid) = modSharedFunctions.ParseDoubleOrDefault(attr.Value, 0.0R)
                             Case modSharedFunctions.AttrOfferRebatePc : Me.SetModifier(PriceModifierTypes.OfferRebatePc, modSharedFunctions.ParseDoubleOrDefault(attr.Value, 0.0R))
                             Case modSharedFunctions.AttrBidRebatePc : Me.SetModifier(PriceModifierTypes.BidrebatePc, modSharedFunctions.ParseDoubleOrDefault(attr.Value, 0.0R))
+                            Case modSharedFunctions.AttrOpen : Me.Price(PriceValueTypes.Open) = modSharedFunctions.ParseDoubleOrDefault(attr.Value, 0.0R)
+                            Case modSharedFunctions.AttrHigh : Me.Price(PriceValueTypes.High) = modSharedFunctions.ParseDoubleOrDefault(attr.Value, 0.0R)
+                            Case modSharedFunctions.AttrLow : Me.Price(PriceValueTypes.Low) = modSharedFunctions.ParseDoubleOrDefault(attr.Value, 0.0R)
+                            Case modSharedFunctions.AttrClose : Me.Price(PriceValueTypes.Close) = modSharedFunctions.ParseDoubleOrDefault(attr.Value, 0.0R)
                         End Select
                     Next
                 End If
