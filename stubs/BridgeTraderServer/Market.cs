@@ -191,8 +191,8 @@ namespace BridgeTraderServer
         long MinuteOf(DateTime t) => t.Ticks / TimeSpan.TicksPerMinute - Started.Ticks / TimeSpan.TicksPerMinute;
 
         /// <summary>
-        /// The price model of the stand-in's past: the mid before the start is noise of the time over scales of 1 minute to
-        /// 2 years (4^j minutes), each scale's values drawn from a fixed seed (symbol, scale, step) and joined linearly, swinging
+        /// The price model of the stand-in's past: the mid before the start is noise of the time over scales of 1 second to
+        /// 2 years (4^j sixty-fourths of a minute), each scale's values drawn from a fixed seed (symbol, scale, step) and joined linearly, swinging
         /// as a random walk at the symbol's volatility would over that scale; shifted to meet the start price at the start.
         /// The same time always gives the same price.
         /// </summary>
@@ -201,11 +201,11 @@ namespace BridgeTraderServer
         static double Noise(Symbol s, DateTime t)
         {
             double x = 0, perMinute = s.Settings.Volatility / 100 / Math.Sqrt(365 * 1440.0);
-            for (var j = 0; j < 11; j++)
+            for (var j = 0; j < 14; j++)
             {
-                long span = TimeSpan.TicksPerMinute << (2 * j), step = t.Ticks / span;
+                long span = TimeSpan.TicksPerMinute / 64 << (2 * j), step = t.Ticks / span;
                 double f = (double)(t.Ticks % span) / span;
-                x += perMinute * (1 << j) * (Seeded(s.Id, j, step) * (1 - f) + Seeded(s.Id, j, step + 1) * f);
+                x += perMinute * (1 << j) / 8 * (Seeded(s.Id, j, step) * (1 - f) + Seeded(s.Id, j, step + 1) * f);
             }
             return x;
         }
@@ -226,7 +226,7 @@ namespace BridgeTraderServer
         public TimeSeriesBar Bar(Symbol s, DateTime a, DateTime b)
         {
             var mids = new List<double>();
-            var step = Math.Max(TimeSpan.TicksPerMinute, (b - a).Ticks / 240);
+            var step = Math.Max(TimeSpan.TicksPerSecond, (b - a).Ticks / 240);
             for (var t = a; t < b && t < Started; t = t.AddTicks(step)) mids.Add(PastMid(s, t));
             for (var m = Math.Max(0, MinuteOf(a)); b > Started && m <= MinuteOf(b.AddTicks(-1)) && m < s.Minutes.Count; m++)
                 mids.AddRange(new[] { s.Minutes[(int)m].Open, s.Minutes[(int)m].High, s.Minutes[(int)m].Low, s.Minutes[(int)m].Close });

@@ -1,4 +1,5 @@
 // Server stand-in for the prices service: symbols, company prices, history and time series over .NET Remoting (started by Remoting.Start).
+// Past prices come from the market's price model before its start and from its live minutes after (Market.Bar, MidAt).
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -44,8 +45,8 @@ namespace BridgeTraderServer
             var s = Sym(symbol);
             lock (M.Lock)
             {
-                var t = s.History.LastOrDefault(x => x.Time <= dateRequested) ?? s.History.First();
-                return PricesXml.CompanyPrices(M, s, t.Bid, t.Ask, t.Time);
+                var mid = M.MidAt(s, dateRequested);
+                return PricesXml.CompanyPrices(M, s, Math.Round(mid - s.Spread / 2, s.Decimals), Math.Round(mid + s.Spread / 2, s.Decimals), dateRequested);
             }
         }
 
@@ -67,8 +68,12 @@ namespace BridgeTraderServer
             var s = Sym(symbol);
             var minutes = (int)period >= 0 && (int)period < PeriodMinutes.Length ? PeriodMinutes[(int)period] : 1;
             var span = minutes == 0 ? TimeSpan.FromTicks(1) : TimeSpan.FromMinutes(minutes);
+            var now = DateTime.UtcNow.Ticks;
+            var first = now / span.Ticks * span.Ticks - (Math.Max(1, bars) - 1) * span.Ticks;
             lock (M.Lock)
-                return s.History.GroupBy(t => t.Time.Ticks / span.Ticks)
+                return minutes > 0
+                    ? Enumerable.Range(0, Math.Max(1, bars)).Select(i => M.Bar(s, new DateTime(first + i * span.Ticks, DateTimeKind.Utc), new DateTime(Math.Min(first + (i + 1) * span.Ticks, now), DateTimeKind.Utc))).ToArray()
+                    : s.History.GroupBy(t => t.Time.Ticks / span.Ticks)
                     .Select(g => new TimeSeriesBar
                     {
                         Time = new DateTime(g.Key * span.Ticks, DateTimeKind.Utc), Open = (g.First().Bid + g.First().Ask) / 2, Close = (g.Last().Bid + g.Last().Ask) / 2,

@@ -16,9 +16,9 @@ namespace BridgeTraderServer
             new XElement("BaseCurrency", s.Ccy2)))).ToString(SaveOptions.DisableFormatting);
 
         /// <summary>
-        /// Company prices at a time: the price (attribute layout) with that day's prices until then, and one settings model whose entries are the symbol's tenors,
-        /// expiring that many days from now; volatility and rates go as fractions, SAM values on the model
-        /// (ContractMultiplier is the margin percent, PointValue the contract size).
+        /// Company prices at a time: the price (attribute layout) with that day's prices until then, and one settings model
+        /// whose entries are the symbol's tenors, expiring that many days from that day (a weekend moved to Monday); volatility
+        /// and rates go as fractions, SAM values on the model (ContractMultiplier is the margin percent, PointValue the contract size).
         /// </summary>
         public static string CompanyPrices(Market m, Symbol s, double bid, double ask, DateTime time)
         {
@@ -26,13 +26,20 @@ namespace BridgeTraderServer
                 new XAttribute("ContractSize", Xml.N(s.Settings.ContractSize)), new XAttribute("UnderlyingBasisMargin", Xml.N(s.Settings.SamMargin)),
                 new XAttribute("ContractMultiplier", Xml.N(s.Settings.SamMargin)), new XAttribute("PointValue", Xml.N(s.Settings.ContractSize)),
                 s.Tenors.Select(t => new XElement("PricesSettingsEntry",
-                    new XAttribute("ExpirationDate", time.Date.AddDays(Math.Round(Pricing.TenorDays(t.Name))).ToString("o")), new XAttribute("EntryDate", time.Date.ToString("o")),
+                    new XAttribute("ExpirationDate", Expiry(time, t.Name).ToString("o")), new XAttribute("EntryDate", time.Date.ToString("o")),
                     new XAttribute("VolatilityPercent", Xml.N(t.Volatility / 100)), new XAttribute("DOM_INTEREST", Xml.N(t.DomesticRate / 100)),
                     new XAttribute("FOR_INTEREST", Xml.N(t.ForeignRate / 100)), new XAttribute("StrikeIncrement", Xml.N(t.StrikeIncrement)), new XAttribute("MinimumSpread", Xml.N(s.Spread * 2)),
                     new XAttribute("MinimumStrike", Xml.N(s.Start * 0.5)), new XAttribute("MaximumStrike", Xml.N(s.Start * 1.5)),
                     new XAttribute("OptionExpirationHour", 10), new XAttribute("SvtModel", 0), new XAttribute("Enabled", 1),
                     new XElement("PS", new XAttribute("Tenor", t.Name)))));
             return new XElement("CompanyPrices", Price(s.Name, s.Decimals, bid, ask, time, m.Bar(s, time.Date, time)), new XElement("CompanySettings", model)).ToString(SaveOptions.DisableFormatting);
+        }
+
+        /// <summary>A tenor's expiry from a day: that many days on, a weekend moved to the Monday after.</summary>
+        static DateTime Expiry(DateTime from, string tenor)
+        {
+            var d = from.Date.AddDays(Math.Round(Pricing.TenorDays(tenor)));
+            return d.AddDays(d.DayOfWeek == DayOfWeek.Saturday ? 2 : d.DayOfWeek == DayOfWeek.Sunday ? 1 : 0);
         }
 
         /// <summary>
