@@ -1,0 +1,113 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports FxBPricesInterfaces
+Imports Models.Application
+Imports ProTrader.Forms
+Imports ProTrader.workspace
+Imports Xunit
+
+''' <summary>
+''' The historical quote windows (jobs 4 and 6) against the server stand-in, opened as PTFormMain's History strip opens
+''' them (PTFormMain docks them in its workspace; here each is shown on its own), with Main's strings, configuration and
+''' workspace as Main.Main sets them; the workspace is left unconstructed (its constructor pushes styles into WPF views).
+''' </summary>
+<Collection("ProTrader signed in")>
+Public Class HistoricalQuoteTests
+    Private ReadOnly mApp As SignedInProTrader
+
+    Public Sub New(app As SignedInProTrader)
+        mApp = app
+        ProTrader.Main.Main.config = New ProTrader.config.PTConfiguration
+        ProTrader.Main.Main.currentCulture = Globalization.CultureInfo.InvariantCulture
+        ProTrader.Main.Main.Strings = New CybeBex.Strings.PTStrings(ProTrader.Main.Main.config.parameters.language)
+        ApplicationModel.ResourceStrings = ProTrader.Main.Main.Strings
+        Dim content As New PTWorkspace.PersistentWorkspace With {.version = 2, .revision = 1, .mainGroup = New PTWorkspaceWindowGroup,
+            .styles = New PTWorkspaceStyles, .preferencesForm = New PTWorkspaceWindow, .priceAlert = New PTWorkspacePriceAlerts, .workspaceDockLayout = New PTWorkspaceDockLayout}
+        For Each section As FieldInfo In GetType(PTWorkspaceStyles).GetFields().Where(Function(f) GetType(IPTStyle).IsAssignableFrom(f.FieldType))
+            If section.GetValue(content.styles) Is Nothing Then section.SetValue(content.styles, Activator.CreateInstance(section.FieldType))
+            CType(section.GetValue(content.styles), IPTStyle).Reset()
+        Next
+        Dim ws As PTWorkspace = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(PTWorkspace)), PTWorkspace)
+        GetType(PTWorkspace).GetField("mPersistentWorkSpace", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(ws, content)
+        ProTrader.Main.Main.workspace = ws
+        ' The first priced date, as PTApplication's constructor sets it (the pickers start there).
+        mApp.SetField("m_dtCOD", New DateTime(2001, 8, 29, 16, 10, 0))
+    End Sub
+
+    Private Shared Function WaitPumping(condition As Func(Of Boolean)) As Boolean
+        Dim deadline As Date = Date.UtcNow.AddSeconds(30)
+        Do Until condition() OrElse Date.UtcNow > deadline
+            Application.DoEvents()
+            Threading.Thread.Sleep(50)
+        Loop
+        Return condition()
+    End Function
+
+    Private Shared Function ToTheSecond(d As Date) As Date
+        Return New Date(d.Ticks - d.Ticks Mod TimeSpan.TicksPerSecond)
+    End Function
+
+    ''' <summary>
+    ''' Job 4. EUR/USD chosen in the window's row (what its symbol combo writes), then Update at the picker's first value
+    ''' (the server time) and at a date 30 days back: the past row holds that date and its own price, the day's prices until
+    ''' then around it and the change from the day's close; Update again gives the same price.
+    ''' </summary>
+    <Fact>
+    Public Sub AHistoricalCashQuoteHoldsThePriceOfItsDate()
+        Using form As New PTFormHistoricalCashQuote(False, True)
+            form.Show()
+            form.PTQuoteGridView.GetDataRow(0)("col.cross.rate") = "EUR/USD"
+            Dim cell = Function(column As String) form.PTQuoteGridView.GetRowCellValue(0, column)
+            form.ButtonUpdate.PerformClick()
+            Dim todaysBid As Object = cell("col.bid")
+            Assert.False(IsDBNull(todaysBid))
+
+            Dim past As Date = form.DateTimePicker.Value.AddDays(-30)
+            form.DateTimePicker.Value = past
+            form.ButtonUpdate.PerformClick()
+            Assert.Equal(ToTheSecond(past), CDate(cell("col.time")))
+            Dim bid As Double = CDbl(cell("col.bid"))
+            Assert.NotEqual(CDbl(todaysBid), bid)
+            Assert.InRange(CDbl(cell("col.last")), CDbl(cell("col.low")), CDbl(cell("col.high")))
+            Assert.InRange(CDbl(cell("col.open")), CDbl(cell("col.low")), CDbl(cell("col.high")))
+            ' The change is from the previous close, which for the stand-in is the price at midnight, the day's open.
+            Assert.Equal(CDbl(cell("col.last")) - CDbl(cell("col.open")), CDbl(cell("col.chg")), 5)
+            form.ButtonUpdate.PerformClick()
+            Assert.Equal(bid, CDbl(cell("col.bid")))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Job 6. PTFormHistoricalOptionQuotes can't be built under Mono: PTFormCashQuoteExp's constructor and the expiry tabs
+    ''' (PTApplication.GetSymbolExpiries) use Models.PTListItem, whose WPF TextAlignment field doesn't load. So this makes the
+    ''' calls of its Update for EUR/USD at a date 30 days back: PTApplication.GetHistoricPrice (GetHistoricPrice), the prices'
+    ''' ConfiguredTenors (what GetSymbolExpiries lists as tabs), and the first tab's historical calls (UpdateGrid's
+    ''' CurrentPTOptionQuoteRow(...).newUpdatedOptionQuoteRange). The 1W expiry is a week from that date (a weekend moved to
+    ''' Monday), and the calls are priced at that date, from its spot and its 1W volatility, with the days from it to that expiry.
+    ''' </summary>
+    <Fact>
+    Public Sub HistoricalOptionQuotesArePricedAtTheirDate()
+        Dim past As Date = ToTheSecond(mApp.App.GetServerTime().AddDays(-30))
+        Dim prices As ICompanyPrices = mApp.App.GetHistoricPrice("EURUSD", past)
+        Dim tenor As IPricesSettings = prices.ConfiguredTenors().Cast(Of IPricesSettings)().First()
+        Dim week As Date = past.Date.AddDays(7)
+        Do While week.DayOfWeek = DayOfWeek.Saturday OrElse week.DayOfWeek = DayOfWeek.Sunday
+            week = week.AddDays(1)
+        Loop
+        Assert.Equal("1W", tenor.Tenor)
+        Assert.Equal(week, tenor.ExpirationDate.Date)
+
+        Dim range As IOptionQuoteRange = ProTrader.PricesDataProvider.CurrentPTOptionQuoteRow(tenor.Tenor, prices).newUpdatedOptionQuoteRange(fxbOptionType.fxbCall, True, past)
+        Dim quote As IOptionQuote = range(range.AtTheMoneyIndex)
+        Assert.Equal(PriceDataStatus.PriceDataStatusLive, quote.Status)
+        Assert.True(quote.PriceData(PriceValueTypes.RequestedPriceBidType) > 0)
+        Assert.Equal(fxbOptionType.fxbCall, quote.OptionType)
+        Assert.Equal(past, quote.DateOfOption)
+        Assert.Equal(tenor.ExpirationDate.Date, quote.ExpirationDate.Date)
+        Assert.InRange(quote.DaysToExpire, 6, 10)
+        Assert.Equal(tenor.SettingsData(SettingValueTypes.VolatilityPercent), quote.OptionCalcData(OptionCalcValueTypes.Volatility))
+        Dim spot As Double = prices.Prices.PriceData(PriceValueTypes.Mid)
+        Assert.Equal(spot, quote.UnderlyingValue(PriceValueTypes.Mid), 5)
+        Assert.NotEqual(ApplicationModel.FxbRemoteCurrent.CompanyPrices("EURUSD").Prices.PriceData(PriceValueTypes.Mid), spot)
+    End Sub
+End Class
