@@ -3,6 +3,7 @@ using System;
 using System.Collections.Generic;
 using System.Globalization;
 using System.Linq;
+using System.Threading;
 using System.Xml.Linq;
 using BridgeTraderInterfaces;
 using FxBPricesInterfaces;
@@ -27,11 +28,19 @@ namespace BridgeTraderServer
 
         static string Type(XElement o) => ((string)o.Attributes().FirstOrDefault(a => a.Name.LocalName == "type") ?? "").Split(':').Last();
 
+        static int mLastGroupOrder;
+
+        /// <summary>
+        /// A group order set's own number, the GroupOrderNumber of each position it opens (001 CBTAccount makes one group position per number):
+        /// a new one for each set sent under a group (group number above 0), else 0.
+        /// </summary>
+        public static int GroupOrderNumber(double groupNumber) => groupNumber > 0 ? Interlocked.Increment(ref mLastGroupOrder) : 0;
+
         public static List<OrderResult> Execute(Market m, User u, string ordersXml)
         {
             var results = new List<OrderResult>();
             var doc = XDocument.Parse(ordersXml);
-            var group = (int)Dbl(F(doc.Root, "group_number"));
+            var group = GroupOrderNumber(Dbl(F(doc.Root, "group_number")));
             foreach (var o in Orders(doc))
             {
                 var type = Type(o);

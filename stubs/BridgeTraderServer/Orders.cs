@@ -30,10 +30,11 @@ namespace BridgeTraderServer
                 var expiry = DateTime.TryParse(Get("expire_date"), CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal, out var e) ? e : DateTime.UtcNow.Date.AddMonths(1);
                 var subs = f.Where(x => x.Key == "subSessionID").Select(x => x.Value).ToList();
                 var qtys = f.Where(x => x.Key == "subQuantity").Select(x => Dbl(x.Value)).ToList();
+                var group = OrderSet.GroupOrderNumber(Int(Get("GroupNumber")));
                 var legs = subs.Count > 0 ? subs.Select((s, i) => (s, q: qtys.ElementAtOrDefault(i))).ToList() : new List<(string s, double q)> { (Get("PersonNumber"), Dbl(Get("Quantity"))) };
                 foreach (var (person, qty) in legs)
                     results.Add(m.Open(AccountFor(m, u, person), Get("symbol"), Int(Get("order_type"), 1), Get("BuyIndicator") == "1", qty, Dbl(Get("Price")),
-                        Dbl(Get("contract_size"), -1), isOption, Get("option_type") == "1", Dbl(Get("strike")), expiry, Get("ClientOrderID") ?? "", Int(Get("GroupNumber"))));
+                        Dbl(Get("contract_size"), -1), isOption, Get("option_type") == "1", Dbl(Get("strike")), expiry, Get("ClientOrderID") ?? "", group));
                 return results;
             }
             // Closes and cancels: each OpenTransactionNumber with the Quantity/Price that follow it; one with no Price is a cancel.
