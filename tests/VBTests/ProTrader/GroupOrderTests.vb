@@ -1,0 +1,44 @@
+Imports BridgeTraderInterfaces
+Imports ProTrader.Base
+Imports Xunit
+
+''' <summary>A dealer signed in to a stand-in of its own, for the group positions its group orders make.</summary>
+<CollectionDefinition("Group positions dealer")>
+Public Class GroupPositionsDealerCollection
+    Implements ICollectionFixture(Of SignedInDealer)
+End Class
+
+<Collection("Group positions dealer")>
+Public Class GroupOrderTests
+    Inherits OrderWindows
+    Private ReadOnly mApp As SignedInDealer
+
+    Public Sub New(app As SignedInDealer)
+        mApp = app
+    End Sub
+
+    ''' <summary>
+    ''' Job 10: two group orders of two products, sent as PTFormGroupOrder sends them (ProcessOrderForm with GetOrderInputs), are two
+    ''' group positions in the dealer's reloaded account (CBTAccount builds one per GroupOrderNumber, copying its first position through XML)
+    ''' holding each order's quantities, and each account's member is found by its group's number as PTFormGroupOrder.UpdateRow finds it.
+    ''' </summary>
+    <Fact>
+    Public Sub EachGroupOrderIsAGroupPositionOfItsOwn()
+        Dim app As PTApplication = mApp.App
+        PTUser.currentUser.SetFrom(app.bridgeTrader, False)
+        Dim accounts As String() = {"1001", "1002", "2001"}
+        For Each symbol As String In {"EURUSD", "GBPUSD"}
+            Dim inputs As List(Of PTOrder.orderInputs) = accounts.Select(Function(a) New PTOrder.orderInputs With {.person_number = CLng(a), .qty = If(symbol = "EURUSD", 2, 3), .symbol = symbol}).ToList()
+            Dim status = Placed(app, Sub(o) o.OpenOrder(BridgeTraderBuyIndicator.Buy, BridgeTraderOrderType.Market, CType(0, BridgeTraderTimeInForce), symbol, 0, 2, 0, 0,
+                                                        BridgeTraderOptionType.Call, DateSerial(1990, 1, 1), -1, app.GroupNumber(), inputs,
+                                                        BridgeTraderTimeInForce.GoodForSession, 0, BridgeTraderTimeInForce.GoodForSession, 0,
+                                                        New PTOrder.extraDataParams(PTOrder.orderMethods.group_ticket), FxBPricesInterfaces.HedgeType.NOT_USED, True))
+            Assert.All(status.Orders.Cast(Of IOrder), Sub(o) Assert.True(o.ExecutionResult.Success, o.ExecutionResult.ExceptionMessage))
+        Next
+        Dim account As IBTAccount = Reloaded(app, PTUser.currentUser.officeNumber)
+        Dim groups As List(Of IBTOpenPosition) = account.GroupPositions().Cast(Of IBTOpenPosition).OrderBy(Function(p) p.Product).ToList()
+        Assert.Equal({"EUR/USD", "GBP/USD"}, groups.Select(Function(p) p.Product))
+        Assert.Equal({6L, 9L}, groups.Select(Function(p) p.Quantity))
+        Assert.All(groups, Sub(g) Assert.Equal(g.Product, account.OpenPositionByGroupOrderNumber(g.GroupOrderNumber, "1002").Product))
+    End Sub
+End Class
