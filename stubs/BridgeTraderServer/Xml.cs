@@ -31,7 +31,7 @@ namespace BridgeTraderServer
                 new XElement("SiteURL", "http://127.0.0.1:" + m.HttpPort + "/127.0.0.1"),
                 new XElement("GroupNumber", p.Group), new XElement("OfficeNumber", p.Office), new XElement("PersonLevel", p.Level),
                 new XElement("PersonType", p.Type), new XElement("TraderType", p.TraderType), new XElement("IsDealer", p.Dealer ? 1 : 0), new XElement("IsDemo", 1),
-                new XElement("TradeCash", 1), new XElement("TradeOptions", 1), new XElement("TradeForOthers", p.Dealer ? 1 : 0), new XElement("CanGroupTrade", p.Dealer ? 1 : 0),
+                new XElement("TradeCash", 1), new XElement("CanGroupTrade", p.Dealer ? 1 : 0),
                 new XElement("CanOverrideCommission", p.Dealer ? 1 : 0), new XElement("CashRoundingLength", 2), new XElement("MaxOrderQuantity", 1000),
                 new XElement("MarginPercentMaintenance", 50), new XElement("MarginPercentMinimum", 100), new XElement("MaxCommission", 100),
                 new XElement("UseExchangeRate", 1), new XElement("AskAboveBidIsMinimumSpread", 0),
