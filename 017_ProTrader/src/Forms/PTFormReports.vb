@@ -543,13 +543,13 @@ Public Class PTFormReports
     End Sub
 
     ''' <summary>
-    ''' Buttons are re-enabled here only when a title was recorded earlier and the new page's title
-    ''' differs from it. The about:blank title is never stored, so clearing the browser does not
-    ''' count as a change of page.
+    ''' Buttons are re-enabled here when a page other than about:blank loads whose title differs
+    ''' from the one recorded; a new request clears the record, so its first page counts. The
+    ''' about:blank title is never stored, so clearing the browser does not count as a change of page.
     ''' </summary>
     Private Sub ptWebBrowser_NavigationCompleted(ByVal sender As Object, ByVal e As Microsoft.Web.WebView2.Core.CoreWebView2NavigationCompletedEventArgs) Handles ptWebBrowser.NavigationCompleted
         If e.IsSuccess Then
-            If mPreviousLocationName <> "" And mPreviousLocationName <> ptWebBrowser.CoreWebView2.DocumentTitle Then
+            If Not ptWebBrowser.CoreWebView2.DocumentTitle.Equals("about:blank") And mPreviousLocationName <> ptWebBrowser.CoreWebView2.DocumentTitle Then
                 EnableButtons(True)
             End If
             If Not ptWebBrowser.CoreWebView2.DocumentTitle.Equals("about:blank") Then
@@ -571,6 +571,14 @@ Public Class PTFormReports
             m_initializedCoreWebview2 = True
         End If
         Base.PTInternet.RaiseOnBeforeGetURL()
+    End Sub
+
+    ''' <summary>
+    ''' No page came back within TimeoutReports: reported as the browser's own timeout, which also
+    ''' stops the browser and re-enables the buttons.
+    ''' </summary>
+    Private Sub RequestTimer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles RequestTimer.Tick
+        AlertBrowserError(CoreWebView2WebErrorStatus.Timeout, 0, ptWebBrowser.Source.ToString)
     End Sub
 
     ''' <summary>
