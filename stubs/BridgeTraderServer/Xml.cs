@@ -37,14 +37,19 @@ namespace BridgeTraderServer
                 new XElement("UseExchangeRate", 1), new XElement("AskAboveBidIsMinimumSpread", 0),
                 new XElement("PricingServer", "127.0.0.1:" + m.RemotingPort), new XElement("DirectRatesKey", m.DirectRatesKey),
                 new XElement("RemotingPort", m.RemotingPort), new XElement("FxCalendar", "17H00M00S"), new XElement("FxZoneOffset", 0),
-                new XElement("ChatURL", "127.0.0.1"), new XElement("ChatSupportID", "support"));
+                new XElement("ChatURL", "127.0.0.1"), new XElement("ChatSupportID", "support"),
+                new XElement("PremiumChartsDownloadURL", "http://127.0.0.1:" + m.HttpPort + "/127.0.0.1"));
             return new XElement("login", cfg).ToString(SaveOptions.DisableFormatting);
         }
 
-        public static string Reports() => new XElement("reports",
+        /// <summary>The report categories; a dealer also gets the category named by its person type (8) with the dealer summary (39) and transaction listing (38).</summary>
+        public static string Reports(Person p) => new XElement("reports",
             Report("1", "Positions", "POSIT", "Open positions"),
             Report("1", "Positions", "POSSTMT", "Closed and cancelled positions"),
-            Report("2", "Account", "BALANCE", "Account balance")).ToString(SaveOptions.DisableFormatting);
+            Report("1", "Positions", "8", "Contract specification"),
+            Report("2", "Account", "BALANCE", "Account balance"),
+            p?.Type == 8 ? Report("8", "Dealer", "39", "Dealer summary") : null,
+            p?.Type == 8 ? Report("8", "Dealer", "38", "Transaction listing") : null).ToString(SaveOptions.DisableFormatting);
 
         static XElement Report(string cat, string catName, string id, string name) =>
             new XElement("category", new XAttribute("id", cat), new XAttribute("name", catName), new XAttribute("reportid", id), new XAttribute("reportname", name),
@@ -74,21 +79,34 @@ namespace BridgeTraderServer
             string.IsNullOrEmpty(r.ClientOrderId) ? null : new XElement("client_order_id", r.ClientOrderId),
             new XElement("buyind", r.Buy)));
 
-        /// <summary>POSIT (open positions and pending orders) or POSSTMT (closed and cancelled on the date) as queryresults rows.</summary>
-        public static string Positions(Market m, User u, string account, string report, DateTime date)
+        /// <summary>
+        /// POSIT (open positions and pending orders, each account led by its balance row) or POSSTMT (closed and cancelled in the coverage) as queryresults rows.
+        /// A dealer asking for its own account gets every account it sees (the dealer summaries read the customers' book).
+        /// Coverage as ReportCoverages_To_String sends it: "S" that day, "M" the month up to the date, "I" on or before the date, any other all (and "Y" the year up to the date, for the site's report page).
+        /// </summary>
+        public static string Positions(Market m, User u, string account, string report, DateTime date, string coverage)
         {
             var accounts = m.AccountsOf(u).Select(a => a.Number).ToList();
-            if (int.TryParse(account, out var only) && accounts.Contains(only)) accounts = new System.Collections.Generic.List<int> { only };
+            if (int.TryParse(account, out var only) && accounts.Contains(only) && !(m.Person(u.Person)?.Dealer == true && m.Account(only).Person == u.Person))
+                accounts = new System.Collections.Generic.List<int> { only };
             var closed = report.ToUpperInvariant() == "POSSTMT";
+            bool Covered(DateTime d) => coverage == "S" ? d.Date == date.Date : coverage == "M" ? d.Date <= date.Date && d.Year == date.Year && d.Month == date.Month
+                : coverage == "Y" ? d.Date <= date.Date && d.Year == date.Year : coverage != "I" || d.Date <= date.Date;
             lock (m.Lock)
             {
-                var rows = m.Positions.Where(p => accounts.Contains(p.Account) && (closed ? p.ProcessInd == 2 && p.CloseDate.Date <= date.Date : p.ProcessInd < 2)).ToList();
-                return new XElement("queryresults", rows.Select(p => Row(m, p))).ToString(SaveOptions.DisableFormatting);
+                if (closed)
+                    return new XElement("queryresults", m.Positions.Where(p => accounts.Contains(p.Account) && p.ProcessInd == 2 && Covered(p.CloseDate)).Select(p => Row(m, p))).ToString(SaveOptions.DisableFormatting);
+                return new XElement("queryresults", accounts.Select(m.Account).SelectMany(a => new[] { BalanceRow(m, a) }.Concat(m.Positions.Where(p => p.Account == a.Number && p.ProcessInd < 2).Select(p => Row(m, p))))).ToString(SaveOptions.DisableFormatting);
             }
         }
 
+        /// <summary>An account's balance as 001 reads it: a row with order number 0 and no product, which no window lists or sums.</summary>
+        static XElement BalanceRow(Market m, Account a) => new XElement("row",
+            new XElement("AccountNumber", a.Number), new XElement("OrderNumber", 0), new XElement("Product", ""), new XElement("value_currency", a.Currency), new XElement("isDemoInt", 1),
+            new XElement("CreditLine", N(a.CreditLine)), new XElement("EndBalance", N(a.Balance)), new XElement("TotalInitialMargin", N(m.MarginInUse(a.Number))));
+
         /// <summary>
-        /// One row in the raw columns of 001's CBTPosition: buyInd BUY/SELL, putInd CALL/PUT, txn_type 0 spot / 1 option,
+        /// One row in the raw columns of 001's CBTPosition: Product the long name (the windows compare it with a price's SymbolLongName), buyInd BUY/SELL, putInd CALL/PUT, txn_type 0 spot / 1 option,
         /// processedind 0 pending / 2 filled / 3 cancelled, openind 1 open / 2 close, trade_type = position type - 1,
         /// Filled = the deal's price, OpenFilled = the opening price.
         /// </summary>
@@ -105,7 +123,7 @@ namespace BridgeTraderServer
                 new XElement("OpenExchangeRate", N(rate)), new XElement("CloseExchangeRate", N(rate)),
                 new XElement("GroupOrderNumber", p.GroupNumber), new XElement("Filled", N(price)), new XElement("OpenFilled", N(isClose ? p.RequestedPrice : price)),
                 new XElement("OrderNumber", p.TransactionNumber), new XElement("ClientOrderID", p.ClientOrderId), new XElement("PositionNumber", p.OpenTransactionNumber),
-                new XElement("Product", s.Name), new XElement("Quantity", (long)p.Quantity), new XElement("RequestedPrice", N(p.RequestedPrice)),
+                new XElement("Product", s.LongName), new XElement("Quantity", (long)p.Quantity), new XElement("RequestedPrice", N(p.RequestedPrice)),
                 new XElement("Strike", N(p.Strike)), new XElement("barrier", 0),
                 new XElement("txn_type", p.IsOption ? 1 : 0), new XElement("trade_type", p.OrderType == 1 ? 1 : p.OrderType == 2 ? 3 : 0),
                 new XElement("buyInd", p.Sell ? "SELL" : "BUY"), new XElement("putInd", p.IsOption ? (p.IsPut ? "PUT" : "CALL") : ""),
@@ -132,6 +150,88 @@ namespace BridgeTraderServer
                 })).ToString(SaveOptions.DisableFormatting);
         }
 
+        /// <summary>
+        /// Report optionquantfx as PTFormOptionQuant reads it: a document whose text is the FXpairs document, one FXpair per currency pair, computed from the market:
+        /// the trend is where the mid sits in the range of the recorded ticks (buy above 60, sell below 40, "!" beyond 80/20), risk one day's move at the 1M volatility and target twice that,
+        /// historical volatility the recorded ticks' annualised, the volatility indicator the 1M implied against it (rich above 60, cheap below 40), and the option a 1M at-the-money
+        /// call or put that follows the trend, bought when cheap and sold when rich (wait when neither). Pips are price units, nets one contract in the base currency, dates OLE days.
+        /// </summary>
+        public static string OptionQuant(Market m)
+        {
+            lock (m.Lock)
+            {
+                var today = DateTime.UtcNow.Date;
+                var pairs = m.Symbols.Where(s => !s.Cfd).Select(s =>
+                {
+                    var set = m.TenorFor(s, today.AddDays(Pricing.TenorDays("1M")));
+                    var expiry = today.AddDays(Pricing.TenorDays(set.Name));
+                    double Round(double v) => Math.Round(v, s.Decimals);
+                    double Net(double price) => Math.Round(m.ToAccountCurrency(s, price * set.ContractSize, m.BaseCurrency), 2);
+                    double low = s.History.Min(t => t.Bid), high = s.History.Max(t => t.Ask);
+                    var trend = high > low ? Math.Round(100 * (s.Mid - low) / (high - low)) : 50;
+                    var spot = trend > 80 ? "buy!" : trend > 60 ? "buy" : trend < 20 ? "sell!" : trend < 40 ? "sell" : "wait";
+                    var risk = Round(s.Mid * set.Volatility / 100 * Math.Sqrt(1 / 365.0));
+                    var returns = s.History.Skip(1).Zip(s.History, (b, a) => Math.Log((b.Bid + b.Ask) / (a.Bid + a.Ask))).ToList();
+                    var seconds = s.History.Count > 1 ? (s.History.Last().Time - s.History[0].Time).TotalSeconds : 0;
+                    var hv = seconds > 0 ? Math.Sqrt(returns.Sum(r => r * r) / seconds * 365 * 86400) : 0;
+                    var iv = set.Volatility / 100;
+                    var vi = Math.Round(Math.Max(iv, hv) > 0 ? 50 + 50 * (iv - hv) / Math.Max(iv, hv) : 50);
+                    var viText = vi > 80 ? "rich!" : vi > 60 ? "rich" : vi < 20 ? "cheap!" : vi < 40 ? "cheap" : "fair";
+                    var put = spot.StartsWith("sell") == viText.StartsWith("cheap");
+                    var sell = viText.StartsWith("rich");
+                    var trade = spot != "wait" && viText != "fair";
+                    var strike = Math.Round(s.Mid / set.StrikeIncrement) * set.StrikeIncrement;
+                    var premium = trade ? Math.Round(m.OptionPremium(s, put, strike, expiry, sell), s.Decimals + 1) : 0;
+                    return new XElement("FXpair", new XElement("Symbol", s.LongName), new XElement("Last", N(Round(s.Mid))), new XElement("SpotTrade", spot), new XElement("TrendIndicator", trend),
+                        new XElement("SpotRiskPips", N(risk)), new XElement("SpotRiskCurrency", N(-Net(risk))), new XElement("SpotTargetPips", N(2 * risk)), new XElement("SpotTargetCurrency", N(Net(2 * risk))),
+                        new XElement("Option1Expiration", expiry.ToString("yyyyMMdd", CultureInfo.InvariantCulture)), new XElement("AtMImpliedVolatility", N(iv)), new XElement("HistoricalVolatility", N(Math.Round(hv, 4))),
+                        new XElement("VolatilityIndicator", vi), new XElement("VItext", viText), new XElement("OptionTrade", trade ? (sell ? "sell " : "buy ") + (put ? "put" : "call") : "wait"),
+                        trade ? new XElement("Option1PC", put ? "put" : "call") : null, trade ? new XElement("Option1BS", sell ? "sell" : "buy") : null, trade ? new XElement("Option1Strike", N(strike)) : null,
+                        new XElement("OptionEntryPips", N(premium)), new XElement("OptionEntryNet", N(sell ? Net(premium) : -Net(premium))),
+                        new XElement("OptionRiskPips", N(sell ? 2 * premium : premium)), new XElement("OptionRiskCurrency", N(-Net(sell ? 2 * premium : premium))),
+                        new XElement("OptionTargetPips", N(sell ? premium : 2 * premium)), new XElement("OptionTargetCurrency", N(Net(sell ? premium : 2 * premium))),
+                        new XElement("ReportTimeStamp", N(DateTime.UtcNow.ToOADate())), new XElement("ReportDate", N(today.ToOADate())));
+                });
+                return new XElement("queryresults", new XElement("FXpairs", pairs).ToString(SaveOptions.DisableFormatting)).ToString(SaveOptions.DisableFormatting);
+            }
+        }
+
+        /// <summary>
+        /// A report's rows by id: POSIT, POSSTMT, BALANCE, 8 contract specification, 38 transaction listing (the deals of every account seen),
+        /// 39 dealer summary (every account's balance), optionquantfx; null for an id the site doesn't offer.
+        /// </summary>
+        public static string Report(Market m, User u, string id, string account, DateTime date, string coverage)
+        {
+            switch (id)
+            {
+                case "POSIT": case "POSSTMT": return Positions(m, u, account, id, date, coverage);
+                case "BALANCE": return Balances(m, u, account);
+                case "39": return Balances(m, u, "");
+                case "38":
+                    return new XElement("queryresults", new[] { "POSIT", "POSSTMT" }.SelectMany(r => XElement.Parse(Positions(m, u, "", r, date, coverage)).Elements())
+                        .Where(r => (string)r.Element("OrderNumber") != "0")).ToString(SaveOptions.DisableFormatting);
+                case "8":
+                    lock (m.Lock)
+                        return new XElement("queryresults", m.Symbols.Select(s => new XElement("row", new XElement("Symbol", s.Name), new XElement("Product", s.LongName),
+                            new XElement("Currency1", s.Ccy1), new XElement("Currency2", s.Ccy2), new XElement("Decimals", s.Decimals), new XElement("ContractSize", N(s.Settings.ContractSize)),
+                            new XElement("StrikeIncrement", N(s.Settings.StrikeIncrement)), new XElement("MarginPercent", N(s.Settings.SamMargin)),
+                            new XElement("Tenors", string.Join(" ", s.Tenors.Select(t => t.Name)))))).ToString(SaveOptions.DisableFormatting);
+                case "optionquantfx": return OptionQuant(m);
+                default: return null;
+            }
+        }
+
+        /// <summary>A report's rows (queryresults rows but the balance rows, or the FXpair rows of optionquantfx) as an HTML page: one column per field.</summary>
+        public static string Html(string title, string rowsXml)
+        {
+            var root = XElement.Parse(rowsXml);
+            var rows = (root.Value.TrimStart().StartsWith("<") ? XElement.Parse(root.Value).Elements() : root.Elements("row").Where(r => (string)r.Element("OrderNumber") != "0")).ToList();
+            var columns = rows.SelectMany(r => r.Elements().Select(e => e.Name.LocalName)).Distinct().ToList();
+            var table = new XElement("table", new XAttribute("border", 1), new XElement("tr", columns.Select(c => new XElement("th", c))),
+                rows.Select(r => new XElement("tr", columns.Select(c => new XElement("td", (string)r.Element(c) ?? "")))));
+            return new XElement("html", new XElement("head", new XElement("title", title)), new XElement("body", new XElement("h1", title), table)).ToString(SaveOptions.DisableFormatting);
+        }
+
         /// <summary>The accounts a user may see, one element per account with its person's details.</summary>
         public static string AccountList(Market m, User u) => new XElement("accounts", m.AccountsOf(u).Select(a =>
         {
@@ -145,7 +245,33 @@ namespace BridgeTraderServer
         /// <summary>Per account and symbol: spot (type 0) with no increment, options (type 1) priced in steps of 0.0001.</summary>
         public static string Spreads(Market m, User u) { lock (m.Lock) return new XElement("SpreadList", from a in m.AccountsOf(u) from s in m.Symbols from t in new[] { 0, 1 } select new XElement("Spread", new XElement("Account", a.Number), new XElement("BridgeTransactionType", t), new XElement("Symbol", s.LongName), new XElement("Id", s.Id), new XElement("Ask", t * 0.0001), new XElement("Bid", t * 0.0001))).ToString(SaveOptions.DisableFormatting); }
 
-        /// <summary>What DealCreated carries: the deal as one queryresults row.</summary>
-        public static string Deal(Market m, Position p) { lock (m.Lock) return new XElement("queryresults", Row(m, p)).ToString(SaveOptions.DisableFormatting); }
+        /// <summary>
+        /// What DealCreated carries: the deal (fill, close, new pending order or cancel) as one queryresults row, in the position columns that 001's CBTAccount
+        /// reads and the transaction listing columns of 017's PTTransListingItem (order and position type codes MARKET / LMTGTC / STPGTC, putind CASH / CALL / PUT,
+        /// processedind 0 pending / 2 processed / 3 cancelled, openind_numeric 1 open / 2 close, N/A where a date does not apply).
+        /// </summary>
+        public static string Deal(Market m, Position p)
+        {
+            lock (m.Lock)
+            {
+                var acc = m.Account(p.Account);
+                var who = m.Person(acc.Person);
+                string A(string name) => string.IsNullOrEmpty((string)who?.Data.Attribute(name)) ? "N/A" : (string)who.Data.Attribute(name);
+                var isClose = p.OpenTransactionNumber != p.TransactionNumber;
+                var cancelled = !isClose && p.ProcessInd == 2 && p.Price == 0;
+                var code = isClose || p.OrderType == 0 ? "MARKET" : p.OrderType == 1 ? "LMTGTC" : "STPGTC";
+                var settled = p.ProcessInd == 0 || cancelled ? "N/A" : D(isClose ? p.CloseDate : p.OrderDate);
+                var row = Row(m, p);
+                row.Add(new XElement("order_number", p.TransactionNumber), new XElement("bkr", A("broker")), new XElement("clerk", A("clerk")), new XElement("person_number", acc.Person),
+                    new XElement("title", ""), new XElement("first_name", (string)who?.Data.Attribute("firstName") ?? ""), new XElement("middle_name", ""),
+                    new XElement("last_name", (string)who?.Data.Attribute("lastName") ?? ""), new XElement("suffix", ""),
+                    new XElement("date", D(isClose || cancelled ? p.CloseDate : p.OrderDate)), new XElement("currency", m.Symbol(p.Symbol).LongName), new XElement("buyind", p.Sell ? "SELL" : "BUY"),
+                    new XElement("month", p.IsOption ? D(p.Expiry) : "N/A"), new XElement("putind", p.IsOption ? (p.IsPut ? "PUT" : "CALL") : "CASH"), new XElement("quantity", (long)p.Quantity),
+                    new XElement("order_type", code), new XElement("position_type", code), new XElement("requested_price", N(isClose ? 0 : p.RequestedPrice)), new XElement("strike", N(p.Strike)),
+                    new XElement("filled", N(p.Price)), new XElement("settled_date", settled), new XElement("settleddate_datetime", settled), new XElement("comm", 0),
+                    new XElement("office_number", who?.Office ?? 0), new XElement("openind_numeric", isClose ? 2 : 1), new XElement("activity_success", 1));
+                return new XElement("queryresults", row).ToString(SaveOptions.DisableFormatting);
+            }
+        }
     }
 }
