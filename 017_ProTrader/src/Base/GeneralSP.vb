@@ -126,7 +126,12 @@ Public Class PTInternet
             Dim response As New RequestState
             response.Request = request
             response.URLForLog = str
+            ' Started outside the caller's synchronization context: Mono posts the request's completion
+            ' to it, and a UI thread waiting in the loop below would never run it.
+            Dim callerContext As SynchronizationContext = SynchronizationContext.Current
+            SynchronizationContext.SetSynchronizationContext(Nothing)
             request.BeginGetResponse(New AsyncCallback(AddressOf RespCallback), response)
+            SynchronizationContext.SetSynchronizationContext(callerContext)
 
             ' Blocks the calling thread, polling every 100 ms. RespCallback and ReadCallBack must
             ' set isComplete on every path, success or exception, or this loop never ends.

@@ -139,7 +139,8 @@ Namespace Base
 
         ''' <summary>
         ''' Finds the category and report by ID and throws if either is missing. For a report that
-        ''' is not closed, requestedDate is ignored and replaced by server time plus one day.
+        ''' is not closed, requestedDate is ignored and replaced by the server time; CReport refuses
+        ''' any later date.
         ''' </summary>
         Public Function GetQueryString(ByVal categoryId As String, ByVal reportId As String, ByVal personNumber As String, ByVal coverage As BridgeTraderReportCoverages, ByVal closed As Boolean, ByVal requestedDate As Date) As String
             Dim url As String
@@ -170,7 +171,7 @@ Namespace Base
                 If report Is Nothing Then Throw New Exception("Unable to find report " & reportId & " category " & categoryId)
 
                 If Not closed Then
-                    requestedDate = mApplication.GetServerTime.AddDays(1)
+                    requestedDate = mApplication.GetServerTime
                 End If
 
                 queryPars = report.GetQueryString(coverage, personNumber, requestedDate)
