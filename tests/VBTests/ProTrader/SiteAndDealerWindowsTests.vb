@@ -1,0 +1,251 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports BridgeTraderInterfaces
+Imports ProTrader.Base
+Imports ProTrader.Forms
+Imports ProTrader.workspace
+Imports Xunit
+
+''' <summary>
+''' The program as Main and PTApplication.Login leave it signed in, over a signed-in fixture; windows are made as PTFormMain's
+''' handlers make them and shown on their own (the main window, shown, restyles the chat window, whose login at the chat
+''' port of the application settings finds no server here and ends in an error box). What Mono can't run is done through
+''' the same calls: PTApplication's constructor gives its fields their first values here; Login's steps after the site
+''' login and the subscriptions CreateBridgeTraderObject makes follow; SetLanguage but for the expiry lists (PTListItem holds
+''' a WPF value); the workspace (its constructor pushes the styles into WPF views) is left unconstructed and given an empty
+''' content with each style section reset.
+''' </summary>
+Friend Module SignedInWindows
+    Private ReadOnly Subscribed As New HashSet(Of PTApplication)
+
+    Private Sub Init(app As PTApplication, field As String, value As Object)
+        Dim f As FieldInfo = GetType(PTApplication).GetField(field, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
+        If f.GetValue(app) Is Nothing Then f.SetValue(app, value)
+    End Sub
+
+    Friend Sub Prepare(signedIn As SignedInProTrader)
+        Dim app As PTApplication = signedIn.App
+        Dim bt As IBridgeTrader = app.bridgeTrader
+        Dim root As String = IO.Path.GetFullPath(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(SignedInWindows).Assembly.Location), "..", "..", "..", ".."))
+        ProTrader.Main.Main.config = New ProTrader.config.PTConfiguration With {.installedFilesFolder = IO.Path.Combine(root, "017_ProTrader", "src") & IO.Path.DirectorySeparatorChar}
+        ProTrader.Main.Main.Strings = New CybeBex.Strings.PTStrings(ProTrader.Main.Main.config.parameters.language)
+        ProTrader.Main.Main.currentCulture = New Globalization.CultureInfo(ProTrader.Main.Main.config.parameters.language)
+        Models.Application.ApplicationModel.ResourceStrings = ProTrader.Main.Main.Strings
+        Dim ws As PTWorkspace = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(PTWorkspace)), PTWorkspace)
+        Dim content As New PTWorkspace.PersistentWorkspace With {.version = 2, .revision = 1, .mainGroup = New PTWorkspaceWindowGroup,
+            .styles = New PTWorkspaceStyles, .preferencesForm = New PTWorkspaceWindow,
+            .priceAlert = New PTWorkspacePriceAlerts, .workspaceDockLayout = New PTWorkspaceDockLayout}
+        For Each section As FieldInfo In GetType(PTWorkspaceStyles).GetFields().Where(Function(f) GetType(IPTStyle).IsAssignableFrom(f.FieldType))
+            If section.GetValue(content.styles) Is Nothing Then section.SetValue(content.styles, Activator.CreateInstance(section.FieldType))
+            CType(section.GetValue(content.styles), IPTStyle).Reset()
+        Next
+        GetType(PTWorkspace).GetField("mPersistentWorkSpace", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(ws, content)
+        ProTrader.Main.Main.workspace = ws
+        Init(app, "m_hashSubscribeTimes", New Hashtable)
+        Init(app, "m_show_tools", New Dictionary(Of PTFormFXTools.FXToolTypes, Boolean))
+        Init(app, "reportsInfo", New PTReports(app))
+        GetType(PTApplication).GetProperty("m_BTRemotingClient", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(app, bt.RemotingClient)
+        signedIn.SetField("m_strSessionID", bt.SessionID)
+        signedIn.SetField("m_strAppURL", bt.SiteURL)
+        PTUser.currentUser.SetFrom(bt, False)
+        app.SetApplicationConfigs()
+        If Not Subscribed.Add(app) Then Return
+        AddHandler bt.RemotingClient.LPConfigurationEvent, CType([Delegate].CreateDelegate(GetType(LPConfigurationEventHandler), app, "OnLPConfigurationEvent"), LPConfigurationEventHandler)
+        AddHandler bt.RemotingClient.ConfigurationEvent, CType([Delegate].CreateDelegate(GetType(ConfigurationEventHandler), app, "OnConfigurationEvent"), ConfigurationEventHandler)
+    End Sub
+
+    ''' <summary>Pumps the window messages until the condition holds or the time is up.</summary>
+    Friend Function WaitFor(condition As Func(Of Boolean), Optional seconds As Integer = 30) As Boolean
+        Dim deadline As Date = Date.UtcNow.AddSeconds(seconds)
+        Do Until condition()
+            If Date.UtcNow > deadline Then Return False
+            Application.DoEvents()
+            Threading.Thread.Sleep(50)
+        Loop
+        Return True
+    End Function
+End Module
+
+<Collection("ProTrader signed in")>
+Public Class ToolsWindowTests
+    Private ReadOnly mApp As SignedInProTrader
+
+    Public Sub New(app As SignedInProTrader)
+        mApp = app
+    End Sub
+
+    <Fact>
+    Public Sub OptionCalculatorExecuteShowsTheOrderResult()
+        Prepare(mApp)
+        ' PTFormMain offers the tool where the configuration's PTP_SHOW_TOOL_<type> allows it.
+        Assert.True(mApp.App.ShowTool(PTFormFXTools.FXToolTypes.OptionCalculator))
+        Using tools As New PTFormFXTools(False, True, PTFormFXTools.FXToolTypes.OptionCalculator, "")
+            tools.Show()
+            Assert.True(WaitFor(Function() CBool(GetType(PTFormFXTools).GetField("m_isControlLoaded", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(tools))), "tool loaded")
+            Dim execute As Control = tools.Controls.Find("btnExecute", True).Single()
+            Assert.True(WaitFor(Function() execute.Enabled), "execute enabled")
+            CType(execute, DevExpress.XtraEditors.SimpleButton).PerformClick()
+            Assert.True(WaitFor(Function() Application.OpenForms.OfType(Of PTFormOrderResult)().Any()), "result window")
+            Dim result As PTFormOrderResult = Application.OpenForms.OfType(Of PTFormOrderResult)().Single()
+            Dim grid As DataGridView = result.PTOrderResultGrid
+            Dim row As DataGridViewRow = Assert.Single(grid.Rows.Cast(Of DataGridViewRow)())
+            Assert.True(WaitFor(Function() row.Cells("col.order.number").Value IsNot Nothing), CStr(row.Cells("col.status").Value))
+            Assert.Equal(PTOrder.ResultToString(PTOrder.PTActivitySuccessEnum.asSuccess, ProTrader.Main.Main.Strings), row.Cells("col.status").Value)
+            Assert.Equal({"lbl.buy", "lbl.call"}.Select(Function(k) ProTrader.Main.Main.Strings.GetValue(k)), {row.Cells("col.buy.or.sell").Value, row.Cells("col.option.type").Value})
+            Assert.True(CLng(row.Cells("col.order.number").Value) > 0)
+            result.Close()
+        End Using
+    End Sub
+End Class
+
+<Collection("ProTrader signed in")>
+Public Class ReportsWindowTests
+    Private ReadOnly mApp As SignedInProTrader
+
+    Public Sub New(app As SignedInProTrader)
+        mApp = app
+    End Sub
+
+    ''' <summary>
+    ''' PTFormReports binds its lists with PTListItem (a WPF value inside), which Mono can't load, and shows the page in
+    ''' WebView2: the contract specification's URL is built by the calls RunContractSpecification and GetURL make and
+    ''' fetched as the browser loads it.
+    ''' </summary>
+    <Fact>
+    Public Sub ContractSpecificationPageListsTheCompanysSymbols()
+        Prepare(mApp)
+        Dim category As PTReports.PTReportCategory = mApp.App.reportsInfo.GetCategory(PTReports.contractSpecCategory)
+        Dim report As PTReports.PTReport = category.GetReport(PTReports.contractSpecReportId)
+        ' The first coverage the window lists, at the current (not closed) time: the server time is asked for.
+        Dim coverage As BridgeTraderReportCoverages = {BridgeTraderReportCoverages.DTD, BridgeTraderReportCoverages.MTD, BridgeTraderReportCoverages.YTD, BridgeTraderReportCoverages.ITD}.
+            Where(Function(c, i) {report.enableDTD, report.enableMTD, report.enableYTD, report.enableITD}(i)).First()
+        Dim url As String = mApp.App.reportsInfo.GetQueryString(category.id, report.id, PTUser.currentUser.ID, coverage, False, Date.Now)
+        Dim page As XElement
+        Using web As New Net.WebClient()
+            page = XElement.Parse(web.DownloadString(New Uri(PTInternet.GetUniqueURL(url))))
+        End Using
+        Assert.Equal(report.name, page.Element("head").Element("title").Value)
+        Dim rows = page.Descendants("tr").ToList()
+        Dim symbolColumn As Integer = rows(0).Elements("th").Select(Function(h) h.Value).ToList().IndexOf("Symbol")
+        Dim symbols = Models.Application.ApplicationModel.SymbolsCompany
+        Assert.Equal(Enumerable.Range(1, symbols.Count).Select(Function(i) symbols.Item(i).Symbol).OrderBy(Function(s) s),
+                     rows.Skip(1).Select(Function(r) r.Elements("td")(symbolColumn).Value).OrderBy(Function(s) s))
+    End Sub
+End Class
+
+<Collection("ProTrader dealer signed in")>
+Public Class DealerWindowsTests
+    Private ReadOnly mApp As SignedInDealer
+
+    Public Sub New(app As SignedInDealer)
+        mApp = app
+    End Sub
+
+    ''' <summary>
+    ''' The routes window toggles an LP through the update route; the server's push refreshes its rows. PTFormConfiguration
+    ''' lists its rows with PTListItem (WPF inside, which Mono can't load): its LP classifications are read by the calls its
+    ''' InitializeTheRows makes.
+    ''' </summary>
+    <Fact>
+    Public Sub RouteToggledOffReadsOffAfterThePushAndHasItsConfigurationRows()
+        Prepare(mApp)
+        Using routes As New PTFormLiquidityProviders(False, True)
+            routes.Show()
+            Dim grid As ProTrader.Controls.PTGridDEView = routes.PtGridView
+            Dim row As Integer = Enumerable.Range(0, grid.DataRowCount).First(Function(r) CInt(grid.GetRowCellValue(r, "dealer_enabled")) = 1)
+            Dim lpID As Integer = CInt(grid.GetRowCellValue(row, "LPID"))
+            ' The row's context menu: the right click names the row, its toggle item runs the handler.
+            grid.MenuShownForRowHandle = row
+            routes.MenuItemToggleEnabled_Click(Nothing, EventArgs.Empty)
+            Try
+                Assert.True(WaitFor(Function() CInt(grid.GetRowCellValue(row, "dealer_enabled")) = 0), "pushed")
+                Assert.Equal(lpID, CInt(grid.GetRowCellValue(row, "LPID")))
+                Assert.Equal(ProTrader.Main.Main.Strings.GetValue("status.lp.off"), grid.GetRowCellValue(row, "col.lp.route.status"))
+            Finally
+                routes.MenuItemToggleEnabled_Click(Nothing, EventArgs.Empty)
+                WaitFor(Function() CInt(grid.GetRowCellValue(row, "dealer_enabled")) = 1)
+            End Try
+        End Using
+        For Each lp As DictionaryEntry In mApp.App.BTRemotingClient.LiquidityProviders()
+            Dim rows = mApp.App.BTRemotingClient.GetConfigRows(CType(lp.Value, lpRowStruct).lpID.ToString()).Cast(Of CConfiguration.CConfigurationRow)()
+            Assert.Contains(rows, Function(r) r.category.Contains("ROUTE"))
+        Next
+    End Sub
+End Class
+
+''' <summary>The same, signed in as the stand-in's cash trader (person 1002, trader type 1).</summary>
+Public Class SignedInTrader
+    Inherits SignedInProTrader
+
+    Public Sub New()
+        MyBase.New("trader", "trader1")
+    End Sub
+End Class
+
+<CollectionDefinition("ProTrader cash trader signed in")>
+Public Class SignedInTraderCollection
+    Implements ICollectionFixture(Of SignedInTrader)
+End Class
+
+''' <summary>Runs the chat server stand-in (stubs/ChatServer) as a child process on a free 127.0.0.1 port.</summary>
+Public Class ChatServerStandIn
+    Implements IDisposable
+
+    Public ReadOnly Port As Integer
+    Private ReadOnly mProcess As Process
+
+    Public Sub New()
+        Dim l As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        l.Start()
+        Port = CType(l.LocalEndpoint, Net.IPEndPoint).Port
+        l.Stop()
+        Dim exe As String = IO.Path.GetFullPath(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(ChatServerStandIn).Assembly.Location), "..", "..", "..", "..", "stubs", "ChatServer", "bin", "Debug", "ChatServer.exe"))
+        mProcess = Process.Start(New ProcessStartInfo("mono", """" & exe & """ " & Port) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Dim ready As Threading.Tasks.Task(Of String) = mProcess.StandardOutput.ReadLineAsync()
+        If Not ready.Wait(20000) OrElse ready.Result Is Nothing OrElse Not ready.Result.Contains("ready") Then
+            Dispose()
+            Throw New InvalidOperationException("The chat server stand-in did not start.")
+        End If
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Not mProcess.HasExited Then mProcess.Kill()
+        mProcess.Dispose()
+    End Sub
+End Class
+
+<Collection("ProTrader cash trader signed in")>
+Public Class TraderChatWindowTests
+    Implements IClassFixture(Of ChatServerStandIn)
+    Private ReadOnly mApp As SignedInTrader
+    Private ReadOnly mChat As ChatServerStandIn
+
+    Public Sub New(app As SignedInTrader, chat As ChatServerStandIn)
+        mApp = app
+        mChat = chat
+    End Sub
+
+    ''' <summary>
+    ''' PTFormTraderChat's constructor logs in on a worker at the chat port of the application settings, which Mono can't
+    ''' point at a free port once read: its control is logged in here with what PTFormTraderChat.SetLoginInfo passes from
+    ''' the session (user key, chat server, person, site name, e-mail, support workgroup), and support's chat answers.
+    ''' </summary>
+    <Fact>
+    Public Sub CashTradersMessageReachesSupport()
+        Dim bt As IBridgeTrader = mApp.App.bridgeTrader
+        Dim person As IBridgeTraderPerson = bt.GetPerson(bt.UserID)
+        Using trader As New PTJabber.TraderChat With {.Port = mChat.Port}, support As New PTJabber.TraderChat With {.Port = mChat.Port}
+            trader.SetLoginInfo(bt.UserID, bt.UserID, bt.ChatURL, person.FirstName, person.LastName, bt.SiteName, person.Email, bt.ChatSupportID & "@workgroup." & bt.ChatURL)
+            support.SetLoginInfo("2001", "2001", bt.ChatURL, "Dario", "Dealer", bt.SiteName, "dealer@" & bt.ChatURL, bt.ChatSupportID & "@workgroup." & bt.ChatURL)
+            Using received As New Threading.ManualResetEventSlim, acknowledged As New Threading.ManualResetEventSlim
+                AddHandler support.MessageReceived, Sub(s, e) received.Set()
+                AddHandler trader.MessageAcknowledged, Sub(s, e) acknowledged.Set()
+                trader.Controls.Find("EnteredText", True).Single().Text = "EURUSD 1M quote please"
+                CType(trader.Controls.Find("SendButton", True).Single(), Button).PerformClick()
+                Assert.True(received.Wait(10000), "support got it")
+                Assert.True(acknowledged.Wait(10000), "receipt came back")
+            End Using
+            Assert.Contains(person.FirstName & " " & person.LastName & ": EURUSD 1M quote please", support.Controls.Find("History", True).Single().Text)
+        End Using
+    End Sub
+End Class
