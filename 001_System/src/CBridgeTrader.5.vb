@@ -141,7 +141,12 @@ Partial Public Class CBridgeTrader
         objAsyncContainer = New RequestState()
 
         objAsyncContainer.Request = objWebRequest
+        ' Started outside the caller's synchronization context: Mono posts the request's completion
+        ' to it, and a UI thread waiting in the loop below would never run it.
+        Dim callerContext As Threading.SynchronizationContext = Threading.SynchronizationContext.Current
+        Threading.SynchronizationContext.SetSynchronizationContext(Nothing)
         objWebRequest.BeginGetResponse(New AsyncCallback(AddressOf btl.GetResponseCallback), objAsyncContainer)
+        Threading.SynchronizationContext.SetSynchronizationContext(callerContext)
 
         strTimeoutStart = Now
         ' HttpWebRequest.Timeout does not apply to BeginGetResponse, so this 5 ms polling loop

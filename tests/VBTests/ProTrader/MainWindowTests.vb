@@ -75,9 +75,9 @@ Friend Module MainWindow
         Application.DoEvents()
     End Sub
 
-    ''' <summary>Pumps the UI thread until the condition holds (or 20 s pass).</summary>
+    ''' <summary>Pumps the UI thread until the condition holds (or 30 s pass).</summary>
     Friend Function WaitFor(condition As Func(Of Boolean)) As Boolean
-        Dim deadline As Date = Date.UtcNow.AddSeconds(20)
+        Dim deadline As Date = Date.UtcNow.AddSeconds(30)
         Do Until condition() OrElse Date.UtcNow > deadline
             Application.DoEvents()
             Threading.Thread.Sleep(50)

@@ -53,17 +53,6 @@ Friend Module SignedInWindows
         AddHandler bt.RemotingClient.LPConfigurationEvent, CType([Delegate].CreateDelegate(GetType(LPConfigurationEventHandler), app, "OnLPConfigurationEvent"), LPConfigurationEventHandler)
         AddHandler bt.RemotingClient.ConfigurationEvent, CType([Delegate].CreateDelegate(GetType(ConfigurationEventHandler), app, "OnConfigurationEvent"), ConfigurationEventHandler)
     End Sub
-
-    ''' <summary>Pumps the window messages until the condition holds or the time is up.</summary>
-    Friend Function WaitFor(condition As Func(Of Boolean), Optional seconds As Integer = 30) As Boolean
-        Dim deadline As Date = Date.UtcNow.AddSeconds(seconds)
-        Do Until condition()
-            If Date.UtcNow > deadline Then Return False
-            Application.DoEvents()
-            Threading.Thread.Sleep(50)
-        Loop
-        Return True
-    End Function
 End Module
 
 <Collection("ProTrader signed in")>
