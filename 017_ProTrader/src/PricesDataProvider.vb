@@ -312,7 +312,7 @@ Public Class PricesDataProvider
                 If optionType = fxbOptionType.Straddle Then
                     requestOptionQuoteRange = currentOptionQuoteRow.newUpdatedOptionQuoteRange(fxbOptionType.Straddle, False, ProTrader.Main.Main.ptApplication.GetServerTime)
                 Else
-                    requestOptionQuoteRange = currentOptionQuoteRow.newUpdatedOptionQuoteRange(fxbOptionType.Put, False, ProTrader.Main.Main.ptApplication.GetServerTime)
+                    requestOptionQuoteRange = currentOptionQuoteRow.newUpdatedOptionQuoteRange(optionType, False, ProTrader.Main.Main.ptApplication.GetServerTime)
                 End If
 
                 optionQuoteRangeCollection(requestKey) = requestOptionQuoteRange
