@@ -187,7 +187,7 @@ namespace ChartFX.WinForms
     /// Chart control: keeps data source, field maps, axes, titles and extensions as set; paints only its first title
     /// and message text. Mouse events carry a hit test that tells the plot area (ChartArea) from the rest.
     /// </summary>
-    public class Chart : Control
+    public class Chart : Control, System.ComponentModel.ISupportInitialize
     {
         readonly Dictionary<string, string> messages = new Dictionary<string, string>();
 
@@ -227,6 +227,8 @@ namespace ChartFX.WinForms
 
         internal event Action<XElement> Exporting, Importing;
 
+        public void BeginInit() { }
+        public void EndInit() { }
         public void SetMessageText(string id, string text) { messages[id] = text; Invalidate(); }
 
         /// <summary>Copies the chart to the clipboard: its data as text, or a picture of the control.</summary>
