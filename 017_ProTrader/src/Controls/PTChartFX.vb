@@ -215,29 +215,29 @@ Namespace Controls
                     ' dropped.
                     If m_dtFinancial.Rows.Count > 0 Then
                         'first remove the duplicates in the new rows of the financialDT
-                        Dim intNumRowtobeDeleted As Integer = 0
                         ' Leading chart rows are deleted until the first row's Date matches the
-                        ' first update row. The count decides how many trailing update rows are
-                        ' appended. For example, chart D1..D5 and updates D2..D6: D1 goes (count
-                        ' 1), D5 goes, then updates rows 3 and 4 (D5, D6) are added, giving
-                        ' D2..D6.
+                        ' first update row. The rows the copy then holds beyond the chart's are the
+                        ' bars opened since; they are appended after the updated last bar. For
+                        ' example, chart D1..D5 and updates D2..D6: D1 goes, D5 goes, then updates
+                        ' rows 3 and 4 (D5, D6) are added, giving D2..D6. Updates D1..D6 (no bar
+                        ' dropped) give D1..D6 the same way.
                         While m_dtFinancial.Rows(0)("Date").Equals(m_dtUpdates.Rows(0)("Date")) = False
                             m_dtFinancial.Rows(0).Delete()
-                            intNumRowtobeDeleted += 1
                         End While
+                        Dim intNumNewRows As Integer = m_dtUpdates.Rows.Count - m_dtFinancial.Rows.Count
 
                         ' The last bar is removed because it is replaced by its updated version
                         ' from the copy.
                         m_dtFinancial.Rows.RemoveAt(m_dtFinancial.Rows.Count - 1)
 
                         'add the updates
-                        m_dtFinancial.Rows.Add(m_dtUpdates.Rows(m_dtUpdates.Rows.Count - (intNumRowtobeDeleted + 1)).ItemArray)
+                        m_dtFinancial.Rows.Add(m_dtUpdates.Rows(m_dtUpdates.Rows.Count - (intNumNewRows + 1)).ItemArray)
 
-                        'now add the rows in the update that were deleted in the chart data table
-                        If intNumRowtobeDeleted > 0 Then
+                        'now add the bars opened since
+                        If intNumNewRows > 0 Then
                             'add starting at the end 
-                            For i As Integer = 0 To intNumRowtobeDeleted - 1
-                                m_dtFinancial.Rows.Add(m_dtUpdates.Rows(m_dtUpdates.Rows.Count - intNumRowtobeDeleted + i).ItemArray)
+                            For i As Integer = 0 To intNumNewRows - 1
+                                m_dtFinancial.Rows.Add(m_dtUpdates.Rows(m_dtUpdates.Rows.Count - intNumNewRows + i).ItemArray)
                             Next
                         End If
                     End If
