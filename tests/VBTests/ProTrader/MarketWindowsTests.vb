@@ -1,0 +1,206 @@
+Imports System.Reflection
+Imports FxBPricesInterfaces
+Imports Models.Application
+Imports ProTrader.Base
+Imports ProTrader.Forms
+Imports ProTrader.workspace
+Imports Xunit
+
+''' <summary>
+''' Option quotes, option map, OptionQuant and charts on the signed-in fixture. The main window is made and shown as
+''' Main.Main shows it after the login: configuration, strings, the workspace (left unconstructed and given its content:
+''' its constructor pushes styles into WPF), the user and the application's own lists that the windows read. The test
+''' thread is the windows' UI thread; their Invoke calls and the history worker's completion run while it pumps.
+''' This project has no WinForms reference, so the windows' members are reached late-bound.
+''' </summary>
+<Collection("ProTrader signed in")>
+Public Class MarketWindowsTests
+    Implements IDisposable
+
+    Private Shared ReadOnly WinFormsApplication As Type = Type.GetType("System.Windows.Forms.Application, System.Windows.Forms, Version=4.0.0.0, Culture=neutral, PublicKeyToken=b77a5c561934e089")
+    Private Const Members As BindingFlags = BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic
+    Private ReadOnly mApp As SignedInProTrader
+
+    Public Sub New(app As SignedInProTrader)
+        mApp = app
+        ProTrader.Main.Main.config = New ProTrader.config.PTConfiguration()
+        ' Installed beside ProTrader.exe (under the test runner, Application.StartupPath is the runner's folder).
+        ProTrader.Main.Main.config.installedFilesFolder = IO.Path.GetDirectoryName(GetType(PTApplication).Assembly.Location) & IO.Path.DirectorySeparatorChar
+        ProTrader.Main.Main.Strings = New CybeBex.Strings.PTStrings("en")
+        ProTrader.Main.Main.currentCulture = Globalization.CultureInfo.InvariantCulture
+        Dim ws As PTWorkspace = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(PTWorkspace)), PTWorkspace)
+        Dim content As New PTWorkspace.PersistentWorkspace With {.version = 2, .revision = 1, .mainGroup = New PTWorkspaceWindowGroup,
+            .styles = New PTWorkspaceStyles, .preferencesForm = New PTWorkspaceWindow, .priceAlert = New PTWorkspacePriceAlerts,
+            .workspaceDockLayout = New PTWorkspaceDockLayout}
+        For Each section As FieldInfo In GetType(PTWorkspaceStyles).GetFields().Where(Function(f) GetType(IPTStyle).IsAssignableFrom(f.FieldType))
+            If section.GetValue(content.styles) Is Nothing Then section.SetValue(content.styles, Activator.CreateInstance(section.FieldType))
+            CType(section.GetValue(content.styles), IPTStyle).Reset()
+        Next
+        GetType(PTWorkspace).GetField("mPersistentWorkSpace", Members).SetValue(ws, content)
+        ProTrader.Main.Main.workspace = ws
+        PTUser.currentUser.SetFrom(mApp.App.bridgeTrader, False)
+        ' PTApplication's field initializers that these windows read.
+        mApp.SetField("m_show_tools", New Dictionary(Of PTFormFXTools.FXToolTypes, Boolean))
+        mApp.SetField("m_hashSubscribeTimes", New Hashtable)
+        mApp.App.priceAlertMger = New PTPriceAlertManager(mApp.App)
+        ' As Login takes the session's remoting client (a WithEvents field, so its property).
+        GetType(PTApplication).GetProperty("m_BTRemotingClient", Members).SetValue(mApp.App, mApp.App.bridgeTrader.RemotingClient)
+        ApplicationModel.FxbRemoteCurrent.Subscribe("EURUSD")
+        ' The pointer rests off the windows: over a chart it holds back the chart's redraw (mouseOverChartPanel).
+        WinFormsApplication.Assembly.GetType("System.Windows.Forms.Cursor").GetProperty("Position").SetValue(Nothing, New Drawing.Point(0, 0))
+        ProTrader.Main.Main.mainForm = New PTFormMain()
+        CObj(ProTrader.Main.Main.mainForm).Show()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        CObj(ProTrader.Main.Main.mainForm).Close()
+        CObj(ProTrader.Main.Main.mainForm).Dispose()
+        ProTrader.Main.Main.mainForm = Nothing
+    End Sub
+
+    ''' <summary>
+    ''' Job 5. PTFormOptionQuotes and PTFormOptionQuotesSheet can't be made under Mono: PTFormCashQuoteExp's constructor
+    ''' lists the company symbols as PTListItem, whose WPF TextAlignment property Mono can't load. This is their grids'
+    ''' data path (UpdateGrid, UpdateOptionGrid): the first expiry's tenor as GetSymbolExpiries reads it and the range
+    ''' PricesDataProvider gives for the type chosen, read strike by strike.
+    ''' </summary>
+    <Fact>
+    Public Sub AnOptionChainWithCallsChosenHoldsCalls()
+        Dim cp As ICompanyPrices = EurUsd()
+        Dim tenor As String = cp.ConfiguredTenors().Cast(Of IPricesSettings)().First().Tenor
+        For Each chosen As fxbOptionType In {fxbOptionType.fxbCall, fxbOptionType.fxbPut}
+            Dim range As IOptionQuoteRange = ProTrader.PricesDataProvider.CurrentOptionQuoteRange(chosen, tenor, cp)
+            Dim quotes As List(Of IOptionQuote) = Enumerable.Range(1, range.Count).Select(Function(j) range.Item(j)).OrderBy(Function(q) q.StrikePrice).ToList()
+            Assert.True(quotes.Count > 2)
+            Assert.All(quotes, Sub(q) Assert.Equal(chosen, q.OptionType))
+            ' Priced as what they are: a call is dearer the lower its strike, a put the higher.
+            Assert.Equal(chosen = fxbOptionType.fxbCall, quotes.First().PriceData(PriceValueTypes.Ask) > quotes.Last().PriceData(PriceValueTypes.Ask))
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Job 7. PTFormOptionMap hosts the WPF OptionMapView and can't be made under Mono, nor can its product list
+    ''' (Models.Products.ProductList holds PTListItem). These are CreateExpiryLabels' calls for the first product that
+    ''' list holds once PTPresentationAdapters.UpdateProductList fills it from the company's symbols at the main
+    ''' window's load (issue 20.3), subscribed as the price thread subscribes them; the expiries are the tenors
+    ''' GetSymbolExpiries lists for ExpiryList. Per expiry, the 10 and 25 delta puts, ATM, 25 and 10 delta calls.
+    ''' </summary>
+    <Fact>
+    Public Sub TheOptionMapPricesEachExpiryAcrossItsDeltas()
+        Dim product As String = ApplicationModel.SymbolsCompany.Item(1).Symbol
+        ApplicationModel.FxbRemoteCurrent.Subscribe(product)
+        PumpUntil(Function() ApplicationModel.FxbRemoteCurrent.CompanyPrices(product) IsNot Nothing, 20)
+        Dim cp As ICompanyPrices = mApp.App.GetCurrentPrice(ApplicationModel.SymbolShortName(product))
+        Dim tenors As List(Of IPricesSettings) = cp.ConfiguredTenors().Cast(Of IPricesSettings)().ToList()
+        Assert.NotEmpty(tenors)
+        For Each tenor As IPricesSettings In tenors
+            Dim row As PTOptionQuoteRow = ProTrader.PricesDataProvider.CurrentPTOptionQuoteRow(tenor.Tenor, cp)
+            Dim cells As New List(Of IOptionQuote)
+            For Each cell In {(fxbOptionType.Put, 1.325, -0.1), (fxbOptionType.Put, 1.33, -0.25), (fxbOptionType.Call, 1.335, 0.5), (fxbOptionType.Call, 1.34, 0.25), (fxbOptionType.Call, 1.345, 0.1)}
+                Dim quote As IOptionQuote = row.GetOptionQuote(cell.Item1, cell.Item2, False, DateTime.UtcNow)
+                quote.Delta = cell.Item3
+                quote.PriceData(PriceValueTypes.Ask)
+                cells.Add(quote)
+            Next
+            ' Every cell is priced (CreateOptionMapCell skips an invalid one) at its delta's strike, the strikes rising
+            ' from the 10 delta put to the 10 delta call, and the ATM is the dearest.
+            Assert.All(cells, Sub(q) Assert.NotEqual(PriceDataStatus.Invalid, q.Status))
+            Dim strikes As List(Of Double) = cells.Select(Function(q) q.GreekData(GreekValueTypes.Strike)).ToList()
+            Assert.True(strikes.Zip(strikes.Skip(1), Function(lower, higher) lower < higher).All(Function(rises) rises), String.Join(" ", strikes))
+            Dim mids As List(Of Double) = cells.Select(Function(q) q.PriceData(PriceValueTypes.Bid) + q.PriceData(PriceValueTypes.Ask)).ToList()
+            Assert.Equal(mids.Max(), mids(2))
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Job 8. The OptionQuant window opened as PTFormMain's Tools item opens it (OpenWindow: registered in the workspace
+    ''' and docked). When shown it reads the report optionquantfx and updateRow makes a row of each FXpair; the main
+    ''' window's status bar shows the report's time.
+    ''' </summary>
+    <Fact>
+    Public Sub OptionQuantRowsParseFromTheReport()
+        Dim pairs As Xml.XmlNodeList = CType(GetType(PTFormOptionQuant).GetMethod("GetQuantXML").Invoke(Nothing, Nothing), Xml.XmlDocument).SelectNodes("//FXpair")
+        Assert.NotEqual(0, pairs.Count)
+        CObj(ProTrader.Main.Main.mainForm).OpenPTFormInWorkspace(CObj(New PTFormOptionQuant(False, True)), GetType(PTWorkspaceWinOptionQuant))
+        Dim view As Object = Member(OpenedWindow(Of PTWorkspaceWinOptionQuant)(), "PTOptionQuantGridView")
+        PumpUntil(Function() view.DataRowCount = pairs.Count, 20)
+        Assert.Equal(pairs.Count, CInt(view.DataRowCount))
+        For i As Integer = 0 To pairs.Count - 1
+            Dim pair As Xml.XmlNode = pairs(i), row As Object = view.GetDataRow(i)
+            Assert.Equal(pair("Symbol").InnerText, CStr(row.Item("col.product")))
+            Assert.Equal(pair("SpotTrade").InnerText, CStr(row.Item("SpotTrade")))
+            Dim expiry As String = pair("Option1Expiration").InnerText
+            Assert.Equal(expiry.Substring(4, 2) & "/" & expiry.Substring(6, 2) & "/" & expiry.Substring(0, 4), CStr(row.Item("OptionExpiration")))
+            Assert.Equal((Val(pair("AtMImpliedVolatility").InnerText) * 100).ToString("0.00") & "%", CStr(row.Item("OptionATMVol")))
+            ' The trend arrows are the shipped images, by their full path.
+            Assert.True(IO.File.Exists(CStr(row.Item("SpotTrendIcon"))), CStr(row.Item("SpotTrendIcon")))
+            Assert.True(IO.File.Exists(CStr(row.Item("OptionVIIcon"))), CStr(row.Item("OptionVIIcon")))
+        Next
+        Dim updated As Date = Date.FromOADate(Val(pairs(0)("ReportTimeStamp").InnerText))
+        Assert.EndsWith(" " & updated.ToString("d", ProTrader.Main.Main.currentCulture), CStr(Member(ProTrader.Main.Main.mainForm, "OptionQuantDateLabel").Text))
+    End Sub
+
+    ''' <summary>
+    ''' Job 9. A daily chart opened as the quote windows' "show chart" menu opens it (PTChartManager.LaunchChart: a
+    ''' PTFormChartFX registered in the workspace and docked) loads its history, a bar a day. Live prices, fed to the
+    ''' application as its price thread feeds them, then open a bar after the last one, which keeps its date (20.7).
+    ''' </summary>
+    <Fact>
+    Public Sub ADailyChartHoldsABarADayAndLivePricesOpenTheNext()
+        EurUsd()
+        ProTrader.Utilities.PTChartManager.LaunchChart("EURUSD", "menu.show.chart.daily.titlecase")
+        Dim chart As Object = OpenedWindow(Of PTWorkspaceWinChartFX)()
+        PumpUntil(Function() Not CBool(Member(chart, "mNoHistoryData")), 30)
+        Dim bars As Object = Member(chart, "ChartFXChart").DataSource
+        Dim days As List(Of Date) = BarDates(bars)
+        Assert.True(days.Count > 1, days.Count & " bar(s)")
+        Assert.Equal(days.Select(Function(d) d.Date).Distinct().OrderBy(Function(d) d), days.Select(Function(d) d.Date))
+
+        Dim remote As IFxBPricesRemote2 = ApplicationModel.FxbRemoteCurrent
+        Dim wasProcessing As Boolean = mApp.App.running
+        mApp.SetField("mProcessing", True)
+        AddHandler remote.ReceivedUpdate, AddressOf mApp.App.OnReceivedUpdate
+        Try
+            PumpUntil(Function() BarDates(bars).Last() > days.Last(), 20)
+        Finally
+            RemoveHandler remote.ReceivedUpdate, AddressOf mApp.App.OnReceivedUpdate
+            mApp.SetField("mProcessing", wasProcessing)
+        End Try
+        Dim withLive As List(Of Date) = BarDates(bars)
+        Assert.True(withLive.Last() > days.Last())
+        ' The bars before it are the history's last ones (the oldest gives way once the chart holds its number of bars).
+        Assert.Equal(days.Skip(days.Count - withLive.Count + 1), withLive.Take(withLive.Count - 1))
+    End Sub
+
+    Private Shared Sub PumpUntil(done As Func(Of Boolean), seconds As Integer)
+        Dim deadline As Date = Date.UtcNow.AddSeconds(seconds)
+        Do Until done() OrElse Date.UtcNow > deadline
+            WinFormsApplication.GetMethod("DoEvents", Type.EmptyTypes).Invoke(Nothing, Nothing)
+            Threading.Thread.Sleep(20)
+        Loop
+    End Sub
+
+    ''' <summary>The window of this kind that PTFormMain's workspace group registered last.</summary>
+    Private Shared Function OpenedWindow(Of T As PTWorkspaceWindow)() As Object
+        Return CObj(ProTrader.Main.Main.workspace.mainGroup.Items.OfType(Of T)().Last()).Form
+    End Function
+
+    Private Shared Function Member(owner As Object, name As String) As Object
+        Dim t As Type = owner.GetType()
+        Dim p As PropertyInfo = t.GetProperty(name, Members)
+        Return If(p IsNot Nothing, p.GetValue(owner), t.GetField(name, Members).GetValue(owner))
+    End Function
+
+    Private Shared Function BarDates(bars As Object) As List(Of Date)
+        Return CType(bars.Rows, IEnumerable).Cast(Of Object)().Select(Function(r) CDate(r.Item("Date"))).ToList()
+    End Function
+
+    Private Shared Function EurUsd() As ICompanyPrices
+        Dim cp As ICompanyPrices = Nothing
+        PumpUntil(Function()
+                      cp = ApplicationModel.FxbRemoteCurrent.CompanyPrices("EURUSD")
+                      Return cp IsNot Nothing
+                  End Function, 20)
+        Return cp
+    End Function
+End Class
