@@ -11,13 +11,12 @@ Imports Xunit
 ''' Main.Main shows it after the login: configuration, strings, the workspace (left unconstructed and given its content:
 ''' its constructor pushes styles into WPF), the user and the application's own lists that the windows read. The test
 ''' thread is the windows' UI thread; their Invoke calls and the history worker's completion run while it pumps.
-''' This project has no WinForms reference, so the windows' members are reached late-bound.
+''' Members the windows keep to themselves (Friend, Protected) are read by reflection or late-bound.
 ''' </summary>
 <Collection("ProTrader signed in")>
 Public Class MarketWindowsTests
     Implements IDisposable
 
-    Private Shared ReadOnly WinFormsApplication As Type = Type.GetType("System.Windows.Forms.Application, System.Windows.Forms, Version=4.0.0.0, Culture=neutral, PublicKeyToken=b77a5c561934e089")
     Private Const Members As BindingFlags = BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic
     Private ReadOnly mApp As SignedInProTrader
 
@@ -47,14 +46,14 @@ Public Class MarketWindowsTests
         GetType(PTApplication).GetProperty("m_BTRemotingClient", Members).SetValue(mApp.App, mApp.App.bridgeTrader.RemotingClient)
         ApplicationModel.FxbRemoteCurrent.Subscribe("EURUSD")
         ' The pointer rests off the windows: over a chart it holds back the chart's redraw (mouseOverChartPanel).
-        WinFormsApplication.Assembly.GetType("System.Windows.Forms.Cursor").GetProperty("Position").SetValue(Nothing, New Drawing.Point(0, 0))
+        System.Windows.Forms.Cursor.Position = New Drawing.Point(0, 0)
         ProTrader.Main.Main.mainForm = New PTFormMain()
-        CObj(ProTrader.Main.Main.mainForm).Show()
+        ProTrader.Main.Main.mainForm.Show()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        CObj(ProTrader.Main.Main.mainForm).Close()
-        CObj(ProTrader.Main.Main.mainForm).Dispose()
+        ProTrader.Main.Main.mainForm.Close()
+        ProTrader.Main.Main.mainForm.Dispose()
         ProTrader.Main.Main.mainForm = Nothing
     End Sub
 
@@ -119,9 +118,9 @@ Public Class MarketWindowsTests
     ''' </summary>
     <Fact>
     Public Sub OptionQuantRowsParseFromTheReport()
-        Dim pairs As Xml.XmlNodeList = CType(GetType(PTFormOptionQuant).GetMethod("GetQuantXML").Invoke(Nothing, Nothing), Xml.XmlDocument).SelectNodes("//FXpair")
+        Dim pairs As Xml.XmlNodeList = PTFormOptionQuant.GetQuantXML().SelectNodes("//FXpair")
         Assert.NotEqual(0, pairs.Count)
-        CObj(ProTrader.Main.Main.mainForm).OpenPTFormInWorkspace(CObj(New PTFormOptionQuant(False, True)), GetType(PTWorkspaceWinOptionQuant))
+        ProTrader.Main.Main.mainForm.OpenPTFormInWorkspace(New PTFormOptionQuant(False, True), GetType(PTWorkspaceWinOptionQuant))
         Dim view As Object = Member(OpenedWindow(Of PTWorkspaceWinOptionQuant)(), "PTOptionQuantGridView")
         PumpUntil(Function() view.DataRowCount = pairs.Count, 20)
         Assert.Equal(pairs.Count, CInt(view.DataRowCount))
@@ -172,17 +171,37 @@ Public Class MarketWindowsTests
         Assert.Equal(days.Skip(days.Count - withLive.Count + 1), withLive.Take(withLive.Count - 1))
     End Sub
 
+    ''' <summary>
+    ''' 20.7. After each live price the chart merges its live copy into its bars; a bar opened while the chart holds fewer
+    ''' bars than it asked for (a tick chart, a short history) comes after the updated last bar and doesn't replace it.
+    ''' </summary>
+    <Fact>
+    Public Sub ALiveBarOpenedBeforeTheChartIsFullFollowsTheLastBar()
+        Dim chart As Object = New ProTrader.Controls.PTChartFX()
+        Dim bars As Object = chart.DataSource
+        Dim day As New Date(2026, 1, 5)
+        ' Two history bars as AddData adds them, then what UpdatePrice does: the last bar's close moves, a new bar opens.
+        bars.Rows.Add(day, 1.1, 1.2, 1.0, 1.15, Date.MinValue)
+        bars.Rows.Add(day.AddDays(1), 1.15, 1.2, 1.1, 1.16, Date.MinValue)
+        Dim live As Object = chart.UpdatesDT
+        live.Rows(1).Item("Close") = 1.18
+        live.Rows.Add(day.AddDays(2), 1.18, 1.18, 1.18, 1.18, day.AddDays(2))
+        chart.SyncUpdateswithChartData()
+        Assert.Equal({day, day.AddDays(1), day.AddDays(2)}, BarDates(bars))
+        Assert.Equal(1.18, CDbl(bars.Rows(1).Item("Close")))
+    End Sub
+
     Private Shared Sub PumpUntil(done As Func(Of Boolean), seconds As Integer)
         Dim deadline As Date = Date.UtcNow.AddSeconds(seconds)
         Do Until done() OrElse Date.UtcNow > deadline
-            WinFormsApplication.GetMethod("DoEvents", Type.EmptyTypes).Invoke(Nothing, Nothing)
+            System.Windows.Forms.Application.DoEvents()
             Threading.Thread.Sleep(20)
         Loop
     End Sub
 
     ''' <summary>The window of this kind that PTFormMain's workspace group registered last.</summary>
     Private Shared Function OpenedWindow(Of T As PTWorkspaceWindow)() As Object
-        Return CObj(ProTrader.Main.Main.workspace.mainGroup.Items.OfType(Of T)().Last()).Form
+        Return ProTrader.Main.Main.workspace.mainGroup.Items.OfType(Of T)().Last().Form
     End Function
 
     Private Shared Function Member(owner As Object, name As String) As Object
@@ -191,8 +210,14 @@ Public Class MarketWindowsTests
         Return If(p IsNot Nothing, p.GetValue(owner), t.GetField(name, Members).GetValue(owner))
     End Function
 
+    ''' <summary>The chart merges live bars on the price update's pool thread; a read it overlaps is read again.</summary>
     Private Shared Function BarDates(bars As Object) As List(Of Date)
-        Return CType(bars.Rows, IEnumerable).Cast(Of Object)().Select(Function(r) CDate(r.Item("Date"))).ToList()
+        Do
+            Try
+                Return CType(bars.Rows, IEnumerable).Cast(Of Object)().Select(Function(r) CDate(r.Item("Date"))).ToList()
+            Catch ex As InvalidOperationException
+            End Try
+        Loop
     End Function
 
     Private Shared Function EurUsd() As ICompanyPrices
