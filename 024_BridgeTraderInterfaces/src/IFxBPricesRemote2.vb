@@ -2,8 +2,8 @@ Namespace FxBPricesInterfaces
     Public Interface IFxBPricesRemote2
         ReadOnly Property CompanyPrices(ByVal Symbol As String) As ICompanyPrices
         Function GetOptionQuote(ByVal symbol As String, ByVal tenor As String, ByVal optionType As fxbOptionType, ByVal strike As Double) As IOptionQuote
-        Function GetOptionQuote(ByVal symbol As String, ByVal expiry As Date, ByVal optionType As fxbOptionType, ByVal strike As Double, Optional ByVal strategy As BridgeTraderInterfaces.OptionStrategies = BridgeTraderInterfaces.OptionStrategies.Vanilla, Optional ByVal barrier As Double = 0) As IOptionQuote
-        Function GetHistoryOptionQuote(ByVal symbol As String, ByVal expiry As Date, ByVal optionType As fxbOptionType, ByVal strike As Double, ByVal dateHistory As Date, ByVal strategy As BridgeTraderInterfaces.OptionStrategies, ByVal barrier As Double) As IOptionQuote
+        Function GetOptionQuote(ByVal symbol As String, ByVal expiry As Date, ByVal optionType As fxbOptionType, ByVal strike As Double, Optional ByVal strategy As BridgeTraderInterfaces.OptionStrategies = BridgeTraderInterfaces.OptionStrategies.Vanilla, Optional ByVal barrier As Double? = Nothing) As IOptionQuote
+        Function GetHistoryOptionQuote(ByVal symbol As String, ByVal expiry As Date, ByVal optionType As fxbOptionType, ByVal strike As Double, ByVal dateHistory As Date, ByVal strategy As BridgeTraderInterfaces.OptionStrategies, ByVal barrier As Double?) As IOptionQuote
         Function GetHistoryOptionQuoteRange(ByVal symbol As String, ByVal expiry As Date, ByVal optionType As fxbOptionType, ByVal dateHistory As Date) As IOptionQuoteRange
         Function GetHistoryPrices(ByVal symbol As String, ByVal dateRequested As Date) As ICompanyPrices
         Function getTimeSeries(ByVal symbol As String, ByVal period As TimePeriods, ByVal bars As Integer) As ICompanyPricesCollection

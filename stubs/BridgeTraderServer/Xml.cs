@@ -162,7 +162,7 @@ namespace BridgeTraderServer
         /// Report optionquantfx as PTFormOptionQuant reads it: a document whose text is the FXpairs document, one FXpair per currency pair, computed from the market:
         /// the trend is where the mid sits in the range of the recorded ticks (buy above 60, sell below 40, "!" beyond 80/20), risk one day's move at the 1M volatility and target twice that,
         /// historical volatility the recorded ticks' annualised, the volatility indicator the 1M implied against it (rich above 60, cheap below 40), and the option a 1M at-the-money
-        /// call or put that follows the trend, bought when cheap and sold when rich (wait when neither). Pips are price units, nets one contract in the base currency, dates OLE days.
+        /// call or put that follows the trend, long when cheap and short when rich (wait when neither). Pips are price units, nets one contract in the base currency, dates OLE days.
         /// </summary>
         public static string OptionQuant(Market m)
         {
@@ -193,7 +193,7 @@ namespace BridgeTraderServer
                     return new XElement("FXpair", new XElement("Symbol", s.LongName), new XElement("Last", N(Round(s.Mid))), new XElement("SpotTrade", spot), new XElement("TrendIndicator", trend),
                         new XElement("SpotRiskPips", N(risk)), new XElement("SpotRiskCurrency", N(-Net(risk))), new XElement("SpotTargetPips", N(2 * risk)), new XElement("SpotTargetCurrency", N(Net(2 * risk))),
                         new XElement("Option1Expiration", expiry.ToString("yyyyMMdd", CultureInfo.InvariantCulture)), new XElement("AtMImpliedVolatility", N(iv)), new XElement("HistoricalVolatility", N(Math.Round(hv, 4))),
-                        new XElement("VolatilityIndicator", vi), new XElement("VItext", viText), new XElement("OptionTrade", trade ? (sell ? "sell " : "buy ") + (put ? "put" : "call") : "wait"),
+                        new XElement("VolatilityIndicator", vi), new XElement("VItext", viText), new XElement("OptionTrade", trade ? (sell ? "short " : "long ") + (put ? "put" : "call") : "wait"),
                         trade ? new XElement("Option1PC", put ? "put" : "call") : null, trade ? new XElement("Option1BS", sell ? "sell" : "buy") : null, trade ? new XElement("Option1Strike", N(strike)) : null,
                         new XElement("OptionEntryPips", N(premium)), new XElement("OptionEntryNet", N(sell ? Net(premium) : -Net(premium))),
                         new XElement("OptionRiskPips", N(sell ? 2 * premium : premium)), new XElement("OptionRiskCurrency", N(-Net(sell ? 2 * premium : premium))),

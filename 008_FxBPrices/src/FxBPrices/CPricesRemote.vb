@@ -216,12 +216,12 @@ Namespace FxBPrices
             Return q
         End Function
 
-        Public Function GetOptionQuote(ByVal symbol As String, ByVal expiry As Date, ByVal optionType As fxbOptionType, ByVal strike As Double, Optional ByVal strategy As OptionStrategies = OptionStrategies.Vanilla, Optional ByVal barrier As Double = 0) As IOptionQuote Implements IFxBPricesRemote2.GetOptionQuote
-            Return Quote(CompanyPrices(symbol), Nothing, expiry, optionType, strike, strategy, barrier)
+        Public Function GetOptionQuote(ByVal symbol As String, ByVal expiry As Date, ByVal optionType As fxbOptionType, ByVal strike As Double, Optional ByVal strategy As OptionStrategies = OptionStrategies.Vanilla, Optional ByVal barrier As Double? = Nothing) As IOptionQuote Implements IFxBPricesRemote2.GetOptionQuote
+            Return Quote(CompanyPrices(symbol), Nothing, expiry, optionType, strike, strategy, barrier.GetValueOrDefault())
         End Function
 
-        Public Function GetHistoryOptionQuote(ByVal symbol As String, ByVal expiry As Date, ByVal optionType As fxbOptionType, ByVal strike As Double, ByVal dateHistory As Date, ByVal strategy As OptionStrategies, ByVal barrier As Double) As IOptionQuote Implements IFxBPricesRemote2.GetHistoryOptionQuote
-            Return Quote(GetHistoryPrices(symbol, dateHistory), dateHistory, expiry, optionType, strike, strategy, barrier)
+        Public Function GetHistoryOptionQuote(ByVal symbol As String, ByVal expiry As Date, ByVal optionType As fxbOptionType, ByVal strike As Double, ByVal dateHistory As Date, ByVal strategy As OptionStrategies, ByVal barrier As Double?) As IOptionQuote Implements IFxBPricesRemote2.GetHistoryOptionQuote
+            Return Quote(GetHistoryPrices(symbol, dateHistory), dateHistory, expiry, optionType, strike, strategy, barrier.GetValueOrDefault())
         End Function
 
         ''' <summary>A quote for an account (its own configuration and spreads), at a past time when one is given.</summary>

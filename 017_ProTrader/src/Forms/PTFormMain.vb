@@ -346,7 +346,7 @@ Public Class PTFormMain
         AddToolItem("menu.tools.model", PTFormFXTools.FXToolTypes.PricingModel)
         AddToolItem("menu.tools.risk.manager", PTFormFXTools.FXToolTypes.RiskManager)
         AddToolItem("menu.tools.strategy.optimizer.beta", PTFormFXTools.FXToolTypes.StrategyOptimizer)
-        AddItem(ToolsToolStrip, "title.optionquantfx.trade.recommendations.updated", Sub() OpenWindow(New PTFormOptionQuant(False, True), GetType(PTWorkspaceWinOptionQuant))).Visible = app.ShowOptionQuant
+        AddItem(ToolsToolStrip, "menu.optionquantfx", Sub() OpenWindow(New PTFormOptionQuant(False, True), GetType(PTWorkspaceWinOptionQuant))).Visible = app.ShowOptionQuant
         AddItem(ToolsToolStrip, "title.chat", AddressOf Chat_Click).Visible = PTFormTraderChat.IsChatServerAvailable
 
         AddItem(OrdersToolStrip, "menu.order", AddressOf Order_Click).Visible = user.AllowCashTrading OrElse user.AllowOptionTrading

@@ -54,10 +54,10 @@ Friend Class FxBPricesTestRemote
     Public Function GetOptionQuote(symbol As String, tenor As String, optionType As fxbOptionType, strike As Double) As IOptionQuote Implements IFxBPricesRemote2.GetOptionQuote
         Throw New NotSupportedException()
     End Function
-    Public Function GetOptionQuote(symbol As String, expiry As Date, optionType As fxbOptionType, strike As Double, Optional strategy As OptionStrategies = OptionStrategies.Vanilla, Optional barrier As Double = 0) As IOptionQuote Implements IFxBPricesRemote2.GetOptionQuote
+    Public Function GetOptionQuote(symbol As String, expiry As Date, optionType As fxbOptionType, strike As Double, Optional strategy As OptionStrategies = OptionStrategies.Vanilla, Optional barrier As Double? = Nothing) As IOptionQuote Implements IFxBPricesRemote2.GetOptionQuote
         Throw New NotSupportedException()
     End Function
-    Public Function GetHistoryOptionQuote(symbol As String, expiry As Date, optionType As fxbOptionType, strike As Double, dateHistory As Date, strategy As OptionStrategies, barrier As Double) As IOptionQuote Implements IFxBPricesRemote2.GetHistoryOptionQuote
+    Public Function GetHistoryOptionQuote(symbol As String, expiry As Date, optionType As fxbOptionType, strike As Double, dateHistory As Date, strategy As OptionStrategies, barrier As Double?) As IOptionQuote Implements IFxBPricesRemote2.GetHistoryOptionQuote
         Throw New NotSupportedException()
     End Function
     Public Function GetHistoryOptionQuoteRange(symbol As String, expiry As Date, optionType As fxbOptionType, dateHistory As Date) As IOptionQuoteRange Implements IFxBPricesRemote2.GetHistoryOptionQuoteRange
