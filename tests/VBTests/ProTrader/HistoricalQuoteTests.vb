@@ -1,47 +1,28 @@
-Imports System.Reflection
-Imports System.Windows.Forms
 Imports FxBPricesInterfaces
 Imports Models.Application
 Imports ProTrader.Forms
-Imports ProTrader.workspace
 Imports Xunit
 
 ''' <summary>
-''' The historical quote windows (jobs 4 and 6) against the server stand-in, opened as PTFormMain's History strip opens
-''' them (PTFormMain docks them in its workspace; here each is shown on its own), with Main's strings, configuration and
-''' workspace as Main.Main sets them; the workspace is left unconstructed (its constructor pushes styles into WPF views).
+''' A program signed in of its own for the past prices: the option rows PricesDataProvider keeps for them would be served
+''' to the live option windows of the shared fixture (and theirs to it).
 ''' </summary>
-<Collection("ProTrader signed in")>
+<CollectionDefinition("ProTrader signed in for history")>
+Public Class SignedInForHistoryCollection
+    Implements ICollectionFixture(Of SignedInProTrader)
+End Class
+
+''' <summary>
+''' The historical quote windows (jobs 4 and 6) against the server stand-in, opened as PTFormMain's History strip opens
+''' them (PTFormMain docks them in its workspace; here each is shown on its own).
+''' </summary>
+<Collection("ProTrader signed in for history")>
 Public Class HistoricalQuoteTests
     Private ReadOnly mApp As SignedInProTrader
 
     Public Sub New(app As SignedInProTrader)
         mApp = app
-        ProTrader.Main.Main.config = New ProTrader.config.PTConfiguration
-        ProTrader.Main.Main.currentCulture = Globalization.CultureInfo.InvariantCulture
-        ProTrader.Main.Main.Strings = New CybeBex.Strings.PTStrings(ProTrader.Main.Main.config.parameters.language)
-        ApplicationModel.ResourceStrings = ProTrader.Main.Main.Strings
-        Dim content As New PTWorkspace.PersistentWorkspace With {.version = 2, .revision = 1, .mainGroup = New PTWorkspaceWindowGroup,
-            .styles = New PTWorkspaceStyles, .preferencesForm = New PTWorkspaceWindow, .priceAlert = New PTWorkspacePriceAlerts, .workspaceDockLayout = New PTWorkspaceDockLayout}
-        For Each section As FieldInfo In GetType(PTWorkspaceStyles).GetFields().Where(Function(f) GetType(IPTStyle).IsAssignableFrom(f.FieldType))
-            If section.GetValue(content.styles) Is Nothing Then section.SetValue(content.styles, Activator.CreateInstance(section.FieldType))
-            CType(section.GetValue(content.styles), IPTStyle).Reset()
-        Next
-        Dim ws As PTWorkspace = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(PTWorkspace)), PTWorkspace)
-        GetType(PTWorkspace).GetField("mPersistentWorkSpace", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(ws, content)
-        ProTrader.Main.Main.workspace = ws
-        ' The first priced date, as PTApplication's constructor sets it (the pickers start there).
-        mApp.SetField("m_dtCOD", New DateTime(2001, 8, 29, 16, 10, 0))
     End Sub
-
-    Private Shared Function WaitPumping(condition As Func(Of Boolean)) As Boolean
-        Dim deadline As Date = Date.UtcNow.AddSeconds(30)
-        Do Until condition() OrElse Date.UtcNow > deadline
-            Application.DoEvents()
-            Threading.Thread.Sleep(50)
-        Loop
-        Return condition()
-    End Function
 
     Private Shared Function ToTheSecond(d As Date) As Date
         Return New Date(d.Ticks - d.Ticks Mod TimeSpan.TicksPerSecond)
@@ -90,10 +71,7 @@ Public Class HistoricalQuoteTests
         Dim past As Date = ToTheSecond(mApp.App.GetServerTime().AddDays(-30))
         Dim prices As ICompanyPrices = mApp.App.GetHistoricPrice("EURUSD", past)
         Dim tenor As IPricesSettings = prices.ConfiguredTenors().Cast(Of IPricesSettings)().First()
-        Dim week As Date = past.Date.AddDays(7)
-        Do While week.DayOfWeek = DayOfWeek.Saturday OrElse week.DayOfWeek = DayOfWeek.Sunday
-            week = week.AddDays(1)
-        Loop
+        Dim week As Date = Weekday(past.Date.AddDays(7))
         Assert.Equal("1W", tenor.Tenor)
         Assert.Equal(week, tenor.ExpirationDate.Date)
 

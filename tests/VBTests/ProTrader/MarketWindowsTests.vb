@@ -7,10 +7,9 @@ Imports ProTrader.workspace
 Imports Xunit
 
 ''' <summary>
-''' Option quotes, option map, OptionQuant and charts on the signed-in fixture. The main window is made and shown as
-''' Main.Main shows it after the login: configuration, strings, the workspace (left unconstructed and given its content:
-''' its constructor pushes styles into WPF), the user and the application's own lists that the windows read. The test
-''' thread is the windows' UI thread; their Invoke calls and the history worker's completion run while it pumps.
+''' Option quotes, option map, OptionQuant and charts on the signed-in fixture, the main window shown as Main.Main shows
+''' it after the login (MainWindow.Open). The test thread is the windows' UI thread; their Invoke calls and the history
+''' worker's completion run while it pumps.
 ''' Members the windows keep to themselves (Friend, Protected) are read by reflection or late-bound.
 ''' </summary>
 <Collection("ProTrader signed in")>
@@ -22,43 +21,14 @@ Public Class MarketWindowsTests
 
     Public Sub New(app As SignedInProTrader)
         mApp = app
-        ProTrader.Main.Main.config = New ProTrader.config.PTConfiguration()
-        ' Installed beside ProTrader.exe (under the test runner, Application.StartupPath is the runner's folder).
-        ProTrader.Main.Main.config.installedFilesFolder = IO.Path.GetDirectoryName(GetType(PTApplication).Assembly.Location) & IO.Path.DirectorySeparatorChar
-        ProTrader.Main.Main.Strings = New CybeBex.Strings.PTStrings("en")
-        ' Not given to ApplicationModel.ResourceStrings, as SetLanguage gives them: PTMsgBox's boxes are modal and nobody
-        ' answers them here; without strings it stops before showing one. (The main window's load makes the chat window,
-        ' whose login finds no chat server in these tests.)
-        ApplicationModel.ResourceStrings = Nothing
-        ProTrader.Main.Main.currentCulture = Globalization.CultureInfo.InvariantCulture
-        Dim ws As PTWorkspace = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(PTWorkspace)), PTWorkspace)
-        Dim content As New PTWorkspace.PersistentWorkspace With {.version = 2, .revision = 1, .mainGroup = New PTWorkspaceWindowGroup,
-            .styles = New PTWorkspaceStyles, .preferencesForm = New PTWorkspaceWindow, .priceAlert = New PTWorkspacePriceAlerts,
-            .workspaceDockLayout = New PTWorkspaceDockLayout}
-        For Each section As FieldInfo In GetType(PTWorkspaceStyles).GetFields().Where(Function(f) GetType(IPTStyle).IsAssignableFrom(f.FieldType))
-            If section.GetValue(content.styles) Is Nothing Then section.SetValue(content.styles, Activator.CreateInstance(section.FieldType))
-            CType(section.GetValue(content.styles), IPTStyle).Reset()
-        Next
-        GetType(PTWorkspace).GetField("mPersistentWorkSpace", Members).SetValue(ws, content)
-        ProTrader.Main.Main.workspace = ws
-        PTUser.currentUser.SetFrom(mApp.App.bridgeTrader, False)
-        ' PTApplication's field initializers that these windows read.
-        mApp.SetField("m_show_tools", New Dictionary(Of PTFormFXTools.FXToolTypes, Boolean))
-        mApp.SetField("m_hashSubscribeTimes", New Hashtable)
-        mApp.App.priceAlertMger = New PTPriceAlertManager(mApp.App)
-        ' As Login takes the session's remoting client (a WithEvents field, so its property).
-        GetType(PTApplication).GetProperty("m_BTRemotingClient", Members).SetValue(mApp.App, mApp.App.bridgeTrader.RemotingClient)
         ApplicationModel.FxbRemoteCurrent.Subscribe("EURUSD")
         ' The pointer rests off the windows: over a chart it holds back the chart's redraw (mouseOverChartPanel).
         System.Windows.Forms.Cursor.Position = New Drawing.Point(0, 0)
-        ProTrader.Main.Main.mainForm = New PTFormMain()
-        ProTrader.Main.Main.mainForm.Show()
+        Open()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        ProTrader.Main.Main.mainForm.Close()
-        ProTrader.Main.Main.mainForm.Dispose()
-        ProTrader.Main.Main.mainForm = Nothing
+        CloseMain()
     End Sub
 
     ''' <summary>
@@ -92,7 +62,7 @@ Public Class MarketWindowsTests
     Public Sub TheOptionMapPricesEachExpiryAcrossItsDeltas()
         Dim product As String = ApplicationModel.SymbolsCompany.Item(1).Symbol
         ApplicationModel.FxbRemoteCurrent.Subscribe(product)
-        PumpUntil(Function() ApplicationModel.FxbRemoteCurrent.CompanyPrices(product) IsNot Nothing, 20)
+        WaitFor(Function() ApplicationModel.FxbRemoteCurrent.CompanyPrices(product) IsNot Nothing, 20)
         Dim cp As ICompanyPrices = mApp.App.GetCurrentPrice(ApplicationModel.SymbolShortName(product))
         Dim tenors As List(Of IPricesSettings) = cp.ConfiguredTenors().Cast(Of IPricesSettings)().ToList()
         Assert.NotEmpty(tenors)
@@ -126,7 +96,7 @@ Public Class MarketWindowsTests
         Assert.NotEqual(0, pairs.Count)
         ProTrader.Main.Main.mainForm.OpenPTFormInWorkspace(New PTFormOptionQuant(False, True), GetType(PTWorkspaceWinOptionQuant))
         Dim view As Object = Member(OpenedWindow(Of PTWorkspaceWinOptionQuant)(), "PTOptionQuantGridView")
-        PumpUntil(Function() view.DataRowCount = pairs.Count, 20)
+        WaitFor(Function() view.DataRowCount = pairs.Count, 20)
         Assert.Equal(pairs.Count, CInt(view.DataRowCount))
         For i As Integer = 0 To pairs.Count - 1
             Dim pair As Xml.XmlNode = pairs(i), row As Object = view.GetDataRow(i)
@@ -152,21 +122,17 @@ Public Class MarketWindowsTests
         EurUsd()
         ProTrader.Utilities.PTChartManager.LaunchChart("EURUSD", "menu.show.chart.daily.titlecase")
         Dim chart As Object = OpenedWindow(Of PTWorkspaceWinChartFX)()
-        PumpUntil(Function() Not CBool(Member(chart, "mNoHistoryData")), 30)
+        WaitFor(Function() Not CBool(Member(chart, "mNoHistoryData")), 30)
         Dim bars As Object = Member(chart, "ChartFXChart").DataSource
         Dim days As List(Of Date) = BarDates(bars)
         Assert.True(days.Count > 1, days.Count & " bar(s)")
         Assert.Equal(days.Select(Function(d) d.Date).Distinct().OrderBy(Function(d) d), days.Select(Function(d) d.Date))
 
-        Dim remote As IFxBPricesRemote2 = ApplicationModel.FxbRemoteCurrent
-        Dim wasProcessing As Boolean = mApp.App.running
-        mApp.SetField("mProcessing", True)
-        AddHandler remote.ReceivedUpdate, AddressOf mApp.App.OnReceivedUpdate
+        mApp.StartPrices()
         Try
-            PumpUntil(Function() BarDates(bars).Last() > days.Last(), 20)
+            WaitFor(Function() BarDates(bars).Last() > days.Last(), 20)
         Finally
-            RemoveHandler remote.ReceivedUpdate, AddressOf mApp.App.OnReceivedUpdate
-            mApp.SetField("mProcessing", wasProcessing)
+            mApp.StopPrices()
         End Try
         Dim withLive As List(Of Date) = BarDates(bars)
         Assert.True(withLive.Last() > days.Last())
@@ -194,14 +160,6 @@ Public Class MarketWindowsTests
         Assert.Equal(1.18, CDbl(bars.Rows(1).Item("Close")))
     End Sub
 
-    Private Shared Sub PumpUntil(done As Func(Of Boolean), seconds As Integer)
-        Dim deadline As Date = Date.UtcNow.AddSeconds(seconds)
-        Do Until done() OrElse Date.UtcNow > deadline
-            System.Windows.Forms.Application.DoEvents()
-            Threading.Thread.Sleep(20)
-        Loop
-    End Sub
-
     ''' <summary>The window of this kind that PTFormMain's workspace group registered last.</summary>
     Private Shared Function OpenedWindow(Of T As PTWorkspaceWindow)() As Object
         Return ProTrader.Main.Main.workspace.mainGroup.Items.OfType(Of T)().Last().Form
@@ -218,17 +176,17 @@ Public Class MarketWindowsTests
         Do
             Try
                 Return CType(bars.Rows, IEnumerable).Cast(Of Object)().Select(Function(r) CDate(r.Item("Date"))).ToList()
-            Catch ex As InvalidOperationException
+            Catch ex As Exception When TypeOf ex Is InvalidOperationException OrElse TypeOf ex Is System.Data.RowNotInTableException
             End Try
         Loop
     End Function
 
     Private Shared Function EurUsd() As ICompanyPrices
         Dim cp As ICompanyPrices = Nothing
-        PumpUntil(Function()
-                      cp = ApplicationModel.FxbRemoteCurrent.CompanyPrices("EURUSD")
-                      Return cp IsNot Nothing
-                  End Function, 20)
+        WaitFor(Function()
+                    cp = ApplicationModel.FxbRemoteCurrent.CompanyPrices("EURUSD")
+                    Return cp IsNot Nothing
+                End Function, 20)
         Return cp
     End Function
 End Class

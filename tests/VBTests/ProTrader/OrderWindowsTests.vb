@@ -1,12 +1,10 @@
 Imports System.Reflection
 Imports System.Threading
-Imports System.Windows.Forms
 Imports BridgeTraderInterfaces
 Imports Models.Application
 Imports ProTrader.Base
 Imports ProTrader.Controls
 Imports ProTrader.Forms
-Imports ProTrader.workspace
 Imports Xunit
 
 ''' <summary>
@@ -14,76 +12,35 @@ Imports Xunit
 ''' PTFormClosedCancelledPositions can't be made under Mono (their account selector and combos hold Models.PTListItem,
 ''' whose WPF TextAlignment property Mono can't load), nor can the WPF ticket; the tests make the calls those windows make.
 ''' </summary>
-Public MustInherit Class OrderWindows
-    ''' <summary>Runs one of PTOrder's calls as the order windows make it (async) and returns the status it raises.</summary>
-    Protected Shared Function Placed(app As PTApplication, send As Action(Of PTOrder)) As PTOrder.BTLPlaceOrderStatusEventArgs
-        Dim status As PTOrder.BTLPlaceOrderStatusEventArgs = Nothing
-        Using done As New ManualResetEvent(False), order As New PTOrder(app)
-            AddHandler order.BTLPlaceOrderStatus, Sub(s, e)
-                                                      status = e
-                                                      done.Set()
-                                                  End Sub
-            send(order)
-            Assert.True(done.WaitOne(30000), "no order status")
-        End Using
-        Assert.True(String.IsNullOrEmpty(status.ExceptionMessage), status.ExceptionMessage)
-        Return status
-    End Function
-
-    ''' <summary>The account reloaded, as a window holds it after its Update.</summary>
-    Protected Shared Function Reloaded(app As PTApplication, accountNumber As String) As IBTAccount
-        Dim account As IBTAccount = app.bridgeTrader.Accounts.GetAccount(accountNumber)
-        Using done As New ManualResetEvent(False)
-            Dim handler As AccountUpdateHandler = Sub(e) done.Set()
-            AddHandler account.AccountUpdate, handler
-            account.Reload()
-            Assert.True(done.WaitOne(20000), "no account update")
-            RemoveHandler account.AccountUpdate, handler
-        End Using
-        Return account
-    End Function
-
-    ''' <summary>A market spot order as PTFormOrder.ProcessOrderForm sends it for one account; its transaction number.</summary>
-    Protected Shared Function SpotPosition(app As PTApplication, qty As Long) As Long
-        Dim status = Placed(app, Sub(o) o.OpenOrder(BridgeTraderBuyIndicator.Buy, BridgeTraderOrderType.Market, CType(0, BridgeTraderTimeInForce), "EURUSD", 0, qty,
-                                                    CLng(app.bridgeTrader.UserID), 0, BridgeTraderOptionType.Call, DateSerial(1990, 1, 1), -1, -1, Nothing,
-                                                    BridgeTraderTimeInForce.GoodForSession, 0, BridgeTraderTimeInForce.GoodForSession, 0,
-                                                    New PTOrder.extraDataParams(PTOrder.orderMethods.winform_ticket), FxBPricesInterfaces.HedgeType.NOT_USED, True))
-        Assert.True(status.Orders(0).ExecutionResult.Success)
-        Return CLng(status.Orders(0).ExecutionResult.TransactionNumber)
-    End Function
-
-    ''' <summary>Calls a window's private member, for a window Mono can't construct.</summary>
-    Protected Shared Function Run(target As Object, name As String, ParamArray args As Object()) As Object
-        Dim type As Type = If(TryCast(target, Type), target.GetType())
-        Return type.GetMethod(name, BindingFlags.Instance Or BindingFlags.Static Or BindingFlags.NonPublic).Invoke(If(TypeOf target Is Type, Nothing, target), args)
-    End Function
-
-    ''' <summary>What a PTForm reads from Main at construction: strings and an empty workspace (PTWorkspace's constructor pushes WPF styles).</summary>
-    Protected Shared Sub FormsReady()
-        If ProTrader.Main.Main.workspace IsNot Nothing Then Return
-        ProTrader.Main.Main.config = New ProTrader.config.PTConfiguration
-        ProTrader.Main.Main.currentCulture = New Globalization.CultureInfo(ProTrader.Main.Main.config.parameters.language, False)
-        ProTrader.Main.Main.Strings = New CybeBex.Strings.PTStrings(ProTrader.Main.Main.config.parameters.language)
-        Dim content As New PTWorkspace.PersistentWorkspace With {.mainGroup = New PTWorkspaceWindowGroup, .styles = New PTWorkspaceStyles}
-        For Each section As FieldInfo In GetType(PTWorkspaceStyles).GetFields().Where(Function(f) GetType(IPTStyle).IsAssignableFrom(f.FieldType))
-            section.SetValue(content.styles, Activator.CreateInstance(section.FieldType))
-            CType(section.GetValue(content.styles), IPTStyle).Reset()
-        Next
-        Dim ws As PTWorkspace = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(PTWorkspace)), PTWorkspace)
-        GetType(PTWorkspace).GetField("mPersistentWorkSpace", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(ws, content)
-        ProTrader.Main.Main.workspace = ws
-    End Sub
-End Class
-
 <Collection("ProTrader signed in")>
 Public Class OrderWindowsTests
-    Inherits OrderWindows
     Private ReadOnly mApp As SignedInProTrader
 
     Public Sub New(app As SignedInProTrader)
         mApp = app
     End Sub
+
+    ''' <summary>A spot order as PTFormOrder.ProcessOrderForm sends it for the user's account; its result, a success.</summary>
+    Private Function Sent(type As BridgeTraderOrderType, timeInForce As BridgeTraderTimeInForce, price As Double, qty As Long) As IOrderResult
+        Dim status = Placed(mApp.App, Sub(o) o.OpenOrder(BridgeTraderBuyIndicator.Buy, type, timeInForce, "EURUSD", price, qty,
+                                                         CLng(mApp.App.bridgeTrader.UserID), 0, BridgeTraderOptionType.Call, DateSerial(1990, 1, 1), -1, -1, Nothing,
+                                                         BridgeTraderTimeInForce.GoodForSession, 0, BridgeTraderTimeInForce.GoodForSession, 0,
+                                                         New PTOrder.extraDataParams(PTOrder.orderMethods.winform_ticket), FxBPricesInterfaces.HedgeType.NOT_USED, True))
+        Dim result As IOrderResult = status.Orders(0).ExecutionResult
+        Assert.True(result.Success, result.ExceptionMessage)
+        Return result
+    End Function
+
+    ''' <summary>A market spot order sent so; its transaction number.</summary>
+    Private Function SpotPosition(qty As Long) As Long
+        Return CLng(Sent(BridgeTraderOrderType.Market, CType(0, BridgeTraderTimeInForce), 0, qty).TransactionNumber)
+    End Function
+
+    ''' <summary>Calls a window's private member, for a window Mono can't construct.</summary>
+    Private Shared Function Run(target As Object, name As String, ParamArray args As Object()) As Object
+        Dim type As Type = If(TryCast(target, Type), target.GetType())
+        Return type.GetMethod(name, BindingFlags.Instance Or BindingFlags.Static Or BindingFlags.NonPublic).Invoke(If(TypeOf target Is Type, Nothing, target), args)
+    End Function
 
     ''' <summary>
     ''' Job 10: the types PTFormOrder.FillOrderTypeCombo and FillExtCombos offer from PRODUCT_SETTINGS/ALLOW_POSITION_TYPES,
@@ -99,12 +56,7 @@ Public Class OrderWindowsTests
         Assert.Contains(CStr(CInt(BridgeTraderPositionExt.Buystop)), allowed)
 
         Dim ask As Double = ApplicationModel.FxbRemoteCurrent.CompanyPrices("EURUSD").Prices.PriceData(FxBPricesInterfaces.PriceValueTypes.Ask)
-        Dim status = Placed(mApp.App, Sub(o) o.OpenOrder(BridgeTraderBuyIndicator.Buy, BridgeTraderOrderType.Stop, BridgeTraderTimeInForce.GoodUntilCancel, "EURUSD", Math.Round(ask + 0.01, 5), 4,
-                                                         CLng(bt.UserID), 0, BridgeTraderOptionType.Call, DateSerial(1990, 1, 1), -1, -1, Nothing,
-                                                         BridgeTraderTimeInForce.GoodForSession, 0, BridgeTraderTimeInForce.GoodForSession, 0,
-                                                         New PTOrder.extraDataParams(PTOrder.orderMethods.winform_ticket), FxBPricesInterfaces.HedgeType.NOT_USED, True))
-        Dim result As IOrderResult = status.Orders(0).ExecutionResult
-        Assert.True(result.Success, result.ExceptionMessage)
+        Dim result As IOrderResult = Sent(BridgeTraderOrderType.Stop, BridgeTraderTimeInForce.GoodUntilCancel, Math.Round(ask + 0.01, 5), 4)
         Dim pending As IBTOpenPosition = Reloaded(mApp.App, bt.UserID).OpenPosition(CLng(result.TransactionNumber))
         Assert.True(pending.isPending)
         Assert.Equal(BridgeTraderOrderType.Stop, pending.OrderType())
@@ -163,8 +115,7 @@ Public Class OrderWindowsTests
     ''' </summary>
     <Fact>
     Public Sub APositionClosesFromTheOpenPositionsWindow()
-        FormsReady()
-        Dim txn As Long = SpotPosition(mApp.App, 3)
+        Dim txn As Long = SpotPosition(3)
         Dim positions As ArrayList = Reloaded(mApp.App, mApp.App.bridgeTrader.UserID).OpenPositions()
         Dim window As Object = Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(PTFormOpenPositions))
         Dim row As PTGridRow = CType(Run(window, "rowData", positions.Cast(Of IBTOpenPosition).Single(Function(p) p.OrderNumber = txn)), PTGridRow)
@@ -184,11 +135,7 @@ Public Class OrderWindowsTests
         orders.Add(CType(Run(GetType(PTFormOpenPositions), "createCloseOrder", pos), IOrder))
         Using result As New PTFormOrderResult(False, False, orders, False, PTOrder.orderMethods.openpos_grid, Nothing)
             result.Show()
-            Dim deadline As Date = Date.UtcNow.AddSeconds(30)
-            Do While result.PTOrderResultGrid.Rows(0).Cells("col.order.number").Value Is Nothing AndAlso Date.UtcNow < deadline
-                Application.DoEvents()
-                Thread.Sleep(50)
-            Loop
+            WaitFor(Function() result.PTOrderResultGrid.Rows(0).Cells("col.order.number").Value IsNot Nothing)
             Assert.NotNull(result.PTOrderResultGrid.Rows(0).Cells("col.price").Value)
         End Using
         Assert.Null(Reloaded(mApp.App, mApp.App.bridgeTrader.UserID).OpenPosition(txn))
@@ -200,7 +147,7 @@ Public Class OrderWindowsTests
     ''' </summary>
     <Fact>
     Public Sub ClosedPositionsAfterADateHoldTheNewerCloses()
-        Dim txn As Long = SpotPosition(mApp.App, 5)
+        Dim txn As Long = SpotPosition(5)
         Dim closed = Placed(mApp.App, Sub(o) o.CloseOrder(txn, "EURUSD", BridgeTraderOrderType.Market, CType(0, BridgeTraderTimeInForce), 0, 5, -1, -1, Nothing,
                                                           New PTOrder.extraDataParams(PTOrder.orderMethods.winform_ticket), True))
         Assert.True(closed.Orders(0).ExecutionResult.Success)
@@ -210,45 +157,5 @@ Public Class OrderWindowsTests
             Where(Function(p) p.OrderNumber <> 0 AndAlso ProTrader.Utilities.Conversion.CompareDates(p.OrderDate, picked) > 0).ToList()
         Dim close As IBTPosition = Assert.Single(rows, Function(p) p.PositionNumber = txn)
         Assert.Equal(5L, close.Quantity)
-    End Sub
-End Class
-
-''' <summary>A dealer signed in to a stand-in of its own: a group order's positions stay out of the shared dealer fixture's accounts.</summary>
-<CollectionDefinition("Group order dealer")>
-Public Class GroupOrderDealerCollection
-    Implements ICollectionFixture(Of SignedInDealer)
-End Class
-
-<Collection("Group order dealer")>
-Public Class GroupOrderWindowTests
-    Inherits OrderWindows
-    Private ReadOnly mApp As SignedInDealer
-
-    Public Sub New(app As SignedInDealer)
-        mApp = app
-    End Sub
-
-    ''' <summary>
-    ''' Job 10: PTFormGroupOrder lists the balances of the account its office number names (one row per account) and
-    ''' sends one order per row with a size, under the dealer's group number (ProcessOrderForm with GetOrderInputs).
-    ''' </summary>
-    <Fact>
-    Public Sub AGroupOrderReachesEachAccountOfTheGroup()
-        Dim app As PTApplication = mApp.App
-        PTUser.currentUser.SetFrom(app.bridgeTrader, False)
-        Dim rows As List(Of String) = Reloaded(app, PTUser.currentUser.officeNumber).Balances().Cast(Of IBTAccountBalanceInfo).Select(Function(b) b.AccountNumber).ToList()
-        Assert.Equal({"1001", "1002", "2001"}, rows.OrderBy(Function(a) a))
-        Dim group As Integer = app.GroupNumber()
-        Assert.True(group > 0)
-
-        Dim inputs As List(Of PTOrder.orderInputs) = rows.Select(Function(a) New PTOrder.orderInputs With {.person_number = CLng(a), .qty = 2, .symbol = "EURUSD"}).ToList()
-        Dim status = Placed(app, Sub(o) o.OpenOrder(BridgeTraderBuyIndicator.Buy, BridgeTraderOrderType.Market, CType(0, BridgeTraderTimeInForce), "EURUSD", 0, 2, 0, 0,
-                                                    BridgeTraderOptionType.Call, DateSerial(1990, 1, 1), -1, group, inputs,
-                                                    BridgeTraderTimeInForce.GoodForSession, 0, BridgeTraderTimeInForce.GoodForSession, 0,
-                                                    New PTOrder.extraDataParams(PTOrder.orderMethods.group_ticket), FxBPricesInterfaces.HedgeType.NOT_USED, True))
-        Assert.IsAssignableFrom(Of IOrdersGroupOpen)(status.Orders)
-        Dim reached = status.Orders.Cast(Of IOrder).Select(Function(o) o.ExecutionResult).ToList()
-        Assert.All(reached, Sub(r) Assert.True(r.Success, r.ExceptionMessage))
-        Assert.Equal(rows.OrderBy(Function(a) a), reached.Select(Function(r) r.PersonNumber.ToString()).OrderBy(Function(a) a))
     End Sub
 End Class

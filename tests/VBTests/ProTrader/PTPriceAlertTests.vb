@@ -38,10 +38,7 @@ Public Class PTPriceAlertTests
                                               reached.Enqueue(e.Alert)
                                           End Sub
         manager.Update(New ArrayList From {buyAbove, notYet, sellBelow})
-        ' The application's price updates, wired as PTApplication.InitializePricesRemote does (its price thread is running).
-        mApp.SetField("mProcessing", True)
-        mApp.SetField("m_hashSubscribeTimes", New Hashtable)
-        AddHandler remote.ReceivedUpdate, AddressOf mApp.App.OnReceivedUpdate
+        mApp.StartPrices()
         Try
             Dim deadline As Date = Date.UtcNow.AddSeconds(20)
             Do While reached.Count < 2 AndAlso Date.UtcNow < deadline
@@ -49,7 +46,7 @@ Public Class PTPriceAlertTests
             Loop
             Threading.Thread.Sleep(1500)
         Finally
-            RemoveHandler remote.ReceivedUpdate, AddressOf mApp.App.OnReceivedUpdate
+            mApp.StopPrices()
             manager.Dispose()
         End Try
         Assert.Equal(New PTPriceAlert() {buyAbove, sellBelow}, reached.OrderBy(Function(a) a.isBuy = False).ToArray())

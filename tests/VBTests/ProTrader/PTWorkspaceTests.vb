@@ -9,33 +9,20 @@ Imports Xunit
 ''' the restore is Load's deserialization, without the WPF push.
 ''' </summary>
 Public Class PTWorkspaceTests
-    Private Shared ReadOnly WorkspaceField As FieldInfo = GetType(PTWorkspace).GetField("mPersistentWorkSpace", BindingFlags.Instance Or BindingFlags.NonPublic)
-
-    Private Shared Function Workspace(content As PTWorkspace.PersistentWorkspace) As PTWorkspace
-        Dim ws As PTWorkspace = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(PTWorkspace)), PTWorkspace)
-        WorkspaceField.SetValue(ws, content)
-        Return ws
-    End Function
-
     <Fact>
     Public Sub EveryKindOfWindowAndTheStylesComeBack()
         ' Every kind the group's XML holds but the WPF price board's (its entry names PTFormCashQuoteNew, a WPF host Mono can't load).
         Dim kinds = GetType(PTWorkspaceWindowGroup).GetField("Items").GetCustomAttributes(Of XmlArrayItemAttribute)().
             Where(Function(k) k.Type IsNot GetType(PTWorkspaceWinCashQuote)).ToList()
-        Dim saved As New PTWorkspace.PersistentWorkspace With {.version = 2, .revision = 1, .mainGroup = New PTWorkspaceWindowGroup,
-            .styles = New PTWorkspaceStyles, .preferencesForm = New PTWorkspaceWindow,
-            .priceAlert = New PTWorkspacePriceAlerts, .workspaceDockLayout = New PTWorkspaceDockLayout}
+        ' Each style section at its defaults, as PTWorkspaceStyles.Reset leaves them before pushing them into the WPF views.
+        Dim ws As PTWorkspace = BlankWorkspace()
+        Dim saved As PTWorkspace.PersistentWorkspace = Workspace(ws)
         For i As Integer = 0 To kinds.Count - 1
             ' As PTWorkspaceWindowGroup.AddForm makes the entry; the values are what SetFrom copies from the window.
             Dim win As PTWorkspaceWindow = CType(Activator.CreateInstance(kinds(i).Type), PTWorkspaceWindow)
             win.id = i : win.name = kinds(i).ElementName : win.text = "Window " & i
             win.top = 10 + i : win.left = 20 + i : win.width = 300 + i : win.height = 200 + i
             saved.mainGroup.Items.Add(win)
-        Next
-        ' Each style section at its defaults, as PTWorkspaceStyles.Reset leaves them before pushing them into the WPF views.
-        For Each section As FieldInfo In GetType(PTWorkspaceStyles).GetFields().Where(Function(f) GetType(IPTStyle).IsAssignableFrom(f.FieldType))
-            If section.GetValue(saved.styles) Is Nothing Then section.SetValue(saved.styles, Activator.CreateInstance(section.FieldType))
-            CType(section.GetValue(saved.styles), IPTStyle).Reset()
         Next
         saved.styles.radTabStrip.backColor.SetFrom(255, 10, 20, 30)
         Dim tabStyle As New PTRadItemStyle
@@ -44,14 +31,13 @@ Public Class PTWorkspaceTests
 
         Dim file As String = IO.Path.GetTempFileName()
         Try
-            Dim ws As PTWorkspace = Workspace(saved)
             ws.changed = True
             ws.Save(file)
             Assert.False(ws.changed)
 
-            Dim restored As PTWorkspace
+            Dim restored As PTWorkspace = BlankWorkspace()
             Using fs As New IO.FileStream(file, IO.FileMode.Open, IO.FileAccess.Read)
-                restored = Workspace(CType(New XmlSerializer(GetType(PTWorkspace.PersistentWorkspace)).Deserialize(fs), PTWorkspace.PersistentWorkspace))
+                Workspace(restored) = CType(New XmlSerializer(GetType(PTWorkspace.PersistentWorkspace)).Deserialize(fs), PTWorkspace.PersistentWorkspace)
             End Using
             Assert.Equal(ws.SaveToString(), restored.SaveToString())
             For i As Integer = 0 To kinds.Count - 1

@@ -3,58 +3,9 @@ Imports System.Windows.Forms
 Imports BridgeTraderInterfaces
 Imports ProTrader.Base
 Imports ProTrader.Forms
-Imports ProTrader.workspace
 Imports Xunit
 
-''' <summary>
-''' The program as Main and PTApplication.Login leave it signed in, over a signed-in fixture; windows are made as PTFormMain's
-''' handlers make them and shown on their own (the main window, shown, restyles the chat window, whose login at the chat
-''' port of the application settings finds no server here and ends in an error box). What Mono can't run is done through
-''' the same calls: PTApplication's constructor gives its fields their first values here; Login's steps after the site
-''' login and the subscriptions CreateBridgeTraderObject makes follow; SetLanguage but for the expiry lists (PTListItem holds
-''' a WPF value); the workspace (its constructor pushes the styles into WPF views) is left unconstructed and given an empty
-''' content with each style section reset.
-''' </summary>
-Friend Module SignedInWindows
-    Private ReadOnly Subscribed As New HashSet(Of PTApplication)
-
-    Private Sub Init(app As PTApplication, field As String, value As Object)
-        Dim f As FieldInfo = GetType(PTApplication).GetField(field, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
-        If f.GetValue(app) Is Nothing Then f.SetValue(app, value)
-    End Sub
-
-    Friend Sub Prepare(signedIn As SignedInProTrader)
-        Dim app As PTApplication = signedIn.App
-        Dim bt As IBridgeTrader = app.bridgeTrader
-        Dim root As String = IO.Path.GetFullPath(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(SignedInWindows).Assembly.Location), "..", "..", "..", ".."))
-        ProTrader.Main.Main.config = New ProTrader.config.PTConfiguration With {.installedFilesFolder = IO.Path.Combine(root, "017_ProTrader", "src") & IO.Path.DirectorySeparatorChar}
-        ProTrader.Main.Main.Strings = New CybeBex.Strings.PTStrings(ProTrader.Main.Main.config.parameters.language)
-        ProTrader.Main.Main.currentCulture = New Globalization.CultureInfo(ProTrader.Main.Main.config.parameters.language)
-        Models.Application.ApplicationModel.ResourceStrings = ProTrader.Main.Main.Strings
-        Dim ws As PTWorkspace = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(PTWorkspace)), PTWorkspace)
-        Dim content As New PTWorkspace.PersistentWorkspace With {.version = 2, .revision = 1, .mainGroup = New PTWorkspaceWindowGroup,
-            .styles = New PTWorkspaceStyles, .preferencesForm = New PTWorkspaceWindow,
-            .priceAlert = New PTWorkspacePriceAlerts, .workspaceDockLayout = New PTWorkspaceDockLayout}
-        For Each section As FieldInfo In GetType(PTWorkspaceStyles).GetFields().Where(Function(f) GetType(IPTStyle).IsAssignableFrom(f.FieldType))
-            If section.GetValue(content.styles) Is Nothing Then section.SetValue(content.styles, Activator.CreateInstance(section.FieldType))
-            CType(section.GetValue(content.styles), IPTStyle).Reset()
-        Next
-        GetType(PTWorkspace).GetField("mPersistentWorkSpace", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(ws, content)
-        ProTrader.Main.Main.workspace = ws
-        Init(app, "m_hashSubscribeTimes", New Hashtable)
-        Init(app, "m_show_tools", New Dictionary(Of PTFormFXTools.FXToolTypes, Boolean))
-        Init(app, "reportsInfo", New PTReports(app))
-        GetType(PTApplication).GetProperty("m_BTRemotingClient", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(app, bt.RemotingClient)
-        signedIn.SetField("m_strSessionID", bt.SessionID)
-        signedIn.SetField("m_strAppURL", bt.SiteURL)
-        PTUser.currentUser.SetFrom(bt, False)
-        app.SetApplicationConfigs()
-        If Not Subscribed.Add(app) Then Return
-        AddHandler bt.RemotingClient.LPConfigurationEvent, CType([Delegate].CreateDelegate(GetType(LPConfigurationEventHandler), app, "OnLPConfigurationEvent"), LPConfigurationEventHandler)
-        AddHandler bt.RemotingClient.ConfigurationEvent, CType([Delegate].CreateDelegate(GetType(ConfigurationEventHandler), app, "OnConfigurationEvent"), ConfigurationEventHandler)
-    End Sub
-End Module
-
+''' <summary>The windows made as PTFormMain's handlers make them, each shown on its own, over the signed-in fixtures.</summary>
 <Collection("ProTrader signed in")>
 Public Class ToolsWindowTests
     Private ReadOnly mApp As SignedInProTrader
@@ -65,7 +16,6 @@ Public Class ToolsWindowTests
 
     <Fact>
     Public Sub OptionCalculatorExecuteShowsTheOrderResult()
-        Prepare(mApp)
         ' PTFormMain offers the tool where the configuration's PTP_SHOW_TOOL_<type> allows it.
         Assert.True(mApp.App.ShowTool(PTFormFXTools.FXToolTypes.OptionCalculator))
         Using tools As New PTFormFXTools(False, True, PTFormFXTools.FXToolTypes.OptionCalculator, "")
@@ -102,7 +52,6 @@ Public Class ReportsWindowTests
     ''' </summary>
     <Fact>
     Public Sub ContractSpecificationPageListsTheCompanysSymbols()
-        Prepare(mApp)
         Dim category As PTReports.PTReportCategory = mApp.App.reportsInfo.GetCategory(PTReports.contractSpecCategory)
         Dim report As PTReports.PTReport = category.GetReport(PTReports.contractSpecReportId)
         ' The first coverage the window lists, at the current (not closed) time: the server time is asked for.
@@ -137,7 +86,6 @@ Public Class DealerWindowsTests
     ''' </summary>
     <Fact>
     Public Sub RouteToggledOffReadsOffAfterThePushAndHasItsConfigurationRows()
-        Prepare(mApp)
         Using routes As New PTFormLiquidityProviders(False, True)
             routes.Show()
             Dim grid As ProTrader.Controls.PTGridDEView = routes.PtGridView
@@ -178,28 +126,12 @@ End Class
 
 ''' <summary>Runs the chat server stand-in (stubs/ChatServer) as a child process on a free 127.0.0.1 port.</summary>
 Public Class ChatServerStandIn
-    Implements IDisposable
+    Inherits StandIn
 
-    Public ReadOnly Port As Integer
-    Private ReadOnly mProcess As Process
+    Public ReadOnly Port As Integer = FreePort()
 
     Public Sub New()
-        Dim l As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        l.Start()
-        Port = CType(l.LocalEndpoint, Net.IPEndPoint).Port
-        l.Stop()
-        Dim exe As String = IO.Path.GetFullPath(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(ChatServerStandIn).Assembly.Location), "..", "..", "..", "..", "stubs", "ChatServer", "bin", "Debug", "ChatServer.exe"))
-        mProcess = Process.Start(New ProcessStartInfo("mono", """" & exe & """ " & Port) With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        Dim ready As Threading.Tasks.Task(Of String) = mProcess.StandardOutput.ReadLineAsync()
-        If Not ready.Wait(20000) OrElse ready.Result Is Nothing OrElse Not ready.Result.Contains("ready") Then
-            Dispose()
-            Throw New InvalidOperationException("The chat server stand-in did not start.")
-        End If
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        If Not mProcess.HasExited Then mProcess.Kill()
-        mProcess.Dispose()
+        Start("ChatServer", CStr(Port))
     End Sub
 End Class
 

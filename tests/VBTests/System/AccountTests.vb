@@ -71,13 +71,24 @@ Public Class AccountMarginTests
         mServer = server
     End Sub
 
-    <Fact>
-    Public Sub NewOrdersGiveTheMarginOfTheWorstScenario()
+    ''' <summary>The steps, signed in to the stand-in as the customer with the session's prices configured.</summary>
+    Friend Shared Sub SignedIn(server As ServerStandIn, steps As Action(Of IBridgeTrader))
         Using calendar As New CFXCalendar(False, IO.Path.GetTempPath())
             Dim bt As IBridgeTrader = New CBridgeTrader(calendar)
-            bt.Login(mServer.SiteUrl, "customer", "customer1")
+            bt.Login(server.SiteUrl, "customer", "customer1")
             Try
                 bt.ConfigureFxBRemote()
+                steps(bt)
+            Finally
+                bt.Logout()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub NewOrdersGiveTheMarginOfTheWorstScenario()
+        SignedIn(mServer,
+            Sub(bt)
                 Dim spot As IOrderOpenSpot = New COrderOpenSpot
                 spot.Symbol = "EURUSD"
                 spot.PersonNumber = "1001"
@@ -97,9 +108,6 @@ Public Class AccountMarginTests
                 put.Strike = 1.1
                 put.ExpireDate = Date.UtcNow.Date.AddDays(30)
                 Assert.InRange(account.EstimatedBalanceInfo("1001", New ArrayList From {spot, put}, True, 1.1).MarginAdjustment, 3000.0, 4400.0)
-            Finally
-                bt.Logout()
-            End Try
-        End Using
+            End Sub)
     End Sub
 End Class

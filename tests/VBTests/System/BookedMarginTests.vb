@@ -1,6 +1,5 @@
 Imports Xunit
 Imports BridgeTraderInterfaces
-Imports FxBPrices
 
 ''' <summary>The what-if margin of an account that holds positions: the margin booked for the product is taken off.</summary>
 Public Class BookedMarginTests
@@ -15,11 +14,8 @@ Public Class BookedMarginTests
     ''' <summary>The close ticket's margin preview (PTTicketTabManager.UpdateMarginSummary with a close order): closing all of it frees the margin in use.</summary>
     <Fact>
     Public Sub ClosingAPositionFreesTheProductsBookedMargin()
-        Using calendar As New CFXCalendar(False, IO.Path.GetTempPath())
-            Dim bt As IBridgeTrader = New CBridgeTrader(calendar)
-            bt.Login(mServer.SiteUrl, "customer", "customer1")
-            Try
-                bt.ConfigureFxBRemote()
+        AccountMarginTests.SignedIn(mServer,
+            Sub(bt)
                 Dim buy As IOrderOpenSpot = New COrderOpenSpot
                 buy.Symbol = "EURUSD"
                 buy.PersonNumber = "1001"
@@ -44,9 +40,6 @@ Public Class BookedMarginTests
                 close.OrderType = BridgeTraderOrderType.Market
                 close.TimeInForce = BridgeTraderTimeInForce.Day
                 Assert.Equal(-booked, account.EstimatedBalanceInfo("1001", New ArrayList From {close}, True).MarginAdjustment, 2)
-            Finally
-                bt.Logout()
-            End Try
-        End Using
+            End Sub)
     End Sub
 End Class
