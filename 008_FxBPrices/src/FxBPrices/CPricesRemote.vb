@@ -135,14 +135,14 @@ Namespace FxBPrices
             Return GetAllSymbols()
         End Function
 
-        ''' <summary>The live company prices of a symbol, loaded on first use and kept current by the pushes.</summary>
+        ''' <summary>The live company prices of a symbol, loaded on first use and kept current by the pushes; each load and refresh is a snapshot of its own GUID.</summary>
         Public ReadOnly Property CompanyPrices(ByVal Symbol As String) As ICompanyPrices Implements IFxBPricesRemote2.CompanyPrices
             Get
                 Dim cp As CCompanyPrices = Nothing
                 SyncLock _prices
                     If _prices.TryGetValue(Symbol, cp) Then Return cp
                 End SyncLock
-                cp = New CCompanyPrices(Me, True) With {.ExportOptions = ExportOptionValues.All}
+                cp = New CCompanyPrices(Me, True) With {.ExportOptions = ExportOptionValues.All, .GUID = Guid.NewGuid()}
                 cp.ImportXml([Call](Of IFxBPricesService, String)(Function(s) s.GetCompanyPrices(SessionKey, "", Symbol)))
                 SyncLock _prices
                     If _prices.ContainsKey(Symbol) Then Return _prices(Symbol)
@@ -159,7 +159,7 @@ Namespace FxBPrices
 
         ''' <summary>Company prices as they stood at a time: from the recent history kept here, else from the server.</summary>
         Public Function GetHistoryPrices(ByVal symbol As String, ByVal dateRequested As Date) As ICompanyPrices Implements IFxBPricesRemote2.GetHistoryPrices
-            Dim cp As New CCompanyPrices(Me)
+            Dim cp As New CCompanyPrices(Me) With {.GUID = Guid.NewGuid()}
             Dim saved As modSharedFunctions.cacheData = modSharedFunctions.getCache(symbol, dateRequested, _history)
             If saved.prices IsNot Nothing AndAlso saved.settings IsNot Nothing Then
                 cp.Prices = New CPrices(cp, CType(saved.prices, CPrices).PriceData)
@@ -289,6 +289,8 @@ Namespace FxBPrices
                 If Not _prices.TryGetValue(symbol, cp) Then Return False
             End SyncLock
             cp.ImportXmlMerge([Call](Of IFxBPricesService, String)(Function(s) s.GetCompanyPrices(SessionKey, "", symbol)))
+            ' Each refresh is a new snapshot: the readers that cache per snapshot (PricesDataProvider) read it again.
+            cp.GUID = Guid.NewGuid()
             modSharedFunctions.updateCache(symbol, ServerTime, cp.Prices, cp.SettingsModels, _history, HistoryMinutes)
             Return True
         End Function

@@ -80,6 +80,11 @@ Public Class MainWindowTests
                 Assert.Equal(product, prices.SymbolLongName)
                 Assert.InRange(prices.PriceData(FxBPricesInterfaces.PriceValueTypes.Bid), 0.0000001, prices.PriceData(FxBPricesInterfaces.PriceValueTypes.Ask))
             Next
+            ' A live row's bid (PricesDataProvider's spot price of the live company prices) follows the price updates.
+            ApplicationModel.FxbRemoteCurrent.Subscribe("EURUSD")
+            Dim live As FxBPricesInterfaces.ICompanyPrices = ApplicationModel.FxbRemoteCurrent.CompanyPrices("EURUSD")
+            Dim first As Double = ProTrader.PricesDataProvider.GetUpdatedSpotPrice(live).Bid
+            Assert.True(WaitFor(Function() ProTrader.PricesDataProvider.GetUpdatedSpotPrice(live).Bid <> first), "the live bid stayed " & first)
         Finally
             CloseMain()
         End Try
