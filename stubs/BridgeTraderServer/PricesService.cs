@@ -72,7 +72,13 @@ namespace BridgeTraderServer
             var first = now / span.Ticks * span.Ticks - (Math.Max(1, bars) - 1) * span.Ticks;
             lock (M.Lock)
                 return minutes > 0
-                    ? Enumerable.Range(0, Math.Max(1, bars)).Select(i => M.Bar(s, new DateTime(first + i * span.Ticks, DateTimeKind.Utc), new DateTime(Math.Min(first + (i + 1) * span.Ticks, now), DateTimeKind.Utc))).ToArray()
+                    ? Enumerable.Range(0, Math.Max(1, bars)).Select(i =>
+                    {
+                        // Dated at the end of its period, as the chart dates a bar it closes: a live price within the last bar's period updates it.
+                        var bar = M.Bar(s, new DateTime(first + i * span.Ticks, DateTimeKind.Utc), new DateTime(Math.Min(first + (i + 1) * span.Ticks, now), DateTimeKind.Utc));
+                        bar.Time = new DateTime(first + (i + 1) * span.Ticks, DateTimeKind.Utc);
+                        return bar;
+                    }).ToArray()
                     : s.History.GroupBy(t => t.Time.Ticks / span.Ticks)
                     .Select(g => new TimeSeriesBar
                     {

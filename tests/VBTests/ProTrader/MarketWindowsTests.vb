@@ -114,11 +114,12 @@ Public Class MarketWindowsTests
 
     ''' <summary>
     ''' Job 9. A daily chart opened as the quote windows' "show chart" menu opens it (PTChartManager.LaunchChart: a
-    ''' PTFormChartFX registered in the workspace and docked) loads its history, a bar a day. Live prices, fed to the
-    ''' application as its price thread feeds them, then open a bar after the last one, which keeps its date (20.7).
+    ''' PTFormChartFX registered in the workspace and docked) loads its history, a bar a day, each dated at its day's end.
+    ''' Live prices, fed to the application as its price thread feeds them, move today's bar, which the chart dates by its
+    ''' latest price; no bar opens before its day's end (20.7).
     ''' </summary>
     <Fact>
-    Public Sub ADailyChartHoldsABarADayAndLivePricesOpenTheNext()
+    Public Sub ADailyChartHoldsABarADayAndLivePricesMoveTodays()
         EurUsd()
         ProTrader.Utilities.PTChartManager.LaunchChart("EURUSD", "menu.show.chart.daily.titlecase")
         Dim chart As Object = OpenedWindow(Of PTWorkspaceWinChartFX)()
@@ -127,17 +128,19 @@ Public Class MarketWindowsTests
         Dim days As List(Of Date) = BarDates(bars)
         Assert.True(days.Count > 1, days.Count & " bar(s)")
         Assert.Equal(days.Select(Function(d) d.Date).Distinct().OrderBy(Function(d) d), days.Select(Function(d) d.Date))
+        Assert.True(days.Last() > Date.UtcNow)
 
+        Dim closes = Function() BarValues(bars, "Close").Cast(Of Double)().Last()
+        Dim close As Double = closes()
         mApp.StartPrices()
         Try
-            WaitFor(Function() BarDates(bars).Last() > days.Last(), 20)
+            Assert.True(WaitFor(Function() closes() <> close, 20), "today's bar never moved")
         Finally
             mApp.StopPrices()
         End Try
         Dim withLive As List(Of Date) = BarDates(bars)
-        Assert.True(withLive.Last() > days.Last())
-        ' The bars before it are the history's last ones (the oldest gives way once the chart holds its number of bars).
-        Assert.Equal(days.Skip(days.Count - withLive.Count + 1), withLive.Take(withLive.Count - 1))
+        Assert.Equal(days.Take(days.Count - 1), withLive.Take(withLive.Count - 1))
+        Assert.InRange(withLive.Last(), days.Last().AddDays(-1), days.Last())
     End Sub
 
     ''' <summary>
@@ -172,13 +175,17 @@ Public Class MarketWindowsTests
     End Function
 
     ''' <summary>The chart merges live bars on the price update's pool thread; a read it overlaps is read again.</summary>
-    Private Shared Function BarDates(bars As Object) As List(Of Date)
+    Private Shared Function BarValues(bars As Object, column As String) As List(Of Object)
         Do
             Try
-                Return CType(bars.Rows, IEnumerable).Cast(Of Object)().Select(Function(r) CDate(r.Item("Date"))).ToList()
+                Return CType(bars.Rows, IEnumerable).Cast(Of Object)().Select(Function(r) r.Item(column)).ToList()
             Catch ex As Exception When TypeOf ex Is InvalidOperationException OrElse TypeOf ex Is System.Data.RowNotInTableException
             End Try
         Loop
+    End Function
+
+    Private Shared Function BarDates(bars As Object) As List(Of Date)
+        Return BarValues(bars, "Date").Select(Function(d) CDate(d)).ToList()
     End Function
 
     Private Shared Function EurUsd() As ICompanyPrices
