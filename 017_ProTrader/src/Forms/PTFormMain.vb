@@ -268,12 +268,11 @@ Public Class PTFormMain
     ''' after login: on a configuration update and when the price initialisation completes.
     ''' </summary>
     Private Sub Application_OnConfigurationUpdate() Handles mApplication.OnConfigurationUpdate
-        Application_OnPriceInitializationProgress("", 100)
+        If Not mIsClosing Then BeginInvoke(New MethodInvoker(AddressOf UpdateToolStrips))
     End Sub
 
     Private Sub Application_OnPriceInitializationProgress(ptStrCaption As String, progress As Integer) Handles mApplication.OnPriceInitializationProgress
-        If progress < 100 OrElse mIsClosing Then Return
-        BeginInvoke(New MethodInvoker(AddressOf UpdateToolStrips))
+        If progress >= 100 Then Application_OnConfigurationUpdate()
     End Sub
 
     Private Sub UpdateToolStrips()

@@ -61,7 +61,10 @@ Public Class AccountTests
     End Function
 End Class
 
-''' <summary>The what-if margin of new orders (as the margin calculator asks it) against the server stand-in.</summary>
+''' <summary>
+''' The what-if margin against the server stand-in: of new orders (as the margin calculator asks it), and of an account that
+''' holds positions, where the margin booked for the product is taken off.
+''' </summary>
 Public Class AccountMarginTests
     Implements IClassFixture(Of ServerStandIn)
 
@@ -72,7 +75,7 @@ Public Class AccountMarginTests
     End Sub
 
     ''' <summary>The steps, signed in to the stand-in as the customer with the session's prices configured.</summary>
-    Friend Shared Sub SignedIn(server As ServerStandIn, steps As Action(Of IBridgeTrader))
+    Private Shared Sub SignedIn(server As ServerStandIn, steps As Action(Of IBridgeTrader))
         Using calendar As New CFXCalendar(False, IO.Path.GetTempPath())
             Dim bt As IBridgeTrader = New CBridgeTrader(calendar)
             bt.Login(server.SiteUrl, "customer", "customer1")
@@ -108,6 +111,38 @@ Public Class AccountMarginTests
                 put.Strike = 1.1
                 put.ExpireDate = Date.UtcNow.Date.AddDays(30)
                 Assert.InRange(account.EstimatedBalanceInfo("1001", New ArrayList From {spot, put}, True, 1.1).MarginAdjustment, 3000.0, 4400.0)
+            End Sub)
+    End Sub
+
+    ''' <summary>The close ticket's margin preview (PTTicketTabManager.UpdateMarginSummary with a close order): closing all of it frees the margin in use.</summary>
+    <Fact>
+    Public Sub ClosingAPositionFreesTheProductsBookedMargin()
+        SignedIn(mServer,
+            Sub(bt)
+                Dim buy As IOrderOpenSpot = New COrderOpenSpot
+                buy.Symbol = "EURUSD"
+                buy.PersonNumber = "1001"
+                buy.Quantity = 2
+                buy.BuyIndicator = BridgeTraderBuyIndicator.Buy
+                buy.OrderType = BridgeTraderOrderType.Market
+                Dim orders As IOrders = New COrdersIndependent
+                orders.Add(buy)
+                bt.Execute(orders)
+                Dim account As IBTAccount = bt.Accounts.GetAccount("1001")
+                Dim updated As Boolean = False
+                AddHandler account.AccountUpdate, Sub(e) updated = True
+                account.Reload()
+                Assert.True(Threading.SpinWait.SpinUntil(Function() updated, 20000), "no account update")
+
+                ' The account holds EURUSD only, so its margin in use is EURUSD's.
+                Dim booked As Double = account.BalanceInfo("1001").InitialMargin
+                Assert.True(booked > 0)
+                Dim close As IOrderClose = New COrderClose
+                close.OpenTransactionNumber = orders(0).ExecutionResult.TransactionNumber
+                close.Quantity = 2
+                close.OrderType = BridgeTraderOrderType.Market
+                close.TimeInForce = BridgeTraderTimeInForce.Day
+                Assert.Equal(-booked, account.EstimatedBalanceInfo("1001", New ArrayList From {close}, True).MarginAdjustment, 2)
             End Sub)
     End Sub
 End Class
