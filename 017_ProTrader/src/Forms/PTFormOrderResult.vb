@@ -119,7 +119,7 @@ Public Class PTFormOrderResult
     End Function
 
     Private Sub mOrder_BTLPlaceOrderStatus(sender As Object, e As PTOrder.BTLPlaceOrderStatusEventArgs) Handles mOrder.BTLPlaceOrderStatus
-        If IsDisposed Then Return
+        If IsDisposed OrElse Not IsHandleCreated Then Return
         If InvokeRequired Then
             BeginInvoke(New EventHandler(Of PTOrder.BTLPlaceOrderStatusEventArgs)(AddressOf mOrder_BTLPlaceOrderStatus), sender, e)
             Return
