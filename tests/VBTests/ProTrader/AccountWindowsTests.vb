@@ -38,10 +38,10 @@ Public Class AccountWindowsTests
         Dim b As IBTAccountBalanceInfo = Assert.Single(account.Balances().Cast(Of IBTAccountBalanceInfo)())
         ' What the stand-in holds: its balance report, read after the positions.
         Dim report As XElement = XElement.Parse(CType(mApp.App.bridgeTrader.RemotingClient, BTRemotingClient).RunReport("BALANCE", PTUser.currentUser.ID, "", "", BridgeTraderReportFormats.Xml)).Element("row")
-        Dim margin As Double = CDbl(report.Element("TotalInitialMargin").Value)
+        Dim margin As Double = CDbl(report.Element("TotalInitialMargin"))
         Assert.Equal(PTUser.currentUser.ID, b.AccountNumber)
         ' (Amounts are compared to 1E-9: Mono's rounding to cents can be off in the 11th decimal.)
-        Assert.Equal(CDbl(report.Element("EndBalance").Value), b.EndBalance, 0.000000001)
+        Assert.Equal(CDbl(report.Element("EndBalance")), b.EndBalance, 0.000000001)
         Assert.True(margin > 0)
         ' Prices move between the two reports; the margin follows the mid price.
         Assert.InRange(b.InitialMargin, margin * 0.995, margin * 1.005)
@@ -94,7 +94,7 @@ Public Class DealerAccountWindowsTests
         Dim account As IBTAccount = Reloaded(mApp.App, PTUser.currentUser.ID)
         Dim balances = account.Balances().Cast(Of IBTAccountBalanceInfo)().ToDictionary(Function(b) b.AccountNumber, Function(b) b.EndBalance)
         Dim report = XElement.Parse(CType(mApp.App.bridgeTrader.RemotingClient, BTRemotingClient).RunReport("BALANCE", "", "", "", BridgeTraderReportFormats.Xml)).Elements("row").
-            ToDictionary(Function(r) r.Element("AccountNumber").Value, Function(r) CDbl(r.Element("EndBalance").Value))
+            ToDictionary(Function(r) r.Element("AccountNumber").Value, Function(r) CDbl(r.Element("EndBalance")))
         Assert.Equal(report.OrderBy(Function(a) a.Key), balances.OrderBy(Function(a) a.Key))
         Dim traded As New HashSet(Of String)(account.OpenPositions().Cast(Of IBTOpenPosition)().Where(Function(p) p.OrderNumber <> 0).Select(Function(p) p.AccountNumber))
         Assert.Contains(balances.Keys, Function(a) Not traded.Contains(a))

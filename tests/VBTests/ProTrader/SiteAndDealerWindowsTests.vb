@@ -32,6 +32,8 @@ Public Class ToolsWindowTests
             Assert.Equal(PTOrder.ResultToString(PTOrder.PTActivitySuccessEnum.asSuccess, ProTrader.Main.Main.Strings), row.Cells("col.status").Value)
             Assert.Equal({"lbl.buy", "lbl.call"}.Select(Function(k) ProTrader.Main.Main.Strings.GetValue(k)), {row.Cells("col.buy.or.sell").Value, row.Cells("col.option.type").Value})
             Assert.True(CLng(row.Cells("col.order.number").Value) > 0)
+            ' The tool's working indicator is stopped before its controls are enabled again (HideWorking); a window closed while it works leaves its thread running.
+            Assert.True(WaitFor(Function() execute.Enabled), "execute enabled again")
             result.Close()
         End Using
     End Sub
