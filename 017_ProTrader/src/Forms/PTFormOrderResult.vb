@@ -67,6 +67,11 @@ Public Class PTFormOrderResult
         For Each order As IOrder In mOrders
             PTOrderResultGrid.Rows.Add(OrderCells(order))
         Next
+    End Sub
+
+    ''' <summary>The orders go out once the window is shown, so their status comes back to its thread.</summary>
+    Protected Overrides Sub OnShown(e As EventArgs)
+        MyBase.OnShown(e)
         mOrder.BTLPlaceOrder(mOrders, New PTOrder.extraDataParams(mOrderMethod), True)
     End Sub
 

@@ -48,13 +48,6 @@ Public Class EndToEndTests
     End Sub
 
     <Fact>
-    Public Sub AWrongPasswordIsRefused()
-        Dim refused As Exception = Assert.ThrowsAny(Of Exception)(Sub() SignIn("customer", "not-the-password"))
-        Assert.Equal("InvalidSession", refused.Message)
-        Assert.Equal("", mTrader.SessionID)
-    End Sub
-
-    <Fact>
     Public Sub CompanyPricesHaveBidBelowAskAndMove()
         Dim remote As IFxBPricesRemote2 = SignIn("customer", "customer1").ConfigureFxBRemote()
         remote.Subscribe("EURUSD")

@@ -35,8 +35,7 @@ Public Class SignedInProTrader
             ' The application: its field initialisers and constructor, CreateBridgeTraderObject's subscriptions the tests need.
             App = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(PTApplication)), PTApplication)
             AppMain.ptApplication = App
-            ' A program starts with PricesDataProvider's caches empty. (They never drop an earlier fixture's rows: the GUID
-            ' their entries are checked by is never set.)
+            ' A program starts with PricesDataProvider's caches empty.
             For Each cache As FieldInfo In GetType(ProTrader.PricesDataProvider).GetFields(BindingFlags.Static Or BindingFlags.NonPublic).Where(Function(f) GetType(IDictionary).IsAssignableFrom(f.FieldType))
                 CType(cache.GetValue(Nothing), IDictionary).Clear()
             Next

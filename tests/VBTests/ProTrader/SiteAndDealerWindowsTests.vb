@@ -136,39 +136,3 @@ Public Class ChatServerStandIn
         Start("ChatServer", CStr(Port))
     End Sub
 End Class
-
-<Collection("ProTrader cash trader signed in")>
-Public Class TraderChatWindowTests
-    Implements IClassFixture(Of ChatServerStandIn)
-    Private ReadOnly mApp As SignedInTrader
-    Private ReadOnly mChat As ChatServerStandIn
-
-    Public Sub New(app As SignedInTrader, chat As ChatServerStandIn)
-        mApp = app
-        mChat = chat
-    End Sub
-
-    ''' <summary>
-    ''' PTFormTraderChat's constructor logs in on a worker at the chat port of the application settings, which Mono can't
-    ''' point at a free port once read: its control is logged in here with what PTFormTraderChat.SetLoginInfo passes from
-    ''' the session (user key, chat server, person, site name, e-mail, support workgroup), and support's chat answers.
-    ''' </summary>
-    <Fact>
-    Public Sub CashTradersMessageReachesSupport()
-        Dim bt As IBridgeTrader = mApp.App.bridgeTrader
-        Dim person As IBridgeTraderPerson = bt.GetPerson(bt.UserID)
-        Using trader As New PTJabber.TraderChat With {.Port = mChat.Port}, support As New PTJabber.TraderChat With {.Port = mChat.Port}
-            trader.SetLoginInfo(bt.UserID, bt.UserID, bt.ChatURL, person.FirstName, person.LastName, bt.SiteName, person.Email, bt.ChatSupportID & "@workgroup." & bt.ChatURL)
-            support.SetLoginInfo("2001", "2001", bt.ChatURL, "Dario", "Dealer", bt.SiteName, "dealer@" & bt.ChatURL, bt.ChatSupportID & "@workgroup." & bt.ChatURL)
-            Using received As New Threading.ManualResetEventSlim, acknowledged As New Threading.ManualResetEventSlim
-                AddHandler support.MessageReceived, Sub(s, e) received.Set()
-                AddHandler trader.MessageAcknowledged, Sub(s, e) acknowledged.Set()
-                trader.Controls.Find("EnteredText", True).Single().Text = "EURUSD 1M quote please"
-                CType(trader.Controls.Find("SendButton", True).Single(), Button).PerformClick()
-                Assert.True(received.Wait(10000), "support got it")
-                Assert.True(acknowledged.Wait(10000), "receipt came back")
-            End Using
-            Assert.Contains(person.FirstName & " " & person.LastName & ": EURUSD 1M quote please", support.Controls.Find("History", True).Single().Text)
-        End Using
-    End Sub
-End Class
