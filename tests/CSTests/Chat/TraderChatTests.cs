@@ -27,7 +27,10 @@ namespace CSTests.Chat
             process = Process.Start(new ProcessStartInfo("mono", "\"" + exe + "\" " + Port) { UseShellExecute = false, RedirectStandardOutput = true });
             var ready = process.StandardOutput.ReadLineAsync();
             if (!ready.Wait(20000) || ready.Result == null || !ready.Result.Contains("ready"))
+            {
+                Dispose();
                 throw new InvalidOperationException("The chat server stand-in did not start");
+            }
         }
 
         public void Dispose()

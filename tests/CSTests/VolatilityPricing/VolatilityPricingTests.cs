@@ -33,7 +33,9 @@ namespace CSTests.VolatilityPricing
             public double GetDaysToExpire(DateTime serverTime) => Math.Round(Expiry.Subtract(serverTime).TotalMinutes / 1440, 4);
         }
 
-        static readonly DateTime Expiry = DateTime.UtcNow.Date.AddDays(91);
+        // 13 weeks on, moved off a weekend: 008 prices no option that expires on one.
+        static readonly DateTime Expiry = Weekday(DateTime.UtcNow.Date.AddDays(91));
+        static DateTime Weekday(DateTime d) => d.AddDays(d.DayOfWeek == DayOfWeek.Saturday ? 2 : d.DayOfWeek == DayOfWeek.Sunday ? 1 : 0);
 
         /// <summary>010's offline service, with the given settings and quotes built by 008 on the calculator's own prices, as the live service does.</summary>
         class OfflineService : EvtaTroTraderMockService, IEvtaTroTraderService
@@ -97,7 +99,7 @@ namespace CSTests.VolatilityPricing
             foreach (var r in rows.Where(r => r.Strike > 0))
             {
                 Assert.True(r.CallsBid < r.CallsAsk);
-                Assert.Equal(1.1 * Math.Exp(-0.01 * t) - r.Strike * Math.Exp(-0.02 * t), r.CallsMid - r.PutsMid, 3);
+                Assert.Equal(1.1 * Math.Exp(-0.01 * t) - r.Strike * Math.Exp(-0.02 * t), r.CallsMid - r.PutsMid, 0.0005);
             }
             Assert.All(output.ModifiedPremiumTable.Rows, r => Assert.Equal(0, r.VolatilityChange, 10));
 
