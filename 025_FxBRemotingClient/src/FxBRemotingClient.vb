@@ -50,9 +50,9 @@ Namespace FxBRemotingClient
         ''' <summary>Picks the first URI (after the failed one, if given) whose service answers.</summary>
         Protected Sub Reconnect(failed As Uri)
             Dim lastError As Exception = Nothing
-            Dim ordered As New List(Of Uri)(mUris)
-            If failed IsNot Nothing AndAlso ordered.Remove(failed) Then ordered.Add(failed)
             SyncLock mProxies
+                Dim ordered As New List(Of Uri)(mUris)
+                If failed IsNot Nothing AndAlso ordered.Remove(failed) Then ordered.Add(failed)
                 mHost = Nothing
                 mProxies.Clear()
                 For Each u In ordered
@@ -66,8 +66,8 @@ Namespace FxBRemotingClient
                         ExternalLogger?.WriteExceptionEntry(Me.GetType().Name, ex, ElsymLogger.LogLevel.Error)
                     End Try
                 Next
+                If mHost Is Nothing Then Throw New RemotingException("No remoting server reachable", lastError)
             End SyncLock
-            If mHost Is Nothing Then Throw New RemotingException("No remoting server reachable", lastError)
         End Sub
 
         ''' <summary>The service proxy of type T on the host in use.</summary>
