@@ -52,7 +52,7 @@ Public Class HistoricalQuoteTests
             Assert.InRange(CDbl(cell("col.last")), CDbl(cell("col.low")), CDbl(cell("col.high")))
             Assert.InRange(CDbl(cell("col.open")), CDbl(cell("col.low")), CDbl(cell("col.high")))
             ' The change is from the previous close, which for the stand-in is the price at midnight, the day's open.
-            Assert.Equal(CDbl(cell("col.last")) - CDbl(cell("col.open")), CDbl(cell("col.chg")), 5)
+            Assert.Equal(CDbl(cell("col.last")) - CDbl(cell("col.open")), CDbl(cell("col.chg")), 0.000001)
             form.ButtonUpdate.PerformClick()
             Assert.Equal(bid, CDbl(cell("col.bid")))
         End Using
@@ -85,7 +85,7 @@ Public Class HistoricalQuoteTests
         Assert.InRange(quote.DaysToExpire, 6, 10)
         Assert.Equal(tenor.SettingsData(SettingValueTypes.VolatilityPercent), quote.OptionCalcData(OptionCalcValueTypes.Volatility))
         Dim spot As Double = prices.Prices.PriceData(PriceValueTypes.Mid)
-        Assert.Equal(spot, quote.UnderlyingValue(PriceValueTypes.Mid), 5)
+        Assert.Equal(spot, quote.UnderlyingValue(PriceValueTypes.Mid), 0.000001)
         Assert.NotEqual(ApplicationModel.FxbRemoteCurrent.CompanyPrices("EURUSD").Prices.PriceData(PriceValueTypes.Mid), spot)
     End Sub
 End Class
