@@ -33,9 +33,11 @@ Namespace FxOptionCache
                     r.SettingsByDate(kv.Key) = CType(kv.Value, CPricesSettings).GetSnapshot()
                 Next
             End SyncLock
-            For Each kv In _samData
-                r._samData(kv.Key) = kv.Value
-            Next
+            SyncLock CType(_samData, ICollection).SyncRoot
+                For Each kv In _samData
+                    r._samData(kv.Key) = kv.Value
+                Next
+            End SyncLock
             Return r
         End Function
 
@@ -74,7 +76,9 @@ Namespace FxOptionCache
         End Function
 
         Friend Sub SetSAMData(ByVal samType As SAMDataValues, ByVal value As Double)
-            _samData(samType) = value
+            SyncLock CType(_samData, ICollection).SyncRoot
+                _samData(samType) = value
+            End SyncLock
             Changed()
         End Sub
 
@@ -87,9 +91,11 @@ Namespace FxOptionCache
             If Label.Length > 0 Then SetAttribute(node, AttrSymbol, Label)
             If ExportTitle.Length > 0 Then SetAttribute(node, AttrSettingsGID, ExportTitle)
             If ResultCode <> 0 Then SetAttribute(node, AttrCompanyID, ResultCode)
-            For Each kv In _samData
-                SetAttribute(node, kv.Key.ToString(), Str(kv.Value))
-            Next
+            SyncLock CType(_samData, ICollection).SyncRoot
+                For Each kv In _samData
+                    SetAttribute(node, kv.Key.ToString(), Str(kv.Value))
+                Next
+            End SyncLock
             SyncLock CType(SettingsByDate, ICollection).SyncRoot
                 For Each ps As CPricesSettings In SettingsByDate.Values
                     Dim wrap As XmlNode = CreateElement(doc, TagPricesSettings)
@@ -130,7 +136,9 @@ Namespace FxOptionCache
                 SyncLock CType(SettingsByDate, ICollection).SyncRoot
                     SettingsByDate.Clear()
                 End SyncLock
-                _samData.Clear()
+                SyncLock CType(_samData, ICollection).SyncRoot
+                    _samData.Clear()
+                End SyncLock
             End If
             For Each a As XmlAttribute In node.Attributes
                 Dim sam As SAMDataValues
@@ -141,7 +149,9 @@ Namespace FxOptionCache
                 ElseIf a.Name = AttrCompanyID Then
                     ResultCode = CShort(ParseInt16Safe(a.Value))
                 ElseIf [Enum].TryParse(a.Name, sam) Then
-                    _samData(sam) = ParseDoubleOrDefault(a.Value, 0)
+                    SyncLock CType(_samData, ICollection).SyncRoot
+                        _samData(sam) = ParseDoubleOrDefault(a.Value, 0)
+                    End SyncLock
                 End If
             Next
             For Each wrap As XmlNode In node.ChildNodes
