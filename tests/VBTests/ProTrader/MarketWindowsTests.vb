@@ -124,13 +124,13 @@ Public Class MarketWindowsTests
         ProTrader.Utilities.PTChartManager.LaunchChart("EURUSD", "menu.show.chart.daily.titlecase")
         Dim chart As Object = OpenedWindow(Of PTWorkspaceWinChartFX)()
         WaitFor(Function() Not CBool(Member(chart, "mNoHistoryData")), 30)
-        Dim bars As Object = Member(chart, "ChartFXChart").DataSource
-        Dim days As List(Of Date) = BarDates(bars)
+        Dim fx As Object = Member(chart, "ChartFXChart")
+        Dim days As List(Of Date) = BarDates(fx)
         Assert.True(days.Count > 1, days.Count & " bar(s)")
         Assert.Equal(days.Select(Function(d) d.Date).Distinct().OrderBy(Function(d) d), days.Select(Function(d) d.Date))
         Assert.True(days.Last() > Date.UtcNow)
 
-        Dim closes = Function() BarValues(bars, "Close").Cast(Of Double)().Last()
+        Dim closes = Function() BarValues(fx, "Close").Cast(Of Double)().Last()
         Dim close As Double = closes()
         mApp.StartPrices()
         Try
@@ -138,7 +138,7 @@ Public Class MarketWindowsTests
         Finally
             mApp.StopPrices()
         End Try
-        Dim withLive As List(Of Date) = BarDates(bars)
+        Dim withLive As List(Of Date) = BarDates(fx)
         Assert.Equal(days.Take(days.Count - 1), withLive.Take(withLive.Count - 1))
         Assert.InRange(withLive.Last(), days.Last().AddDays(-1), days.Last())
     End Sub
@@ -159,7 +159,7 @@ Public Class MarketWindowsTests
         live.Rows(1).Item("Close") = 1.18
         live.Rows.Add(day.AddDays(2), 1.18, 1.18, 1.18, 1.18, day.AddDays(2))
         chart.SyncUpdateswithChartData()
-        Assert.Equal({day, day.AddDays(1), day.AddDays(2)}, BarDates(bars))
+        Assert.Equal({day, day.AddDays(1), day.AddDays(2)}, BarDates(chart))
         Assert.Equal(1.18, CDbl(bars.Rows(1).Item("Close")))
     End Sub
 
@@ -174,18 +174,18 @@ Public Class MarketWindowsTests
         Return If(p IsNot Nothing, p.GetValue(owner), t.GetField(name, Members).GetValue(owner))
     End Function
 
-    ''' <summary>The chart merges live bars on the price update's pool thread; a read it overlaps is read again.</summary>
-    Private Shared Function BarValues(bars As Object, column As String) As List(Of Object)
-        Do
-            Try
-                Return CType(bars.Rows, IEnumerable).Cast(Of Object)().Select(Function(r) r.Item(column)).ToList()
-            Catch ex As Exception When TypeOf ex Is InvalidOperationException OrElse TypeOf ex Is System.Data.RowNotInTableException
-            End Try
-        Loop
+    ''' <summary>
+    ''' A PTChartFX's bars, read under the lock of its merge of live bars (SyncUpdateswithChartData, on the price update's
+    ''' pool thread), which removes the last bar before it adds the updated one: a read in between would miss it.
+    ''' </summary>
+    Private Shared Function BarValues(chart As Object, column As String) As List(Of Object)
+        SyncLock Member(chart, "m_lock")
+            Return CType(chart.DataSource.Rows, IEnumerable).Cast(Of Object)().Select(Function(r) r.Item(column)).ToList()
+        End SyncLock
     End Function
 
-    Private Shared Function BarDates(bars As Object) As List(Of Date)
-        Return BarValues(bars, "Date").Select(Function(d) CDate(d)).ToList()
+    Private Shared Function BarDates(chart As Object) As List(Of Date)
+        Return BarValues(chart, "Date").Select(Function(d) CDate(d)).ToList()
     End Function
 
     Private Shared Function EurUsd() As ICompanyPrices
