@@ -1,4 +1,3 @@
-Imports System.Reflection
 Imports FxBPricesInterfaces
 Imports Models.Application
 Imports ProTrader.Base
@@ -16,7 +15,6 @@ Imports Xunit
 Public Class MarketWindowsTests
     Implements IDisposable
 
-    Private Const Members As BindingFlags = BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic
     Private ReadOnly mApp As SignedInProTrader
 
     Public Sub New(app As SignedInProTrader)
@@ -166,12 +164,6 @@ Public Class MarketWindowsTests
     ''' <summary>The window of this kind that PTFormMain's workspace group registered last.</summary>
     Private Shared Function OpenedWindow(Of T As PTWorkspaceWindow)() As Object
         Return ProTrader.Main.Main.workspace.mainGroup.Items.OfType(Of T)().Last().Form
-    End Function
-
-    Private Shared Function Member(owner As Object, name As String) As Object
-        Dim t As Type = owner.GetType()
-        Dim p As PropertyInfo = t.GetProperty(name, Members)
-        Return If(p IsNot Nothing, p.GetValue(owner), t.GetField(name, Members).GetValue(owner))
     End Function
 
     ''' <summary>

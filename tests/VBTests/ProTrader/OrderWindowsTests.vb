@@ -36,12 +36,6 @@ Public Class OrderWindowsTests
         Return CLng(Sent(BridgeTraderOrderType.Market, CType(0, BridgeTraderTimeInForce), 0, qty).TransactionNumber)
     End Function
 
-    ''' <summary>Calls a window's private member, for a window Mono can't construct.</summary>
-    Private Shared Function Run(target As Object, name As String, ParamArray args As Object()) As Object
-        Dim type As Type = If(TryCast(target, Type), target.GetType())
-        Return type.GetMethod(name, BindingFlags.Instance Or BindingFlags.Static Or BindingFlags.NonPublic).Invoke(If(TypeOf target Is Type, Nothing, target), args)
-    End Function
-
     ''' <summary>
     ''' Job 10: the types PTFormOrder.FillOrderTypeCombo and FillExtCombos offer from PRODUCT_SETTINGS/ALLOW_POSITION_TYPES,
     ''' and a stop order good until cancel sent as ProcessOrderForm sends it, waiting as a pending order.

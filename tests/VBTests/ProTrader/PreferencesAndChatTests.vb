@@ -67,17 +67,16 @@ Public Class TraderChatFormTests
     ''' </summary>
     <Fact>
     Public Sub CashTradersMessageReachesSupport()
-        Dim flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic
         ' The window outlives a fixture: one an earlier main window made holds that session's prices remote. Disposed,
         ' GetSingleton makes another.
         CType(GetType(PTFormTraderChat).GetField("_thisInstance", BindingFlags.Static Or BindingFlags.NonPublic).GetValue(Nothing), Form)?.Dispose()
         Dim bt As IBridgeTrader = mApp.App.bridgeTrader
         Using chat As PTFormTraderChat = PTFormTraderChat.GetSingleton(), support As New PTJabber.TraderChat With {.Port = mChat.Port}
             chat.Show()
-            Dim worker As BackgroundWorker = CType(GetType(PTFormTraderChat).GetField("backgroundWorker1", flags).GetValue(chat), BackgroundWorker)
+            Dim worker As BackgroundWorker = CType(Member(chat, "backgroundWorker1"), BackgroundWorker)
             Assert.True(WaitFor(Function() Not worker.IsBusy), "the window's login ended")
             chat.TraderChat1.Port = mChat.Port
-            GetType(PTFormTraderChat).GetMethod("SetLoginInfo", flags).Invoke(chat, Nothing)
+            Run(chat, "SetLoginInfo")
             support.SetLoginInfo("2001", "2001", bt.ChatURL, "Dario", "Dealer", bt.SiteName, "dealer@" & bt.ChatURL, bt.ChatSupportID & "@workgroup." & bt.ChatURL)
             Dim received As Boolean = False, acknowledged As Boolean = False
             AddHandler support.MessageReceived, Sub(s, e) received = True

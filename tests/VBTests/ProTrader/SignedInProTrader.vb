@@ -175,6 +175,20 @@ Friend Module MainWindow
         Application.DoEvents()
     End Sub
 
+    ''' <summary>A member a window keeps to itself (a property or field), read by reflection.</summary>
+    Friend Function Member(owner As Object, name As String) As Object
+        Const members As BindingFlags = BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic
+        Dim t As Type = owner.GetType()
+        Dim p As PropertyInfo = t.GetProperty(name, members)
+        Return If(p IsNot Nothing, p.GetValue(owner), t.GetField(name, members).GetValue(owner))
+    End Function
+
+    ''' <summary>Calls a window's private method (a shared one when the target is its type).</summary>
+    Friend Function Run(target As Object, name As String, ParamArray args As Object()) As Object
+        Dim type As Type = If(TryCast(target, Type), target.GetType())
+        Return type.GetMethod(name, BindingFlags.Instance Or BindingFlags.Static Or BindingFlags.NonPublic).Invoke(If(TypeOf target Is Type, Nothing, target), args)
+    End Function
+
     ''' <summary>Pumps the UI thread until the condition holds (or the time is up).</summary>
     Friend Function WaitFor(condition As Func(Of Boolean), Optional seconds As Integer = 30) As Boolean
         Dim deadline As Date = Date.UtcNow.AddSeconds(seconds)

@@ -1,4 +1,3 @@
-Imports System.Reflection
 Imports System.Windows.Forms
 Imports BridgeTraderInterfaces
 Imports ProTrader.Base
@@ -20,7 +19,7 @@ Public Class ToolsWindowTests
         Assert.True(mApp.App.ShowTool(PTFormFXTools.FXToolTypes.OptionCalculator))
         Using tools As New PTFormFXTools(False, True, PTFormFXTools.FXToolTypes.OptionCalculator, "")
             tools.Show()
-            Assert.True(WaitFor(Function() CBool(GetType(PTFormFXTools).GetField("m_isControlLoaded", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(tools))), "tool loaded")
+            Assert.True(WaitFor(Function() CBool(Member(tools, "m_isControlLoaded"))), "tool loaded")
             Dim execute As Control = tools.Controls.Find("btnExecute", True).Single()
             Assert.True(WaitFor(Function() execute.Enabled), "execute enabled")
             CType(execute, DevExpress.XtraEditors.SimpleButton).PerformClick()
