@@ -48,7 +48,6 @@ Public Class PTFormMain
         Dim iconFile As String = Main.config.imageFileName(Main.config.mainIcon, False)
         If iconFile <> "" Then Me.Icon = New Icon(iconFile)
         Me.Text = Main.ptApplication.ApplicationName
-        BuildToolStrips()
         AddHandler Main.workspace.OnLanguageUpdate, AddressOf Workspace_OnLanguageUpdate
     End Sub
 
