@@ -110,8 +110,11 @@ Public Class EndToEndTests
         closing.Add(close)
         bt.Execute(closing)
         Assert.True(close.ExecutionResult.Success, close.ExecutionResult.ExceptionMessage)
-        ReloadAndWait(account)
-        Assert.Null(account.OpenPosition(txn))
+        ' A reload asked for while an earlier one (the open's push) still runs may be answered by that one's rows.
+        Assert.True(WaitFor(Function()
+                                ReloadAndWait(account)
+                                Return account.OpenPosition(txn) Is Nothing
+                            End Function, 20), "the closed position is still open")
         ' The close is booked with the PnL of the move between the two fills (2 lots of 100,000 in USD).
         Dim closed As IBTPosition = account.ClosedCancelledPositions(Date.UtcNow, BridgeTraderReportCoverages.btlReportCoverageDaily).Cast(Of IBTPosition)().Single(Function(p) p.PositionNumber = txn)
         Assert.True(closed.isSell)
