@@ -41,11 +41,14 @@ Partial Public Class CBridgeTrader
     End Function
 
     ''' <summary>
-    ''' The site is the application prefix when that is an absolute address; otherwise there is no
-    ''' site and Li attempts no sign-in.
+    ''' The site is the application prefix when that is an absolute address, else the site that the
+    ''' program's config file gives that prefix (appSettings, key: the prefix, value: the site's
+    ''' address); with neither there is no site and Li attempts no sign-in.
     ''' </summary>
     Private Function GetSiteURL(ByVal appPrefix As String) As String
         If Uri.IsWellFormedUriString(appPrefix, UriKind.Absolute) Then Return appPrefix.TrimEnd("/"c)
+        Dim site As String = Global.System.Configuration.ConfigurationManager.AppSettings(appPrefix)
+        If Uri.IsWellFormedUriString(site, UriKind.Absolute) Then Return site.TrimEnd("/"c)
         Return ""
     End Function
 

@@ -40,4 +40,27 @@ Public Class SessionTests
             Assert.True(bt.LoadXmlResponseFromBTRemoting(LoginXml, "ProTrader", "", "", "S-0123456789"))
         End Using
     End Sub
+
+    ''' <summary>
+    ''' Job 1 outside a Debug build: PTApplication.Login signs in under the program's name, "ProTrader", whose site the
+    ''' program's config file gives (appSettings). Under xunit with -appdomains denied the process's config is the runner's
+    ''' (xunit.console.exe.config), read once into the configuration Mono's ConfigurationManager keeps; the setting is put
+    ''' there for this test, pointing at its own stand-in.
+    ''' </summary>
+    <Fact>
+    Public Sub SignInUnderTheProgramsNameReachesTheSiteOfTheConfigFile()
+        Dim configSystem As Object = GetType(Configuration.ConfigurationManager).GetField("configSystem", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).GetValue(Nothing)
+        Dim settings As Configuration.KeyValueConfigurationCollection = CType(configSystem.GetType().GetProperty("Configuration", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(configSystem), Configuration.Configuration).AppSettings.Settings
+        Using server As New ServerStandIn, calendar As New CFXCalendar(False, IO.Path.GetTempPath())
+            settings.Add("ProTrader", server.SiteUrl)
+            Dim bt As IBridgeTrader = New CBridgeTrader(calendar)
+            Try
+                bt.Login("ProTrader", "customer", "customer1")
+                Assert.Equal("1001", bt.UserID)
+            Finally
+                settings.Remove("ProTrader")
+                bt.Logout()
+            End Try
+        End Using
+    End Sub
 End Class
