@@ -57,3 +57,40 @@ Public Class PTWorkspaceTests
         End Try
     End Sub
 End Class
+
+''' <summary>
+''' Job 2: New from the Dealer template, as PTFormMain's New loads PTFormNew's choice (PTWorkspace.LoadFromTemplate) and
+''' shows it, but the style pushes into the WPF views (Load's styles, ShowWorkspace's ApplyStyles): the template read as
+''' Load reads it, then shown.
+''' </summary>
+<Collection("ProTrader dealer signed in")>
+Public Class WorkspaceTemplateTests
+    Public Sub New(app As SignedInDealer)
+    End Sub
+
+    <Fact>
+    Public Sub NewFromTheDealerTemplateOpensItsWindows()
+        Dim form As ProTrader.Forms.PTFormMain = Open()
+        Try
+            ' The templates as PTConfiguration.Load lists them for PTFormNew.
+            ProTrader.Main.Main.config.workspaceTemplates.Load(ProTrader.Main.Main.config.templatesFolder)
+            Dim template As PTWorkspaceTemplate = Assert.Single(ProTrader.Main.Main.config.workspaceTemplates.dealer.Cast(Of PTWorkspaceTemplate)())
+            Dim blankStyles As PTWorkspaceStyles = ProTrader.Main.Main.workspace.styles
+            Using fs As New IO.FileStream(template.fileName, IO.FileMode.Open, IO.FileAccess.Read)
+                Workspace(ProTrader.Main.Main.workspace) = CType(New XmlSerializer(GetType(PTWorkspace.PersistentWorkspace)).Deserialize(fs), PTWorkspace.PersistentWorkspace)
+            End Using
+            ' The template has no styles: Load gives it the default ones (the blank workspace's, reset without the push).
+            Workspace(ProTrader.Main.Main.workspace).styles = blankStyles
+            ProTrader.Main.Main.workspace.mainGroup.Show(Models.Application.ApplicationModel.GetBenchmarker())
+            Windows.Forms.Application.DoEvents()
+
+            Dim tab As ProTrader.Controls.PTTabItem = Assert.Single(form.MainTabStrip.Items.Cast(Of ProTrader.Controls.PTTabItem)())
+            Assert.Equal("Risk Management", tab.Text)
+            Dim docked = CType(tab.ContentPanel.Controls(0), Telerik.WinControls.UI.Docking.RadDock).DockWindows.Select(Function(w) w.Controls(0))
+            Assert.Equal({GetType(ProTrader.Forms.PTFormDealerCashSummary), GetType(ProTrader.Forms.PTFormDealerOptionSummary), GetType(ProTrader.Forms.PTFormTransListing)}, docked.Select(Function(f) f.GetType()))
+            Assert.All(docked, Sub(f) Assert.True(CType(f, ProTrader.Forms.PTForm).IsShown))
+        Finally
+            CloseMain()
+        End Try
+    End Sub
+End Class
