@@ -2,6 +2,7 @@ Imports System.Reflection
 Imports System.Xml.Serialization
 Imports ProTrader.workspace
 Imports Xunit
+Imports AppMain = ProTrader.Main.Main
 
 ''' <summary>
 ''' A workspace saved by PTWorkspace.Save and read back as PTWorkspace.Load reads it. Load and the constructor push the
@@ -73,15 +74,15 @@ Public Class WorkspaceTemplateTests
         Dim form As ProTrader.Forms.PTFormMain = Open()
         Try
             ' The templates as PTConfiguration.Load lists them for PTFormNew.
-            ProTrader.Main.Main.config.workspaceTemplates.Load(ProTrader.Main.Main.config.templatesFolder)
-            Dim template As PTWorkspaceTemplate = Assert.Single(ProTrader.Main.Main.config.workspaceTemplates.dealer.Cast(Of PTWorkspaceTemplate)())
-            Dim blankStyles As PTWorkspaceStyles = ProTrader.Main.Main.workspace.styles
+            AppMain.config.workspaceTemplates.Load(AppMain.config.templatesFolder)
+            Dim template As PTWorkspaceTemplate = Assert.Single(AppMain.config.workspaceTemplates.dealer.Cast(Of PTWorkspaceTemplate)())
+            Dim blankStyles As PTWorkspaceStyles = AppMain.workspace.styles
             Using fs As New IO.FileStream(template.fileName, IO.FileMode.Open, IO.FileAccess.Read)
-                Workspace(ProTrader.Main.Main.workspace) = CType(New XmlSerializer(GetType(PTWorkspace.PersistentWorkspace)).Deserialize(fs), PTWorkspace.PersistentWorkspace)
+                Workspace(AppMain.workspace) = CType(New XmlSerializer(GetType(PTWorkspace.PersistentWorkspace)).Deserialize(fs), PTWorkspace.PersistentWorkspace)
             End Using
             ' The template has no styles: Load gives it the default ones (the blank workspace's, reset without the push).
-            Workspace(ProTrader.Main.Main.workspace).styles = blankStyles
-            ProTrader.Main.Main.workspace.mainGroup.Show(Models.Application.ApplicationModel.GetBenchmarker())
+            Workspace(AppMain.workspace).styles = blankStyles
+            AppMain.workspace.mainGroup.Show(Models.Application.ApplicationModel.GetBenchmarker())
             Windows.Forms.Application.DoEvents()
 
             Dim tab As ProTrader.Controls.PTTabItem = Assert.Single(form.MainTabStrip.Items.Cast(Of ProTrader.Controls.PTTabItem)())
