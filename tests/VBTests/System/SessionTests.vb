@@ -43,22 +43,22 @@ Public Class SessionTests
 
     ''' <summary>
     ''' Job 1 outside a Debug build: PTApplication.Login signs in under the program's name, "ProTrader", whose site the
-    ''' program's config file gives (appSettings). Under xunit with -appdomains denied the process's config is the runner's
-    ''' (xunit.console.exe.config), read once into the configuration Mono's ConfigurationManager keeps; the setting is put
-    ''' there for this test, pointing at its own stand-in.
+    ''' program's config file gives (appSettings). Under xunit with -appdomains denied the process's config file is the
+    ''' runner's (xunit.console.exe.config); the setting is put into its appSettings for this test, pointing at its own
+    ''' stand-in. Mono keeps them in one writable collection once System.Web's configuration is in place, as the
+    ''' sign-in's HttpUtility puts it (before, each read is a read-only copy of the file's).
     ''' </summary>
     <Fact>
     Public Sub SignInUnderTheProgramsNameReachesTheSiteOfTheConfigFile()
-        Dim configSystem As Object = GetType(Configuration.ConfigurationManager).GetField("configSystem", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).GetValue(Nothing)
-        Dim settings As Configuration.KeyValueConfigurationCollection = CType(configSystem.GetType().GetProperty("Configuration", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(configSystem), Configuration.Configuration).AppSettings.Settings
+        Web.HttpUtility.HtmlDecode("&amp;")
         Using server As New ServerStandIn, calendar As New CFXCalendar(False, IO.Path.GetTempPath())
-            settings.Add("ProTrader", server.SiteUrl)
+            Configuration.ConfigurationManager.AppSettings.Set("ProTrader", server.SiteUrl)
             Dim bt As IBridgeTrader = New CBridgeTrader(calendar)
             Try
                 bt.Login("ProTrader", "customer", "customer1")
                 Assert.Equal("1001", bt.UserID)
             Finally
-                settings.Remove("ProTrader")
+                Configuration.ConfigurationManager.AppSettings.Remove("ProTrader")
                 bt.Logout()
             End Try
         End Using
