@@ -139,13 +139,13 @@ Public Class PTActivityControl
             Dim endTime As Date = Now
             Select Case traffic
                 Case Base.PTInternet.PTTraffic.downloading
-                    mTimeDownloading += CLng(endTime.Ticks = mStartedDown.Ticks)
+                    mTimeDownloading += endTime.Ticks - mStartedDown.Ticks
                 Case Base.PTInternet.PTTraffic.none
-                    mTimeNone += CLng(endTime.Ticks = mStartedNone.Ticks)
+                    mTimeNone += endTime.Ticks - mStartedNone.Ticks
                 Case Base.PTInternet.PTTraffic.uploading
-                    mTimeUploading += CLng(endTime.Ticks = mStartedUp.Ticks)
+                    mTimeUploading += endTime.Ticks - mStartedUp.Ticks
                 Case Base.PTInternet.PTTraffic.uploadingDownloading
-                    mTimeUploadingDownloading += CLng(endTime.Ticks = mStartedUpDown.Ticks)
+                    mTimeUploadingDownloading += endTime.Ticks - mStartedUpDown.Ticks
             End Select
         End Sub
 #End Region

@@ -28,11 +28,19 @@ Public Class PTFormMain
     Friend OrdersToolStrip As ToolStrip
     Friend MainStatusStrip As StatusStrip
     Friend OptionQuantDateLabel As ToolStripStatusLabel
+    Friend ConnectionLabel As ToolStripStatusLabel
+    Friend ActivityIndicator As PTActivityControl
+    Friend ActivityIndicatorHost As ToolStripControlHost
+    Friend ServerTimeLabel As ToolStripStatusLabel
+    Friend OrderPreferenceLabel As ToolStripStatusLabel
+    Friend ChatStatusLabel As ToolStripStatusLabel
     Private WithEvents DaysToExpiryTimer As Timer
     Private components As System.ComponentModel.IContainer
 
     Private WithEvents mApplication As PTApplication
     Private WithEvents mAlertManager As PTPriceAlertManager
+    Private WithEvents mTraderChat As PTFormTraderChat
+    Private mChatMessagesWaiting As Integer
 
     Public normalWindowRect As Rectangle
     Public dateShowDialog As DateTime
@@ -57,6 +65,12 @@ Public Class PTFormMain
         ToolStripPanelTop = New ToolStripPanel()
         MainStatusStrip = New StatusStrip()
         OptionQuantDateLabel = New ToolStripStatusLabel()
+        ConnectionLabel = New ToolStripStatusLabel()
+        ActivityIndicator = New PTActivityControl()
+        ActivityIndicatorHost = New ToolStripControlHost(ActivityIndicator)
+        ServerTimeLabel = New ToolStripStatusLabel()
+        OrderPreferenceLabel = New ToolStripStatusLabel()
+        ChatStatusLabel = New ToolStripStatusLabel()
         DaysToExpiryTimer = New Timer(components)
         SuspendLayout()
         MainTabStrip.Dock = DockStyle.Fill
@@ -76,7 +90,11 @@ Public Class PTFormMain
         ToolsToolStrip = NewToolStrip("ToolsToolStrip")
         ContractSpecToolStrip = NewToolStrip("ContractSpecToolStrip")
         OrdersToolStrip = NewToolStrip("OrdersToolStrip")
-        MainStatusStrip.Items.Add(OptionQuantDateLabel)
+        OptionQuantDateLabel.Spring = True
+        OptionQuantDateLabel.TextAlign = ContentAlignment.MiddleLeft
+        ActivityIndicator.Size = New Size(16, 16)
+        MainStatusStrip.Items.AddRange(New ToolStripItem() {OptionQuantDateLabel, ConnectionLabel, ActivityIndicatorHost,
+                                       ServerTimeLabel, OrderPreferenceLabel, ChatStatusLabel})
         MainStatusStrip.Name = "MainStatusStrip"
         DaysToExpiryTimer.Interval = 60000
         ClientSize = New Size(1024, 700)
@@ -139,6 +157,7 @@ Public Class PTFormMain
         Main.workspace.mainGroup.Show(ApplicationModel.GetBenchmarker())
         UpdateStyle()
         DaysToExpiryTimer.Start()
+        StartStatusStrip()
     End Sub
 
     Protected Overrides Sub OnResizeEnd(e As EventArgs)
@@ -154,6 +173,7 @@ Public Class PTFormMain
         End If
         mIsClosing = True
         DaysToExpiryTimer.Stop()
+        ActivityIndicator.StopAnimation()
         MyBase.OnFormClosing(e)
     End Sub
 
@@ -280,6 +300,97 @@ Public Class PTFormMain
         Next
         BuildToolStrips()
     End Sub
+#Region " Status strip "
+    ''' <summary>
+    ''' The indicators, from load on: the connection (the window opens once signed in), the traffic
+    ''' the application reports, the server time it raises about every second, the order preference
+    ''' of the user's trading defaults, and the trader chat's messages that came while its window was
+    ''' closed (the chat logs in when the workspace is first shown).
+    ''' </summary>
+    Private Sub StartStatusStrip()
+        Dim images As New ImageList()
+        For Each frame As Color In New Color() {Color.Transparent, Color.LimeGreen, Color.OrangeRed, Color.Gold}
+            Dim image As New Bitmap(16, 16)
+            Using g As Graphics = Graphics.FromImage(image)
+                g.Clear(frame)
+            End Using
+            images.Images.Add(image)
+        Next
+        ActivityIndicator.SetImages(images)
+        ActivityIndicator.indexNone = 0
+        ActivityIndicator.indexDonwloadFirst = 1
+        ActivityIndicator.indexDonwloadLast = 1
+        ActivityIndicator.indexUploadFirst = 2
+        ActivityIndicator.indexUploadLast = 2
+        ActivityIndicator.indexUploaDownloadFirst = 3
+        ActivityIndicator.indexUploadDonwloadLast = 3
+        ActivityIndicator.StartAnimation()
+        ConnectionLabel.Tag = "status.connected"
+        ShowOrderPreference()
+        ChatStatusLabel.Visible = PTFormTraderChat.IsChatServerAvailable
+        mTraderChat = PTFormTraderChat.GetSingleton()
+        UpdateStatusStripLanguage()
+    End Sub
+
+    Private Sub UpdateStatusStripLanguage()
+        ConnectionLabel.ToolTipText = Main.Strings.GetValue(PTStrings.Tooltips.stbarConnection)
+        ActivityIndicatorHost.ToolTipText = Main.Strings.GetValue(PTStrings.Tooltips.stbarActivityInd)
+        ServerTimeLabel.ToolTipText = Main.Strings.GetValue(PTStrings.Tooltips.stbarServerTimestamp)
+        OrderPreferenceLabel.ToolTipText = Main.Strings.GetValue(PTStrings.Tooltips.stbarOrderPreferenceIndicator)
+        ChatStatusLabel.ToolTipText = Main.Strings.GetValue(PTStrings.Tooltips.stbarChatStatusIndicator)
+        ConnectionLabel.Text = Main.Strings.GetValue(CStr(ConnectionLabel.Tag))
+        OrderPreferenceLabel.Text = Main.Strings.GetValue(CStr(OrderPreferenceLabel.Tag))
+        ShowChatStatus()
+    End Sub
+
+    Private Sub ShowOrderPreference()
+        Select Case Main.config.GetAccountInfo(PTUser.currentUser).tradingDefaults.orderMode
+            Case Models.OrderMode.One_Click
+                OrderPreferenceLabel.Tag = "lbl.single.click.order"
+            Case Models.OrderMode.Double_Click
+                OrderPreferenceLabel.Tag = "lbl.double.click.order"
+            Case Else
+                OrderPreferenceLabel.Tag = "lbl.show.ticket.order"
+        End Select
+        OrderPreferenceLabel.Text = Main.Strings.GetValue(CStr(OrderPreferenceLabel.Tag))
+    End Sub
+
+    Private Sub ShowChatStatus()
+        ChatStatusLabel.Text = Main.Strings.GetValue("title.chat") & If(mChatMessagesWaiting > 0, " (" & mChatMessagesWaiting & ")", "")
+    End Sub
+
+    Private Sub Application_OnServerTime(serverTime As DateTime) Handles mApplication.OnServerTime
+        If Not mIsClosing Then BeginInvoke(New Action(Of DateTime)(Sub(t) ServerTimeLabel.Text = t.ToString("G", Main.currentCulture)), serverTime)
+    End Sub
+
+    Private Sub Application_OnStatusChanged(status As FxBStatusCodes) Handles mApplication.OnStatusChanged
+        ConnectionLabel.Tag = If(status = FxBStatusCodes.Connected, "status.connected", "status.disconnected")
+        If Not mIsClosing Then BeginInvoke(New MethodInvoker(AddressOf UpdateStatusStripLanguage))
+    End Sub
+
+    Private Sub Application_OnTrafficStarts(traffic As PTInternet.PTTraffic) Handles mApplication.OnTrafficStarts
+        ActivityIndicator.TrafficStarts(traffic)
+    End Sub
+
+    Private Sub Application_OnTrafficEnds(traffic As PTInternet.PTTraffic) Handles mApplication.OnTrafficEnds
+        ActivityIndicator.TrafficEnds(traffic)
+    End Sub
+
+    ''' <summary>
+    ''' A message that comes while the chat window is closed (not docked) waits, counted on the
+    ''' indicator, until Chat opens the window. Raised on the chat's reader thread while the chat
+    ''' control has no window.
+    ''' </summary>
+    Private Sub TraderChat_MessageReceived(sender As Object, e As EventArgs) Handles mTraderChat.MessageReceived
+        If mIsClosing Then Return
+        If InvokeRequired Then
+            BeginInvoke(New EventHandler(AddressOf TraderChat_MessageReceived), sender, e)
+        ElseIf mTraderChat.Parent Is Nothing Then
+            mChatMessagesWaiting += 1
+            ShowChatStatus()
+        End If
+    End Sub
+#End Region
 #Region " Toolstrips "
     ''' <summary>
     ''' One button per window; an item shows only where the checks that guard its window on workspace
@@ -323,7 +434,7 @@ Public Class PTFormMain
         DealFlowToolStrip.Visible = user.isDealer AndAlso app.reportsInfo.transactionListingIsAvailable
 
         AddItem(SettingsToolStrip, "menu.preferences", AddressOf Preferences_Click)
-        AddItem(SettingsToolStrip, "title.trading.defaults", Sub() If ShowDialogForm(New PTFormTradingDefaults(False, False)) = DialogResult.OK Then Main.config.Save())
+        AddItem(SettingsToolStrip, "title.trading.defaults", AddressOf TradingDefaults_Click)
         AddItem(SettingsToolStrip, "title.alerts", Sub() OpenWindow(New PTFormAlerts(False, True), GetType(PTWorkspaceWindow)))
         AddItem(SettingsToolStrip, "title.about", Sub() ShowDialogForm(New PTFormAbout(False, False)))
 
@@ -381,6 +492,7 @@ Public Class PTFormMain
                 If TypeOf item.Tag Is String Then item.Text = Main.Strings.GetValue(CStr(item.Tag))
             Next
         Next
+        UpdateStatusStripLanguage()
         Utilities.PTPresentationAdapters.InstrumentAdapter.UpdateLanguage(Me)
     End Sub
 
@@ -445,13 +557,27 @@ Public Class PTFormMain
         OpenWindow(report, GetType(PTWorkspaceWinReports))
     End Sub
 
+    ''' <summary>
+    ''' A closed chat window (close window, close all) is kept without a parent, still Visible: it is
+    ''' docked again as at its first opening. Its waiting messages are then read.
+    ''' </summary>
     Private Sub Chat_Click(sender As Object, e As EventArgs)
         Dim chat As PTFormTraderChat = PTFormTraderChat.GetSingleton()
         If chat Is Nothing Then Return
-        If chat.Visible Then
+        mTraderChat = chat
+        If chat.Parent IsNot Nothing Then
             chat.Activate()
         Else
             OpenWindow(chat, GetType(PTWorkspaceWinTraderChat))
+        End If
+        mChatMessagesWaiting = 0
+        ShowChatStatus()
+    End Sub
+
+    Private Sub TradingDefaults_Click(sender As Object, e As EventArgs)
+        If ShowDialogForm(New PTFormTradingDefaults(False, False)) = DialogResult.OK Then
+            Main.config.Save()
+            ShowOrderPreference()
         End If
     End Sub
 

@@ -20,6 +20,8 @@ Public Class PTWorkspace
         Public styles As PTWorkspaceStyles
         Public mainGroup As PTWorkspaceWindowGroup
         Public preferencesForm As PTWorkspaceWindow
+        ''' <summary>The main window's bounds and toolstrips, as Update last took them; Nothing until then.</summary>
+        Public mainForm As PTWorkspaceWinMain
         Public priceAlert As PTWorkspacePriceAlerts
         Public workspaceDockLayout As PTWorkspaceDockLayout
 
@@ -117,6 +119,12 @@ Public Class PTWorkspace
     Public ReadOnly Property preferencesForm() As PTWorkspaceWindow
         Get
             Return mPersistentWorkSpace.preferencesForm
+        End Get
+    End Property
+
+    Public ReadOnly Property mainForm() As PTWorkspaceWinMain
+        Get
+            Return mPersistentWorkSpace.mainForm
         End Get
     End Property
 
@@ -338,6 +346,7 @@ Public Class PTWorkspace
     Public Sub Reset()
         If Not mainGroup Is Nothing Then mainGroup.Items.Clear()
         If Not Me.DockLayout Is Nothing Then Me.DockLayout.TabLayoutList.Clear()
+        mPersistentWorkSpace.mainForm = Nothing
         If Not Me.styles Is Nothing Then Me.styles.Reset()
         mFileName = ""
         If Not Me.priceAlerts Is Nothing Then Me.priceAlerts.Reset()
@@ -345,8 +354,18 @@ Public Class PTWorkspace
         ResetChanged()
     End Sub
 
+    ''' <summary>
+    ''' Also takes the main window's bounds and toolstrips, which PTWorkspaceWindowGroup.Show puts back.
+    ''' </summary>
     Public Sub Update()
         mainGroup.Update()
+        Dim mainWindow As Form = Main.Main.mainForm
+        If mainWindow Is Nothing Then Return
+        If mPersistentWorkSpace.mainForm Is Nothing Then
+            mPersistentWorkSpace.mainForm = New PTWorkspaceWinMain
+            mPersistentWorkSpace.mainForm.Initialize()
+        End If
+        mPersistentWorkSpace.mainForm.SetFrom(mainWindow)
     End Sub
 
     Private Sub Group_OnChanged()

@@ -351,12 +351,14 @@ Namespace workspace
                     Me.FormClosed(current_form)
 
                     ' The chat form is taken out of its window before RemoveWindow, so it is not
-                    ' disposed with the window. Its size is reset for the next time it is docked.
+                    ' disposed with the window. Its size and settings are reset for the next time it
+                    ' is docked, which then goes as its first docking went.
                     If TypeOf current_form Is PTFormTraderChat Then
                         'Don't dispose of the PTFormTraderChat
                         'Remove the Form and "Minimize" it, so remove it from the PTRadDockWindow
                         e.DockWindow.Controls.RemoveAt(0)
                         current_form.Size = PTFormTraderChat.DefaultWindowSize
+                        current_form.Tag = Nothing
                         CType(sender, RadDock).RemoveWindow(e.DockWindow)
                     Else
                         Dim Pers As IPersistence = Nothing
@@ -502,6 +504,9 @@ Namespace workspace
                 mLoading = True
                 'When you select a new workspace close all other workspaces' tabs
                 Main.Main.workspace.mainGroup.CloseAllTabs()
+
+                ' The main window's bounds and toolstrips, where the workspace was saved with them.
+                If Main.Main.workspace.mainForm IsNot Nothing Then Main.Main.workspace.mainForm.CopyTo(Main.Main.mainForm)
 
                 Dim selectedTabItem As PTTabItem = Nothing
 

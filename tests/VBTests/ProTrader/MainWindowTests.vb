@@ -21,6 +21,7 @@ Public Class MainWindowTests
         Return CType(tab.ContentPanel.Controls(0), Telerik.WinControls.UI.Docking.RadDock).DockWindows.ToArray()
     End Function
 
+    ''' <summary>Also the main window's bounds and a hidden toolstrip, saved with the workspace and restored when it is shown.</summary>
     <Fact>
     Public Sub SecondTabAndClosedWindowAreSavedAndRestored()
         Dim form As PTFormMain = Open()
@@ -34,8 +35,12 @@ Public Class MainWindowTests
             Assert.Equal(2, form.MainTabStrip.Items.Count)
             Assert.Equal(2, AppMain.workspace.mainGroup.Items.Count)
 
+            form.Bounds = New Drawing.Rectangle(40, 30, 900, 640)
+            form.SettingsToolStrip.Visible = False
             GetType(PTWorkspace).GetField("mFileName", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(AppMain.workspace, file)
             Click(form, "menu.file.save")
+            form.Bounds = New Drawing.Rectangle(0, 0, 1000, 700)
+            form.SettingsToolStrip.Visible = True
             ' Open's calls but the style push (Load and ApplyStyles reach WPF): the file read as Load reads it, then shown.
             Using fs As New IO.FileStream(file, IO.FileMode.Open, IO.FileAccess.Read)
                 Workspace(AppMain.workspace) = CType(New Xml.Serialization.XmlSerializer(GetType(PTWorkspace.PersistentWorkspace)).Deserialize(fs), PTWorkspace.PersistentWorkspace)
@@ -47,6 +52,9 @@ Public Class MainWindowTests
             Assert.Equal(2, tabs.Length)
             Assert.IsType(Of PTFormHistoricalCashQuote)(Assert.Single(Docked(tabs(0))).Controls(0))
             Assert.IsType(Of PTFormHistoricalCashQuote)(Assert.Single(Docked(tabs(1))).Controls(0))
+            Assert.Equal(New Drawing.Rectangle(40, 30, 900, 640), form.Bounds)
+            Assert.False(form.SettingsToolStrip.Visible)
+            Assert.True(form.QuotesToolStrip.Visible)
         Finally
             CloseMain()
             IO.File.Delete(file)
@@ -85,6 +93,26 @@ Public Class MainWindowTests
             Dim live As FxBPricesInterfaces.ICompanyPrices = ApplicationModel.FxbRemoteCurrent.CompanyPrices("EURUSD")
             Dim first As Double = ProTrader.PricesDataProvider.GetUpdatedSpotPrice(live).Bid
             Assert.True(WaitFor(Function() ProTrader.PricesDataProvider.GetUpdatedSpotPrice(live).Bid <> first), "the live bid stayed " & first)
+        Finally
+            CloseMain()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The status bar's server time follows OnServerTime, raised off the UI thread as the price thread raises it each second
+    ''' with the prices service's time (the price thread itself subscribes PTListItem symbols, which Mono can't load).
+    ''' </summary>
+    <Fact>
+    Public Sub ServerTimeIndicatorFollowsOnServerTime()
+        Dim form As PTFormMain = Open()
+        Try
+            Dim raise = CType(GetType(PTApplication).GetField("OnServerTimeEvent", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(mApp.App), PTApplication.OnServerTimeEventHandler)
+            Dim serverTime As Date = mApp.App.GetServerTime()
+            For Each tick As Date In {serverTime, serverTime.AddSeconds(1)}
+                Threading.Tasks.Task.Run(Sub() raise(tick)).Wait()
+                Dim shown As String = tick.ToString("G", AppMain.currentCulture)
+                Assert.True(WaitFor(Function() form.ServerTimeLabel.Text = shown), form.ServerTimeLabel.Text & " is not " & shown)
+            Next
         Finally
             CloseMain()
         End Try

@@ -61,9 +61,11 @@ Public Class TraderChatFormTests
     End Sub
 
     ''' <summary>
-    ''' Job 21. The chat window as Chat_Click takes it (GetSingleton). Its constructor's worker logs in at the settings' chat
-    ''' port, where no chat server runs (the error is logged); its control is pointed at the stand-in's port and the form's
-    ''' own SetLoginInfo run again. A message sent in the window reaches support, and the receipt comes back to the form.
+    ''' Job 21. The chat window as the main window's Chat opens it: the workspace's show makes it (GetSingleton), and its
+    ''' constructor's worker logs in at the settings' chat port, where no chat server runs (the error is logged); its control is
+    ''' pointed at the stand-in's port and the form's own SetLoginInfo run again. A message sent in the docked window reaches
+    ''' support, and the receipt comes back. Closed by "close all", support's reply waits on the status bar's chat indicator,
+    ''' and Chat docks the window again.
     ''' </summary>
     <Fact>
     Public Sub CashTradersMessageReachesSupport()
@@ -71,22 +73,37 @@ Public Class TraderChatFormTests
         ' GetSingleton makes another.
         CType(GetType(PTFormTraderChat).GetField("_thisInstance", BindingFlags.Static Or BindingFlags.NonPublic).GetValue(Nothing), Form)?.Dispose()
         Dim bt As IBridgeTrader = mApp.App.bridgeTrader
-        Using chat As PTFormTraderChat = PTFormTraderChat.GetSingleton(), support As New PTJabber.TraderChat With {.Port = mChat.Port}
-            chat.Show()
-            Dim worker As BackgroundWorker = CType(Member(chat, "backgroundWorker1"), BackgroundWorker)
-            Assert.True(WaitFor(Function() Not worker.IsBusy), "the window's login ended")
-            chat.TraderChat1.Port = mChat.Port
-            Run(chat, "SetLoginInfo")
-            support.SetLoginInfo("2001", "2001", bt.ChatURL, "Dario", "Dealer", bt.SiteName, "dealer@" & bt.ChatURL, bt.ChatSupportID & "@workgroup." & bt.ChatURL)
-            Dim received As Boolean = False, acknowledged As Boolean = False
-            AddHandler support.MessageReceived, Sub(s, e) received = True
-            AddHandler chat.MessageAcknowledged, Sub(s, e) acknowledged = True
-            chat.TraderChat1.Controls.Find("EnteredText", True).Single().Text = "EURUSD 1M quote please"
-            CType(chat.TraderChat1.Controls.Find("SendButton", True).Single(), Button).PerformClick()
-            Assert.True(WaitFor(Function() received, 10), "support got it")
-            Assert.True(WaitFor(Function() acknowledged, 10), "receipt came back")
-            Dim person As IBridgeTraderPerson = bt.GetPerson(bt.UserID)
-            Assert.Contains(person.FirstName & " " & person.LastName & ": EURUSD 1M quote please", support.Controls.Find("History", True).Single().Text)
+        Dim form As PTFormMain = Open()
+        Using support As New PTJabber.TraderChat With {.Port = mChat.Port}
+            Try
+                Dim chat As PTFormTraderChat = PTFormTraderChat.GetSingleton()
+                Dim worker As BackgroundWorker = CType(Member(chat, "backgroundWorker1"), BackgroundWorker)
+                Assert.True(WaitFor(Function() Not worker.IsBusy), "the window's login ended")
+                chat.TraderChat1.Port = mChat.Port
+                Run(chat, "SetLoginInfo")
+                support.SetLoginInfo("2001", "2001", bt.ChatURL, "Dario", "Dealer", bt.SiteName, "dealer@" & bt.ChatURL, bt.ChatSupportID & "@workgroup." & bt.ChatURL)
+                Click(form, "title.chat")
+                Dim received As Boolean = False, acknowledged As Boolean = False
+                AddHandler support.MessageReceived, Sub(s, e) received = True
+                AddHandler chat.MessageAcknowledged, Sub(s, e) acknowledged = True
+                chat.TraderChat1.Controls.Find("EnteredText", True).Single().Text = "EURUSD 1M quote please"
+                CType(chat.TraderChat1.Controls.Find("SendButton", True).Single(), Button).PerformClick()
+                Assert.True(WaitFor(Function() received, 10), "support got it")
+                Assert.True(WaitFor(Function() acknowledged, 10), "receipt came back")
+                Dim person As IBridgeTraderPerson = bt.GetPerson(bt.UserID)
+                Assert.Contains(person.FirstName & " " & person.LastName & ": EURUSD 1M quote please", support.Controls.Find("History", True).Single().Text)
+
+                Click(form, "menu.window.close.all")
+                Assert.Null(chat.Parent)
+                support.Controls.Find("EnteredText", True).Single().Text = "1.1000/05"
+                CType(support.Controls.Find("SendButton", True).Single(), Button).PerformClick()
+                Assert.True(WaitFor(Function() form.ChatStatusLabel.Text = "Chat (1)", 10), "indicator: " & form.ChatStatusLabel.Text)
+                Click(form, "title.chat")
+                Assert.Equal("Chat", form.ChatStatusLabel.Text)
+                Assert.Contains(Assert.IsAssignableFrom(Of Telerik.WinControls.UI.Docking.DockWindow)(chat.Parent), AppMain.workspace.mainGroup.GetActiveDock().DockWindows)
+            Finally
+                CloseMain()
+            End Try
         End Using
     End Sub
 End Class

@@ -170,7 +170,7 @@ Friend Module MainWindow
 
     ''' <summary>Clicks the main window's toolstrip item with that string key.</summary>
     Friend Sub Click(form As PTFormMain, key As String)
-        Dim strips As ToolStrip() = {form.FileToolStrip, form.QuotesToolStrip, form.SettingsToolStrip, form.HistoryToolStrip}
+        Dim strips As ToolStrip() = {form.FileToolStrip, form.QuotesToolStrip, form.SettingsToolStrip, form.HistoryToolStrip, form.ToolsToolStrip}
         strips.SelectMany(Function(s) s.Items.Cast(Of ToolStripItem)()).First(Function(i) Equals(i.Tag, key)).PerformClick()
         Application.DoEvents()
     End Sub
@@ -270,5 +270,6 @@ Friend Class MonoMainForm
         AppMain.workspace.mainGroup.Show(ApplicationModel.GetBenchmarker())
         UpdateStyle()
         CType(t.GetProperty("DaysToExpiryTimer", flags).GetValue(Me), Timer).Start()
+        t.GetMethod("StartStatusStrip", flags).Invoke(Me, Nothing)
     End Sub
 End Class
