@@ -385,7 +385,7 @@ Public Class PTFormMain
         If mIsClosing Then Return
         If InvokeRequired Then
             BeginInvoke(New EventHandler(AddressOf TraderChat_MessageReceived), sender, e)
-        ElseIf mTraderChat.Parent Is Nothing Then
+        ElseIf CType(sender, Control).Parent Is Nothing Then
             mChatMessagesWaiting += 1
             ShowChatStatus()
         End If
