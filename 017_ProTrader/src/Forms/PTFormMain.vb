@@ -308,13 +308,10 @@ Public Class PTFormMain
     ''' closed (the chat logs in when the workspace is first shown).
     ''' </summary>
     Private Sub StartStatusStrip()
+        ' No activity art ships: four blank placeholder frames (none, download, upload, both).
         Dim images As New ImageList()
-        For Each frame As Color In New Color() {Color.Transparent, Color.LimeGreen, Color.OrangeRed, Color.Gold}
-            Dim image As New Bitmap(16, 16)
-            Using g As Graphics = Graphics.FromImage(image)
-                g.Clear(frame)
-            End Using
-            images.Images.Add(image)
+        For frame As Integer = 0 To 3
+            images.Images.Add(New Bitmap(16, 16))
         Next
         ActivityIndicator.SetImages(images)
         ActivityIndicator.indexNone = 0
