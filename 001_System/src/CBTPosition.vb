@@ -463,7 +463,7 @@ Imports System.ComponentModel
 			Return modBridgeTraderHelper.ParseDouble(lmtRequestedPrice, 0)
 		End Get
 		Set(ByVal Value As Double)
-			lmtRequestedPrice = modBridgeTraderHelper.FormatNullableDouble(Value, 0)
+			lmtRequestedPrice = modBridgeTraderHelper.ToStringValue(Value, 0)
 		End Set
 	End Property
 
@@ -579,7 +579,7 @@ Imports System.ComponentModel
 			Return modBridgeTraderHelper.ParseDouble(reqPriceStr, 0)
 		End Get
 		Set(ByVal Value As Double?)
-			reqPriceStr = modBridgeTraderHelper.FormatNullableDouble(Value, 0)
+			reqPriceStr = modBridgeTraderHelper.ToStringValue(Value, 0)
 		End Set
 	End Property
 
@@ -607,7 +607,7 @@ Imports System.ComponentModel
 			Return modBridgeTraderHelper.ParseDouble(stpRequestedPrice, 0)
 		End Get
 		Set(ByVal Value As Double)
-			stpRequestedPrice = modBridgeTraderHelper.FormatNullableDouble(Value, 0)
+			stpRequestedPrice = modBridgeTraderHelper.ToStringValue(Value, 0)
 		End Set
 	End Property
 
@@ -898,7 +898,7 @@ Imports System.ComponentModel
 			Return dblTmp
 		End Get
 		Set(ByVal Value As Double)
-			lp_filled = modBridgeTraderHelper.FormatNullableDouble(Value, 0)
+			lp_filled = modBridgeTraderHelper.ToStringValue(Value, 0)
 		End Set
 	End Property
 

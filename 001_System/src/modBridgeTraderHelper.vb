@@ -576,6 +576,14 @@ Public Module modBridgeTraderHelper
     End Function
 
     ''' <summary>
+    ''' The text ParseDouble reads back: the value with all its digits ("R"), so 1.06474 gives
+    ''' "1.06474". Nothing formats defaultValue instead.
+    ''' </summary>
+    Friend Function ToStringValue(ByVal s As Nullable(Of Double), Optional defaultValue As Double = 0) As String
+        Return s.GetValueOrDefault(defaultValue).ToString("R", CultureInfo.InvariantCulture)
+    End Function
+
+    ''' <summary>
     ''' timeGetTime returns milliseconds since Windows started. Declared as Integer, it turns
     ''' negative after about 24.8 days and wraps after about 49.7 days, so compare two readings by
     ''' subtraction only.
