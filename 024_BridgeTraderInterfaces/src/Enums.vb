@@ -10,9 +10,9 @@ Namespace BridgeTraderInterfaces
     End Enum
     Public Enum BridgeTraderTimeInForce
         Unknown = -1 : NotSet = -1 : NA = -1 : None = -1 : btlOrderTIFNone = -1
-        Day = 0 : BTTIF_DAY = 0 : BT_TIME_IN_FORCE_Day = 0 : tifDay = 0 : Market = 0 : ExerciseMarket = 0 : GoodTillCancel = 0
+        Day = 0 : BTTIF_DAY = 0 : BT_TIME_IN_FORCE_Day = 0 : tifDay = 0 : Market = 0 : ExerciseMarket = 0 : GoodTillCancel = 0 : GFD = 0
         Good = 1 : GTC = 1 : GTCTimeInForce = 1 : GoodTilCancel = 1 : GoodUntilCancel = 1 : btGTC = 1 : tifGTC = 1 : tifGoodUntilCancel = 1 : BridgeTraderGoodTillCanceled = 1
-        ImmediateOrCancel = 2 : EndOfDay = 2 : tifGoodDay = 2 : GFD = 2 : GoodForDay = 2 : GoodForSession = 2 : DayTimeInForce = 2 : BridgeTraderDayOrder = 2
+        ImmediateOrCancel = 2 : EndOfDay = 2 : tifGoodDay = 2 : GoodForDay = 2 : GoodForSession = 2 : DayTimeInForce = 2 : BridgeTraderDayOrder = 2
         FillOrKill = 3 : GoodToWeek = 3 : tifGoodWeek = 3 : GoodTillDate = 3
     End Enum
     Public Enum BridgeTraderOptionType
@@ -49,12 +49,12 @@ Namespace BridgeTraderInterfaces
     End Enum
     Public Enum BridgeTraderPersonTypes
         Customer = 1 : ptCustomer = 1 : BridgeTraderPersonCustomer = 1 : PersonTypeCustomer = 1 : Trader = 1 : btPersonTrader = 1 : btlPersonTrader = 1
-        User = 2 : MIBEVANUser = 2
+        User = 2 : MIBEVANUser = 2 : Office = 2 : BridgeTraderPersonTypesOFFICE_ADMINISTRATOR = 2
         IRUser = 3 : btlPersonAdvisor = 3
-        Office = 4 : OfficeEmployee = 4 : ptOfficeEmployee = 4 : BridgeTraderPersonTypesOFFICE_ADMINISTRATOR = 4
-        MIB = 5
+        OfficeEmployee = 4 : ptOfficeEmployee = 4
+        MIB = 5 : AdminEmployee = 5 : ptAdminEmployee = 5
         Division = 6
-        Admin = 7 : AdminEmployee = 7 : ptAdminEmployee = 7 : BTPERSON_HOUSE = 7
+        Admin = 7 : BTPERSON_HOUSE = 7
         BridgeTraderPersonTypesDEALER = 8
         BridgeTraderPersonTypesDEVELOPER = 9
     End Enum
