@@ -1,4 +1,5 @@
 Imports BridgeTraderInterfaces
+Imports Models.Application
 Imports ProTrader.Base
 Imports Xunit
 
@@ -45,5 +46,36 @@ Public Class PTOrderTests
         Assert.Equal(strike, optionPosition.Strike, 5)
         ' Buy's expiry.
         Assert.Equal(Weekday(Date.Today.AddDays(30)), optionPosition.ExpirationDate.Date)
+    End Sub
+
+    ''' <summary>
+    ''' Job 11: the ticket's cost and margin panes for a market order: ProcessOrderTicket's preview order, sent as GFD as
+    ''' the ticket sends every market order, estimated as PTTicketTabManager.UpdateMarginSummary estimates it.
+    ''' </summary>
+    <Fact>
+    Public Sub TheTicketEstimatesAMarketOrder()
+        Dim bt As IBridgeTrader = mApp.App.bridgeTrader
+        Dim orders As IOrders = PTOrder.GetOpenSpotOrderForMarginCalculations(BridgeTraderBuyIndicator.Buy, BridgeTraderOrderType.Market, BridgeTraderTimeInForce.GFD, "EURUSD", 0, 2,
+                                                                              CLng(bt.UserID), 0, mApp.App.GroupNumber(), Nothing, BridgeTraderTimeInForce.GTC, 0, BridgeTraderTimeInForce.GTC, 0)
+        Dim account As IBTAccount = bt.Accounts.GetAccount(bt.UserID)
+        Dim mid As Func(Of Double) = Function() ApplicationModel.FxbRemoteCurrent.CompanyPrices("EURUSD").Prices.PriceData(FxBPricesInterfaces.PriceValueTypes.Mid)
+        Dim before As Double = mid()
+        Dim info As IBTAccountBalanceInfo = account.EstimatedBalanceInfo(account.AccountNumber, New ArrayList(orders.Cast(Of IOrder).ToList()), True)
+        Dim after As Double = mid()
+        ' The margin pane: 2 lots of 100000 at EURUSD's 2 % margin, at the mid the estimate read; a spot order costs nothing.
+        Assert.InRange(info.MarginAdjustment, 4000 * Math.Min(before, after) - 0.1, 4000 * Math.Max(before, after) + 0.1)
+        Assert.Equal(0.0, info.BalanceAdjustment)
+    End Sub
+
+    ''' <summary>Job 10: a pending limit's order-type text (Format.FormatOrderType, the positions windows' order type cell) keeps its requested price's digits.</summary>
+    <Fact>
+    Public Sub APendingLimitShowsItsRequestedPrice()
+        Dim status = Placed(mApp.App, Sub(o) o.OpenOrder(BridgeTraderBuyIndicator.Buy, BridgeTraderOrderType.Limit, BridgeTraderTimeInForce.GTC, "EURUSD", 1.06474, 1,
+                                                         CLng(mApp.App.bridgeTrader.UserID), 0, BridgeTraderOptionType.otSpot, Date.Today, -1,
+                                                         New PTOrder.extraDataParams(PTOrder.orderMethods.winform_ticket), FxBPricesInterfaces.HedgeType.NOT_USED, True))
+        Dim pending As IBTOpenPosition = Reloaded(mApp.App, mApp.App.bridgeTrader.UserID).OpenPosition(CLng(status.Orders(0).ExecutionResult.TransactionNumber))
+        Dim strings = ProTrader.Main.Main.Strings
+        Assert.Equal(strings.GetValue("lbl.order.limit.good.until.cancel") & strings.GetValue("lbl.open.position.limit.prefix") & "1.06474",
+                     ProTrader.Utilities.Format.FormatOrderType(pending))
     End Sub
 End Class
