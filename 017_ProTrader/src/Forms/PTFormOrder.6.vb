@@ -345,9 +345,10 @@ Partial Public Class PTFormOrder
             Dim tick As Double = 1 / baseMultiplier
 
             ' compare minimum gap with EBS min gap
-            If orderOperation = Models.PTOrderOperationType.OpenClosePosition Then
+            If mOperation = Models.PTOrderOperationType.OpenClosePosition Then
                 ' Only when closing, the gap is raised to the first settings model's SAM_STOPLIMIT
-                ' value whenever that value is at least as large.
+                ' value whenever that value is at least as large. This tests mOperation, not the
+                ' orderOperation argument.
                 If minStopGap <= companyPrice.SettingsModels(0).GetSAMData(FxBPricesInterfaces.SAMDataValues.SAM_STOPLIMIT) Then
                     minStopGap = companyPrice.SettingsModels(0).GetSAMData(FxBPricesInterfaces.SAMDataValues.SAM_STOPLIMIT)
                 End If

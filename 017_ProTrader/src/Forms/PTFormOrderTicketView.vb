@@ -1813,7 +1813,7 @@ Partial Public Class PTFormOrderTicketView
             minGapSize = defaultGapSize
             ' For closes the gap is raised to the minimum stop distance when the default is not
             ' larger, so the suggestion passes ValidStopLimit's band.
-            If operationType = PTOrderOperationType.pt_close AndAlso minGapSize <= currencyPrice.SettingsModels.Item(0).GetSAMData(MibeVanPricesInterfaces.SAMDataValues.SAM_MinStopDistance) Then
+            If Me.mOperation = PTOrderOperationType.pt_close AndAlso minGapSize <= currencyPrice.SettingsModels.Item(0).GetSAMData(MibeVanPricesInterfaces.SAMDataValues.SAM_MinStopDistance) Then
                 minGapSize = currencyPrice.SettingsModels.Item(0).GetSAMData(MibeVanPricesInterfaces.SAMDataValues.SAM_MinStopDistance)
             End If
 
