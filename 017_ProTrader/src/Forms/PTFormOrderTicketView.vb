@@ -2208,7 +2208,7 @@ Partial Public Class PTFormOrderTicketView
                                                                              timeInForce,
                                                                              orderProduct,
                                                                              requestedPrice, CInt(legQty), personNo,
-                                                                             delta, legOptionType, maturityDate, -1.0, hedgeType)
+                                                                             leg.OptionQuote.StrikePrice, legOptionType, maturityDate, -1.0, hedgeType)
                     Else
                         ' On close every leg targets the same OrderNumber, each with its own
                         ' quantity.
