@@ -62,8 +62,9 @@ Public Class PTOrderTests
         Dim before As Double = mid()
         Dim info As IBTAccountBalanceInfo = account.EstimatedBalanceInfo(account.AccountNumber, New ArrayList(orders.Cast(Of IOrder).ToList()), True)
         Dim after As Double = mid()
-        ' The margin pane: 2 lots of 100000 at EURUSD's 2 % margin, at the mid the estimate read; a spot order costs nothing.
-        Assert.InRange(info.MarginAdjustment, 4000 * Math.Min(before, after) - 0.1, 4000 * Math.Max(before, after) + 0.1)
+        ' The margin pane: 2 lots of 100000 at EURUSD's 2 % margin, at the mid of the account's own prices (updated apart
+        ' from the shown ones: within 10 pips); a spot order costs nothing.
+        Assert.InRange(info.MarginAdjustment, 4000 * (Math.Min(before, after) - 0.001), 4000 * (Math.Max(before, after) + 0.001))
         Assert.Equal(0.0, info.BalanceAdjustment)
     End Sub
 
