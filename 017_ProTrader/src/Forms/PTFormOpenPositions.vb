@@ -700,7 +700,7 @@ Public Class PTFormOpenPositions
         row("lbl.lp.order.id.titlecase") = pos.LPOrderId
         If pos.isPending Then
             row("col.status") = "lbl.pending"
-            row("col.lmt.requested.price") = FormatPendingRequestedPrice(pos.OrderType.ToString(), pos.RequestedPrice.GetValueOrDefault(), pos.Product)
+            row("col.lmt.requested.price") = FormatPendingRequestedPrice(DirectCast(pos, CBTPosition).orderTypeStr, pos.RequestedPrice.GetValueOrDefault(), pos.Product)
         Else
             row("col.status") = "lbl.open"
             row("col.filled") = pos.Filled
@@ -1079,7 +1079,7 @@ Public Class PTFormOpenPositions
     ''' </summary>
     Private Sub openOrderResultsForm(ByRef orders As IOrders, ByVal orderMethod As PTOrder.orderMethods)
 
-        Dim openOrderResultForm As New PTFormOrderResult(False, False, orders, False, orderMethod, Nothing)
+        Dim openOrderResultForm As New PTFormOrderResult(False, False, orders, False, orderMethod, Nothing, mAccount)
 
         If (Not openOrderResultForm Is Nothing) Then
             If (Not openOrderResultForm.PTOrderResultGrid Is Nothing) Then

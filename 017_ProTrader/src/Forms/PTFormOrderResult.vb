@@ -4,7 +4,8 @@ Imports BridgeTraderInterfaces
 Namespace Forms
 ''' <summary>
 ''' Places a batch of orders (several legs, a tool's Execute, a multiple close) and lists each order
-''' with its result as the bridge reports it.
+''' with its result as the bridge reports it. A close or cancel row shows the product and side of the position it acts on,
+''' found in the account the caller names (the open positions window's).
 ''' </summary>
 Public Class PTFormOrderResult
     Inherits PTForm
@@ -15,14 +16,16 @@ Public Class PTFormOrderResult
     Private mShowOrderTypeAndPrice As Boolean
     Private mOrderMethod As PTOrder.orderMethods
     Private mOrderType As String
+    Private mAccount As IBTAccount
 
-    Public Sub New(LoadedByWorkspace As Boolean, dockableWindow As Boolean, orders As IOrders, showOrderTypeAndPrice As Boolean, orderMethod As PTOrder.orderMethods, orderType As String)
+    Public Sub New(LoadedByWorkspace As Boolean, dockableWindow As Boolean, orders As IOrders, showOrderTypeAndPrice As Boolean, orderMethod As PTOrder.orderMethods, orderType As String, Optional account As IBTAccount = Nothing)
         MyBase.New(LoadedByWorkspace, dockableWindow)
         InitializeComponent()
         mOrders = orders
         mShowOrderTypeAndPrice = showOrderTypeAndPrice
         mOrderMethod = orderMethod
         mOrderType = orderType
+        mAccount = account
         mOrder = New PTOrder(Main.ptApplication)
     End Sub
 
@@ -85,17 +88,16 @@ Public Class PTFormOrderResult
         Dim opt = TryCast(order, IOrderOpenOption)
         Dim close = TryCast(order, IOrderClose)
         Dim multileg = TryCast(order, IOrderOpenOptionMultileg)
-        Dim symbol As String = If(open IsNot Nothing, open.Symbol, If(multileg IsNot Nothing, multileg.Symbol, ""))
+        Dim target As String = If(close IsNot Nothing, close.OpenTransactionNumber, TryCast(order, IOrderCancel)?.OpenTransactionNumber)
+        Dim position As IBTOpenPosition = If(mAccount IsNot Nothing AndAlso IsNumeric(target), mAccount.OpenPosition(CLng(target)), Nothing)
+        Dim symbol As String = If(open IsNot Nothing, open.Symbol, If(multileg IsNot Nothing, multileg.Symbol, If(position?.Product, "")))
         cells.Add(symbol)
         If open IsNot Nothing Then
             cells.Add(mStrings.GetValue(If(open.BuyIndicator = BridgeTraderBuyIndicator.Buy, "lbl.buy", "lbl.sell")))
             cells.Add(open.Quantity)
-        ElseIf close IsNot Nothing Then
-            cells.Add(close.OpenTransactionNumber)
-            cells.Add(close.Quantity)
         Else
-            cells.Add(TryCast(order, IOrderCancel)?.OpenTransactionNumber)
-            cells.Add(Nothing)
+            cells.Add(If(position Is Nothing, Nothing, mStrings.GetValue(If(position.isBuy, "lbl.buy", "lbl.sell"))))
+            cells.Add(close?.Quantity)
         End If
         If opt IsNot Nothing Then
             cells.Add(mStrings.GetValue(If(opt.OptionType = BridgeTraderOptionType.Put, "lbl.put", "lbl.call")))
@@ -108,9 +110,9 @@ Public Class PTFormOrderResult
             If Not String.IsNullOrEmpty(mOrderType) Then
                 cells.Add(mOrderType)
             ElseIf open IsNot Nothing Then
-                cells.Add(open.OrderType.ToString())
+                cells.Add(Models.PTPosition.GetOrderTypeTimeInForceLocalizedDisplayText(open.OrderType, open.TimeInForce))
             ElseIf close IsNot Nothing Then
-                cells.Add(close.OrderType.ToString())
+                cells.Add(Models.PTPosition.GetOrderTypeTimeInForceLocalizedDisplayText(close.OrderType, close.TimeInForce))
             Else
                 cells.Add(Nothing)
             End If
