@@ -18,13 +18,15 @@ namespace BridgeTraderServer
         /// <summary>
         /// Company prices at a time: the price (attribute layout) with that day's prices until then, and one settings model
         /// whose entries are the symbol's tenors, expiring that many days from that day (a weekend moved to Monday); volatility
-        /// and rates go as fractions, SAM values on the model (ContractMultiplier is the margin percent, PointValue the contract size).
+        /// and rates go as fractions, SAM values on the model (ContractMultiplier is the margin percent, PointValue and ltPrefSAMLotRatio the contract size,
+        /// the latter the lot ratio PTApplication.ContractSize reads).
         /// </summary>
         public static string CompanyPrices(Market m, Symbol s, double bid, double ask, DateTime time)
         {
             var model = new XElement("SettingsModel", new XAttribute("Symbol", s.Name),
                 new XAttribute("ContractSize", Xml.N(s.Settings.ContractSize)), new XAttribute("UnderlyingBasisMargin", Xml.N(s.Settings.SamMargin)),
                 new XAttribute("ContractMultiplier", Xml.N(s.Settings.SamMargin)), new XAttribute("PointValue", Xml.N(s.Settings.ContractSize)),
+                new XAttribute("ltPrefSAMLotRatio", Xml.N(s.Settings.ContractSize)),
                 s.Tenors.Select(t => new XElement("PricesSettingsEntry",
                     new XAttribute("ExpirationDate", Expiry(time, t.Name).ToString("o")), new XAttribute("EntryDate", time.Date.ToString("o")),
                     new XAttribute("VolatilityPercent", Xml.N(t.Volatility / 100)), new XAttribute("DOM_INTEREST", Xml.N(t.DomesticRate / 100)),
