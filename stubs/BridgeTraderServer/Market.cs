@@ -31,10 +31,14 @@ namespace BridgeTraderServer
 
     public class Config { public string Category, Tag, Symbol, Value; public int Account; }
 
-    /// <summary>An order or position: pending (ProcessInd 0), open (1) or closed/cancelled (2).</summary>
+    /// <summary>
+    /// An order or position: pending (ProcessInd 0), open (1) or closed/cancelled (2). PositionType is the client's code of the order type and
+    /// time in force it was sent with (1 market, 2/3/6 limit until cancel, end of day, to week, 4/5/7 stop the same), OrderType its kind (Market.Kind).
+    /// </summary>
     public class Position
     {
-        public int TransactionNumber, OpenTransactionNumber, Account, OrderType, ProcessInd, GroupNumber;
+        public int TransactionNumber, OpenTransactionNumber, Account, ProcessInd, GroupNumber, PositionType = 1;
+        public int OrderType => Market.Kind(PositionType);
         public string Symbol, ClientOrderId = "";
         public bool Sell, IsOption, IsPut;
         public double Quantity, RequestedPrice, Price, ContractSize, Strike, Premium, PnL;
@@ -245,6 +249,10 @@ namespace BridgeTraderServer
         /// <summary>order_type code from the client's order-type/time-in-force map: 1 market, 2/3/6 limit, 4/5/7 stop.</summary>
         public static int Kind(int orderType) => orderType == 2 || orderType == 3 || orderType == 6 ? 1 : orderType == 4 || orderType == 5 || orderType == 7 ? 2 : 0;
 
+        /// <summary>The text code of a position type, as the client's PTPosition reads order texts: MARKET, LMTGTC / LMTEOD / LMTGTW, STPGTC / STPEOD / STPGTW.</summary>
+        public static string Code(int positionType) => Kind(positionType) == 0 ? "MARKET"
+            : (Kind(positionType) == 1 ? "LMT" : "STP") + (positionType == 3 || positionType == 5 ? "EOD" : positionType == 6 || positionType == 7 ? "GTW" : "GTC");
+
         public double ContractSize(Symbol s, double overrideSize) => overrideSize > 0 ? overrideSize : s.Settings.ContractSize;
 
         /// <summary>Value in the account currency of an amount in the symbol's second currency.</summary>
@@ -270,7 +278,7 @@ namespace BridgeTraderServer
             return s.Tenors.OrderBy(x => Math.Abs(Pricing.TenorDays(x.Name) - days)).FirstOrDefault() ?? s.Settings;
         }
 
-        /// <summary>Places an open order: a market order fills now, a limit or stop order waits.</summary>
+        /// <summary>Places an open order (orderType a position type, Position.PositionType): a market order fills now, a limit or stop order waits.</summary>
         public OrderResult Open(int account, string symbol, int orderType, bool sell, double quantity, double price, double contractSize,
                                 bool isOption, bool put, double strike, DateTime expiry, string clientOrderId, int groupNumber)
         {
@@ -280,7 +288,7 @@ namespace BridgeTraderServer
                 return new OrderResult { Success = 0, Text = s == null ? "Unknown symbol " + symbol : acc == null ? "Unknown account " + account : "Invalid quantity", ClientOrderId = clientOrderId };
             var p = new Position
             {
-                Account = account, Symbol = s.Name, OrderType = Kind(orderType), Sell = sell, Quantity = quantity, RequestedPrice = price,
+                Account = account, Symbol = s.Name, PositionType = orderType, Sell = sell, Quantity = quantity, RequestedPrice = price,
                 ContractSize = ContractSize(s, contractSize), IsOption = isOption, IsPut = put, Strike = strike, Expiry = expiry,
                 OrderDate = DateTime.UtcNow, ClientOrderId = clientOrderId ?? "", GroupNumber = groupNumber
             };

@@ -23,6 +23,17 @@ namespace BridgeTraderServer
             return Enum.TryParse<T>(s.Split(' ')[0], true, out var v) ? Convert.ToInt32(v) : def;
         }
 
+        /// <summary>
+        /// The position type of an order type and time in force, as the client's BridgeTraderPositionType_From_OrderType_TimeInForce maps them:
+        /// market 1; limit 2 until cancel, 3 end of day (ImmediateOrCancel), 6 to week (FillOrKill); stop 4, 5, 7 the same.
+        /// </summary>
+        public static int PositionType(int orderType, int timeInForce)
+        {
+            if (orderType != (int)BridgeTraderOrderType.Limit && orderType != (int)BridgeTraderOrderType.Stop) return 1;
+            var types = orderType == (int)BridgeTraderOrderType.Limit ? new[] { 2, 3, 6 } : new[] { 4, 5, 7 };
+            return types[timeInForce == (int)BridgeTraderTimeInForce.ImmediateOrCancel ? 1 : timeInForce == (int)BridgeTraderTimeInForce.FillOrKill ? 2 : 0];
+        }
+
         static IEnumerable<XElement> Orders(XDocument doc) =>
             doc.Root.Elements().Where(x => x.Name.LocalName == "orders").SelectMany(x => x.Elements());
 
@@ -54,10 +65,10 @@ namespace BridgeTraderServer
                 else
                 {
                     var kind = En<BridgeTraderOrderType>(F(o, "order_type"), 0);
+                    var tif = En<BridgeTraderTimeInForce>(F(o, "time_in_force"), (int)BridgeTraderTimeInForce.Good);
                     var isOption = type.Contains("Option");
                     var expiry = DateTime.TryParse(F(o, "expire_date"), CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal, out var e) ? e : DateTime.UtcNow.Date.AddMonths(1);
-                    var orderType = kind == 1 ? 2 : kind == 2 ? 4 : 1;
-                    r = m.Open(BridgeTraderServer.Orders.AccountFor(m, u, F(o, "person_number")), F(o, "symbol"), orderType,
+                    r = m.Open(BridgeTraderServer.Orders.AccountFor(m, u, F(o, "person_number")), F(o, "symbol"), PositionType(kind, tif),
                         En<BridgeTraderBuyIndicator>(F(o, "buyind"), 0) == 1, Dbl(F(o, "qty")), Dbl(F(o, "requested_price")), Dbl(F(o, "contract_size_override"), -1),
                         isOption, En<BridgeTraderOptionType>(F(o, "option_type"), 0) == 1, Dbl(F(o, "strike")), expiry, client, group);
                 }

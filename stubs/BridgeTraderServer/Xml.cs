@@ -133,7 +133,7 @@ namespace BridgeTraderServer
                 new XElement("OrderNumber", p.TransactionNumber), new XElement("ClientOrderID", p.ClientOrderId), new XElement("PositionNumber", p.OpenTransactionNumber),
                 new XElement("Product", s.LongName), new XElement("Quantity", (long)p.Quantity), new XElement("RequestedPrice", N(p.RequestedPrice)),
                 new XElement("Strike", N(p.Strike)), new XElement("barrier", 0),
-                new XElement("txn_type", p.IsOption ? 1 : 0), new XElement("trade_type", p.OrderType == 1 ? 1 : p.OrderType == 2 ? 3 : 0), new XElement("lmtPosType", 3), new XElement("stopPosType", 5),
+                new XElement("txn_type", p.IsOption ? 1 : 0), new XElement("trade_type", p.PositionType - 1), new XElement("lmtPosType", 3), new XElement("stopPosType", 5),
                 new XElement("buyInd", p.Sell ? "SELL" : "BUY"), new XElement("putInd", p.IsOption ? (p.IsPut ? "PUT" : "CALL") : ""),
                 new XElement("openind", isClose ? 2 : 1), new XElement("processedind", p.ProcessInd == 0 ? 0 : cancelled ? 3 : 2),
                 new XElement("opening_value_raw", N(Math.Round(rate * price * p.Quantity * p.ContractSize * (p.Sell ? 1 : -1), 2))),
@@ -255,7 +255,7 @@ namespace BridgeTraderServer
 
         /// <summary>
         /// What DealCreated carries: the deal (fill, close, new pending order or cancel) as one queryresults row, in the position columns that 001's CBTAccount
-        /// reads and the transaction listing columns of 017's PTTransListingItem (order and position type codes MARKET / LMTGTC / STPGTC, putind CASH / CALL / PUT,
+        /// reads and the transaction listing columns of 017's PTTransListingItem (order and position type codes as Market.Code: MARKET, LMTGTC, STPEOD, ..., putind CASH / CALL / PUT,
         /// processedind 0 pending / 2 processed / 3 cancelled, openind_numeric 1 open / 2 close, N/A where a date does not apply).
         /// </summary>
         public static string Deal(Market m, Position p)
@@ -267,7 +267,7 @@ namespace BridgeTraderServer
                 string A(string name) => string.IsNullOrEmpty((string)who?.Data.Attribute(name)) ? "N/A" : (string)who.Data.Attribute(name);
                 var isClose = p.OpenTransactionNumber != p.TransactionNumber;
                 var cancelled = !isClose && p.ProcessInd == 2 && p.Price == 0;
-                var code = isClose || p.OrderType == 0 ? "MARKET" : p.OrderType == 1 ? "LMTGTC" : "STPGTC";
+                var code = isClose ? "MARKET" : Market.Code(p.PositionType);
                 var settled = p.ProcessInd == 0 || cancelled ? "N/A" : D(isClose ? p.CloseDate : p.OrderDate);
                 var row = Row(m, p);
                 row.Add(new XElement("order_number", p.TransactionNumber), new XElement("bkr", A("broker")), new XElement("clerk", A("clerk")), new XElement("person_number", acc.Person),
