@@ -40,8 +40,10 @@ namespace BridgeTraderServer
         public int TransactionNumber, OpenTransactionNumber, Account, ProcessInd, GroupNumber, PositionType = 1;
         public int OrderType => Market.Kind(PositionType);
         public string Symbol, ClientOrderId = "";
-        public bool Sell, IsOption, IsPut;
-        public double Quantity, RequestedPrice, Price, ContractSize, Strike, Premium, PnL;
+        public bool Sell, IsOption, IsPut, Cancelled;
+        /// <summary>OpenPrice: for a close, the opening fill of the position it closes.</summary>
+        public double Quantity, RequestedPrice, Price, OpenPrice, ContractSize, Strike, Premium, PnL;
+        public bool IsClose => OpenTransactionNumber != TransactionNumber;
         public DateTime OrderDate, CloseDate, Expiry;
     }
 
@@ -241,7 +243,7 @@ namespace BridgeTraderServer
         bool Reached(Position p)
         {
             var s = Symbol(p.Symbol);
-            var price = p.Sell ? s.Bid : s.Ask;
+            var price = p.IsOption ? OptionPremium(s, p.IsPut, p.Strike, p.Expiry, p.Sell) : p.Sell ? s.Bid : s.Ask;
             var limit = p.OrderType == 1;
             return p.Sell == limit ? price >= p.RequestedPrice : price <= p.RequestedPrice;
         }
@@ -306,6 +308,7 @@ namespace BridgeTraderServer
         OrderResult Fill(Position p, string text)
         {
             var s = Symbol(p.Symbol);
+            if (p.IsClose) return FillClose(p);
             lock (Lock)
             {
                 if (p.ProcessInd != 0) return Result(p, 0, "Order is no longer pending", 4);
@@ -319,37 +322,81 @@ namespace BridgeTraderServer
             return Result(p, 1, text, 1);
         }
 
-        /// <summary>Closes an open position (whole or part) at the current price and books its PnL.</summary>
-        public OrderResult Close(int openTxn, double? quantity)
+        /// <summary>A pending stop or limit close that its market reached: fills at its price, for no more than the position still holds.</summary>
+        OrderResult FillClose(Position close)
+        {
+            lock (Lock)
+            {
+                if (close.ProcessInd != 0) return Result(close, 0, "Order is no longer pending", 4);
+                var open = Positions.FirstOrDefault(x => x.TransactionNumber == close.OpenTransactionNumber && x.ProcessInd == 1);
+                if (open == null) { close.ProcessInd = 2; close.Cancelled = true; close.CloseDate = DateTime.UtcNow; }
+                else Book(open, close, close.RequestedPrice);
+            }
+            PositionsChanged?.Invoke(new[] { close.Account }, close.Cancelled ? "Order cancelled" : "Position closed", close);
+            return Result(close, close.Cancelled ? 0 : 1, close.Cancelled ? "Position already closed" : "Position closed", close.Cancelled ? 2 : 1);
+        }
+
+        /// <summary>
+        /// Books a close of an open position at a price (under the lock): the close, for no more than the position holds, becomes a closed row with its PnL
+        /// in the account's balance; a position closed in full leaves the book, and its pending stop and limit closes are cancelled.
+        /// </summary>
+        void Book(Position p, Position close, double price)
+        {
+            var s = Symbol(p.Symbol);
+            var q = Math.Min(p.Quantity, close.Quantity);
+            close.Quantity = q; close.Price = price; close.OpenPrice = p.Price; close.CloseDate = DateTime.UtcNow; close.ProcessInd = 2;
+            var acc = Account(p.Account);
+            close.PnL = ToAccountCurrency(s, (price - p.Price) * q * p.ContractSize * (p.Sell ? -1 : 1), acc.Currency);
+            acc.Balance += p.IsOption ? ToAccountCurrency(s, (p.Sell ? -1 : 1) * price * q * p.ContractSize, acc.Currency) : close.PnL;
+            p.Quantity -= q;
+            if (p.Quantity <= 0)
+            {
+                p.ProcessInd = 2; p.CloseDate = close.CloseDate; Positions.Remove(p);
+                foreach (var x in Positions.Where(x => x.OpenTransactionNumber == p.TransactionNumber && x.ProcessInd == 0 && x != close)) { x.ProcessInd = 2; x.Cancelled = true; x.CloseDate = close.CloseDate; }
+            }
+            if (!Positions.Contains(close)) Positions.Add(close);
+        }
+
+        /// <summary>The quantity of an open position still open to closes of a kind (1 limit, 2 stop): its quantity less that of its pending closes of that kind.</summary>
+        public double Available(Position p, int kind) =>
+            Math.Max(0, p.Quantity - Positions.Where(x => x.OpenTransactionNumber == p.TransactionNumber && x.IsClose && x.ProcessInd == 0 && x.OrderType == kind).Sum(x => x.Quantity));
+
+        /// <summary>
+        /// Closes an open position (whole or part; positionType as Position.PositionType). A market close fills at once at the current price;
+        /// a stop or limit close waits, pending, until its market reaches its price (Step) and fills at that price. It may take no more
+        /// than the quantity still open to closes of its kind (Available).
+        /// </summary>
+        public OrderResult Close(int openTxn, double? quantity, int positionType = 1, double requestedPrice = 0)
         {
             Position p, closed;
+            var kind = Kind(positionType);
             lock (Lock)
             {
                 p = Positions.FirstOrDefault(x => x.TransactionNumber == openTxn && x.ProcessInd == 1);
                 if (p == null) return new OrderResult { Success = 0, OpenOrderNumber = openTxn, Text = "No open position " + openTxn };
                 var s = Symbol(p.Symbol);
                 var want = quantity ?? p.Quantity;
-                var q = want <= 0 ? p.Quantity : Math.Min(p.Quantity, want);
-                var price = p.IsOption ? Math.Round(OptionPremium(s, p.IsPut, p.Strike, p.Expiry, !p.Sell), s.Decimals + 1) : p.Sell ? s.Ask : s.Bid;
+                if (kind != 0 && requestedPrice <= 0) return new OrderResult { Success = 0, OpenOrderNumber = openTxn, Text = "No price for a stop or limit close" };
+                if (kind != 0 && want > Available(p, kind)) return new OrderResult { Success = 0, OpenOrderNumber = openTxn, Text = "Only " + Available(p, kind) + " open to a " + (kind == 1 ? "limit" : "stop") + " close" };
                 closed = new Position
                 {
                     TransactionNumber = mNextTxn++, OpenTransactionNumber = p.TransactionNumber, Account = p.Account, Symbol = p.Symbol, Sell = !p.Sell,
-                    Quantity = q, Price = price, ContractSize = p.ContractSize, IsOption = p.IsOption, IsPut = p.IsPut, Strike = p.Strike, Expiry = p.Expiry,
-                    OrderDate = p.OrderDate, CloseDate = DateTime.UtcNow, ProcessInd = 2, RequestedPrice = p.Price, GroupNumber = p.GroupNumber
+                    Quantity = want <= 0 ? p.Quantity : Math.Min(p.Quantity, want), ContractSize = p.ContractSize, IsOption = p.IsOption, IsPut = p.IsPut, Strike = p.Strike, Expiry = p.Expiry,
+                    OrderDate = kind == 0 ? p.OrderDate : DateTime.UtcNow, RequestedPrice = requestedPrice, OpenPrice = p.Price, PositionType = positionType, GroupNumber = p.GroupNumber
                 };
-                var acc = Account(p.Account);
-                var pnl = (price - p.Price) * q * p.ContractSize * (p.Sell ? -1 : 1);
-                closed.PnL = ToAccountCurrency(s, pnl, acc.Currency);
-                acc.Balance += p.IsOption ? ToAccountCurrency(s, (p.Sell ? -1 : 1) * price * q * p.ContractSize, acc.Currency) : closed.PnL;
-                p.Quantity -= q;
-                if (p.Quantity <= 0) { p.ProcessInd = 2; p.CloseDate = closed.CloseDate; Positions.Remove(p); }
-                Positions.Add(closed);
+                if (kind != 0) Positions.Add(closed);
+                else Book(p, closed, p.IsOption ? Math.Round(OptionPremium(s, p.IsPut, p.Strike, p.Expiry, !p.Sell), s.Decimals + 1) : p.Sell ? s.Ask : s.Bid);
+            }
+            if (kind != 0)
+            {
+                PositionsChanged?.Invoke(new[] { p.Account }, "Order placed", null);
+                return Result(closed, 1, "Order accepted", 0);
             }
             PositionsChanged?.Invoke(new[] { p.Account }, "Position closed", closed);
             return Result(closed, 1, "Position closed", 1);
         }
 
-        /// <summary>Cancels a pending order.</summary>
+        /// <summary>Cancels a pending order (an open order or a stop or limit close).</summary>
         public OrderResult Cancel(int txn)
         {
             Position p;
@@ -359,6 +406,7 @@ namespace BridgeTraderServer
                 if (p == null) return new OrderResult { Success = 0, TransactionNumber = txn, Text = "No order " + txn };
                 if (p.ProcessInd != 0) return new OrderResult { Success = 0, TransactionNumber = txn, ProcessInd = 4, Text = "Order already filled" };
                 p.ProcessInd = 2;
+                p.Cancelled = true;
                 p.CloseDate = DateTime.UtcNow;
             }
             PositionsChanged?.Invoke(new[] { p.Account }, "Order cancelled", null);

@@ -61,7 +61,8 @@ namespace BridgeTraderServer
                 if (type.Contains("Cancel"))
                     r = Orders_Owns(m, u, txn) ? m.Cancel(txn) : Refused(txn);
                 else if (type.Contains("Close"))
-                    r = Orders_Owns(m, u, txn) ? m.Close(txn, F(o, "qty") == null ? (double?)null : Dbl(F(o, "qty"))) : Refused(txn);
+                    r = Orders_Owns(m, u, txn) ? m.Close(txn, F(o, "qty") == null ? (double?)null : Dbl(F(o, "qty")),
+                        PositionType(En<BridgeTraderOrderType>(F(o, "order_type"), 0), En<BridgeTraderTimeInForce>(F(o, "time_in_force"), (int)BridgeTraderTimeInForce.Good)), Dbl(F(o, "requested_price"))) : Refused(txn);
                 else
                 {
                     var kind = En<BridgeTraderOrderType>(F(o, "order_type"), 0);

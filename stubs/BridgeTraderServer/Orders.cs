@@ -37,7 +37,9 @@ namespace BridgeTraderServer
                         Dbl(Get("contract_size"), -1), isOption, Get("option_type") == "1", Dbl(Get("strike")), expiry, Get("ClientOrderID") ?? "", group));
                 return results;
             }
-            // Closes and cancels: each OpenTransactionNumber with the Quantity/Price that follow it; one with no Price is a cancel.
+            // Closes and cancels: each OpenTransactionNumber with the Quantity/Price that follow it; one with no Price is a cancel. The closes' position type:
+            // order_movements for a single close, order_type for a set.
+            var closeType = Int(Get("order_movements") ?? Get("order_type"), 1);
             for (var i = 0; i < f.Count; i++)
             {
                 if (f[i].Key != "OpenTransactionNumber") continue;
@@ -49,7 +51,7 @@ namespace BridgeTraderServer
                 }
                 var txn = Int(f[i].Value);
                 if (!Owns(m, u, txn)) results.Add(new OrderResult { Success = 0, OpenOrderNumber = txn, TransactionNumber = txn, Text = "Not your position " + txn });
-                else results.Add(price == null ? m.Cancel(txn) : m.Close(txn, qty));
+                else results.Add(price == null ? m.Cancel(txn) : m.Close(txn, qty, closeType, Dbl(price)));
             }
             if (results.Count == 0) results.Add(new OrderResult { Success = 0, Text = "Nothing to do" });
             return results;

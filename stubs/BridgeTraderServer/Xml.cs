@@ -116,32 +116,34 @@ namespace BridgeTraderServer
         /// processedind 0 pending / 2 filled / 3 cancelled, openind 1 open / 2 close, trade_type = position type - 1,
         /// lmtPosType and stopPosType the position types of the attached limit and stop: none is attached here, so the end-of-day types (3, 5) that 017's order
         /// windows send for a leg not set (GoodForSession), which CBTPosition reads back as a time in force its setters take (the group position's XML copy sets them),
-        /// Filled = the deal's price, OpenFilled = the opening price.
+        /// Filled = the deal's price (a pending order's its requested price), OpenFilled = the opening price; a close (openind 2) pending at a stop or limit
+        /// carries its own position type and requested price. An open position carries StopQuantityAvailable and LimitQuantityAvailable, the quantity still
+        /// open to a stop or limit close (Market.Available), which 017's order windows check a stop or limit close against.
         /// </summary>
         public static XElement Row(Market m, Position p)
         {
             var s = m.Symbol(p.Symbol);
             var acc = m.Account(p.Account);
-            var isClose = p.OpenTransactionNumber != p.TransactionNumber;
-            var cancelled = !isClose && p.ProcessInd == 2 && p.Price == 0;
+            var isClose = p.IsClose;
             var rate = m.ToAccountCurrency(s, 1, acc.Currency);
             var price = p.ProcessInd == 0 ? p.RequestedPrice : p.Price;
             return new XElement("row",
                 new XElement("AccountNumber", p.Account), new XElement("ContractSize", N(p.ContractSize)),
                 new XElement("OpenExchangeRate", N(rate)), new XElement("CloseExchangeRate", N(rate)),
-                new XElement("GroupOrderNumber", p.GroupNumber), new XElement("Filled", N(price)), new XElement("OpenFilled", N(isClose ? p.RequestedPrice : price)),
+                new XElement("GroupOrderNumber", p.GroupNumber), new XElement("Filled", N(price)), new XElement("OpenFilled", N(isClose ? p.OpenPrice : price)),
                 new XElement("OrderNumber", p.TransactionNumber), new XElement("ClientOrderID", p.ClientOrderId), new XElement("PositionNumber", p.OpenTransactionNumber),
                 new XElement("Product", s.LongName), new XElement("Quantity", (long)p.Quantity), new XElement("RequestedPrice", N(p.RequestedPrice)),
                 new XElement("Strike", N(p.Strike)), new XElement("barrier", 0),
                 new XElement("txn_type", p.IsOption ? 1 : 0), new XElement("trade_type", p.PositionType - 1), new XElement("lmtPosType", 3), new XElement("stopPosType", 5),
                 new XElement("buyInd", p.Sell ? "SELL" : "BUY"), new XElement("putInd", p.IsOption ? (p.IsPut ? "PUT" : "CALL") : ""),
-                new XElement("openind", isClose ? 2 : 1), new XElement("processedind", p.ProcessInd == 0 ? 0 : cancelled ? 3 : 2),
+                new XElement("openind", isClose ? 2 : 1), new XElement("processedind", p.ProcessInd == 0 ? 0 : p.Cancelled ? 3 : 2),
                 new XElement("opening_value_raw", N(Math.Round(rate * price * p.Quantity * p.ContractSize * (p.Sell ? 1 : -1), 2))),
-                new XElement("expireDateStr", p.IsOption ? D(p.Expiry) : ""), new XElement("orderDateStr", D(isClose ? p.CloseDate : p.OrderDate)),
+                new XElement("expireDateStr", p.IsOption ? D(p.Expiry) : ""), new XElement("orderDateStr", D(isClose && p.ProcessInd == 2 ? p.CloseDate : p.OrderDate)),
                 new XElement("value_currency", acc.Currency), new XElement("product_margin", N(m.MarginInUse(p.Account, p.Symbol))),
                 new XElement("isDemoInt", 1), new XElement("underlying_spot_price", N(s.Mid)), new XElement("CreditLine", N(acc.CreditLine)),
                 new XElement("EndBalance", N(acc.Balance)),
-                new XElement("TotalInitialMargin", N(m.MarginInUse(p.Account))), new XElement("OriginalOpenQuantity", (long)Math.Max(1, p.Quantity)));
+                new XElement("TotalInitialMargin", N(m.MarginInUse(p.Account))), new XElement("OriginalOpenQuantity", (long)Math.Max(1, p.Quantity)),
+                p.ProcessInd == 1 ? new XElement("StopQuantityAvailable", (long)m.Available(p, 2)) : null, p.ProcessInd == 1 ? new XElement("LimitQuantityAvailable", (long)m.Available(p, 1)) : null);
         }
 
         /// <summary>Balance report: per account the balance, open PnL, margin in use and what is free.</summary>
@@ -265,17 +267,17 @@ namespace BridgeTraderServer
                 var acc = m.Account(p.Account);
                 var who = m.Person(acc.Person);
                 string A(string name) => string.IsNullOrEmpty((string)who?.Data.Attribute(name)) ? "N/A" : (string)who.Data.Attribute(name);
-                var isClose = p.OpenTransactionNumber != p.TransactionNumber;
-                var cancelled = !isClose && p.ProcessInd == 2 && p.Price == 0;
-                var code = isClose ? "MARKET" : Market.Code(p.PositionType);
+                var isClose = p.IsClose;
+                var cancelled = p.Cancelled;
+                var code = Market.Code(p.PositionType);
                 var settled = p.ProcessInd == 0 || cancelled ? "N/A" : D(isClose ? p.CloseDate : p.OrderDate);
                 var row = Row(m, p);
                 row.Add(new XElement("order_number", p.TransactionNumber), new XElement("bkr", A("broker")), new XElement("clerk", A("clerk")), new XElement("person_number", acc.Person),
                     new XElement("title", ""), new XElement("first_name", (string)who?.Data.Attribute("firstName") ?? ""), new XElement("middle_name", ""),
                     new XElement("last_name", (string)who?.Data.Attribute("lastName") ?? ""), new XElement("suffix", ""),
-                    new XElement("date", D(isClose || cancelled ? p.CloseDate : p.OrderDate)), new XElement("currency", m.Symbol(p.Symbol).LongName), new XElement("buyind", p.Sell ? "SELL" : "BUY"),
+                    new XElement("date", D((isClose || cancelled) && p.ProcessInd == 2 ? p.CloseDate : p.OrderDate)), new XElement("currency", m.Symbol(p.Symbol).LongName), new XElement("buyind", p.Sell ? "SELL" : "BUY"),
                     new XElement("month", p.IsOption ? D(p.Expiry) : "N/A"), new XElement("putind", p.IsOption ? (p.IsPut ? "PUT" : "CALL") : "CASH"), new XElement("quantity", (long)p.Quantity),
-                    new XElement("order_type", code), new XElement("position_type", code), new XElement("requested_price", N(isClose ? 0 : p.RequestedPrice)), new XElement("strike", N(p.Strike)),
+                    new XElement("order_type", code), new XElement("position_type", code), new XElement("requested_price", N(p.RequestedPrice)), new XElement("strike", N(p.Strike)),
                     new XElement("filled", N(p.Price)), new XElement("settled_date", settled), new XElement("settleddate_datetime", settled), new XElement("comm", 0),
                     new XElement("office_number", who?.Office ?? 0), new XElement("openind_numeric", isClose ? 2 : 1), new XElement("activity_success", 1));
                 return new XElement("queryresults", row).ToString(SaveOptions.DisableFormatting);
