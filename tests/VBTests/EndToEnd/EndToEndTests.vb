@@ -7,12 +7,12 @@ Imports Xunit
 ''' EvtaTroTraderService do) against the server stand-in; the site is found through its URL alone.
 ''' </summary>
 Public Class EndToEndTests
-    Implements IClassFixture(Of ServerStandIn), IDisposable
+    Implements IClassFixture(Of NarrowMarket), IDisposable
 
-    Private ReadOnly mServer As ServerStandIn
+    Private ReadOnly mServer As NarrowMarket
     Private mTrader As IBridgeTrader
 
-    Public Sub New(server As ServerStandIn)
+    Public Sub New(server As NarrowMarket)
         mServer = server
     End Sub
 
@@ -102,10 +102,13 @@ Public Class EndToEndTests
         Assert.Equal(2L, position.Quantity)
         Assert.True(position.isBuy)
 
+        ' A sell stop close a pip above the lowest bid the market reaches waits for the bid to fall to it, then fills at it.
+        Dim stopPrice As Double = Math.Round(mServer.LowestBid("EURUSD") + 0.0001, 5)
         Dim close As IOrderClose = New COrderClose
         close.OpenTransactionNumber = CStr(txn)
-        close.OrderType = BridgeTraderOrderType.Market
-        close.TimeInForce = BridgeTraderTimeInForce.Day
+        close.OrderType = BridgeTraderOrderType.Stop
+        close.TimeInForce = BridgeTraderTimeInForce.GoodUntilCancel
+        close.RequestedPrice = stopPrice
         Dim closing As IOrders = New COrdersClose
         closing.Add(close)
         bt.Execute(closing)
@@ -114,10 +117,45 @@ Public Class EndToEndTests
         Assert.True(WaitFor(Function()
                                 ReloadAndWait(account)
                                 Return account.OpenPosition(txn) Is Nothing
-                            End Function, 20), "the closed position is still open")
-        ' The close is booked with the PnL of the move between the two fills (2 lots of 100,000 in USD).
+                            End Function, 60), "the stop close did not fill")
+        ' The close is booked at the stop with the PnL of the move between the two fills (2 lots of 100,000 in USD).
         Dim closed As IBTPosition = account.ClosedCancelledPositions(Date.UtcNow, BridgeTraderReportCoverages.btlReportCoverageDaily).Cast(Of IBTPosition)().Single(Function(p) p.PositionNumber = txn)
         Assert.True(closed.isSell)
-        Assert.Equal(2 * Math.Round((close.ExecutionResult.SettledPrice - open.ExecutionResult.SettledPrice) * 100000, 2), closed.PnL, 2)
+        Assert.Equal(stopPrice, closed.Filled, 5)
+        Assert.Equal(2 * Math.Round((stopPrice - open.ExecutionResult.SettledPrice) * 100000, 2), closed.PnL, 2)
+    End Sub
+End Class
+
+''' <summary>
+''' The server stand-in on a copy of its data whose prices stay within 0.01% of their spots (maxMove), about a pip for
+''' EUR/USD: a stop set in that band is reached within seconds.
+''' </summary>
+Public Class NarrowMarket
+    Inherits ServerStandIn
+
+    Private Shared ReadOnly Folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "narrow-" & Guid.NewGuid().ToString("N"))
+    Private Const MaxMove As Double = 0.0001
+
+    Public Sub New()
+        MyBase.New(Narrowed())
+    End Sub
+
+    Private Shared Function Narrowed() As String
+        Dim data As XDocument = XDocument.Load(Built("BridgeTraderServer", "BridgeTraderServer.xml"))
+        data.Root.SetAttributeValue("maxMove", MaxMove)
+        IO.Directory.CreateDirectory(Folder)
+        data.Save(IO.Path.Combine(Folder, "data.xml"))
+        Return IO.Path.Combine(Folder, "data.xml")
+    End Function
+
+    ''' <summary>The lowest bid of the symbol: its mid no lower than spot * (1 - maxMove), less half the spread, rounded to its decimals.</summary>
+    Public Function LowestBid(symbol As String) As Double
+        Dim s As XElement = XDocument.Load(IO.Path.Combine(Folder, "data.xml")).Root.Elements("symbol").Single(Function(e) e.@name = symbol)
+        Return Math.Round(CDbl(s.@spot) * (1 - MaxMove) - CDbl(s.@spread) / 2, CInt(s.@decimals))
+    End Function
+
+    Public Overrides Sub Dispose()
+        MyBase.Dispose()
+        IO.Directory.Delete(Folder, True)
     End Sub
 End Class

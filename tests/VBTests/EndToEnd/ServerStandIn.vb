@@ -10,8 +10,13 @@ Public Class ServerStandIn
     Public ReadOnly SiteUrl As String
 
     Public Sub New()
+        Me.New(Nothing)
+    End Sub
+
+    ''' <summary>On the data file given (Nothing: the one beside it).</summary>
+    Protected Sub New(data As String)
         Dim httpPort As Integer = FreePort(), remotingPort As Integer = FreePort()
-        Start("BridgeTraderServer", "--http-port " & httpPort & " --remoting-port " & remotingPort)
+        Start("BridgeTraderServer", "--http-port " & httpPort & " --remoting-port " & remotingPort & If(data Is Nothing, "", " --data """ & data & """"))
         SiteUrl = "http://127.0.0.1:" & httpPort
     End Sub
 End Class
@@ -22,8 +27,13 @@ Public MustInherit Class StandIn
 
     Private mProcess As Process
 
+    ''' <summary>A file of the stand-in's build.</summary>
+    Protected Shared Function Built(name As String, file As String) As String
+        Return IO.Path.GetFullPath(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(StandIn).Assembly.Location), "..", "..", "..", "..", "stubs", name, "bin", "Debug", file))
+    End Function
+
     Protected Sub Start(name As String, args As String)
-        Dim exe As String = IO.Path.GetFullPath(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(StandIn).Assembly.Location), "..", "..", "..", "..", "stubs", name, "bin", "Debug", name & ".exe"))
+        Dim exe As String = Built(name, name & ".exe")
         mProcess = Process.Start(New ProcessStartInfo("mono", """" & exe & """ " & args) With {.UseShellExecute = False, .RedirectStandardOutput = True})
         Dim ready As Threading.Tasks.Task(Of String) = mProcess.StandardOutput.ReadLineAsync()
         If Not ready.Wait(30000) OrElse ready.Result Is Nothing OrElse Not ready.Result.Contains("ready") Then
@@ -39,7 +49,7 @@ Public MustInherit Class StandIn
         l.Stop()
     End Function
 
-    Public Sub Dispose() Implements IDisposable.Dispose
+    Public Overridable Sub Dispose() Implements IDisposable.Dispose
         If Not mProcess.HasExited Then mProcess.Kill()
         mProcess.Dispose()
     End Sub

@@ -1,5 +1,6 @@
 Imports System.Reflection
 Imports System.Threading
+Imports System.Windows.Forms
 Imports BridgeTraderInterfaces
 Imports Models.Application
 Imports ProTrader.Base
@@ -103,22 +104,32 @@ Public Class OrderWindowsTests
     End Sub
 
     ''' <summary>
-    ''' Job 14: a position closed by PTFormOpenPositions' close-selected handler: the row its builder makes (the hidden pos
-    ''' column the handler reads, the price cells, and HasSymbolForUpdate on the row's product), the market close
-    ''' createCloseOrder makes, and the PTFormOrderResult window openOrderResultsForm shows, which sends it.
+    ''' Job 14: PTFormOpenPositions' rows (rowData) for a position and a pending limit, the limit's showing its requested
+    ''' price; close-selected (a market close from createCloseOrder for the position, a cancel for the pending limit) sent
+    ''' by the PTFormOrderResult window openOrderResultsForm shows for the window's account: its rows name the product and
+    ''' side of the positions they act on, and the close's fill is the closed position's price.
     ''' </summary>
     <Fact>
     Public Sub APositionClosesFromTheOpenPositionsWindow()
         Dim txn As Long = SpotPosition(3)
-        Dim positions As ArrayList = Reloaded(mApp.App, mApp.App.bridgeTrader.UserID).OpenPositions()
+        Dim limitPrice As Double = Math.Round(ApplicationModel.FxbRemoteCurrent.CompanyPrices("EURUSD").Prices.PriceData(FxBPricesInterfaces.PriceValueTypes.Ask) - 0.01, 5)
+        Dim limit As Long = CLng(Sent(BridgeTraderOrderType.Limit, BridgeTraderTimeInForce.GoodUntilCancel, limitPrice, 2).TransactionNumber)
+        Dim account As IBTAccount = Nothing
+        Assert.True(WaitFor(Function()
+                                account = Reloaded(mApp.App, mApp.App.bridgeTrader.UserID)
+                                Return account.OpenPosition(txn) IsNot Nothing AndAlso account.OpenPosition(limit) IsNot Nothing
+                            End Function), "the position and the limit are not both open")
         Dim window As Object = Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(PTFormOpenPositions))
-        Dim row As PTGridRow = CType(Run(window, "rowData", positions.Cast(Of IBTOpenPosition).Single(Function(p) p.OrderNumber = txn)), PTGridRow)
-        Dim pos As IBTOpenPosition = DirectCast(DirectCast(row("pos"), PTGridCell).Value, IBTOpenPosition)
+        Dim rows As PTGridRow() = {txn, limit}.Select(Function(n) CType(Run(window, "rowData", account.OpenPosition(n)), PTGridRow)).ToArray()
+        Dim pos As IBTOpenPosition = DirectCast(DirectCast(rows(0)("pos"), PTGridCell).Value, IBTOpenPosition)
         Assert.Equal(txn, pos.OrderNumber)
+        Dim strings As CybeBex.Strings.PTStrings = ProTrader.Main.Main.Strings, culture As Globalization.CultureInfo = mApp.App.CurrentPTPCulture
+        Assert.Equal(strings.GetValue("lbl.order.good.until.cancel") & strings.GetValue("lbl.open.position.limit.prefix") & limitPrice.ToString("F5", culture),
+                     CType(rows(1)("col.lmt.requested.price"), PTGridCell).Value)
 
         ' The price ticks reach the row: its product is the long name a price's symbol carries.
         GetType(PTFormOpenPositions).GetField("mAccountLock", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(window, New Object)
-        GetType(PTFormOpenPositions).GetField("mOpenPositions", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(window, positions)
+        GetType(PTFormOpenPositions).GetField("mOpenPositions", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(window, account.OpenPositions())
         Dim symbol As FxBPricesInterfaces.ISymbol = Enumerable.Range(1, ApplicationModel.SymbolsCompany.Count).Select(Function(i) ApplicationModel.SymbolsCompany.Item(i)).Single(Function(s) s.Symbol = "EURUSD")
         Assert.True(CBool(Run(window, "HasSymbolForUpdate", symbol)))
         Dim prices As PTGridRow = CType(Run(window, "rowPriceData", pos, Nothing), PTGridRow)
@@ -127,12 +138,19 @@ Public Class OrderWindowsTests
 
         Dim orders As IOrders = New COrdersClose
         orders.Add(CType(Run(GetType(PTFormOpenPositions), "createCloseOrder", pos), IOrder))
-        Using result As New PTFormOrderResult(False, False, orders, False, PTOrder.orderMethods.openpos_grid, Nothing)
+        orders.Add(CType(Run(GetType(PTFormOpenPositions), "createCancelOrder", account.OpenPosition(limit)), IOrder))
+        Using result As New PTFormOrderResult(False, False, orders, False, PTOrder.orderMethods.openpos_grid, Nothing, account)
             result.Show()
-            WaitFor(Function() result.PTOrderResultGrid.Rows(0).Cells("col.order.number").Value IsNot Nothing)
-            Assert.NotNull(result.PTOrderResultGrid.Rows(0).Cells("col.price").Value)
+            Dim shown As DataGridViewRow() = result.PTOrderResultGrid.Rows.Cast(Of DataGridViewRow).ToArray()
+            Assert.True(WaitFor(Function() shown.All(Function(r) r.Cells("col.order.number").Value IsNot Nothing)), "no results")
+            Assert.All(shown, Sub(r) Assert.Equal({"EUR/USD", strings.GetValue("lbl.buy")}, {r.Cells("col.product").Value, r.Cells("col.buy.or.sell").Value}))
+            Dim closed As IBTPosition = Nothing
+            Assert.True(WaitFor(Function()
+                                    closed = account.ClosedCancelledPositions(Date.UtcNow, BridgeTraderReportCoverages.btlReportCoverageDaily).Cast(Of IBTPosition).SingleOrDefault(Function(p) p.PositionNumber = txn)
+                                    Return closed IsNot Nothing
+                                End Function), "no closed position")
+            Assert.Equal(closed.Filled, Double.Parse(CStr(shown(0).Cells("col.price").Value), culture), 5)
         End Using
-        Assert.Null(Reloaded(mApp.App, mApp.App.bridgeTrader.UserID).OpenPosition(txn))
     End Sub
 
     ''' <summary>
