@@ -37,6 +37,16 @@ Public Class OrderWindowsTests
         Return CLng(Sent(BridgeTraderOrderType.Market, CType(0, BridgeTraderTimeInForce), 0, qty).TransactionNumber)
     End Function
 
+    ''' <summary>The account reloaded until it holds these open positions (a reload asked for while another runs may get that one's rows).</summary>
+    Private Function Holding(ParamArray txns As Long()) As IBTAccount
+        Dim account As IBTAccount = Nothing
+        Assert.True(WaitFor(Function()
+                                account = Reloaded(mApp.App, mApp.App.bridgeTrader.UserID)
+                                Return txns.All(Function(t) account.OpenPosition(t) IsNot Nothing)
+                            End Function), "not all open: " & String.Join(", ", txns))
+        Return account
+    End Function
+
     ''' <summary>
     ''' Job 10: the types PTFormOrder.FillOrderTypeCombo and FillExtCombos offer from PRODUCT_SETTINGS/ALLOW_POSITION_TYPES,
     ''' and a stop order good until cancel sent as ProcessOrderForm sends it, waiting as a pending order.
@@ -52,7 +62,7 @@ Public Class OrderWindowsTests
 
         Dim ask As Double = ApplicationModel.FxbRemoteCurrent.CompanyPrices("EURUSD").Prices.PriceData(FxBPricesInterfaces.PriceValueTypes.Ask)
         Dim result As IOrderResult = Sent(BridgeTraderOrderType.Stop, BridgeTraderTimeInForce.GoodUntilCancel, Math.Round(ask + 0.01, 5), 4)
-        Dim pending As IBTOpenPosition = Reloaded(mApp.App, bt.UserID).OpenPosition(CLng(result.TransactionNumber))
+        Dim pending As IBTOpenPosition = Holding(CLng(result.TransactionNumber)).OpenPosition(CLng(result.TransactionNumber))
         Assert.True(pending.isPending)
         Assert.Equal(BridgeTraderOrderType.Stop, pending.OrderType())
         Assert.Equal(4L, pending.Quantity)
@@ -66,10 +76,11 @@ Public Class OrderWindowsTests
     <Fact>
     Public Sub TheTicketsQuoteRequestIsAnsweredTradeableAndTrades()
         Dim bt As IBridgeTrader = mApp.App.bridgeTrader
-        ' One call leg as GetMultilegOrderInputData builds it (its delta passed where the builder takes the strike).
+        ' One at-the-money call leg (strike increment 0.0005) as GetMultilegOrderInputData builds it, the leg's strike where the builder takes it.
+        Dim strike As Double = Math.Round(Math.Round(ApplicationModel.FxbRemoteCurrent.CompanyPrices("EURUSD").Prices.PriceData(FxBPricesInterfaces.PriceValueTypes.Mid) / 0.0005) * 0.0005, 4)
         Dim request As IOrders = New COrdersIndependent()
         request.Add(ApplicationModel.OrderBuilderInstance().GetOpenOptionOrder(BridgeTraderBuyIndicator.Buy, BridgeTraderOrderType.Market, BridgeTraderTimeInForce.GFD, "EURUSD",
-                                                                         0.01, 2, CInt(bt.UserID), 0.5, BridgeTraderOptionType.Call, Date.Today.AddDays(30), -1.0, FxBPricesInterfaces.HedgeType.NONE))
+                                                                         0.01, 2, CInt(bt.UserID), strike, BridgeTraderOptionType.Call, Date.Today.AddDays(30), -1.0, FxBPricesInterfaces.HedgeType.NONE))
 
         Dim quote As QuoteResponseEventArgs = Nothing, executed As ExecutionStatusEventArgs = Nothing
         Using answered As New ManualResetEvent(False), done As New ManualResetEvent(False)
@@ -89,7 +100,8 @@ Public Class OrderWindowsTests
                 Assert.True(quote.Orders.QuoteAttributes.lpID > 0 AndAlso Not String.IsNullOrEmpty(quote.Orders.QuoteAttributes.feedName))
                 Assert.NotEqual(Guid.Empty, quote.Orders.QuoteAttributes.QuoteIdentifier)
                 Dim leg As IOrderOpenOption = CType(quote.Orders(0), IOrderOpenOption)
-                Assert.True(leg.RequestedPrice > 0 AndAlso leg.RequestedPrice <> 0.01)
+                ' A month's at-the-money call at 7.8% volatility is worth about 0.01 (0.4 * 0.078 * Sqrt(30 / 365) * spot, and half the forward points); a strike of 0.5 would price 0.58.
+                Assert.InRange(leg.RequestedPrice.Value, 0.007, 0.013)
 
                 bt.ExecuteAsync(quote.Orders)
                 Assert.True(done.WaitOne(30000), "no execution status")
@@ -100,7 +112,8 @@ Public Class OrderWindowsTests
         End Using
         Dim result As IOrderResult = executed.Orders(0).ExecutionResult
         Assert.True(result.Success, result.ExceptionMessage)
-        Assert.Equal(2L, Reloaded(mApp.App, bt.UserID).OpenPosition(CLng(result.TransactionNumber)).Quantity)
+        Dim opened As IBTOpenPosition = Holding(CLng(result.TransactionNumber)).OpenPosition(CLng(result.TransactionNumber))
+        Assert.Equal({2.0, strike}, {CDbl(opened.Quantity), Math.Round(opened.Strike, 4)})
     End Sub
 
     ''' <summary>
@@ -114,11 +127,7 @@ Public Class OrderWindowsTests
         Dim txn As Long = SpotPosition(3)
         Dim limitPrice As Double = Math.Round(ApplicationModel.FxbRemoteCurrent.CompanyPrices("EURUSD").Prices.PriceData(FxBPricesInterfaces.PriceValueTypes.Ask) - 0.01, 5)
         Dim limit As Long = CLng(Sent(BridgeTraderOrderType.Limit, BridgeTraderTimeInForce.GoodUntilCancel, limitPrice, 2).TransactionNumber)
-        Dim account As IBTAccount = Nothing
-        Assert.True(WaitFor(Function()
-                                account = Reloaded(mApp.App, mApp.App.bridgeTrader.UserID)
-                                Return account.OpenPosition(txn) IsNot Nothing AndAlso account.OpenPosition(limit) IsNot Nothing
-                            End Function), "the position and the limit are not both open")
+        Dim account As IBTAccount = Holding(txn, limit)
         Dim window As Object = Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(PTFormOpenPositions))
         Dim rows As PTGridRow() = {txn, limit}.Select(Function(n) CType(Run(window, "rowData", account.OpenPosition(n)), PTGridRow)).ToArray()
         Dim pos As IBTOpenPosition = DirectCast(DirectCast(rows(0)("pos"), PTGridCell).Value, IBTOpenPosition)
@@ -155,7 +164,7 @@ Public Class OrderWindowsTests
 
     ''' <summary>
     ''' Job 15: PTFormClosedCancelledPositions "after" a date: GetClosedPositions asks for AllNewerThanDate from the
-    ''' picker's date, and createRows keeps the rows dated after it.
+    ''' picker's date, and createRows keeps the rows dated after it, the close's row holding its fill (col.closed).
     ''' </summary>
     <Fact>
     Public Sub ClosedPositionsAfterADateHoldTheNewerCloses()
@@ -169,5 +178,6 @@ Public Class OrderWindowsTests
             Where(Function(p) p.OrderNumber <> 0 AndAlso ProTrader.Utilities.Conversion.CompareDates(p.OrderDate, picked) > 0).ToList()
         Dim close As IBTPosition = Assert.Single(rows, Function(p) p.PositionNumber = txn)
         Assert.Equal(5L, close.Quantity)
+        Assert.Equal(closed.Orders(0).ExecutionResult.SettledPrice, close.Filled, 5)
     End Sub
 End Class
