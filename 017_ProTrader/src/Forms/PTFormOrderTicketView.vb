@@ -1813,7 +1813,7 @@ Partial Public Class PTFormOrderTicketView
             minGapSize = defaultGapSize
             ' For closes the gap is raised to the minimum stop distance when the default is not
             ' larger, so the suggestion passes ValidStopLimit's band.
-            If operationType = PTOrderOperationType.pt_close AndAlso minGapSize <= currencyPrice.SettingsModels.Item(0).GetSAMData(MibeVanPricesInterfaces.SAMDataValues.SAM_MinStopDistance) Then
+            If Me.mOperation = PTOrderOperationType.pt_close AndAlso minGapSize <= currencyPrice.SettingsModels.Item(0).GetSAMData(MibeVanPricesInterfaces.SAMDataValues.SAM_MinStopDistance) Then
                 minGapSize = currencyPrice.SettingsModels.Item(0).GetSAMData(MibeVanPricesInterfaces.SAMDataValues.SAM_MinStopDistance)
             End If
 
@@ -2208,7 +2208,7 @@ Partial Public Class PTFormOrderTicketView
                                                                              timeInForce,
                                                                              orderProduct,
                                                                              requestedPrice, CInt(legQty), personNo,
-                                                                             delta, legOptionType, maturityDate, -1.0, hedgeType)
+                                                                             leg.OptionQuote.StrikePrice, legOptionType, maturityDate, -1.0, hedgeType)
                     Else
                         ' On close every leg targets the same OrderNumber, each with its own
                         ' quantity.
