@@ -63,8 +63,8 @@ Public Class PTOrderTests
         Dim info As IBTAccountBalanceInfo = account.EstimatedBalanceInfo(account.AccountNumber, New ArrayList(orders.Cast(Of IOrder).ToList()), True)
         Dim after As Double = mid()
         ' The margin pane: 2 lots of 100000 at EURUSD's 2 % margin, at the mid of the account's own prices (updated apart
-        ' from the shown ones: within 10 pips); a spot order costs nothing.
-        Assert.InRange(info.MarginAdjustment, 4000 * (Math.Min(before, after) - 0.001), 4000 * (Math.Max(before, after) + 0.001))
+        ' from the shown ones, which the stand-in's walk can move apart by over 10 pips: within 1 %); a spot order costs nothing.
+        Assert.InRange(info.MarginAdjustment, 4000 * Math.Min(before, after) * 0.99, 4000 * Math.Max(before, after) * 1.01)
         Assert.Equal(0.0, info.BalanceAdjustment)
     End Sub
 
