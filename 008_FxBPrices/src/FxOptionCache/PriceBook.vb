@@ -4,15 +4,15 @@ Imports System.Xml
 
 Namespace FxOptionCache
     ''' <summary>
-    ''' The data of one settings model (CCompanySettings): prices settings by expiry, SAM values and the
-    ''' model's labels. Revision moves on every change, so copies can tell whether they are current.
+    ''' The data of one settings model (CCompanySettings): prices settings by expiry and tenor, SAM values and
+    ''' the model's labels. Revision moves on every change, so copies can tell whether they are current.
     ''' </summary>
     Friend Class PriceBook
         Implements IDisposable
 
         Private ReadOnly _companyPrices As ICompanyPrices
         Private ReadOnly _samData As New Dictionary(Of SAMDataValues, Double)
-        Friend ReadOnly SettingsByDate As New SortedList(Of Date, IPricesSettings)
+        Friend ReadOnly SettingsByDate As New SettingsList
         Friend Revision As Integer
         Friend ResultCode As Short
         Friend OnlyExportGids As Boolean
@@ -30,7 +30,7 @@ Namespace FxOptionCache
                 .ExportTitle = ExportTitle, .Label = Label, .XmlFormat = XmlFormat}
             SyncLock CType(SettingsByDate, ICollection).SyncRoot
                 For Each kv In SettingsByDate
-                    r.SettingsByDate(kv.Key) = CType(kv.Value, CPricesSettings).GetSnapshot()
+                    r.SettingsByDate.Put(kv.Key, CType(kv.Value, CPricesSettings).GetSnapshot())
                 Next
             End SyncLock
             SyncLock CType(_samData, ICollection).SyncRoot
@@ -55,7 +55,7 @@ Namespace FxOptionCache
             End Get
             Set(value As IPricesSettings)
                 SyncLock CType(SettingsByDate, ICollection).SyncRoot
-                    SettingsByDate(expiry) = value
+                    SettingsByDate.Put(expiry, value)
                 End SyncLock
                 Changed()
             End Set
@@ -169,7 +169,7 @@ Namespace FxOptionCache
                     End If
                 Next
                 SyncLock CType(SettingsByDate, ICollection).SyncRoot
-                    SettingsByDate(CType(ps, IPricesSettings).ExpirationDate) = ps
+                    SettingsByDate.Put(CType(ps, IPricesSettings).ExpirationDate, ps)
                 End SyncLock
             Next
             Changed()
@@ -180,5 +180,41 @@ Namespace FxOptionCache
                 SettingsByDate.Clear()
             End SyncLock
         End Sub
+    End Class
+
+    ''' <summary>
+    ''' Prices settings in expiry order, one per expiry and tenor: two tenors expiring the same day (1M and the
+    ''' fixed-expiry 1MF) both stay, the one put first ahead. Read by date, the first of that day; removed by date, all.
+    ''' </summary>
+    Friend Class SettingsList
+        Inherits List(Of KeyValuePair(Of Date, IPricesSettings))
+
+        Friend ReadOnly Property Values As List(Of IPricesSettings)
+            Get
+                Return ConvertAll(Function(kv) kv.Value)
+            End Get
+        End Property
+
+        ''' <summary>Puts the settings at that expiry, in place of the entry of that expiry and tenor.</summary>
+        Friend Sub Put(ByVal expiry As Date, ByVal settings As IPricesSettings)
+            Dim entry As New KeyValuePair(Of Date, IPricesSettings)(expiry, settings)
+            Dim i As Integer = FindIndex(Function(kv) kv.Key = expiry AndAlso kv.Value.Tenor = settings.Tenor)
+            If i >= 0 Then
+                Me(i) = entry
+            Else
+                i = FindIndex(Function(kv) kv.Key > expiry)
+                Insert(If(i < 0, Count, i), entry)
+            End If
+        End Sub
+
+        Friend Function TryGetValue(ByVal expiry As Date, ByRef settings As IPricesSettings) As Boolean
+            Dim i As Integer = FindIndex(Function(kv) kv.Key = expiry)
+            If i >= 0 Then settings = Me(i).Value
+            Return i >= 0
+        End Function
+
+        Friend Overloads Function Remove(ByVal expiry As Date) As Boolean
+            Return RemoveAll(Function(kv) kv.Key = expiry) > 0
+        End Function
     End Class
 End Namespace

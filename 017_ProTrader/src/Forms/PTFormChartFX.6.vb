@@ -732,7 +732,7 @@ Partial Public Class PTFormChartFX
         ClearOpenPositionGridLines()
         If mOpenPositions Is Nothing Then Return
         For Each position As IBTOpenPosition In mOpenPositions
-            If position.isSpot AndAlso position.Product = mSymbol Then
+            If position.isSpot AndAlso Models.Application.ApplicationModel.SymbolShortName(position.Product) = mSymbol Then
                 Dim price As Double = If(position.isPending, position.RequestedPrice.GetValueOrDefault(), position.Filled)
                 Dim description As String = mStrings.GetValue(If(position.isBuy, "lbl.buy", "lbl.sell")) & " " & position.Quantity & " @ " & Utilities.Format.FormatPrice(price, mSymbol, False)
                 Dim gridLine As New OpenPosPendingOrderGridLine(price, position.OrderNumber, description, position)

@@ -77,9 +77,13 @@ Public Class OptionPricingTests
 
     <Fact>
     Public Sub ConfiguredTenorsKeepTheTenorNamesOfTheSettings()
+        ' A fixed-expiry tenor expiring the day 3M does stays beside it, with its own settings.
+        _prices.ImportXml(PricesXml.Replace("</SettingsModel>", "<PricesSettingsEntry ExpirationDate=""2027-03-22T00:00:00"" EntryDate=""2026-12-22T00:00:00"" " &
+            "VolatilityPercent=""0.12"" SvtModel=""0"" Enabled=""1""><PS Tenor=""3MF""/></PricesSettingsEntry></SettingsModel>"))
         Dim tenors As String() = _prices.ConfiguredTenors.Cast(Of IPricesSettings)().Select(Function(s) s.Tenor).ToArray()
-        Assert.Equal({"3M"}, tenors)
+        Assert.Equal({"3M", "3MF"}, tenors)
         Assert.Equal(Expiry, _prices.Settings.PricesSettings(tenors(0), ValueDate).ExpirationDate)
+        Assert.Equal({0.1, 0.12}, tenors.Select(Function(t) _prices.Settings.PricesSettings(t, ValueDate).SettingsData(SettingValueTypes.VolatilityPercent)))
     End Sub
 
     <Fact>

@@ -31,7 +31,8 @@ Public Class HistoricalQuoteTests
     ''' <summary>
     ''' Job 4. EUR/USD chosen in the window's row (what its symbol combo writes), then Update at the picker's first value
     ''' (the server time) and at a date 30 days back: the past row holds that date and its own price, the day's prices until
-    ''' then around it and the change from the day's close; Update again gives the same price.
+    ''' then around it and the change from the day's close; Update again gives the same price. A pip is worth the contract
+    ''' size (the data file's 100,000 for EUR/USD) times 0.0001 dollars, today and then.
     ''' </summary>
     <Fact>
     Public Sub AHistoricalCashQuoteHoldsThePriceOfItsDate()
@@ -42,6 +43,7 @@ Public Class HistoricalQuoteTests
             form.ButtonUpdate.PerformClick()
             Dim todaysBid As Object = cell("col.bid")
             Assert.False(IsDBNull(todaysBid))
+            Assert.Equal(100000 * 0.0001, CDbl(cell("col.pip.dollar")), 9)
 
             Dim past As Date = form.DateTimePicker.Value.AddDays(-30)
             form.DateTimePicker.Value = past
@@ -53,6 +55,7 @@ Public Class HistoricalQuoteTests
             Assert.InRange(CDbl(cell("col.open")), CDbl(cell("col.low")), CDbl(cell("col.high")))
             ' The change is from the previous close, which for the stand-in is the price at midnight, the day's open.
             Assert.Equal(CDbl(cell("col.last")) - CDbl(cell("col.open")), CDbl(cell("col.chg")), 0.000001)
+            Assert.Equal(100000 * 0.0001, CDbl(cell("col.pip.dollar")), 9)
             form.ButtonUpdate.PerformClick()
             Assert.Equal(bid, CDbl(cell("col.bid")))
         End Using

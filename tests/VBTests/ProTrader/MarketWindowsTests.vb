@@ -33,11 +33,13 @@ Public Class MarketWindowsTests
     ''' Job 5. PTFormOptionQuotes and PTFormOptionQuotesSheet can't be made under Mono: PTFormCashQuoteExp's constructor
     ''' lists the company symbols as PTListItem, whose WPF TextAlignment property Mono can't load. This is their grids'
     ''' data path (UpdateGrid, UpdateOptionGrid): the first expiry's tenor as GetSymbolExpiries reads it and the range
-    ''' PricesDataProvider gives for the type chosen, read strike by strike.
+    ''' PricesDataProvider gives for the type chosen, read strike by strike. There is a tab per tenor the stand-in sends,
+    ''' 1M and 1MF, which expire the same day, too.
     ''' </summary>
     <Fact>
     Public Sub AnOptionChainWithCallsChosenHoldsCalls()
         Dim cp As ICompanyPrices = EurUsd()
+        Assert.Equal({"1W", "1M", "1MF", "3M"}, cp.ConfiguredTenors().Cast(Of IPricesSettings)().Select(Function(s) s.Tenor))
         Dim tenor As String = cp.ConfiguredTenors().Cast(Of IPricesSettings)().First().Tenor
         For Each chosen As fxbOptionType In {fxbOptionType.fxbCall, fxbOptionType.fxbPut}
             Dim range As IOptionQuoteRange = ProTrader.PricesDataProvider.CurrentOptionQuoteRange(chosen, tenor, cp)
@@ -114,15 +116,25 @@ Public Class MarketWindowsTests
     ''' Job 9. A daily chart opened as the quote windows' "show chart" menu opens it (PTChartManager.LaunchChart: a
     ''' PTFormChartFX registered in the workspace and docked) loads its history, a bar a day, each dated at its day's end.
     ''' Live prices, fed to the application as its price thread feeds them, move today's bar, which the chart dates by its
-    ''' latest price; no bar opens before its day's end (20.7).
+    ''' latest price; no bar opens before its day's end (20.7). The user's EUR/USD position and pending order each draw
+    ''' a line at their price: the fill, the price asked.
     ''' </summary>
     <Fact>
     Public Sub ADailyChartHoldsABarADayAndLivePricesMoveTodays()
-        EurUsd()
+        Dim account As Long = CLng(PTUser.currentUser.ID)
+        Dim stopAt As Double = Math.Round(EurUsd().Prices.PriceData(PriceValueTypes.Ask) + 0.01, 5)
+        Dim pending As Long = CLng(Placed(mApp.App, Sub(o) o.OpenOrder(BridgeTraderInterfaces.BridgeTraderBuyIndicator.Buy, BridgeTraderInterfaces.BridgeTraderOrderType.Stop,
+            BridgeTraderInterfaces.BridgeTraderTimeInForce.GoodUntilCancel, "EURUSD", stopAt, 1, account, 0, BridgeTraderInterfaces.BridgeTraderOptionType.otSpot, Date.Today, -1,
+            New PTOrder.extraDataParams(PTOrder.orderMethods.spot_ticket), HedgeType.NOT_USED, PTApplication.ASYNC_ORDER_PROCESSING)).Orders(0).ExecutionResult.TransactionNumber)
+        Dim filled As Long = CLng(Buy(mApp.App, account, 1).TransactionNumber)
+        Dim positions As BridgeTraderInterfaces.IBTAccount = Reloaded(mApp.App, PTUser.currentUser.ID)
         ProTrader.Utilities.PTChartManager.LaunchChart("EURUSD", "menu.show.chart.daily.titlecase")
         Dim chart As Object = OpenedWindow(Of PTWorkspaceWinChartFX)()
         WaitFor(Function() Not CBool(Member(chart, "mNoHistoryData")), 30)
         Dim fx As Object = Member(chart, "ChartFXChart")
+        Dim lines = CType(fx.AxisY.CustomGridLines, IEnumerable).OfType(Of OpenPosPendingOrderGridLine)().ToDictionary(Function(l) CLng(l.OrderNo), Function(l) l.Value)
+        Assert.Equal(stopAt, lines(pending))
+        Assert.Equal(positions.OpenPosition(filled).Filled, lines(filled))
         Dim days As List(Of Date) = BarDates(fx)
         Assert.True(days.Count > 1, days.Count & " bar(s)")
         Assert.Equal(days.Select(Function(d) d.Date).Distinct().OrderBy(Function(d) d), days.Select(Function(d) d.Date))
