@@ -199,14 +199,15 @@ namespace BridgeTraderServer
         /// <summary>
         /// The price model of the stand-in's past: the mid before the start is noise of the time over scales of 1 second to
         /// 2 years (4^j sixty-fourths of a minute), each scale's values drawn from a fixed seed (symbol, scale, step) and joined linearly, swinging
-        /// as a random walk at the symbol's volatility would over that scale; shifted to meet the start price at the start.
+        /// as a random walk at the symbol's volatility would over that scale (two values in [-1, 1] differ by 0.82 on average in the root mean square,
+        /// so they are sized by √(3/2) to differ by the walk's move over the span: the daily closes' volatility is the symbol's); shifted to meet the start price at the start.
         /// The same time always gives the same price.
         /// </summary>
         public double PastMid(Symbol s, DateTime t) => s.Start * Math.Exp(Noise(s, t) - Noise(s, Started));
 
         static double Noise(Symbol s, DateTime t)
         {
-            double x = 0, perMinute = s.Settings.Volatility / 100 / Math.Sqrt(365 * 1440.0);
+            double x = 0, perMinute = s.Settings.Volatility / 100 / Math.Sqrt(365 * 1440.0) * Math.Sqrt(1.5);
             for (var j = 0; j < 14; j++)
             {
                 long span = TimeSpan.TicksPerMinute / 64 << (2 * j), step = t.Ticks / span;
@@ -238,6 +239,31 @@ namespace BridgeTraderServer
                 mids.AddRange(new[] { s.Minutes[(int)m].Open, s.Minutes[(int)m].High, s.Minutes[(int)m].Low, s.Minutes[(int)m].Close });
             if (mids.Count == 0) mids.Add(MidAt(s, a));
             return new TimeSeriesBar { Time = a, Open = mids[0], High = mids.Max(), Low = mids.Min(), Close = mids[mids.Count - 1] };
+        }
+
+        /// <summary>
+        /// The last bars of a period as the price-history service serves them (PricesService.GetTimeSeries): each from the start of its period
+        /// to its end (the last one to now), dated at the end of its period, as the chart dates a bar it closes.
+        /// </summary>
+        public TimeSeriesBar[] Bars(Symbol s, TimeSpan span, int count)
+        {
+            var now = DateTime.UtcNow.Ticks;
+            var first = now / span.Ticks * span.Ticks - (count - 1) * span.Ticks;
+            return Enumerable.Range(0, count).Select(i =>
+            {
+                var bar = Bar(s, new DateTime(first + i * span.Ticks, DateTimeKind.Utc), new DateTime(Math.Min(first + (i + 1) * span.Ticks, now), DateTimeKind.Utc));
+                bar.Time = new DateTime(first + (i + 1) * span.Ticks, DateTimeKind.Utc);
+                return bar;
+            }).ToArray();
+        }
+
+        /// <summary>Historical volatility: the annualised standard deviation of the log returns of the last days' daily closes the price-history service serves.</summary>
+        public double HistoricalVolatility(Symbol s, int days = 30)
+        {
+            var closes = Bars(s, TimeSpan.FromDays(1), days + 1).Select(b => b.Close).ToList();
+            var returns = closes.Skip(1).Zip(closes, (b, a) => Math.Log(b / a)).ToList();
+            var mean = returns.Average();
+            return Math.Sqrt(returns.Sum(r => (r - mean) * (r - mean)) / (returns.Count - 1) * 365);
         }
 
         bool Reached(Position p)

@@ -68,17 +68,10 @@ namespace BridgeTraderServer
             var s = Sym(symbol);
             var minutes = (int)period >= 0 && (int)period < PeriodMinutes.Length ? PeriodMinutes[(int)period] : 1;
             var span = minutes == 0 ? TimeSpan.FromTicks(1) : TimeSpan.FromMinutes(minutes);
-            var now = DateTime.UtcNow.Ticks;
-            var first = now / span.Ticks * span.Ticks - (Math.Max(1, bars) - 1) * span.Ticks;
             lock (M.Lock)
                 return minutes > 0
-                    ? Enumerable.Range(0, Math.Max(1, bars)).Select(i =>
-                    {
-                        // Dated at the end of its period, as the chart dates a bar it closes: a live price within the last bar's period updates it.
-                        var bar = M.Bar(s, new DateTime(first + i * span.Ticks, DateTimeKind.Utc), new DateTime(Math.Min(first + (i + 1) * span.Ticks, now), DateTimeKind.Utc));
-                        bar.Time = new DateTime(first + (i + 1) * span.Ticks, DateTimeKind.Utc);
-                        return bar;
-                    }).ToArray()
+                    // Dated at the end of its period, as the chart dates a bar it closes: a live price within the last bar's period updates it.
+                    ? M.Bars(s, span, Math.Max(1, bars))
                     : s.History.GroupBy(t => t.Time.Ticks / span.Ticks)
                     .Select(g => new TimeSeriesBar
                     {

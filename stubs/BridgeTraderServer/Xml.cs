@@ -163,7 +163,8 @@ namespace BridgeTraderServer
         /// <summary>
         /// Report optionquantfx as PTFormOptionQuant reads it: a document whose text is the FXpairs document, one FXpair per currency pair, computed from the market:
         /// the trend is where the mid sits in the range of the recorded ticks (buy above 60, sell below 40, "!" beyond 80/20), risk one day's move at the 1M volatility and target twice that,
-        /// historical volatility the recorded ticks' annualised, the volatility indicator the 1M implied against it (rich above 60, cheap below 40), and the option a 1M at-the-money
+        /// sent as the spot trade's stop and limit levels (SpotRiskPips, SpotTargetPips, which PTFormOptionQuant.currentPrices measures from the live price) with the
+        /// money of those moves (SpotRiskCurrency, SpotTargetCurrency), historical volatility that of the daily closes the price-history service serves (Market.HistoricalVolatility), the volatility indicator the 1M implied against it (rich above 60, cheap below 40), and the option a 1M at-the-money
         /// call or put that follows the trend, long when cheap and short when rich (wait when neither). Pips are price units, nets one contract in the base currency, dates OLE days.
         /// </summary>
         public static string OptionQuant(Market m)
@@ -181,9 +182,10 @@ namespace BridgeTraderServer
                     var trend = high > low ? Math.Round(100 * (s.Mid - low) / (high - low)) : 50;
                     var spot = trend > 80 ? "buy!" : trend > 60 ? "buy" : trend < 20 ? "sell!" : trend < 40 ? "sell" : "wait";
                     var risk = Round(s.Mid * set.Volatility / 100 * Math.Sqrt(1 / 365.0));
-                    var returns = s.History.Skip(1).Zip(s.History, (b, a) => Math.Log((b.Bid + b.Ask) / (a.Bid + a.Ask))).ToList();
-                    var seconds = s.History.Count > 1 ? (s.History.Last().Time - s.History[0].Time).TotalSeconds : 0;
-                    var hv = seconds > 0 ? Math.Sqrt(returns.Sum(r => r * r) / seconds * 365 * 86400) : 0;
+                    // The spot trade's levels: a buy (or a wait leaning up) from the ask, its stop below and target above; a sell from the bid the other way.
+                    var up = spot.StartsWith("buy") || spot == "wait" && trend >= 50;
+                    double entry = up ? s.Ask : s.Bid, stop = Round(entry - (up ? risk : -risk)), target = Round(entry + (up ? 2 * risk : -2 * risk));
+                    var hv = m.HistoricalVolatility(s);
                     var iv = set.Volatility / 100;
                     var vi = Math.Round(Math.Max(iv, hv) > 0 ? 50 + 50 * (iv - hv) / Math.Max(iv, hv) : 50);
                     var viText = vi > 80 ? "rich!" : vi > 60 ? "rich" : vi < 20 ? "cheap!" : vi < 40 ? "cheap" : "fair";
@@ -193,7 +195,8 @@ namespace BridgeTraderServer
                     var strike = Math.Round(s.Mid / set.StrikeIncrement) * set.StrikeIncrement;
                     var premium = trade ? Math.Round(m.OptionPremium(s, put, strike, expiry, sell), s.Decimals + 1) : 0;
                     return new XElement("FXpair", new XElement("Symbol", s.LongName), new XElement("Last", N(Round(s.Mid))), new XElement("SpotTrade", spot), new XElement("TrendIndicator", trend),
-                        new XElement("SpotRiskPips", N(risk)), new XElement("SpotRiskCurrency", N(-Net(risk))), new XElement("SpotTargetPips", N(2 * risk)), new XElement("SpotTargetCurrency", N(Net(2 * risk))),
+                        new XElement("SpotRiskPips", N(stop)), new XElement("SpotRiskCurrency", N(-Net(Math.Abs(entry - stop)))),
+                        new XElement("SpotTargetPips", N(target)), new XElement("SpotTargetCurrency", N(Net(Math.Abs(target - entry)))),
                         new XElement("Option1Expiration", expiry.ToString("yyyyMMdd", CultureInfo.InvariantCulture)), new XElement("AtMImpliedVolatility", N(iv)), new XElement("HistoricalVolatility", N(Math.Round(hv, 4))),
                         new XElement("VolatilityIndicator", vi), new XElement("VItext", viText), new XElement("OptionTrade", trade ? (sell ? "short " : "long ") + (put ? "put" : "call") : "wait"),
                         trade ? new XElement("Option1PC", put ? "put" : "call") : null, trade ? new XElement("Option1BS", sell ? "sell" : "buy") : null, trade ? new XElement("Option1Strike", N(strike)) : null,
