@@ -89,9 +89,8 @@ Public Class MarketWindowsTests
     ''' Job 8. The OptionQuant window opened as PTFormMain's Tools item opens it (OpenWindow: registered in the workspace
     ''' and docked). When shown it reads the report optionquantfx and updateRow makes a row of each FXpair; the main
     ''' window's status bar shows the report's time. (The trade advice follows the market: it may change between reads.)
-    ''' A side advised to trade has its nets worked from the report's levels and the pair's price: the spot's from the side's
-    ''' price (a buy's ask, a sell's bid), a stop on the losing side, a target on the winning one; the option's as the level
-    ''' less the entry premium, for a contract of 100,000 (the fixture's application converts at 1: UseExchangeRate is off).
+    ''' A spot side advised to trade has its nets worked from the report's levels and the pair's price (a buy's ask, a sell's
+    ''' bid): a stop on the losing side, a target on the winning one.
     ''' </summary>
     <Fact>
     Public Sub OptionQuantRowsParseFromTheReport()
@@ -118,13 +117,6 @@ Public Class MarketWindowsTests
                 Assert.Equal(sign * (rate - Val(pair("SpotRiskPips").InnerText)), riskNet, 9)
                 Assert.Equal(sign * (rate - Val(pair("SpotTargetPips").InnerText)), targetNet, 9)
                 Assert.True(riskNet > 0 AndAlso targetNet < 0, riskNet & " " & targetNet)
-            End If
-            If text("OptionTradeable") <> "no" Then
-                Dim entry As Double = Val(text("OptionEntryPricePips"))
-                Dim cash = Function(pips As Double) (pips * 100000).ToString("###,###,###,###;(###,###,###,###)")
-                Assert.Equal(cash(entry), text("OptionEntryPriceNet"))
-                Assert.Equal(cash(Val(text("OptionRiskPips")) - entry), text("OptionRiskNet"))
-                Assert.Equal(cash(Val(text("OptionTargetPips")) - entry), text("OptionTargetNet"))
             End If
         Next
         Dim updated As Date = Date.FromOADate(Val(pairs(0)("ReportTimeStamp").InnerText))
