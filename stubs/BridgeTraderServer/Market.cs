@@ -47,10 +47,21 @@ namespace BridgeTraderServer
         public DateTime OrderDate, CloseDate, Expiry;
     }
 
+    /// <summary>An order's result; Success is its activity_success code (1 success, Refused's codes).</summary>
     public class OrderResult
     {
         public int Success, TransactionNumber, OpenOrderNumber, ProcessInd, PersonNumber, Decimals, Buy;
         public double Price; public string Text = "", ClientOrderId = "", Currency = "";
+
+        /// <summary>Refusal codes, as 017's PTOrder.PTActivitySuccessEnum maps result codes to texts (PTOrder.ResultToString).</summary>
+        public const int Unauthorized = 0, InvalidPrice = 2, InvalidStrike = 3, InvalidQuantity = 4, InvalidPositionType = 5, InvalidCurrency = 6;
+
+        /// <summary>
+        /// A refusal with the code of its reason. One of an invalid stop or limit price carries the market's price as the settled price:
+        /// the ticket checks its stop or limit against that price again (PTFormOrderTicketView, failed_price_change_alert).
+        /// </summary>
+        public static OrderResult Refused(int code, string text, int txn = 0, double price = 0) =>
+            new OrderResult { Success = code, Text = text, TransactionNumber = txn, OpenOrderNumber = txn, Price = price };
     }
 
     public class Market
@@ -306,14 +317,21 @@ namespace BridgeTraderServer
             return s.Tenors.OrderBy(x => Math.Abs(Pricing.TenorDays(x.Name) - days)).FirstOrDefault() ?? s.Settings;
         }
 
-        /// <summary>Places an open order (orderType a position type, Position.PositionType): a market order fills now, a limit or stop order waits.</summary>
+        /// <summary>
+        /// Places an open order (orderType a position type, Position.PositionType): a market order fills now, a limit or stop order waits.
+        /// Refused with the code of the reason (OrderResult.Refused): another's account, an unknown symbol, no quantity, an option with no strike,
+        /// a stop or limit with no price or one its market has already reached.
+        /// </summary>
         public OrderResult Open(int account, string symbol, int orderType, bool sell, double quantity, double price, double contractSize,
                                 bool isOption, bool put, double strike, DateTime expiry, string clientOrderId, int groupNumber)
         {
             var s = Symbol(symbol);
             var acc = Account(account);
-            if (s == null || acc == null || quantity <= 0)
-                return new OrderResult { Success = 0, Text = s == null ? "Unknown symbol " + symbol : acc == null ? "Unknown account " + account : "Invalid quantity", ClientOrderId = clientOrderId };
+            OrderResult No(int code, string text, double market = 0) { var r = OrderResult.Refused(code, text, 0, market); r.ClientOrderId = clientOrderId ?? ""; return r; }
+            if (acc == null) return No(OrderResult.Unauthorized, "Not an account you may trade");
+            if (s == null) return No(OrderResult.InvalidCurrency, "Unknown symbol " + symbol);
+            if (quantity <= 0) return No(OrderResult.InvalidQuantity, "Invalid quantity " + quantity);
+            if (isOption && strike <= 0) return No(OrderResult.InvalidStrike, "Invalid strike " + strike);
             var p = new Position
             {
                 Account = account, Symbol = s.Name, PositionType = orderType, Sell = sell, Quantity = quantity, RequestedPrice = price,
@@ -322,6 +340,8 @@ namespace BridgeTraderServer
             };
             lock (Lock)
             {
+                if (p.OrderType != 0 && !isOption && (price <= 0 || Reached(p)))
+                    return No(OrderResult.InvalidPrice, "A " + (sell ? "sell " : "buy ") + (p.OrderType == 1 ? "limit" : "stop") + " at " + price + " is not away from the market", sell ? s.Bid : s.Ask);
                 p.TransactionNumber = mNextTxn++;
                 p.OpenTransactionNumber = p.TransactionNumber;
                 Positions.Add(p);
@@ -399,17 +419,20 @@ namespace BridgeTraderServer
             lock (Lock)
             {
                 p = Positions.FirstOrDefault(x => x.TransactionNumber == openTxn && x.ProcessInd == 1);
-                if (p == null) return new OrderResult { Success = 0, OpenOrderNumber = openTxn, Text = "No open position " + openTxn };
+                if (p == null) return OrderResult.Refused(OrderResult.InvalidPositionType, "No open position " + openTxn, openTxn);
                 var s = Symbol(p.Symbol);
                 var want = quantity ?? p.Quantity;
-                if (kind != 0 && requestedPrice <= 0) return new OrderResult { Success = 0, OpenOrderNumber = openTxn, Text = "No price for a stop or limit close" };
-                if (kind != 0 && want > Available(p, kind)) return new OrderResult { Success = 0, OpenOrderNumber = openTxn, Text = "Only " + Available(p, kind) + " open to a " + (kind == 1 ? "limit" : "stop") + " close" };
+                if (kind != 0 && want > Available(p, kind))
+                    return OrderResult.Refused(OrderResult.InvalidQuantity, "Only " + Available(p, kind) + " open to a " + (kind == 1 ? "limit" : "stop") + " close", openTxn);
                 closed = new Position
                 {
-                    TransactionNumber = mNextTxn++, OpenTransactionNumber = p.TransactionNumber, Account = p.Account, Symbol = p.Symbol, Sell = !p.Sell,
+                    OpenTransactionNumber = p.TransactionNumber, Account = p.Account, Symbol = p.Symbol, Sell = !p.Sell,
                     Quantity = want <= 0 ? p.Quantity : Math.Min(p.Quantity, want), ContractSize = p.ContractSize, IsOption = p.IsOption, IsPut = p.IsPut, Strike = p.Strike, Expiry = p.Expiry,
                     OrderDate = kind == 0 ? p.OrderDate : DateTime.UtcNow, RequestedPrice = requestedPrice, OpenPrice = p.Price, PositionType = positionType, GroupNumber = p.GroupNumber
                 };
+                if (kind != 0 && (requestedPrice <= 0 || Reached(closed)))
+                    return OrderResult.Refused(OrderResult.InvalidPrice, "A " + (kind == 1 ? "limit" : "stop") + " close at " + requestedPrice + " is not away from the market", openTxn, closed.Sell ? s.Bid : s.Ask);
+                closed.TransactionNumber = mNextTxn++;
                 if (kind != 0) Positions.Add(closed);
                 else Book(p, closed, p.IsOption ? Math.Round(OptionPremium(s, p.IsPut, p.Strike, p.Expiry, !p.Sell), s.Decimals + 1) : p.Sell ? s.Ask : s.Bid);
             }
@@ -429,8 +452,9 @@ namespace BridgeTraderServer
             lock (Lock)
             {
                 p = Positions.FirstOrDefault(x => x.TransactionNumber == txn);
-                if (p == null) return new OrderResult { Success = 0, TransactionNumber = txn, Text = "No order " + txn };
-                if (p.ProcessInd != 0) return new OrderResult { Success = 0, TransactionNumber = txn, ProcessInd = 4, Text = "Order already filled" };
+                if (p == null) return OrderResult.Refused(OrderResult.Unauthorized, "No order " + txn, txn);
+                // processedind 4: the client tells "already filled, can't be cancelled".
+                if (p.ProcessInd != 0) return new OrderResult { Success = OrderResult.Unauthorized, TransactionNumber = txn, ProcessInd = 4, Text = "Order already filled" };
                 p.ProcessInd = 2;
                 p.Cancelled = true;
                 p.CloseDate = DateTime.UtcNow;

@@ -76,12 +76,12 @@ namespace BridgeTraderServer
                 if (string.IsNullOrEmpty(r.ClientOrderId)) r.ClientOrderId = client;
                 results.Add(r);
             }
-            if (results.Count == 0) results.Add(new OrderResult { Success = 0, Text = "No orders" });
+            if (results.Count == 0) results.Add(OrderResult.Refused(OrderResult.Unauthorized, "No orders"));
             return results;
         }
 
         static bool Orders_Owns(Market m, User u, int txn) => BridgeTraderServer.Orders.Owns(m, u, txn);
-        static OrderResult Refused(int txn) => new OrderResult { Success = 0, TransactionNumber = txn, OpenOrderNumber = txn, Text = "Not your position " + txn };
+        static OrderResult Refused(int txn) => OrderResult.Refused(OrderResult.Unauthorized, "Not your position " + txn, txn);
 
         /// <summary>
         /// A quote: the order set back with each open order's requested price set to the current price or premium, and the quote's

@@ -50,10 +50,10 @@ namespace BridgeTraderServer
                     if (f[j].Key == "Price") price = f[j].Value;
                 }
                 var txn = Int(f[i].Value);
-                if (!Owns(m, u, txn)) results.Add(new OrderResult { Success = 0, OpenOrderNumber = txn, TransactionNumber = txn, Text = "Not your position " + txn });
+                if (!Owns(m, u, txn)) results.Add(OrderResult.Refused(OrderResult.Unauthorized, "Not your position " + txn, txn));
                 else results.Add(price == null ? m.Cancel(txn) : m.Close(txn, qty, closeType, Dbl(price)));
             }
-            if (results.Count == 0) results.Add(new OrderResult { Success = 0, Text = "Nothing to do" });
+            if (results.Count == 0) results.Add(OrderResult.Refused(OrderResult.Unauthorized, "Nothing to do"));
             return results;
         }
 
