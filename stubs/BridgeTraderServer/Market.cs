@@ -189,18 +189,20 @@ namespace BridgeTraderServer
             foreach (var p in due) Fill(p, "Filled pending order");
         }
 
+        /// <summary>Records the quote as a tick and in its minute's bar; the bars hold the quoted mids (of the rounded bid and ask), which the prices carry.</summary>
         void Record(Symbol s)
         {
             var now = DateTime.UtcNow;
             s.History.Add(new Tick { Time = now, Bid = s.Bid, Ask = s.Ask });
             if (s.History.Count > 20000) s.History.RemoveAt(0);
-            var last = s.Minutes.Count > 0 ? s.Minutes[s.Minutes.Count - 1].Close : s.Mid;
+            var mid = (s.Bid + s.Ask) / 2;
+            var last = s.Minutes.Count > 0 ? s.Minutes[s.Minutes.Count - 1].Close : mid;
             while (s.Minutes.Count <= MinuteOf(now))
                 s.Minutes.Add(new TimeSeriesBar { Open = last, High = last, Low = last, Close = last });
             var bar = s.Minutes[s.Minutes.Count - 1];
-            bar.High = Math.Max(bar.High, s.Mid);
-            bar.Low = Math.Min(bar.Low, s.Mid);
-            bar.Close = s.Mid;
+            bar.High = Math.Max(bar.High, mid);
+            bar.Low = Math.Min(bar.Low, mid);
+            bar.Close = mid;
             s.Minutes[s.Minutes.Count - 1] = bar;
         }
 
@@ -240,11 +242,15 @@ namespace BridgeTraderServer
         /// <summary>The mid at a time: the model's before the start, after it the close of that minute of the live walk.</summary>
         public double MidAt(Symbol s, DateTime t) => t < Started ? PastMid(s, t) : s.Minutes[(int)Math.Min(MinuteOf(t), s.Minutes.Count - 1)].Close;
 
-        /// <summary>Open, high, low and close of the mids from a to b: the model's at up to 240 points before the start, the live minutes' after.</summary>
-        public TimeSeriesBar Bar(Symbol s, DateTime a, DateTime b)
+        /// <summary>
+        /// Open, high, low and close of the mids from a to b, in a period that starts at a: the model's at 240 points of the period before the start,
+        /// the live minutes' after. The points are fixed by the period, not by b, so a bar asked for again later in its period (the day's prices
+        /// as they go) only takes more: its high and low hold the extremes so far.
+        /// </summary>
+        public TimeSeriesBar Bar(Symbol s, DateTime a, DateTime b, TimeSpan period)
         {
             var mids = new List<double>();
-            var step = Math.Max(TimeSpan.TicksPerSecond, (b - a).Ticks / 240);
+            var step = Math.Max(TimeSpan.TicksPerSecond, period.Ticks / 240);
             for (var t = a; t < b && t < Started; t = t.AddTicks(step)) mids.Add(PastMid(s, t));
             for (var m = Math.Max(0, MinuteOf(a)); b > Started && m <= MinuteOf(b.AddTicks(-1)) && m < s.Minutes.Count; m++)
                 mids.AddRange(new[] { s.Minutes[(int)m].Open, s.Minutes[(int)m].High, s.Minutes[(int)m].Low, s.Minutes[(int)m].Close });
@@ -254,16 +260,19 @@ namespace BridgeTraderServer
 
         /// <summary>
         /// The last bars of a period as the price-history service serves them (PricesService.GetTimeSeries): each from the start of its period
-        /// to its end (the last one to now), dated at the end of its period, as the chart dates a bar it closes.
+        /// to its end (the last one to now), dated at the end of its period, as the chart dates a bar it closes. Periods are spans from
+        /// midnight of 1 January 0001, or with months calendar months (from the 1st to the 1st, as the chart's monthly bars run).
         /// </summary>
-        public TimeSeriesBar[] Bars(Symbol s, TimeSpan span, int count)
+        public TimeSeriesBar[] Bars(Symbol s, TimeSpan span, int count, bool months = false)
         {
-            var now = DateTime.UtcNow.Ticks;
-            var first = now / span.Ticks * span.Ticks - (count - 1) * span.Ticks;
+            var now = DateTime.UtcNow;
+            DateTime Start(int i) => months ? new DateTime(now.Year, now.Month, 1, 0, 0, 0, DateTimeKind.Utc).AddMonths(i - count + 1)
+                : new DateTime((now.Ticks / span.Ticks - count + 1 + i) * span.Ticks, DateTimeKind.Utc);
             return Enumerable.Range(0, count).Select(i =>
             {
-                var bar = Bar(s, new DateTime(first + i * span.Ticks, DateTimeKind.Utc), new DateTime(Math.Min(first + (i + 1) * span.Ticks, now), DateTimeKind.Utc));
-                bar.Time = new DateTime(first + (i + 1) * span.Ticks, DateTimeKind.Utc);
+                DateTime a = Start(i), end = Start(i + 1);
+                var bar = Bar(s, a, end < now ? end : now, end - a);
+                bar.Time = end;
                 return bar;
             }).ToArray();
         }

@@ -60,6 +60,7 @@ namespace BridgeTraderServer
             return PricesXml.Price(s.Ccy2 + baseCurrency, 6, rate, rate).ToString(System.Xml.Linq.SaveOptions.DisableFormatting);
         }
 
+        /// <summary>Minutes of each period; a month (43200) is served as calendar months (Market.Bars).</summary>
         static readonly double[] PeriodMinutes = { 0, 1, 2, 5, 15, 30, 60, 1440, 43200 };
 
         public TimeSeriesBar[] GetTimeSeries(string sessionId, string symbol, FxBPricesInterfaces.TimePeriods period, int bars)
@@ -71,7 +72,7 @@ namespace BridgeTraderServer
             lock (M.Lock)
                 return minutes > 0
                     // Dated at the end of its period, as the chart dates a bar it closes: a live price within the last bar's period updates it.
-                    ? M.Bars(s, span, Math.Max(1, bars))
+                    ? M.Bars(s, span, Math.Max(1, bars), period == FxBPricesInterfaces.TimePeriods.Months1)
                     : s.History.GroupBy(t => t.Time.Ticks / span.Ticks)
                     .Select(g => new TimeSeriesBar
                     {

@@ -34,7 +34,7 @@ namespace BridgeTraderServer
                     new XAttribute("MinimumStrike", Xml.N(s.Start * 0.5)), new XAttribute("MaximumStrike", Xml.N(s.Start * 1.5)),
                     new XAttribute("OptionExpirationHour", 10), new XAttribute("SvtModel", 0), new XAttribute("Enabled", 1),
                     new XElement("PS", new XAttribute("Tenor", t.Name)))));
-            return new XElement("CompanyPrices", Price(s.Name, s.Decimals, bid, ask, time, m.Bar(s, time.Date, time)), new XElement("CompanySettings", model)).ToString(SaveOptions.DisableFormatting);
+            return new XElement("CompanyPrices", Price(s.Name, s.Decimals, bid, ask, time, m.Bar(s, time.Date, time, TimeSpan.FromDays(1))), new XElement("CompanySettings", model)).ToString(SaveOptions.DisableFormatting);
         }
 
         /// <summary>A tenor's expiry from a day: that many days on, a weekend moved to the Monday after.</summary>
