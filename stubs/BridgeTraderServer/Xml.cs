@@ -113,7 +113,7 @@ namespace BridgeTraderServer
 
         /// <summary>
         /// One row in the raw columns of 001's CBTPosition: Product the long name (the windows compare it with a price's SymbolLongName), buyInd BUY/SELL, putInd CALL/PUT, txn_type 0 spot / 1 option,
-        /// processedind 0 pending / 2 filled / 3 cancelled, openind 1 open / 2 close, trade_type = position type - 1,
+        /// processedind 0 pending / 2 filled / 3 cancelled, openind 1 open / 2 close, trade_type = position type - 1 and orderTypeStr its text code (Market.Code: MARKET, LMTEOD, ...),
         /// lmtPosType and stopPosType the position types of the attached limit and stop: none is attached here, so the end-of-day types (3, 5) that 017's order
         /// windows send for a leg not set (GoodForSession), which CBTPosition reads back as a time in force its setters take (the group position's XML copy sets them),
         /// Filled = the deal's price (a pending order's its requested price), OpenFilled = the opening price; a close (openind 2) pending at a stop or limit
@@ -134,7 +134,7 @@ namespace BridgeTraderServer
                 new XElement("OrderNumber", p.TransactionNumber), new XElement("ClientOrderID", p.ClientOrderId), new XElement("PositionNumber", p.OpenTransactionNumber),
                 new XElement("Product", s.LongName), new XElement("Quantity", (long)p.Quantity), new XElement("RequestedPrice", N(p.RequestedPrice)),
                 new XElement("Strike", N(p.Strike)), new XElement("barrier", 0),
-                new XElement("txn_type", p.IsOption ? 1 : 0), new XElement("trade_type", p.PositionType - 1), new XElement("lmtPosType", 3), new XElement("stopPosType", 5),
+                new XElement("txn_type", p.IsOption ? 1 : 0), new XElement("trade_type", p.PositionType - 1), new XElement("orderTypeStr", Market.Code(p.PositionType)), new XElement("lmtPosType", 3), new XElement("stopPosType", 5),
                 new XElement("buyInd", p.Sell ? "SELL" : "BUY"), new XElement("putInd", p.IsOption ? (p.IsPut ? "PUT" : "CALL") : ""),
                 new XElement("openind", isClose ? 2 : 1), new XElement("processedind", p.ProcessInd == 0 ? 0 : p.Cancelled ? 3 : 2),
                 new XElement("opening_value_raw", N(Math.Round(rate * price * p.Quantity * p.ContractSize * (p.Sell ? 1 : -1), 2))),
