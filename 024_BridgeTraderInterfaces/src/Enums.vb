@@ -87,11 +87,11 @@ Namespace BridgeTraderInterfaces
         CannotCreateUnmatchedCashOrder = 5
     End Enum
     Public Enum BridgeTraderSuccessCodeIndicator
-        Success = 0
-        InvalidOrderPrice = 1
-        MinimunTickSizeUpdate = 2
-        TradingOff = 3
-        UserAccountDisabledTrading = 4
+        Success = 1
+        InvalidOrderPrice = 2
+        MinimunTickSizeUpdate = 58
+        UserAccountDisabledTrading = 77
+        TradingOff = 85
     End Enum
     Public Enum BridgeTraderBookType
         ABook = 0 : btbtA = 0

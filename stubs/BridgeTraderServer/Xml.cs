@@ -42,12 +42,12 @@ namespace BridgeTraderServer
             return new XElement("login", cfg).ToString(SaveOptions.DisableFormatting);
         }
 
-        /// <summary>The report categories; a dealer also gets the category named by its person type (8) with the dealer summary (39) and transaction listing (38).</summary>
+        /// <summary>The report categories, each named by a person type: the customer's (1) reports; a dealer also gets the category of its person type (8) with the dealer summary (39) and transaction listing (38).</summary>
         public static string Reports(Person p) => new XElement("reports",
-            Report("1", "Positions", "POSIT", "Open positions"),
-            Report("1", "Positions", "POSSTMT", "Closed and cancelled positions"),
-            Report("1", "Positions", "8", "Contract specification"),
-            Report("2", "Account", "BALANCE", "Account balance"),
+            Report("1", "Customer", "POSIT", "Open positions"),
+            Report("1", "Customer", "POSSTMT", "Closed and cancelled positions"),
+            Report("1", "Customer", "8", "Contract specification"),
+            Report("1", "Customer", "BALANCE", "Account balance"),
             p?.Type == 8 ? Report("8", "Dealer", "39", "Dealer summary") : null,
             p?.Type == 8 ? Report("8", "Dealer", "38", "Transaction listing") : null).ToString(SaveOptions.DisableFormatting);
 
