@@ -194,15 +194,18 @@ namespace BridgeTraderServer
                     var trade = spot != "wait" && viText != "fair";
                     var strike = Math.Round(s.Mid / set.StrikeIncrement) * set.StrikeIncrement;
                     var premium = trade ? Math.Round(m.OptionPremium(s, put, strike, expiry, sell), s.Decimals + 1) : 0;
+                    // The option trade's levels, as PTFormOptionQuant measures them from the net premium (bought +, sold -): a long risks its
+                    // premium for twice that, a short risks twice its premium for the premium.
+                    double optionEntry = sell ? -premium : premium, optionRisk = sell ? -2 * premium : -premium, optionTarget = sell ? premium : 2 * premium;
                     return new XElement("FXpair", new XElement("Symbol", s.LongName), new XElement("Last", N(Round(s.Mid))), new XElement("SpotTrade", spot), new XElement("TrendIndicator", trend),
                         new XElement("SpotRiskPips", N(stop)), new XElement("SpotRiskCurrency", N(-Net(Math.Abs(entry - stop)))),
                         new XElement("SpotTargetPips", N(target)), new XElement("SpotTargetCurrency", N(Net(Math.Abs(target - entry)))),
                         new XElement("Option1Expiration", expiry.ToString("yyyyMMdd", CultureInfo.InvariantCulture)), new XElement("AtMImpliedVolatility", N(iv)), new XElement("HistoricalVolatility", N(Math.Round(hv, 4))),
                         new XElement("VolatilityIndicator", vi), new XElement("VItext", viText), new XElement("OptionTrade", trade ? (sell ? "short " : "long ") + (put ? "put" : "call") : "wait"),
                         trade ? new XElement("Option1PC", put ? "put" : "call") : null, trade ? new XElement("Option1BS", sell ? "sell" : "buy") : null, trade ? new XElement("Option1Strike", N(strike)) : null,
-                        new XElement("OptionEntryPips", N(premium)), new XElement("OptionEntryNet", N(sell ? Net(premium) : -Net(premium))),
-                        new XElement("OptionRiskPips", N(sell ? 2 * premium : premium)), new XElement("OptionRiskCurrency", N(-Net(sell ? 2 * premium : premium))),
-                        new XElement("OptionTargetPips", N(sell ? premium : 2 * premium)), new XElement("OptionTargetCurrency", N(Net(sell ? premium : 2 * premium))),
+                        new XElement("OptionEntryPips", N(optionEntry)), new XElement("OptionEntryNet", N(Net(optionEntry))),
+                        new XElement("OptionRiskPips", N(optionEntry + optionRisk)), new XElement("OptionRiskCurrency", N(Net(optionRisk))),
+                        new XElement("OptionTargetPips", N(optionEntry + optionTarget)), new XElement("OptionTargetCurrency", N(Net(optionTarget))),
                         new XElement("ReportTimeStamp", N(DateTime.UtcNow.ToOADate())), new XElement("ReportDate", N(today.ToOADate())));
                 });
                 return new XElement("queryresults", new XElement("FXpairs", pairs).ToString(SaveOptions.DisableFormatting)).ToString(SaveOptions.DisableFormatting);
