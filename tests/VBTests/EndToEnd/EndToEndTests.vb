@@ -80,7 +80,8 @@ Public Class EndToEndTests
     <Fact>
     Public Sub ASpotOrderBecomesAPositionThenCloses()
         Dim bt As IBridgeTrader = SignIn("customer", "customer1")
-        bt.ConfigureFxBRemote()
+        Dim remote As IFxBPricesRemote2 = bt.ConfigureFxBRemote()
+        remote.Subscribe("EURUSD")
         Dim open As IOrderOpenSpot = New COrderOpenSpot
         open.ClientOrderID = Guid.NewGuid().ToString()
         open.Symbol = "EURUSD"
@@ -102,17 +103,26 @@ Public Class EndToEndTests
         Assert.Equal(2L, position.Quantity)
         Assert.True(position.isBuy)
 
-        ' A sell stop close a pip above the lowest bid the market reaches waits for the bid to fall to it, then fills at it.
-        Dim stopPrice As Double = Math.Round(mServer.LowestBid("EURUSD") + 0.0001, 5)
-        Dim close As IOrderClose = New COrderClose
-        close.OpenTransactionNumber = CStr(txn)
-        close.OrderType = BridgeTraderOrderType.Stop
-        close.TimeInForce = BridgeTraderTimeInForce.GoodUntilCancel
-        close.RequestedPrice = stopPrice
-        Dim closing As IOrders = New COrdersClose
-        closing.Add(close)
-        bt.Execute(closing)
-        Assert.True(close.ExecutionResult.Success, close.ExecutionResult.ExceptionMessage)
+        ' A sell stop close a tenth of a pip under the bid, no lower than the lowest bid the market reaches, waits for the bid
+        ' to fall to it, then fills at it. One the bid has already reached when it arrives is refused: sent again from the
+        ' bid then.
+        Dim prices As IPrices = remote.CompanyPrices("EURUSD").Prices
+        Dim stopPrice As Double
+        Dim close As IOrderClose = Nothing
+        Assert.True(WaitFor(Function()
+                                If close IsNot Nothing AndAlso close.ExecutionResult.Success Then Return True
+                                stopPrice = Math.Round(prices.PriceData(PriceValueTypes.Bid) - 0.00001, 5)
+                                If stopPrice < mServer.LowestBid("EURUSD") Then Return False
+                                close = New COrderClose
+                                close.OpenTransactionNumber = CStr(txn)
+                                close.OrderType = BridgeTraderOrderType.Stop
+                                close.TimeInForce = BridgeTraderTimeInForce.GoodUntilCancel
+                                close.RequestedPrice = stopPrice
+                                Dim closing As IOrders = New COrdersClose
+                                closing.Add(close)
+                                bt.Execute(closing)
+                                Return close.ExecutionResult.Success
+                            End Function), "no stop close placed")
         ' A reload asked for while an earlier one (the open's push) still runs may be answered by that one's rows.
         Assert.True(WaitFor(Function()
                                 ReloadAndWait(account)
