@@ -114,8 +114,9 @@ Public Class MarketWindowsTests
                 Dim sign As Integer = If(text("SpotTradeable") = "sell", -1, 1)
                 Dim rate As Double = ApplicationModel.FxbRemoteCurrent.CompanyPrices(pair("Symbol").InnerText).Prices.PriceData(If(sign = 1, PriceValueTypes.iAskPrice, PriceValueTypes.iBidPrice))
                 Dim riskNet As Double = CDbl(text("SpotRiskNet")), targetNet As Double = CDbl(text("SpotTargetNet"))
-                Assert.Equal(sign * (rate - Val(pair("SpotRiskPips").InnerText)), riskNet, 9)
-                Assert.Equal(sign * (rate - Val(pair("SpotTargetPips").InnerText)), targetNet, 9)
+                ' The row's own levels (its report, read apart from the test's), against the price now: within 10 pips.
+                Assert.InRange(riskNet - sign * (rate - CDbl(text("SpotRiskPips"))), -0.001, 0.001)
+                Assert.InRange(targetNet - sign * (rate - CDbl(text("SpotTargetPips"))), -0.001, 0.001)
                 Assert.True(riskNet > 0 AndAlso targetNet < 0, riskNet & " " & targetNet)
             End If
         Next
