@@ -139,7 +139,7 @@ Public Class MarketWindowsTests
             BridgeTraderInterfaces.BridgeTraderTimeInForce.GoodUntilCancel, "EURUSD", stopAt, 1, account, 0, BridgeTraderInterfaces.BridgeTraderOptionType.otSpot, Date.Today, -1,
             New PTOrder.extraDataParams(PTOrder.orderMethods.spot_ticket), HedgeType.NOT_USED, PTApplication.ASYNC_ORDER_PROCESSING)).Orders(0).ExecutionResult.TransactionNumber)
         Dim filled As Long = CLng(Buy(mApp.App, account, 1).TransactionNumber)
-        Dim positions As BridgeTraderInterfaces.IBTAccount = Reloaded(mApp.App, PTUser.currentUser.ID)
+        Dim positions As BridgeTraderInterfaces.IBTAccount = Holding(mApp.App, PTUser.currentUser.ID, pending, filled)
         ProTrader.Utilities.PTChartManager.LaunchChart("EURUSD", "menu.show.chart.daily.titlecase")
         Dim chart As Object = OpenedWindow(Of PTWorkspaceWinChartFX)()
         WaitFor(Function() Not CBool(Member(chart, "mNoHistoryData")), 30)

@@ -37,16 +37,6 @@ Public Class OrderWindowsTests
         Return CLng(Sent(BridgeTraderOrderType.Market, CType(0, BridgeTraderTimeInForce), 0, qty).TransactionNumber)
     End Function
 
-    ''' <summary>The account reloaded until it holds these open positions (a reload asked for while another runs may get that one's rows).</summary>
-    Private Function Holding(ParamArray txns As Long()) As IBTAccount
-        Dim account As IBTAccount = Nothing
-        Assert.True(WaitFor(Function()
-                                account = Reloaded(mApp.App, mApp.App.bridgeTrader.UserID)
-                                Return txns.All(Function(t) account.OpenPosition(t) IsNot Nothing)
-                            End Function), "not all open: " & String.Join(", ", txns))
-        Return account
-    End Function
-
     ''' <summary>
     ''' Job 10: the types PTFormOrder.FillOrderTypeCombo and FillExtCombos offer from PRODUCT_SETTINGS/ALLOW_POSITION_TYPES,
     ''' and a stop order good until cancel sent as ProcessOrderForm sends it, waiting as a pending order.
@@ -62,7 +52,7 @@ Public Class OrderWindowsTests
 
         Dim ask As Double = ApplicationModel.FxbRemoteCurrent.CompanyPrices("EURUSD").Prices.PriceData(FxBPricesInterfaces.PriceValueTypes.Ask)
         Dim result As IOrderResult = Sent(BridgeTraderOrderType.Stop, BridgeTraderTimeInForce.GoodUntilCancel, Math.Round(ask + 0.01, 5), 4)
-        Dim pending As IBTOpenPosition = Holding(CLng(result.TransactionNumber)).OpenPosition(CLng(result.TransactionNumber))
+        Dim pending As IBTOpenPosition = Holding(mApp.App, mApp.App.bridgeTrader.UserID, CLng(result.TransactionNumber)).OpenPosition(CLng(result.TransactionNumber))
         Assert.True(pending.isPending)
         Assert.Equal(BridgeTraderOrderType.Stop, pending.OrderType())
         Assert.Equal(4L, pending.Quantity)
@@ -112,7 +102,7 @@ Public Class OrderWindowsTests
         End Using
         Dim result As IOrderResult = executed.Orders(0).ExecutionResult
         Assert.True(result.Success, result.ExceptionMessage)
-        Dim opened As IBTOpenPosition = Holding(CLng(result.TransactionNumber)).OpenPosition(CLng(result.TransactionNumber))
+        Dim opened As IBTOpenPosition = Holding(mApp.App, mApp.App.bridgeTrader.UserID, CLng(result.TransactionNumber)).OpenPosition(CLng(result.TransactionNumber))
         Assert.Equal({2.0, strike}, {CDbl(opened.Quantity), Math.Round(opened.Strike, 4)})
     End Sub
 
@@ -127,7 +117,7 @@ Public Class OrderWindowsTests
         Dim txn As Long = SpotPosition(3)
         Dim limitPrice As Double = Math.Round(ApplicationModel.FxbRemoteCurrent.CompanyPrices("EURUSD").Prices.PriceData(FxBPricesInterfaces.PriceValueTypes.Ask) - 0.01, 5)
         Dim limit As Long = CLng(Sent(BridgeTraderOrderType.Limit, BridgeTraderTimeInForce.GoodUntilCancel, limitPrice, 2).TransactionNumber)
-        Dim account As IBTAccount = Holding(txn, limit)
+        Dim account As IBTAccount = Holding(mApp.App, mApp.App.bridgeTrader.UserID, txn, limit)
         Dim window As Object = Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(PTFormOpenPositions))
         Dim rows As PTGridRow() = {txn, limit}.Select(Function(n) CType(Run(window, "rowData", account.OpenPosition(n)), PTGridRow)).ToArray()
         Dim pos As IBTOpenPosition = DirectCast(DirectCast(rows(0)("pos"), PTGridCell).Value, IBTOpenPosition)

@@ -33,7 +33,7 @@ Public Class PTOrderTests
         Dim strike As Double = Math.Round(spot.SettledPrice, 3)
         Dim opt As IOrderResult = Place(strike, BridgeTraderOptionType.Put, 2)
 
-        Dim account As IBTAccount = Reloaded(mApp.App, mApp.App.bridgeTrader.UserID)
+        Dim account As IBTAccount = Holding(mApp.App, mApp.App.bridgeTrader.UserID, CLng(spot.TransactionNumber), CLng(opt.TransactionNumber))
         Dim spotPosition As IBTOpenPosition = account.OpenPosition(CLng(spot.TransactionNumber))
         Assert.Equal("EUR/USD", spotPosition.Product)
         Assert.Equal(3L, spotPosition.Quantity)
@@ -74,7 +74,8 @@ Public Class PTOrderTests
         Dim status = Placed(mApp.App, Sub(o) o.OpenOrder(BridgeTraderBuyIndicator.Buy, BridgeTraderOrderType.Limit, BridgeTraderTimeInForce.GTC, "EURUSD", 1.06474, 1,
                                                          CLng(mApp.App.bridgeTrader.UserID), 0, BridgeTraderOptionType.otSpot, Date.Today, -1,
                                                          New PTOrder.extraDataParams(PTOrder.orderMethods.winform_ticket), FxBPricesInterfaces.HedgeType.NOT_USED, True))
-        Dim pending As IBTOpenPosition = Reloaded(mApp.App, mApp.App.bridgeTrader.UserID).OpenPosition(CLng(status.Orders(0).ExecutionResult.TransactionNumber))
+        Dim txn As Long = CLng(status.Orders(0).ExecutionResult.TransactionNumber)
+        Dim pending As IBTOpenPosition = Holding(mApp.App, mApp.App.bridgeTrader.UserID, txn).OpenPosition(txn)
         Dim strings = ProTrader.Main.Main.Strings
         Assert.Equal(strings.GetValue("lbl.order.limit.good.until.cancel") & strings.GetValue("lbl.open.position.limit.prefix") & "1.06474",
                      ProTrader.Utilities.Format.FormatOrderType(pending))

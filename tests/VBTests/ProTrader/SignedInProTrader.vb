@@ -250,6 +250,16 @@ Friend Module MainWindow
         End Try
         Return account
     End Function
+
+    ''' <summary>The account reloaded until it holds these open positions (a reload asked for while another runs may get that one's rows).</summary>
+    Friend Function Holding(app As PTApplication, accountNumber As String, ParamArray txns As Long()) As IBTAccount
+        Dim account As IBTAccount = Nothing
+        Assert.True(WaitFor(Function()
+                                account = Reloaded(app, accountNumber)
+                                Return txns.All(Function(t) account.OpenPosition(t) IsNot Nothing)
+                            End Function), "not all open: " & String.Join(", ", txns))
+        Return account
+    End Function
 End Module
 
 ''' <summary>
