@@ -1975,9 +1975,7 @@ Namespace Base
                 ' Tenors ending in "F" are shown by days to expiry; all others by their tenor
                 ' text.
                 If Microsoft.VisualBasic.Right(expiry.tenor, 1) = "F" Then
-                    ' Compares month numbers only. In December 12 + 1 = 13, so a January expiry
-                    ' shows as the month name.
-                    If FxbRemoteCurrent.ServerTime.Month = expiry.expiryDate.Month Or FxbRemoteCurrent.ServerTime.Month + 1 = expiry.expiryDate.Month Then
+                    If FxbRemoteCurrent.ServerTime.Month = expiry.expiryDate.Month Or FxbRemoteCurrent.ServerTime.AddMonths(1).Month = expiry.expiryDate.Month Then
                         expiry.unselectedDisplay = CStr(expiry.CalDTE) & " " & Main.Strings.GetValue("lbl.dte")
                     Else
                         expiry.unselectedDisplay = Utilities.Conversion.DateTimeToStr(expiry.expiryDate, "MMM")
