@@ -139,7 +139,7 @@ Public Class PTFormOrderResult
                 row.Cells("col.status").Value = If(e.ExceptionMessage, mStrings.GetValue("error.unknown.order.result"))
             Else
                 row.Cells("col.order.number").Value = result.TransactionNumber
-                If result.Success Then row.Cells("col.price").Value = Utilities.Format.FormatPrice(result.SettledPrice, CStr(row.Cells("col.product").Value), False)
+                If result.Success AndAlso Not TypeOf orders(index) Is IOrderCancel Then row.Cells("col.price").Value = Utilities.Format.FormatPrice(result.SettledPrice, CStr(row.Cells("col.product").Value), False)
                 Dim text As String = PTOrder.ResultToString(CType(result.SuccessCode, PTOrder.PTActivitySuccessEnum), mStrings)
                 If Not String.IsNullOrEmpty(result.ExceptionMessage) Then text &= " - " & result.ExceptionMessage
                 row.Cells("col.status").Value = text

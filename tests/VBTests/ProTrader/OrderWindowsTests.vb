@@ -110,7 +110,8 @@ Public Class OrderWindowsTests
     ''' Job 14: PTFormOpenPositions' rows (rowData) for a position and a pending limit, the limit's showing its requested
     ''' price; close-selected (a market close from createCloseOrder for the position, a cancel for the pending limit) sent
     ''' by the PTFormOrderResult window openOrderResultsForm shows for the window's account: its rows name the product and
-    ''' side of the positions they act on, and the close's fill is the closed position's price.
+    ''' side of the positions they act on, the close's fill is the closed position's price, and the cancel, which has no
+    ''' fill, succeeds with an empty price.
     ''' </summary>
     <Fact>
     Public Sub APositionClosesFromTheOpenPositionsWindow()
@@ -149,6 +150,7 @@ Public Class OrderWindowsTests
                                     Return closed IsNot Nothing
                                 End Function), "no closed position")
             Assert.Equal(closed.Filled, Double.Parse(CStr(shown(0).Cells("col.price").Value), culture), 5)
+            Assert.Equal({PTOrder.ResultToString(PTOrder.PTActivitySuccessEnum.asSuccess, strings), Nothing}, {shown(1).Cells("col.status").Value, shown(1).Cells("col.price").Value})
         End Using
     End Sub
 
