@@ -267,8 +267,10 @@ Partial Public Class CBTAccount
         Return modBridgeTraderHelper.ParseDouble(configValue, 1)
     End Function
 
+    ''' <summary>Logs the reason a server notice names and queues the account's reload with it.</summary>
     Private Sub LogMessage(ByVal message As String)
         DirectCast(m_btl, CBridgeTrader).LogState(message, ElsymLogger.LogLevel.Information)
+        Reload(message)
     End Sub
 
     Partial Public Class XmlPositions

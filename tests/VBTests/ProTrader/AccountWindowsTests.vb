@@ -86,6 +86,38 @@ Public Class DealerAccountWindowsTests
     End Sub
 
     ''' <summary>
+    ''' The dealer's account, loaded once, follows a customer's market buy placed in the customer's own session: the
+    ''' server's pushes have it reload, and the account windows' Update comes with the new position, no Reload of the test's.
+    ''' </summary>
+    <Fact>
+    Public Sub TheAccountFollowsABuyPlacedInAnotherSession()
+        Dim account As IBTAccount = mApp.App.bridgeTrader.Accounts.GetAccount(PTUser.currentUser.ID)
+        account.OpenPositions()
+        Assert.True(WaitFor(Function() CBool(Member(account, "m_blnReloadedOnce"))), "the account was not loaded")
+        Dim held As New Concurrent.ConcurrentDictionary(Of Long, Boolean)
+        Dim handler As AccountUpdateHandler = Sub(e) account.OpenPositions().Cast(Of IBTOpenPosition)().ToList().ForEach(Sub(p) held(p.OrderNumber) = True)
+        AddHandler account.Update, handler
+        Dim customer As IBridgeTrader = New CBridgeTrader(New FxBPrices.CFXCalendar(False, IO.Path.GetTempPath()))
+        customer.Login(mApp.Server.SiteUrl, "customer", "customer1")
+        Try
+            Dim buy As IOrderOpenSpot = New COrderOpenSpot
+            buy.Symbol = "EURUSD"
+            buy.PersonNumber = "1001"
+            buy.Quantity = 2
+            buy.BuyIndicator = BridgeTraderBuyIndicator.Buy
+            buy.OrderType = BridgeTraderOrderType.Market
+            Dim orders As IOrders = New COrdersIndependent
+            orders.Add(buy)
+            customer.Execute(orders)
+            Dim txn As Long = CLng(orders(0).ExecutionResult.TransactionNumber)
+            Assert.True(WaitFor(Function() held.ContainsKey(txn)), "no update with the new position")
+        Finally
+            customer.Logout()
+            RemoveHandler account.Update, handler
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' PTFormAccounts opened by the dealer (its Update button's and UpdateRows' calls, as for job 12): one balance per
     ''' account the dealer sees, each with that account's own balance, an account without positions too.
     ''' </summary>

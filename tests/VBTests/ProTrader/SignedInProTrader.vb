@@ -236,14 +236,18 @@ Friend Module MainWindow
         Return result
     End Function
 
-    ''' <summary>The account reloaded as the account windows' Update button reloads it, once its AccountUpdate came.</summary>
+    ''' <summary>
+    ''' The account reloaded as the account windows' Update button reloads it (a full reload), once that reload's
+    ''' AccountUpdate came: it is given a reason of its own, as a reload the server's pushes queued may have read the
+    ''' positions before the last order.
+    ''' </summary>
     Friend Function Reloaded(app As PTApplication, accountNumber As String) As IBTAccount
         Dim account As IBTAccount = app.bridgeTrader.Accounts.GetAccount(accountNumber)
-        Dim updated As Boolean = False
-        Dim handler As AccountUpdateHandler = Sub(e) updated = True
+        Dim reason As String = Guid.NewGuid().ToString("N"), updated As Boolean = False
+        Dim handler As AccountUpdateHandler = Sub(e) updated = updated OrElse e.ReloadReason = reason
         AddHandler account.AccountUpdate, handler
         Try
-            account.Reload()
+            GetType(CBTAccount).GetMethod("Reload", BindingFlags.Instance Or BindingFlags.NonPublic, Nothing, {GetType(Boolean), GetType(String)}, Nothing).Invoke(account, {True, reason})
             Assert.True(WaitFor(Function() updated), "no account update")
         Finally
             RemoveHandler account.AccountUpdate, handler
@@ -251,7 +255,7 @@ Friend Module MainWindow
         Return account
     End Function
 
-    ''' <summary>The account reloaded until it holds these open positions (a reload asked for while another runs may get that one's rows).</summary>
+    ''' <summary>The account reloaded until it holds these open positions.</summary>
     Friend Function Holding(app As PTApplication, accountNumber As String, ParamArray txns As Long()) As IBTAccount
         Dim account As IBTAccount = Nothing
         Assert.True(WaitFor(Function()
