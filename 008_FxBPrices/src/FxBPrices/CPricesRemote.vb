@@ -135,9 +135,10 @@ Namespace FxBPrices
             Return GetAllSymbols()
         End Function
 
-        ''' <summary>The live company prices of a symbol, loaded on first use and kept current by the pushes; each load and refresh is a snapshot of its own GUID.</summary>
+        ''' <summary>The live company prices of a symbol, loaded on first use and kept current by the pushes, under the short name they give (the long name reads the same); each load and refresh is a snapshot of its own GUID.</summary>
         Public ReadOnly Property CompanyPrices(ByVal Symbol As String) As ICompanyPrices Implements IFxBPricesRemote2.CompanyPrices
             Get
+                Symbol = If(GetAllSymbols().Item(Symbol)?.Symbol, Symbol)
                 Dim cp As CCompanyPrices = Nothing
                 SyncLock _prices
                     If _prices.TryGetValue(Symbol, cp) Then Return cp

@@ -88,11 +88,12 @@ Public Class MainWindowTests
                 Assert.Equal(product, prices.SymbolLongName)
                 Assert.InRange(prices.PriceData(FxBPricesInterfaces.PriceValueTypes.Bid), 0.0000001, prices.PriceData(FxBPricesInterfaces.PriceValueTypes.Ask))
             Next
-            ' A live row's bid (PricesDataProvider's spot price of the live company prices) follows the price updates.
+            ' A live row's bid (PricesDataProvider's spot price of its product's prices, asked by long name as the refresh asks) follows
+            ' the price updates, which name the short name.
             ApplicationModel.FxbRemoteCurrent.Subscribe("EURUSD")
-            Dim live As FxBPricesInterfaces.ICompanyPrices = ApplicationModel.FxbRemoteCurrent.CompanyPrices("EURUSD")
-            Dim first As Double = ProTrader.PricesDataProvider.GetUpdatedSpotPrice(live).Bid
-            Assert.True(WaitFor(Function() ProTrader.PricesDataProvider.GetUpdatedSpotPrice(live).Bid <> first), "the live bid stayed " & first)
+            Dim bid As Func(Of String, Double) = Function(name) ProTrader.PricesDataProvider.GetUpdatedSpotPrice(mApp.App.GetCurrentPrice(name)).Bid
+            Dim first As Double = bid("EUR/USD")
+            Assert.True(WaitFor(Function() bid("EUR/USD") <> first AndAlso bid("EUR/USD") = bid("EURUSD")), "EUR/USD's bid stayed " & first & ", EURUSD's is " & bid("EURUSD"))
         Finally
             CloseMain()
         End Try
