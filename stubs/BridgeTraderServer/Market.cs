@@ -239,13 +239,22 @@ namespace BridgeTraderServer
             return ((z ^ (z >> 31)) >> 11) * (2.0 / (1UL << 53)) - 1;
         }
 
-        /// <summary>The mid at a time: the model's before the start, after it the close of that minute of the live walk.</summary>
-        public double MidAt(Symbol s, DateTime t) => t < Started ? PastMid(s, t) : s.Minutes[(int)Math.Min(MinuteOf(t), s.Minutes.Count - 1)].Close;
+        /// <summary>
+        /// The mid at a time: the model's before the start; after it the live walk's, the mid of its last tick at or before that time (a time
+        /// before the ticks kept gets the close of its minute), so a past time of the forming minute keeps its price.
+        /// </summary>
+        public double MidAt(Symbol s, DateTime t)
+        {
+            if (t < Started) return PastMid(s, t);
+            var tick = s.History.FindLast(x => x.Time <= t);
+            return tick != null ? (tick.Bid + tick.Ask) / 2 : s.Minutes[(int)Math.Min(MinuteOf(t), s.Minutes.Count - 1)].Close;
+        }
 
         /// <summary>
         /// Open, high, low and close of the mids from a to b, in a period that starts at a: the model's at 240 points of the period before the start,
-        /// the live minutes' after. The points are fixed by the period, not by b, so a bar asked for again later in its period (the day's prices
-        /// as they go) only takes more: its high and low hold the extremes so far.
+        /// the live minutes' after, and of a minute that b cuts its open and its ticks until b (while they are kept, as MidAt), so that a bar until
+        /// a past time holds the prices until then and ends at MidAt(b). The points are fixed by the period, not by b, so a bar asked for again
+        /// later in its period (the day's prices as they go) only takes more: its high and low hold the extremes so far.
         /// </summary>
         public TimeSeriesBar Bar(Symbol s, DateTime a, DateTime b, TimeSpan period)
         {
@@ -253,7 +262,12 @@ namespace BridgeTraderServer
             var step = Math.Max(TimeSpan.TicksPerSecond, period.Ticks / 240);
             for (var t = a; t < b && t < Started; t = t.AddTicks(step)) mids.Add(PastMid(s, t));
             for (var m = Math.Max(0, MinuteOf(a)); b > Started && m <= MinuteOf(b.AddTicks(-1)) && m < s.Minutes.Count; m++)
-                mids.AddRange(new[] { s.Minutes[(int)m].Open, s.Minutes[(int)m].High, s.Minutes[(int)m].Low, s.Minutes[(int)m].Close });
+            {
+                var start = (Started.Ticks / TimeSpan.TicksPerMinute + m) * TimeSpan.TicksPerMinute;
+                if (b.Ticks < start + TimeSpan.TicksPerMinute && s.History.Count > 0 && s.History[0].Time <= b)
+                    mids.AddRange(new[] { s.Minutes[(int)m].Open }.Concat(s.History.Where(x => x.Time.Ticks >= start && x.Time <= b).Select(x => (x.Bid + x.Ask) / 2)));
+                else mids.AddRange(new[] { s.Minutes[(int)m].Open, s.Minutes[(int)m].High, s.Minutes[(int)m].Low, s.Minutes[(int)m].Close });
+            }
             if (mids.Count == 0) mids.Add(MidAt(s, a));
             return new TimeSeriesBar { Time = a, Open = mids[0], High = mids.Max(), Low = mids.Min(), Close = mids[mids.Count - 1] };
         }

@@ -1,5 +1,5 @@
 // Server stand-in for the prices service: symbols, company prices, history and time series over .NET Remoting (started by Remoting.Start).
-// Past prices come from the market's price model before its start and from its live minutes after (Market.Bar, MidAt).
+// Past prices come from the market's price model before its start and from its live walk after, its ticks and minutes (Market.Bar, MidAt).
 using System;
 using System.Collections.Generic;
 using System.Linq;

@@ -164,7 +164,8 @@ namespace BridgeTraderServer
         /// Report optionquantfx as PTFormOptionQuant reads it: a document whose text is the FXpairs document, one FXpair per currency pair, computed from the market:
         /// the trend is where the mid sits in the range of the recorded ticks (buy above 60, sell below 40, "!" beyond 80/20), risk one day's move at the 1M volatility and target twice that,
         /// sent as the spot trade's stop and limit levels (SpotRiskPips, SpotTargetPips, which PTFormOptionQuant.currentPrices measures from the live price) with the
-        /// money of those moves (SpotRiskCurrency, SpotTargetCurrency), historical volatility that of the daily closes the price-history service serves (Market.HistoricalVolatility), the volatility indicator the 1M implied against it (rich above 60, cheap below 40), and the option a 1M at-the-money
+        /// distances from the report's price (Last) to them (SpotRiskCurrency, SpotTargetCurrency), signed as currentPrices signs them: a buy's (or a wait leaning up) price
+        /// less the level, a sell's the level less the price, so the stop's is positive and the target's negative; historical volatility that of the daily closes the price-history service serves (Market.HistoricalVolatility), the volatility indicator the 1M implied against it (rich above 60, cheap below 40), and the option a 1M at-the-money
         /// call or put that follows the trend, long when cheap and short when rich (wait when neither). Pips are price units, nets one contract in the base currency, dates OLE days.
         /// </summary>
         public static string OptionQuant(Market m)
@@ -198,8 +199,8 @@ namespace BridgeTraderServer
                     // premium for twice that, a short risks twice its premium for the premium.
                     double optionEntry = sell ? -premium : premium, optionRisk = sell ? -2 * premium : -premium, optionTarget = sell ? premium : 2 * premium;
                     return new XElement("FXpair", new XElement("Symbol", s.LongName), new XElement("Last", N(Round(s.Mid))), new XElement("SpotTrade", spot), new XElement("TrendIndicator", trend),
-                        new XElement("SpotRiskPips", N(stop)), new XElement("SpotRiskCurrency", N(-Net(Math.Abs(entry - stop)))),
-                        new XElement("SpotTargetPips", N(target)), new XElement("SpotTargetCurrency", N(Net(Math.Abs(target - entry)))),
+                        new XElement("SpotRiskPips", N(stop)), new XElement("SpotRiskCurrency", N(Round((up ? 1 : -1) * (Round(s.Mid) - stop)))),
+                        new XElement("SpotTargetPips", N(target)), new XElement("SpotTargetCurrency", N(Round((up ? 1 : -1) * (Round(s.Mid) - target)))),
                         new XElement("Option1Expiration", expiry.ToString("yyyyMMdd", CultureInfo.InvariantCulture)), new XElement("AtMImpliedVolatility", N(iv)), new XElement("HistoricalVolatility", N(Math.Round(hv, 4))),
                         new XElement("VolatilityIndicator", vi), new XElement("VItext", viText), new XElement("OptionTrade", trade ? (sell ? "short " : "long ") + (put ? "put" : "call") : "wait"),
                         trade ? new XElement("Option1PC", put ? "put" : "call") : null, trade ? new XElement("Option1BS", sell ? "sell" : "buy") : null, trade ? new XElement("Option1Strike", N(strike)) : null,

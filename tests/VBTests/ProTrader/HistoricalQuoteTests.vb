@@ -62,6 +62,33 @@ Public Class HistoricalQuoteTests
     End Sub
 
     ''' <summary>
+    ''' Issue 32.5. The window asked six times, half a second apart, for a moment of the live walk (after the test began) a
+    ''' few seconds ago within the current minute (the walk steps every half second) shows that moment, the same bid and the
+    ''' same day's high and low until then each time. GBP/USD, whose live prices this program hasn't loaded: the prices
+    ''' client answers a time after its first load from its own record of them.
+    ''' </summary>
+    <Fact>
+    Public Sub AMomentOfTheCurrentMinuteKeepsItsPrice()
+        Assert.True(WaitFor(Function() mApp.App.GetServerTime().Second < 40, 30))
+        Dim moment As Date = ToTheSecond(mApp.App.GetServerTime()).AddSeconds(1)
+        WaitFor(Function() mApp.App.GetServerTime() > moment.AddSeconds(2), 10)
+        Using form As New PTFormHistoricalCashQuote(False, True)
+            form.Show()
+            form.PTQuoteGridView.GetDataRow(0)("col.cross.rate") = "GBP/USD"
+            form.DateTimePicker.Value = moment
+            Dim cell = Function(column As String) form.PTQuoteGridView.GetRowCellValue(0, column)
+            Dim quotes As New List(Of String)
+            For i As Integer = 1 To 6
+                form.ButtonUpdate.PerformClick()
+                Assert.Equal(moment, CDate(cell("col.time")))
+                quotes.Add(cell("col.bid") & " " & cell("col.high") & " " & cell("col.low"))
+                Threading.Thread.Sleep(500)
+            Next
+            Assert.Single(quotes.Distinct())
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' Job 6. PTFormHistoricalOptionQuotes can't be built under Mono: PTFormCashQuoteExp's constructor and the expiry tabs
     ''' (PTApplication.GetSymbolExpiries) use Models.PTListItem, whose WPF TextAlignment field doesn't load. So this makes the
     ''' calls of its Update for EUR/USD at a date 30 days back: PTApplication.GetHistoricPrice (GetHistoricPrice), the prices'

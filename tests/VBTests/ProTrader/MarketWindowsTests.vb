@@ -90,7 +90,7 @@ Public Class MarketWindowsTests
     ''' and docked). When shown it reads the report optionquantfx and updateRow makes a row of each FXpair; the main
     ''' window's status bar shows the report's time. (The trade advice follows the market: it may change between reads.)
     ''' A spot side advised to trade has its nets worked from the report's levels and the pair's price (a buy's ask, a sell's
-    ''' bid): a stop on the losing side, a target on the winning one.
+    ''' bid): a stop on the losing side, a target on the winning one; one advised to wait keeps the report's.
     ''' </summary>
     <Fact>
     Public Sub OptionQuantRowsParseFromTheReport()
@@ -110,15 +110,21 @@ Public Class MarketWindowsTests
             Assert.True(IO.File.Exists(CStr(row.Item("SpotTrendIcon"))), CStr(row.Item("SpotTrendIcon")))
             Assert.True(IO.File.Exists(CStr(row.Item("OptionVIIcon"))), CStr(row.Item("OptionVIIcon")))
             Dim text = Function(column As String) CStr(row.Item(column))
+            Dim riskNet As Double = CDbl(text("SpotRiskNet")), targetNet As Double = CDbl(text("SpotTargetNet"))
             If text("SpotTradeable") <> "no" Then
                 Dim sign As Integer = If(text("SpotTradeable") = "sell", -1, 1)
                 Dim rate As Double = ApplicationModel.FxbRemoteCurrent.CompanyPrices(pair("Symbol").InnerText).Prices.PriceData(If(sign = 1, PriceValueTypes.iAskPrice, PriceValueTypes.iBidPrice))
-                Dim riskNet As Double = CDbl(text("SpotRiskNet")), targetNet As Double = CDbl(text("SpotTargetNet"))
                 ' The row's own levels (its report, read apart from the test's), against the price now: within 10 pips.
                 Assert.InRange(riskNet - sign * (rate - CDbl(text("SpotRiskPips"))), -0.001, 0.001)
                 Assert.InRange(targetNet - sign * (rate - CDbl(text("SpotTargetPips"))), -0.001, 0.001)
-                Assert.True(riskNet > 0 AndAlso targetNet < 0, riskNet & " " & targetNet)
+            Else
+                ' A row advised to wait shows the report's nets: its price's distances to its levels, signed as a buy's when
+                ' the stop is under the target, else as a sell's.
+                Dim sign As Integer = If(CDbl(text("SpotRiskPips")) < CDbl(text("SpotTargetPips")), 1, -1)
+                Assert.Equal(sign * (Val(text("SpotPrice")) - CDbl(text("SpotRiskPips"))), riskNet, 6)
+                Assert.Equal(sign * (Val(text("SpotPrice")) - CDbl(text("SpotTargetPips"))), targetNet, 6)
             End If
+            Assert.True(riskNet > 0 AndAlso targetNet < 0, riskNet & " " & targetNet)
         Next
         Dim updated As Date = Date.FromOADate(Val(pairs(0)("ReportTimeStamp").InnerText))
         Assert.EndsWith(" " & updated.ToString("d", ProTrader.Main.Main.currentCulture), CStr(Member(ProTrader.Main.Main.mainForm, "OptionQuantDateLabel").Text))
