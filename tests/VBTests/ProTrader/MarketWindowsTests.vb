@@ -117,14 +117,18 @@ Public Class MarketWindowsTests
                 ' The row's own levels (its report, read apart from the test's), against the price now: within 10 pips.
                 Assert.InRange(riskNet - sign * (rate - CDbl(text("SpotRiskPips"))), -0.001, 0.001)
                 Assert.InRange(targetNet - sign * (rate - CDbl(text("SpotTargetPips"))), -0.001, 0.001)
-            Else
-                ' A row advised to wait shows the report's nets: its price's distances to its levels, signed as a buy's when
-                ' the stop is under the target, else as a sell's.
-                Dim sign As Integer = If(CDbl(text("SpotRiskPips")) < CDbl(text("SpotTargetPips")), 1, -1)
-                Assert.Equal(sign * (Val(text("SpotPrice")) - CDbl(text("SpotRiskPips"))), riskNet, 6)
-                Assert.Equal(sign * (Val(text("SpotPrice")) - CDbl(text("SpotTargetPips"))), targetNet, 6)
             End If
             Assert.True(riskNet > 0 AndAlso targetNet < 0, riskNet & " " & targetNet)
+        Next
+        ' A side advised to wait keeps the report's nets, as no live price applies: each pair read as advised to wait shows
+        ' its price's distances to its levels, signed as a buy's when the stop is under the target, else as a sell's.
+        For Each pair As Xml.XmlNode In pairs
+            pair("SpotTrade").InnerText = "wait"
+            Dim row As Object = Run(OpenedWindow(Of PTWorkspaceWinOptionQuant)(), "updateRow", pair)
+            Dim level = Function(column As String) CDbl(row.Item(column).ToString())
+            Dim sign As Integer = If(level("SpotRiskPips") < level("SpotTargetPips"), 1, -1)
+            Assert.Equal(sign * (Val(row.Item("SpotPrice").ToString()) - level("SpotRiskPips")), level("SpotRiskNet"), 6)
+            Assert.Equal(sign * (Val(row.Item("SpotPrice").ToString()) - level("SpotTargetPips")), level("SpotTargetNet"), 6)
         Next
         Dim updated As Date = Date.FromOADate(Val(pairs(0)("ReportTimeStamp").InnerText))
         Assert.EndsWith(" " & updated.ToString("d", ProTrader.Main.Main.currentCulture), CStr(Member(ProTrader.Main.Main.mainForm, "OptionQuantDateLabel").Text))
