@@ -97,22 +97,13 @@ Public Class DealerAccountWindowsTests
         Dim held As New Concurrent.ConcurrentDictionary(Of Long, Boolean)
         Dim handler As AccountUpdateHandler = Sub(e) account.OpenPositions().Cast(Of IBTOpenPosition)().ToList().ForEach(Sub(p) held(p.OrderNumber) = True)
         AddHandler account.Update, handler
-        Dim customer As IBridgeTrader = New CBridgeTrader(New FxBPrices.CFXCalendar(False, IO.Path.GetTempPath()))
-        customer.Login(mApp.Server.SiteUrl, "customer", "customer1")
         Try
-            Dim buy As IOrderOpenSpot = New COrderOpenSpot
-            buy.Symbol = "EURUSD"
-            buy.PersonNumber = "1001"
-            buy.Quantity = 2
-            buy.BuyIndicator = BridgeTraderBuyIndicator.Buy
-            buy.OrderType = BridgeTraderOrderType.Market
-            Dim orders As IOrders = New COrdersIndependent
-            orders.Add(buy)
-            customer.Execute(orders)
-            Dim txn As Long = CLng(orders(0).ExecutionResult.TransactionNumber)
-            Assert.True(WaitFor(Function() held.ContainsKey(txn)), "no update with the new position")
+            AccountMarginTests.SignedIn(mApp.Server,
+                Sub(customer)
+                    Dim txn As Long = CLng(AccountMarginTests.MarketBuy(customer, 2)(0).ExecutionResult.TransactionNumber)
+                    Assert.True(WaitFor(Function() held.ContainsKey(txn)), "no update with the new position")
+                End Sub)
         Finally
-            customer.Logout()
             RemoveHandler account.Update, handler
         End Try
     End Sub

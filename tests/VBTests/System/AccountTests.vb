@@ -75,7 +75,7 @@ Public Class AccountMarginTests
     End Sub
 
     ''' <summary>The steps, signed in to the stand-in as the customer with the session's prices configured.</summary>
-    Private Shared Sub SignedIn(server As ServerStandIn, steps As Action(Of IBridgeTrader))
+    Friend Shared Sub SignedIn(server As ServerStandIn, steps As Action(Of IBridgeTrader))
         Using calendar As New CFXCalendar(False, IO.Path.GetTempPath())
             Dim bt As IBridgeTrader = New CBridgeTrader(calendar)
             bt.Login(server.SiteUrl, "customer", "customer1")
@@ -87,6 +87,20 @@ Public Class AccountMarginTests
             End Try
         End Using
     End Sub
+
+    ''' <summary>A market buy of EURUSD lots for the customer's account 1001, executed in the session given.</summary>
+    Friend Shared Function MarketBuy(bt As IBridgeTrader, lots As Integer) As IOrders
+        Dim buy As IOrderOpenSpot = New COrderOpenSpot
+        buy.Symbol = "EURUSD"
+        buy.PersonNumber = "1001"
+        buy.Quantity = lots
+        buy.BuyIndicator = BridgeTraderBuyIndicator.Buy
+        buy.OrderType = BridgeTraderOrderType.Market
+        Dim orders As IOrders = New COrdersIndependent
+        orders.Add(buy)
+        bt.Execute(orders)
+        Return orders
+    End Function
 
     <Fact>
     Public Sub NewOrdersGiveTheMarginOfTheWorstScenario()
@@ -119,15 +133,7 @@ Public Class AccountMarginTests
     Public Sub ClosingAPositionFreesTheProductsBookedMargin()
         SignedIn(mServer,
             Sub(bt)
-                Dim buy As IOrderOpenSpot = New COrderOpenSpot
-                buy.Symbol = "EURUSD"
-                buy.PersonNumber = "1001"
-                buy.Quantity = 2
-                buy.BuyIndicator = BridgeTraderBuyIndicator.Buy
-                buy.OrderType = BridgeTraderOrderType.Market
-                Dim orders As IOrders = New COrdersIndependent
-                orders.Add(buy)
-                bt.Execute(orders)
+                Dim orders As IOrders = MarketBuy(bt, 2)
                 Dim account As IBTAccount = bt.Accounts.GetAccount("1001")
                 Dim updated As Boolean = False
                 AddHandler account.AccountUpdate, Sub(e) updated = True
