@@ -119,6 +119,9 @@ Partial Public Class CBTAccount
             Dim c As New COpenPositionsContainer(m_bridgeTrader)
             If positions IsNot Nothing Then
                 For Each p As IBTPosition In positions
+                    ' The import cleared the totals and demo flag on the position; they are carried over from here.
+                    c.oFQQRFClPxbJZKKBWfMfLibATMOV(p.AccountNumber) = GetBalanceTotals(p.AccountNumber)
+                    If OavruEeNaNcjQFvFztTMHhOjToce.Contains(p.AccountNumber) Then c.OavruEeNaNcjQFvFztTMHhOjToce.Add(p.AccountNumber)
                     c.ImportFromXml(p)
                 Next
             End If

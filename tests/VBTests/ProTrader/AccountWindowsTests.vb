@@ -124,6 +124,19 @@ Public Class DealerAccountWindowsTests
     End Sub
 
     ''' <summary>
+    ''' PTFormAccounts with a customer picked by the dealer (its UpdateAccountGrid's GetAccount and UpdateRows' Balances): the
+    ''' customer's account, a sub-account of the dealer's, has the balance, margin and excess the dealer's own account has for it.
+    ''' </summary>
+    <Fact>
+    Public Sub APickedCustomersAccountHasTheDealersBalanceForIt()
+        Buy(mApp.App, 1001, 2)
+        Dim own As IBTAccountBalanceInfo = Reloaded(mApp.App, PTUser.currentUser.ID).Balances().Cast(Of IBTAccountBalanceInfo)().Single(Function(b) b.AccountNumber = "1001")
+        Dim b1001 As IBTAccountBalanceInfo = Assert.Single(mApp.App.bridgeTrader.Accounts.GetAccount("1001").Balances().Cast(Of IBTAccountBalanceInfo)())
+        Assert.True(own.InitialMargin > 0)
+        Assert.Equal({own.EndBalance, own.InitialMargin, own.CashExcess}, {b1001.EndBalance, b1001.InitialMargin, b1001.CashExcess})
+    End Sub
+
+    ''' <summary>
     ''' Job 16. The deal feed, opened from the deal flow toolstrip, gets a row for a deal the stand-in pushes to the
     ''' application's transaction listing (wired to DealCreated and started as CreateBridgeTraderObject and Login do).
     ''' </summary>
