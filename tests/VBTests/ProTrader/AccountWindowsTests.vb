@@ -130,10 +130,16 @@ Public Class DealerAccountWindowsTests
     <Fact>
     Public Sub APickedCustomersAccountHasTheDealersBalanceForIt()
         Buy(mApp.App, 1001, 2)
-        Dim own As IBTAccountBalanceInfo = Reloaded(mApp.App, PTUser.currentUser.ID).Balances().Cast(Of IBTAccountBalanceInfo)().Single(Function(b) b.AccountNumber = "1001")
-        Dim b1001 As IBTAccountBalanceInfo = Assert.Single(mApp.App.bridgeTrader.Accounts.GetAccount("1001").Balances().Cast(Of IBTAccountBalanceInfo)())
-        Assert.True(own.InitialMargin > 0)
-        Assert.Equal({own.EndBalance, own.InitialMargin, own.CashExcess}, {b1001.EndBalance, b1001.InitialMargin, b1001.CashExcess})
+        Dim dealer As IBTAccount = Reloaded(mApp.App, PTUser.currentUser.ID)
+        Dim shown = Function(a As IBTAccount) a.Balances().Cast(Of IBTAccountBalanceInfo)().Where(Function(b) b.AccountNumber = "1001").
+                        Select(Function(b) {b.EndBalance, b.InitialMargin, b.CashExcess}).Single()
+        Dim own As Double() = Nothing, picked As Double() = Nothing
+        ' A reload that the buy's pushes queued may come between two reads, with the margin at a newer price.
+        Assert.True(WaitFor(Function()
+                                own = shown(dealer)
+                                picked = shown(mApp.App.bridgeTrader.Accounts.GetAccount("1001"))
+                                Return own(1) > 0 AndAlso own.SequenceEqual(picked)
+                            End Function), String.Format("dealer's {0}, picked {1}", String.Join("/", own), String.Join("/", picked)))
     End Sub
 
     ''' <summary>
