@@ -124,6 +124,25 @@ Public Class DealerAccountWindowsTests
     End Sub
 
     ''' <summary>
+    ''' PTFormAccounts with a customer picked by the dealer (its UpdateAccountGrid's GetAccount and UpdateRows' Balances): the
+    ''' customer's account, a sub-account of the dealer's, has the balance, margin and excess the dealer's own account has for it.
+    ''' </summary>
+    <Fact>
+    Public Sub APickedCustomersAccountHasTheDealersBalanceForIt()
+        Buy(mApp.App, 1001, 2)
+        Dim dealer As IBTAccount = Reloaded(mApp.App, PTUser.currentUser.ID)
+        Dim shown = Function(a As IBTAccount) a.Balances().Cast(Of IBTAccountBalanceInfo)().Where(Function(b) b.AccountNumber = "1001").
+                        Select(Function(b) {b.EndBalance, b.InitialMargin, b.CashExcess}).Single()
+        Dim own As Double() = Nothing, picked As Double() = Nothing
+        ' A reload that the buy's pushes queued may come between two reads, with the margin at a newer price.
+        Assert.True(WaitFor(Function()
+                                own = shown(dealer)
+                                picked = shown(mApp.App.bridgeTrader.Accounts.GetAccount("1001"))
+                                Return own(1) > 0 AndAlso own.SequenceEqual(picked)
+                            End Function), String.Format("dealer's {0}, picked {1}", String.Join("/", own), String.Join("/", picked)))
+    End Sub
+
+    ''' <summary>
     ''' Job 16. The deal feed, opened from the deal flow toolstrip, gets a row for a deal the stand-in pushes to the
     ''' application's transaction listing (wired to DealCreated and started as CreateBridgeTraderObject and Login do).
     ''' </summary>
