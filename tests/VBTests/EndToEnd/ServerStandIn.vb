@@ -15,8 +15,18 @@ Public Class ServerStandIn
 
     ''' <summary>On the data file given (Nothing: the one beside it).</summary>
     Protected Sub New(data As String)
-        Dim httpPort As Integer = FreePort(), remotingPort As Integer = FreePort()
-        Start("BridgeTraderServer", "--http-port " & httpPort & " --remoting-port " & remotingPort & If(data Is Nothing, "", " --data """ & data & """"))
+        ' A port found free can be taken before the stand-in binds it (by another process's listener or connection, as
+        ' under load): the stand-in then stops at once, "Address already in use", and is started again on other ports.
+        Dim httpPort As Integer
+        For attempt As Integer = 1 To 3
+            httpPort = FreePort()
+            Dim remotingPort As Integer = FreePort()
+            Try
+                Start("BridgeTraderServer", "--http-port " & httpPort & " --remoting-port " & remotingPort & If(data Is Nothing, "", " --data """ & data & """"))
+                Exit For
+            Catch ex As Exception When attempt < 3
+            End Try
+        Next
         SiteUrl = "http://127.0.0.1:" & httpPort
     End Sub
 End Class
@@ -37,7 +47,7 @@ Public MustInherit Class StandIn
         mProcess = Process.Start(New ProcessStartInfo("mono", """" & exe & """ " & args) With {.UseShellExecute = False, .RedirectStandardOutput = True})
         Dim ready As Threading.Tasks.Task(Of String) = mProcess.StandardOutput.ReadLineAsync()
         If Not ready.Wait(30000) OrElse ready.Result Is Nothing OrElse Not ready.Result.Contains("ready") Then
-            Dispose()
+            MyClass.Dispose()
             Throw New InvalidOperationException("The " & name & " stand-in did not start.")
         End If
     End Sub

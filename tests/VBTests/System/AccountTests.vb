@@ -135,20 +135,23 @@ Public Class AccountMarginTests
             Sub(bt)
                 Dim orders As IOrders = MarketBuy(bt, 2)
                 Dim account As IBTAccount = bt.Accounts.GetAccount("1001")
-                Dim updated As Boolean = False
-                AddHandler account.AccountUpdate, Sub(e) updated = True
-                account.Reload()
-                Assert.True(Threading.SpinWait.SpinUntil(Function() updated, 20000), "no account update")
-
-                ' The account holds EURUSD only, so its margin in use is EURUSD's.
-                Dim booked As Double = account.BalanceInfo("1001").InitialMargin
-                Assert.True(booked > 0)
                 Dim close As IOrderClose = New COrderClose
                 close.OpenTransactionNumber = orders(0).ExecutionResult.TransactionNumber
                 close.Quantity = 2
                 close.OrderType = BridgeTraderOrderType.Market
                 close.TimeInForce = BridgeTraderTimeInForce.Day
-                Assert.Equal(-booked, account.EstimatedBalanceInfo("1001", New ArrayList From {close}, True).MarginAdjustment, 2)
+                ' Both are read in an update, on the account's reload thread: a reload that the buy's pushes queue, at a later
+                ' price, comes after them, not between.
+                Dim read As Double() = Nothing
+                AddHandler account.AccountUpdate, Sub(e) read = {account.BalanceInfo("1001").InitialMargin, account.EstimatedBalanceInfo("1001", New ArrayList From {close}, True).MarginAdjustment}
+                account.Reload()
+                Assert.True(Threading.SpinWait.SpinUntil(Function() read IsNot Nothing, 20000), "no account update")
+
+                ' The account holds EURUSD only, so its margin in use is EURUSD's.
+                Dim margins As Double() = read
+                Dim booked As Double = margins(0)
+                Assert.True(booked > 0)
+                Assert.Equal(-booked, margins(1), 2)
             End Sub)
     End Sub
 End Class
