@@ -129,18 +129,7 @@ Public Class EndToEndTests
                                 Return account.OpenPosition(txn) Is Nothing
                             End Function, 60), "the stop close did not fill")
         ' The close is booked at the stop with the PnL of the move between the two fills (2 lots of 100,000 in USD).
-        ' A reload that a push queued may clear the cached report between its download and its lookup (CBTAccount.3.vb,
-        ' ClosedCancelledPositions): the read then fails, and is made again, as PTFormClosedCancelledPositions reads at the
-        ' next update.
-        Dim rows As ArrayList = Nothing
-        Assert.True(WaitFor(Function()
-                                Try
-                                    rows = account.ClosedCancelledPositions(Date.UtcNow, BridgeTraderReportCoverages.btlReportCoverageDaily)
-                                Catch ex As ArgumentNullException
-                                End Try
-                                Return rows IsNot Nothing
-                            End Function), "no closed positions")
-        Dim closed As IBTPosition = rows.Cast(Of IBTPosition)().Single(Function(p) p.PositionNumber = txn)
+        Dim closed As IBTPosition = ClosedPositions(account, Date.UtcNow, BridgeTraderReportCoverages.btlReportCoverageDaily).Single(Function(p) p.PositionNumber = txn)
         Assert.True(closed.isSell)
         Assert.Equal(stopPrice, closed.Filled, 5)
         Assert.Equal(2 * Math.Round((stopPrice - open.ExecutionResult.SettledPrice) * 100000, 2), closed.PnL, 2)

@@ -146,7 +146,7 @@ Public Class OrderWindowsTests
             Assert.All(shown, Sub(r) Assert.Equal({"EUR/USD", strings.GetValue("lbl.buy")}, {r.Cells("col.product").Value, r.Cells("col.buy.or.sell").Value}))
             Dim closed As IBTPosition = Nothing
             Assert.True(WaitFor(Function()
-                                    closed = account.ClosedCancelledPositions(Date.UtcNow, BridgeTraderReportCoverages.btlReportCoverageDaily).Cast(Of IBTPosition).SingleOrDefault(Function(p) p.PositionNumber = txn)
+                                    closed = ClosedPositions(account, Date.UtcNow, BridgeTraderReportCoverages.btlReportCoverageDaily).SingleOrDefault(Function(p) p.PositionNumber = txn)
                                     Return closed IsNot Nothing
                                 End Function), "no closed position")
             Assert.Equal(closed.Filled, Double.Parse(CStr(shown(0).Cells("col.price").Value), culture), 5)
@@ -166,7 +166,7 @@ Public Class OrderWindowsTests
         Assert.True(closed.Orders(0).ExecutionResult.Success)
         Dim account As IBTAccount = Reloaded(mApp.App, mApp.App.bridgeTrader.UserID)
         Dim picked As Date = Date.Today.AddDays(-1)
-        Dim rows = account.ClosedCancelledPositions(picked, BridgeTraderReportCoverages.AllNewerThanDate).Cast(Of IBTPosition).
+        Dim rows = ClosedPositions(account, picked, BridgeTraderReportCoverages.AllNewerThanDate).
             Where(Function(p) p.OrderNumber <> 0 AndAlso ProTrader.Utilities.Conversion.CompareDates(p.OrderDate, picked) > 0).ToList()
         Dim close As IBTPosition = Assert.Single(rows, Function(p) p.PositionNumber = txn)
         Assert.Equal(5L, close.Quantity)

@@ -255,6 +255,23 @@ Friend Module MainWindow
         Return account
     End Function
 
+    ''' <summary>
+    ''' The account's closed and cancelled positions, as PTFormClosedCancelledPositions reads them. A reload that a push queued
+    ''' may clear the cached report between its download and its lookup (CBTAccount.ClosedCancelledPositions): that read fails,
+    ''' and is made again, as the window reads again at the account's next update.
+    ''' </summary>
+    Friend Function ClosedPositions(account As IBTAccount, requestDate As Date, coverage As BridgeTraderReportCoverages) As IEnumerable(Of IBTPosition)
+        Dim rows As ArrayList = Nothing
+        Assert.True(WaitFor(Function()
+                                Try
+                                    rows = account.ClosedCancelledPositions(requestDate, coverage)
+                                Catch ex As ArgumentNullException
+                                End Try
+                                Return rows IsNot Nothing
+                            End Function), "no closed positions")
+        Return rows.Cast(Of IBTPosition)()
+    End Function
+
     ''' <summary>The account reloaded until it holds these open positions.</summary>
     Friend Function Holding(app As PTApplication, accountNumber As String, ParamArray txns As Long()) As IBTAccount
         Dim account As IBTAccount = Nothing
