@@ -57,7 +57,7 @@ Partial Public Class CBridgeTrader
                     ' For Open Option order and spot order
                     Dim l As IOrderOpen = vv
                     x = x & "&order_type=" & CInt(gpt(l.OrderType, l.TimeInForce)) & "&symbol=" & l.Symbol
-                    x = x & "&Price=" & FormatParam(l.RequestedPrice, 0)
+                    x = x & "&Price=" & ToStringValue(l.RequestedPrice, 0)
                     x = x & "&Quantity=" & l.Quantity
                     x = x & "&PersonNumber=" & l.PersonNumber
                     x = x & "&BuyIndicator=" & CInt(l.BuyIndicator)
@@ -73,15 +73,15 @@ Partial Public Class CBridgeTrader
                     ' A TimeInForce of None means no contingent stop is attached.
                     If l.ContingentStop.TimeInForce <> BridgeTraderTimeInForce.None Then
                         x = x & "&stoploss_type=" & CInt(gpt(BridgeTraderOrderType.Stop, l.ContingentStop.TimeInForce))
-                        x = x & "&stoploss_price=" & FormatParam(l.ContingentStop.RequestedPrice, 0)
+                        x = x & "&stoploss_price=" & ToStringValue(l.ContingentStop.RequestedPrice, 0)
                     End If
                     If l.ContingentLimit.TimeInForce <> BridgeTraderTimeInForce.None Then
                         x = x & "&idtm_limit_type=" & CInt(gpt(BridgeTraderOrderType.Limit, l.ContingentLimit.TimeInForce))
-                        x = x & "&idtm_limit_price=" & FormatParam(l.ContingentLimit.RequestedPrice, 0)
+                        x = x & "&idtm_limit_price=" & ToStringValue(l.ContingentLimit.RequestedPrice, 0)
                     End If
                     ' A negative value means no contract size override.
                     If l.ContractSizeOverride >= 0 Then
-                        x = x & "&contract_size=" & FormatParam(l.ContractSizeOverride, 0)
+                        x = x & "&contract_size=" & ToStringValue(l.ContractSizeOverride, 0)
                     End If
                     ' Nothing and empty both leave the clerk override out.
                     If l.ClerkOverride Is Nothing Then
@@ -89,11 +89,11 @@ Partial Public Class CBridgeTrader
                         x = x & "&admin_override=" & l.ClerkOverride
                     End If
                     If l.CommissionOverride IsNot Nothing Then
-                        x = x & "&fees=" & FormatParam(l.CommissionOverride, 0)
+                        x = x & "&fees=" & ToStringValue(l.CommissionOverride, 0)
                     End If
                     If TypeOf vv Is IOrderOpenOption Then
                         Dim o As IOrderOpenOption = vv
-                        x = x & "&strike=" & FormatParam(o.Strike, 0)
+                        x = x & "&strike=" & ToStringValue(o.Strike, 0)
                         If o.HedgeType <> HedgeType.None Then
                             x = x & "&option_type=" & o.OptionType
                             x = x & "&expire_date=" & FormatDate(o.ExpireDate)
@@ -112,7 +112,7 @@ Partial Public Class CBridgeTrader
                         x = x & "&admin_override=" & y.ClerkOverride.Trim
                     End If
                     If y.CommissionOverride IsNot Nothing Then
-                        x = x & "&fees=" & FormatParam(y.CommissionOverride, 0)
+                        x = x & "&fees=" & ToStringValue(y.CommissionOverride, 0)
                     End If
                     For Each so As IOrder In s
                         If TypeOf so Is IOrderClose Then
@@ -121,7 +121,7 @@ Partial Public Class CBridgeTrader
                             If z.Quantity IsNot Nothing Then
                                 x = x & "&Quantity=" & z.Quantity
                             End If
-                            x = x & "&Price=" & FormatParam(z.RequestedPrice, 0)
+                            x = x & "&Price=" & ToStringValue(z.RequestedPrice, 0)
                         ElseIf TypeOf so Is IOrderCancel Then
                             Dim c As IOrderCancel = so
                             x = x & "&OpenTransactionNumber=" & c.OpenTransactionNumber
@@ -145,9 +145,9 @@ Partial Public Class CBridgeTrader
                     If Not IsNullOrWhiteSpace(z.ClerkOverride) Then
                         x = x & "&admin_override=" & z.ClerkOverride.Trim
                     End If
-                    x = x & "&Price=" & FormatParam(z.RequestedPrice, 0)
+                    x = x & "&Price=" & ToStringValue(z.RequestedPrice, 0)
                     If z.CommissionOverride IsNot Nothing Then
-                        x = x & "&fees=" & FormatParam(z.CommissionOverride, 0)
+                        x = x & "&fees=" & ToStringValue(z.CommissionOverride, 0)
                     End If
                 ElseIf TypeOf vv Is IOrderCancel Then
                     Dim z As IOrderCancel = vv 'For closing option

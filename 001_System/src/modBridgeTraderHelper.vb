@@ -1159,13 +1159,6 @@ Public Module modBridgeTraderHelper
         Return doc.SelectSingleNode("//*[@" & attributeName & "='" & value & "']")
     End Function
 
-    ''' <summary>
-    ''' A form value for a number: invariant culture, full precision; Nothing gives the default.
-    ''' </summary>
-    Friend Function FormatParam(ByVal value As Double?, ByVal defaultValue As Double) As String
-        Return value.GetValueOrDefault(defaultValue).ToString("R", CultureInfo.InvariantCulture)
-    End Function
-
     Friend Function ParseDbDate(ByVal s As String) As DateTime
         Return DateTime.Parse(s, CultureInfo.InvariantCulture)
     End Function
