@@ -52,15 +52,16 @@ namespace EvtaTro.Tools.StrategyOptimizer.Model.Calculations.Strategies.Core
 				{
 					continue;
 				}
-				// Walks the first 60 call strikes from index zero, not around the at-the-money
-				// index; the bound check only guards call lists shorter than 60.
+				// Walks 60 call strikes from 19 below the at-the-money index to 40 above it; the
+				// bound check skips those outside the call list.
 				for (int i = 0; i < 60; i++)
 				{
-					if (i < 0 || i >= calls.Count)
+					int index = optionQuoteCollection.CallsAtTheMoneyIndexList[ptd.Tenor] + i - 19;
+					if (index < 0 || index >= calls.Count)
 					{
 						continue;
 					}
-					PremiumBidAsk call = calls[i];
+					PremiumBidAsk call = calls[index];
 					double strike = call.Strike;
 					// The put must be quoted at the same strike as the call, and strike zero means
 					// none was found.
