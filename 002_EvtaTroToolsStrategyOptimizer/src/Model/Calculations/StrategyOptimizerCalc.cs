@@ -214,12 +214,13 @@ namespace EvtaTro.Tools.StrategyOptimizer.Model.Calculations
 						var pl = value - sor.Entry;
 						sor.PLAnalysis[i,j2] = pl;
 						var valueCurr = state.GetValueCurrency(value);
-						var plCurr = valueCurr - sor.EntryCurrency;
+						var plCurr = valueCurr - state.GetValueCurrency(sor.Entry);
 						sor.ValueAnalysisCurrency[i, j2] = valueCurr;
 						sor.PLAnalysisCurrency[i, j2] = plCurr;
-						// Return is zero when risk in currency is zero, avoiding a division by
-						// zero.
-						sor.RoRAnalysis[i, j2] = sor.RiskCurrency == 0 ? 0 : plCurr / sor.RiskCurrency;
+						// Return is zero when one unit's risk in currency is zero, avoiding a
+						// division by zero.
+						var riskCurr = state.GetValueCurrency(sor.Risk);
+						sor.RoRAnalysis[i, j2] = riskCurr == 0 ? 0 : plCurr / riskCurr;
 
 						var intrinsic = sor.GetNetIntrinsicValue(underlying);
 						sor.IntrinsicAnalysis[i, j2] = intrinsic;
