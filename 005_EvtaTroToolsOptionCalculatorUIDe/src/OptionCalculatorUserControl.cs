@@ -447,6 +447,7 @@ namespace EvtaTro.Tools.OptionCalculator.UI.DevEx
             catch (Exception ex)
             {
                 Common.Services.Logging.LoggingService.Instance.Log(ex);
+                OnUnhandledException(ex);
             }
             finally
             {
