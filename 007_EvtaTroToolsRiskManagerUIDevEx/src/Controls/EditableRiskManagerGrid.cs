@@ -135,8 +135,8 @@ namespace EvtaTro.Tools.RiskManager.UI.DevEx.Controls
 
 	    private void GridView_InvalidValueException(object sender, InvalidValueExceptionEventArgs e)
 	    {
-	        // An invalid value throws instead of showing the grid's error prompt.
-	        e.ExceptionMode = ExceptionMode.ThrowException;
+	        // An invalid value shows the grid's error prompt.
+	        e.ExceptionMode = ExceptionMode.DisplayError;
 	    }
 
 	    private void GridView_ShowingEditor(object sender, CancelEventArgs e)
