@@ -43,9 +43,12 @@ namespace EvtaTro.Tools.Common.Services.EvtaTroTrader
         public event EventHandler Execute;
         public void ExecuteOrders(Order[] orders)
         {
-            // Passes the orders array as the event sender with null arguments; with no handler
-            // attached the event is null and this throws NullReferenceException.
-            Execute(orders, null);
+            // Passes the orders array as the event sender with null arguments when a handler
+            // is attached, then forwards the orders to the wrapped service.
+            EventHandler handler = Execute;
+            if (handler != null)
+                handler(orders, null);
+            m_Service.ExecuteOrders(orders);
         }
 
         public virtual void Login()
