@@ -171,7 +171,7 @@ namespace EvtaTro.Tools.Common.Services.EvtaTroTrader
             DateTime datetime = GetServerTime();
             // Strips time of day but keeps the Kind: 14:30:05.250 UTC becomes 00:00 of the same
             // UTC day.
-            datetime = datetime.Subtract(new TimeSpan(0, datetime.Hour, datetime.Minute, datetime.Second, datetime.Millisecond));
+            datetime = datetime.Subtract(datetime.TimeOfDay);
             return datetime;
         }
 
