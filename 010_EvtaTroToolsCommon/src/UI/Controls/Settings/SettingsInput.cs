@@ -16,6 +16,6 @@ namespace EvtaTro.Tools.Common.UI.Controls.Settings
         SlopeUpper,
         CurveLower,
         CurveUpper,
-        Undefined = NotSpecified, AtTheMoney = AtTheMoneyVolatility
+        AtTheMoney = AtTheMoneyVolatility
     }
 }

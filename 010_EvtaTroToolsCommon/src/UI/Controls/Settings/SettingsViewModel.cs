@@ -204,8 +204,8 @@ namespace EvtaTro.Tools.Common.UI.Controls.Settings
         {
             foreach (SettingsInput item in Enum.GetValues(typeof(SettingsInput)))
             {
-                // Undefined has no field behind it.
-                if (item == SettingsInput.Undefined)
+                // NotSpecified has no field behind it.
+                if (item == SettingsInput.NotSpecified)
                 {
                     continue;
                 }
