@@ -1,4 +1,5 @@
 using System;
+using System.Globalization;
 using EvtaTro.Tools.Common.UI.Data;
 
 namespace EvtaTro.Tools.Common.UI.Helpers
@@ -94,6 +95,16 @@ namespace EvtaTro.Tools.Common.UI.Helpers
 
         public static double FormatDoubleToNumber(double value, DoubleFormat format)
         {
+            NumberFormatInfo info = NumberFormatInfo.CurrentInfo;
+            switch (format)
+            {
+                case DoubleFormat.Percent:
+                    return Convert.ToDouble(FormatDouble(value, info.PercentDecimalDigits + 2));
+                case DoubleFormat.Currency:
+                    return Convert.ToDouble(FormatDouble(value, info.CurrencyDecimalDigits));
+                case DoubleFormat.ZeroCurrency:
+                    return Convert.ToDouble(FormatDouble(value, 0));
+            }
             return Convert.ToDouble(FormatDouble(value, format));
         }
 
