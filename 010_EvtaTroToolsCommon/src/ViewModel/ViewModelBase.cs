@@ -564,19 +564,20 @@ namespace EvtaTro.Tools.Common.ViewModel
                             {
                                 LoggingService.Instance.Log(ex);
                                 Models.Application.ApplicationModel.AppMsgBox.DebugMsg(ex, LanguageService.GetString("error.technical.difficulties") );
-                                // After a failed price read, the order keeps its existing
-                                // RequestedPrice and stays in the batch.
-                                continue;
+                                // After a failed price read, the batch is not sent and ExecuteOrders
+                                // shows the error.
+                                throw;
                             }                            
                         }
                         else
                         {
-                            // The user is told the price is missing. The order is not removed from
-                            // the batch sent below.
+                            // The user is told the price is missing, and the batch is not
+                            // sent.
                             string msg = LanguageService.GetString("error.price.unavailable.titlecase");
 
                             Models.Application.ApplicationModel.Logger.WriteToLog("[" + GetType().Name + "]" + msg + "(" + order.Symbol + ")", EvtaTro.ProTrader.Model.Interfaces.LoggerConstants.LogLevel.Error);
                             Models.Application.ApplicationModel.AppMsgBox.ErrorMsg(msg + "(" + order.Symbol + ")");
+                            return;
                         }
                     }
 
@@ -607,7 +608,7 @@ namespace EvtaTro.Tools.Common.ViewModel
                             {
                                 LoggingService.Instance.Log(ex);
                                 Models.Application.ApplicationModel.AppMsgBox.DebugMsg(ex, LanguageService.GetString("error.technical.difficulties"));
-                                continue;
+                                throw;
                             }
 
                         }
@@ -617,6 +618,7 @@ namespace EvtaTro.Tools.Common.ViewModel
 
                             Models.Application.ApplicationModel.Logger.WriteToLog("[" + GetType().Name + "]" + msg + "(" + order.Symbol + ")", EvtaTro.ProTrader.Model.Interfaces.LoggerConstants.LogLevel.Error);
                             Models.Application.ApplicationModel.AppMsgBox.ErrorMsg(msg);
+                            return;
 
                           
                         }
@@ -628,8 +630,7 @@ namespace EvtaTro.Tools.Common.ViewModel
 
                 #endregion
 
-                // The whole array is sent in one call, whether or not each order received a price
-                // above.
+                // The whole array is sent in one call, once every price above has been read.
                 m_EvtaTroTraderService.ExecuteOrders(orders);
             }
             finally
