@@ -262,10 +262,11 @@ namespace EvtaTro.Tools.Common.UI.DevEx.Controls.Settings
 
         private void BindToSettings()
         {
-            // Bindings are created once; later view models do not rebind here, and UpdateSettings
-            // rebinds to the current model instead.
+            // Bindings are created once; for later view models UpdateSettings rebinds to the
+            // current model instead.
             if (m_BoundToSettings)
             {
+                UpdateSettings();
                 return;
             }
 
@@ -330,9 +331,12 @@ namespace EvtaTro.Tools.Common.UI.DevEx.Controls.Settings
 
         private void SetupLabels()
         {
-            // Assumes LanguageService is set; a null service throws here, although OnViewModelSet
-            // checks for null afterwards.
+            // Without a LanguageService the labels keep their current text.
             var language = m_SettingsViewModel.LanguageService;
+            if (language == null)
+            {
+                return;
+            }
 
             lblUpper.Text = language.GetString("tools.common.lbl.upper");
             lblStrikeInc.Text = language.GetString("tools.common.lbl.strikeinc");
