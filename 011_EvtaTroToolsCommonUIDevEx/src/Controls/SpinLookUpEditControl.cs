@@ -59,8 +59,11 @@ namespace EvtaTro.Tools.Common.UI.DevEx.Controls
             if (lookUpEdit.ItemIndex > -1)
             {
                 if (e.IsSpinUp)
-                    ++lookUpEdit.ItemIndex;
-                else
+                {
+                    if (lookUpEdit.ItemIndex < lookUpEdit.Properties.GetDataSourceRowCount() - 1)
+                        ++lookUpEdit.ItemIndex;
+                }
+                else if (lookUpEdit.ItemIndex > 0)
                     --lookUpEdit.ItemIndex;
             }
         }

@@ -200,6 +200,7 @@ namespace DevExpress.XtraEditors.Repository
         public bool ShowFooter { get; set; } = true;
         public BestFitMode BestFitMode { get; set; }
         public SearchMode SearchMode { get; set; }
+        public int GetDataSourceRowCount() { var list = List; return list == null ? 0 : list.Count; }
         public override void Assign(RepositoryItem item)
         {
             base.Assign(item);
