@@ -141,6 +141,7 @@ namespace EvtaTro.Tools.Common.UI.DevEx.Controls
         }
         protected override void Dispose(bool disposing)
         {
+            mRunning = false;
             if (disposing && (components != null))
             {
                 components.Dispose();
@@ -168,8 +169,13 @@ namespace EvtaTro.Tools.Common.UI.DevEx.Controls
                         if (mPosition >= mImages.Images.Count)
                             mPosition = 0;
 
-                        this.BackgroundImage = null;
-                        this.BackgroundImage = mImages.Images[mPosition];
+                        Image frame = mImages.Images[mPosition];
+                        this.BeginInvoke((MethodInvoker)delegate
+                        {
+                            if (!mRunning) return;
+                            this.BackgroundImage = null;
+                            this.BackgroundImage = frame;
+                        });
                         mPosition++;
                     }
 
