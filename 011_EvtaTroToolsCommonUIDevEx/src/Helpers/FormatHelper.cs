@@ -138,7 +138,7 @@ namespace EvtaTro.Tools.Common.UI.DevEx.Helpers
 
         public static void SetDateEditFormat(RepositoryItemDateEdit edit, string format, CultureInfo culture)
         {
-            edit.EditMask = format;
+            edit.Mask.EditMask = format;
             edit.Mask.UseMaskAsDisplayFormat = true;
             edit.Mask.Culture = culture;
         }

@@ -211,7 +211,6 @@ namespace DevExpress.XtraEditors.Repository
     public class RepositoryItemDateEdit : RepositoryItemPopupBase
     {
         public RepositoryItemButtonEdit VistaTimeProperties { get; } = new RepositoryItemButtonEdit();
-        public string EditMask { get => Mask.EditMask; set => Mask.EditMask = value; }
         public override string GetDisplayText(object editValue)
         {
             if (!(editValue is DateTime d)) return NullText;
