@@ -31,8 +31,7 @@ namespace EvtaTro.Tools.Common.UI.DevEx.Helpers
         {
             m_StyleService = styleService;
             // Any failure while loading the styles is logged and swallowed; m_CommonStyleCreated
-            // stays false, so ApplyStyles does nothing. ApplyStyleToChart does not check this
-            // flag.
+            // stays false, so ApplyStyles and ApplyStyleToChart do nothing.
             try
             {
                 m_CommonStyle = m_StyleService.CreateStyle<CommonStyle>();
@@ -71,6 +70,11 @@ namespace EvtaTro.Tools.Common.UI.DevEx.Helpers
 
         public void ApplyStyleToChart(ChartControl chartControl)
         {
+            if (!CanApplyStyles())
+            {
+                return;
+            }
+
             m_StylerFactory.CreateStyler(chartControl).ApplyStyle(chartControl);
         }
 
