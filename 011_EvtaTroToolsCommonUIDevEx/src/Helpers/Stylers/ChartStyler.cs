@@ -7,9 +7,9 @@ namespace EvtaTro.Tools.Common.UI.DevEx.Helpers.Stylers
     {
         protected override void ApplyStyleCore(ChartControl chartControl)
         {
-            // A direct cast, so a diagram that is not an XYDiagram throws an InvalidCastException.
-            // Only a missing diagram is skipped.
-            var xyDiagram = (XYDiagram)chartControl.Diagram;
+            // A safe cast, so a diagram that is not an XYDiagram is skipped.
+            // A missing diagram is skipped as well.
+            var xyDiagram = chartControl.Diagram as XYDiagram;
 
             if (xyDiagram == null)
             {
