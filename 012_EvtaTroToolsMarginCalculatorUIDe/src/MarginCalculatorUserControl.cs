@@ -111,7 +111,7 @@ namespace EvtaTro.Tools.MarginCalculator.UI.DevEx
 
         private void rgpBuySell_SelectedIndexChanged(object sender, EventArgs e)
         {
-            m_ViewModel.OnBuySellSelected(buySell: rgpBuySell.SelectedIndex == 0 ? BuySell.Buy : BuySell.Sell);
+            m_ViewModel.OnBuySellSelected(buySell: rgpBuySell.SelectedIndex >= 0 && Equals(rgpBuySell.Properties.Items[rgpBuySell.SelectedIndex].Value, BuySell.Buy) ? BuySell.Buy : BuySell.Sell);
         }
 
         private void rgpBuySell_EnabledChanged(object sender, EventArgs e)
@@ -233,9 +233,10 @@ namespace EvtaTro.Tools.MarginCalculator.UI.DevEx
             }
             catch (Exception ex)
             {
-                // Failures during setup are only logged, not shown through OnUnhandledException.
-                // The panel can therefore stay on its blank data.
+                // Failures during setup are logged and shown through OnUnhandledException.
+                // The panel can still stay on its blank data.
                 LoggingService.Instance.Log(ex);
+                OnUnhandledException(ex);
             }
             finally
             {
@@ -354,7 +355,16 @@ namespace EvtaTro.Tools.MarginCalculator.UI.DevEx
         private void ApplyLayout(MarginCalculatorLayout layout)
         {
             // Relies on SetupBuySell having added Buy at index 0 and Sell at 1. SetupBuySell must
-            // therefore run before the first ApplyLayout.
+            // therefore run before the first ApplyLayout. Items removed by an earlier layout are
+            // restored here first.
+            if (rgpBuySell.Properties.Items.Count != 2)
+            {
+                rgpBuySell.SelectedIndexChanged -= rgpBuySell_SelectedIndexChanged;
+                rgpBuySell.Properties.Items.Clear();
+                SetupBuySell();
+                rgpBuySell.SelectedIndexChanged += rgpBuySell_SelectedIndexChanged;
+            }
+
             var buy = rgpBuySell.Properties.Items[0];
             var sell = rgpBuySell.Properties.Items[1];
 
