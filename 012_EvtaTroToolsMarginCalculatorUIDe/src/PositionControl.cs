@@ -204,9 +204,10 @@ namespace EvtaTro.Tools.MarginCalculator.UI.DevEx
 
         private BuySell GetBuySell()
         {
-            // This goes by position, not by item value. Any index other than 0, including -1 for
-            // no selection, is read as Sell.
-            return rgpBuySell.SelectedIndex == 0 ? BuySell.Buy : BuySell.Sell;
+            // This goes by the selected item's value, so it stays right after a layout has removed
+            // an item. An index of -1 for no selection is read as Sell.
+            int selectedIndex = rgpBuySell.SelectedIndex;
+            return selectedIndex < 0 ? BuySell.Sell : (BuySell)rgpBuySell.Properties.Items[selectedIndex].Value;
         }
 
         private void ApplyLayoutToBuySell(MarginCalculatorLayout layout)
