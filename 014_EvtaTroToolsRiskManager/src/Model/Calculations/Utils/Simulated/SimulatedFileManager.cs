@@ -55,8 +55,8 @@ namespace EvtaTro.Tools.RiskManager.Model.Calculations.Utils.Simulated
 
         private void WritePositionsCore(Position[] positions)
         {
-            // Writing is enabled only after a read has been attempted, so an unread file is never
-            // overwritten.
+            // Writing is enabled only after a read that did not fail, so an unread or unreadable
+            // file is never overwritten.
             if (!m_CanWriteSimulated) return;
 
             using (var fs = new FileStream(m_SimulatedFile, FileMode.Create, FileAccess.Write))
@@ -106,6 +106,7 @@ namespace EvtaTro.Tools.RiskManager.Model.Calculations.Utils.Simulated
             catch (Exception ex)
             {
                 LoggingService.Instance.Log(string.Format("Simulated file {0} can not be read: {1}", m_SimulatedFile, ex.Message));
+                m_CanWriteSimulated = false;
                 // Any read failure yields the fixed set of empty positions instead of an
                 // exception.
                 return CreateEmptyPositions();
