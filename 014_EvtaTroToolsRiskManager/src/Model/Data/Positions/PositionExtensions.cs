@@ -107,7 +107,7 @@ namespace EvtaTro.Tools.RiskManager.Model.Data.Positions
                 throw new ApplicationException("Can not convert to Types enum: " + position.PosType);
             }
 
-            return (Common.Data.Types)Enum.Parse(typeof(Common.Data.Types), position.PosType);
+            return (Common.Data.Types)Enum.Parse(typeof(Common.Data.Types), position.PosType, true);
         }
 
         public static void SetTenorName(this Position position, TenorData Tenor)
