@@ -188,6 +188,11 @@ namespace EvtaTro.Tools.RiskManager.View.Utils
                 simulatedTotalRow.Gamma = null;
                 simulatedTotalRow.Vega = null;
                 simulatedTotalRow.Theta = null;
+
+                combinedTotalRow.Delta = null;
+                combinedTotalRow.Gamma = null;
+                combinedTotalRow.Vega = null;
+                combinedTotalRow.Theta = null;
             }
 
             if (usePlatformValues)
