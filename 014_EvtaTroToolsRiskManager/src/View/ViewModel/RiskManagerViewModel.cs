@@ -775,6 +775,7 @@ namespace EvtaTro.Tools.RiskManager.View.ViewModel
                     if (sender == HeaderFilterComponent.CustomerCombo && !IsBlankCustomerSelected && m_Positions.AllActual.Length == 0)
                     {
                         ShowWorking();
+                        AccountRefreshPending = true;
                         mAccount.Reload();
                     }
                     else
@@ -1218,7 +1219,10 @@ namespace EvtaTro.Tools.RiskManager.View.ViewModel
 
         private void UpdateOrderPlacer()
         {
-            m_OrderPlacer.Update();
+            if (m_OrderPlacer != null)
+            {
+                m_OrderPlacer.Update();
+            }
         }
 
         private void SetupOrderPlacer()
