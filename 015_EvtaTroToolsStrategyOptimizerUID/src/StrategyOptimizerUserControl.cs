@@ -204,7 +204,7 @@ namespace EvtaTro.Tools.StrategyOptimizer.UI.DevEx
         /// The order matters. Culture is applied before any string lookups. Controls get blank data
         /// and captions, then the view model is created and its values copied in. Model and control
         /// events are hooked last, so the initial population does not raise them. Exceptions are
-        /// logged and swallowed; the working indicator is always hidden.
+        /// logged and reported; the working indicator is always hidden.
         /// </summary>
         private void Setup()
         {
@@ -236,6 +236,7 @@ namespace EvtaTro.Tools.StrategyOptimizer.UI.DevEx
             catch (Exception ex)
             {
                 LoggingService.Instance.Log(ex);
+                OnUnhandledException(ex);
             }
             finally
             {
@@ -973,7 +974,7 @@ namespace EvtaTro.Tools.StrategyOptimizer.UI.DevEx
 
         private static void SetupStrategiesListBox(ListBoxControl listBox, IList<StrategyData> strategies, EventHandler editValueChangedEventHandler)
         {
-            listBox.SelectedIndexChanged -= editValueChangedEventHandler;
+            listBox.SelectedValueChanged -= editValueChangedEventHandler;
             listBox.DataSource = null;
             // Clearing DataSource first forces a rebind even when the view model hands back the
             // same list instance.
@@ -982,7 +983,7 @@ namespace EvtaTro.Tools.StrategyOptimizer.UI.DevEx
             listBox.ValueMember = "Index";
             // After rebinding, no item is preselected.
             listBox.SelectedIndex = -1;
-            listBox.SelectedIndexChanged += editValueChangedEventHandler;
+            listBox.SelectedValueChanged += editValueChangedEventHandler;
             listBox.Refresh();
         }
 
@@ -1256,7 +1257,10 @@ namespace EvtaTro.Tools.StrategyOptimizer.UI.DevEx
         {
             // The view model renames the date series first; the labels then copy those names.
             m_ViewModel.UpdateChartLabelsText();
-            SetupChartLabelsText();
+            if (m_ViewModel.AnalysisGraph != null)
+            {
+                SetupChartLabelsText();
+            }
         }
 
         private void UpdateChartTitles()
