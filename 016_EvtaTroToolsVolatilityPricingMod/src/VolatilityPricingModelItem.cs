@@ -148,6 +148,11 @@ namespace EvtaTro.Tools.VolatilityPricingModel.UI.DevEx.Controls
         /// </summary>
         private void m_LanguageService_CultureChanged(object sender, EventArgs e)
             {
+            if (m_ViewModel == null)
+                {
+                return;
+                }
+
             SetupControls();
             }
 
@@ -250,6 +255,11 @@ namespace EvtaTro.Tools.VolatilityPricingModel.UI.DevEx.Controls
                 if(m_LanguageService != null)
                     {
                     m_LanguageService.CultureChanged -= m_LanguageService_CultureChanged;
+                    }
+
+                if(m_ViewModel != null)
+                    {
+                    m_ViewModel.PropertyChanged -= m_ViewModel_PropertyChanged;
                     }
                 }
             
