@@ -274,10 +274,10 @@ namespace Models
     {
         private string id = null;
         /// <summary>
-        /// Stays 0 unless Precision is called. Only a negative value makes build fall back to the
+        /// Stays -1 unless Precision is called. Only a negative value makes build fall back to the
         /// underlying's Precision.
         /// </summary>
-        private int precision;
+        private int precision = -1;
         private readonly string tenorValue;
         private readonly string tenorDisplay;
         private readonly DateTime expiry = DateTime.MinValue;
