@@ -88,7 +88,9 @@ namespace PTPresentation.Controls
 
             string currentValue = this.Text.Trim();
 
-            currentValue = (currentValue.Length == 0 ? 0.0 : double.Parse(currentValue, NumberStyles.Currency)).ToString("n" + Precision.ToString());
+            double parsed = 0.0;
+            if (currentValue.Length == 0 || double.TryParse(currentValue, NumberStyles.Currency, NumberFormatInfo.CurrentInfo, out parsed))
+                currentValue = parsed.ToString("n" + Precision.ToString());
 
 
             this.Text = currentValue;
