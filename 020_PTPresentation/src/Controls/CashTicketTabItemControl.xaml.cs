@@ -277,8 +277,8 @@ namespace PTPresentation.Controls
 
         /// <summary>
         /// Pulls range, step, precision and value for all three boxes from the model. It runs on
-        /// every data context change, and it casts the data context to OrderTicketCashTabViewModel
-        /// before the null check further down.
+        /// every data context change, and it returns before casting the data context to
+        /// OrderTicketCashTabViewModel when the data context is null.
         /// </summary>
         private void InitializeUpDownControls()
         {
@@ -296,6 +296,10 @@ namespace PTPresentation.Controls
                 this.GetDrawingFontStyle());
             this.priceLimitUpDownControl.ForeColor = this.GetDrawingColor(
                 TicketViewStyle.Instance.LabelForegroundColor);
+            if (this.DataContext == null)
+            {
+                return;
+            }
             this.priceLimitUpDownControl.Increment = ((OrderTicketCashTabViewModel)this.DataContext).RequestedPriceIncrement;
             this.priceLimitUpDownControl.DecimalPlaces =
                 ((OrderTicketCashTabViewModel)this.DataContext).RequestedPriceDecimalPlaces;
@@ -375,7 +379,7 @@ namespace PTPresentation.Controls
             // Set only after all three Values are in place, so from here on user edits flow back
             // to the model.
             this.upDownControlDataInitialized = true;
-            // Each call adds another handler to the model and to the shared TicketViewStyle
+            // Each call leaves one handler on the model and on the shared TicketViewStyle
             // instance.
             if (this.DataContext != null)
             {
@@ -383,6 +387,8 @@ namespace PTPresentation.Controls
                     this.CashTicketTabItemControl_PropertyChanged;
             }
 
+            TicketViewStyle.Instance.PropertyChanged -=
+                this.TicketViewStyle_PropertyChanged;
             TicketViewStyle.Instance.PropertyChanged +=
                 this.TicketViewStyle_PropertyChanged;
         }
@@ -451,6 +457,11 @@ namespace PTPresentation.Controls
                 this.CashQuoteControl.buyButton,
                 IsEnabledProperty,
                 buyButtonBinding);
+            var oldViewModel = e.OldValue as OrderTicketCashTabViewModel;
+            if (oldViewModel != null)
+            {
+                oldViewModel.PropertyChanged -= this.CashTicketTabItemControl_PropertyChanged;
+            }
             // Invoke runs synchronously, so the up-down controls are initialised before the margin
             // panels are laid out on the next line.
             this.Dispatcher.Invoke(new InitializeControlsDelegate(this.InitializeUpDownControls));
