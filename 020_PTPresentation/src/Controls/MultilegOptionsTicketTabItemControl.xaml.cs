@@ -143,13 +143,16 @@ namespace PTPresentation.Controls
         }
 
         /// <summary>
-        /// The cast assumes the new DataContext is always an
-        /// OrderTicketMultilegOptionsTabViewModel; null or another type throws here.
+        /// The cast assumes a non-null DataContext is always an
+        /// OrderTicketMultilegOptionsTabViewModel; another type throws here, and null skips the collections.
         /// </summary>
         private void MultilegOptionsTicketTabItemControl_DataContextChanged(object sender, DependencyPropertyChangedEventArgs e)
         {
-            ((OrderTicketMultilegOptionsTabViewModel)this.DataContext).AskCollection = (CollectionViewSource)this.Resources["AskDepthCollection"];
-            ((OrderTicketMultilegOptionsTabViewModel)this.DataContext).BidCollection = (CollectionViewSource)this.Resources["BidDepthCollection"];
+            if (this.DataContext != null)
+            {
+                ((OrderTicketMultilegOptionsTabViewModel)this.DataContext).AskCollection = (CollectionViewSource)this.Resources["AskDepthCollection"];
+                ((OrderTicketMultilegOptionsTabViewModel)this.DataContext).BidCollection = (CollectionViewSource)this.Resources["BidDepthCollection"];
+            }
 
             // Set sell/buy button enabled state
             Binding sellBinding = new Binding("IsSellButtonEnabled");
