@@ -17,9 +17,9 @@ namespace PTPresentation.Util
             if(value is InstrumentType)
             {
                 var b = (InstrumentType) value;
-                // Text mode is the default. A string parameter naming a mode overrides it, and
-                // unrecognised strings keep text mode.
-                var p = (InstrumentTypeConverterParam)(parameter is InstrumentTypeConverterParam ? (InstrumentTypeConverterParam) parameter : InstrumentTypeConverterParam.text);
+                // Name mode is the default. A string parameter naming a mode overrides it, and
+                // unrecognised strings keep name mode.
+                var p = (InstrumentTypeConverterParam)(parameter is InstrumentTypeConverterParam ? (InstrumentTypeConverterParam) parameter : InstrumentTypeConverterParam.name);
                 if(parameter is string)
                     try{
                         if(Enum.IsDefined(typeof(InstrumentTypeConverterParam), (string)parameter))
@@ -27,7 +27,7 @@ namespace PTPresentation.Util
                     }catch(Exception){}
                 switch(p)
                 {
-                    case InstrumentTypeConverterParam.text: return Formatter.Convert(b.ToString(), targetType, parameter, culture);
+                    case InstrumentTypeConverterParam.name: return Formatter.Convert(b.ToString(), targetType, parameter, culture);
                     // Path comes from the enum member name, e.g. a member X gives
                     // "../Resources/X.png", relative to where the binding resolves it.
                     case InstrumentTypeConverterParam.image: return "../Resources/" + b + ".png";

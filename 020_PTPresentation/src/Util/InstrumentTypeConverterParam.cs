@@ -8,8 +8,7 @@ namespace PTPresentation.Util
 	public enum InstrumentTypeConverterParam
 	{
 		name,
-		image,
-		text = name
+		image
 	}
 		
 }
