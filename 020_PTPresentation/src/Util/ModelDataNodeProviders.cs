@@ -189,7 +189,11 @@ namespace PTPresentation.Util
                         }
                         else
                         {
-                            theContainer.Items.Insert(theContainer.Items.IndexOf(theNextObject), theObject);
+                            var iIndex = theContainer.Items.IndexOf(theNextObject);
+                            if (iIndex >= 0)
+                                theContainer.Items.Insert(iIndex, theObject);
+                            else
+                                theContainer.Items.Add(theObject);
                         }
                     }
                     e.Effects = System.Windows.DragDropEffects.Move;
