@@ -14,8 +14,8 @@ namespace PTPresentation.Util
         public object Convert(object[] values, Type targetType, object parameter,
                               System.Globalization.CultureInfo culture)
         {
-            // Yields empty text while the side or quote binding is still unset.
-            if (DependencyProperty.UnsetValue.Equals(values[0]) || DependencyProperty.UnsetValue.Equals(values[2]))
+            // Yields empty text while the side, lot count or quote binding is still unset.
+            if (DependencyProperty.UnsetValue.Equals(values[0]) || DependencyProperty.UnsetValue.Equals(values[1]) || DependencyProperty.UnsetValue.Equals(values[2]))
                 return "";
 
             var s = (Side) values[0];
