@@ -99,7 +99,7 @@ namespace PTPresentation.Util
             // Follows the default view, so any sorting and filtering on that view decide which
             // item is first.
             var enumerator = CollectionViewSource.GetDefaultView(observableCollection).GetEnumerator();
-            enumerator.MoveNext();
+            if (!enumerator.MoveNext()) return default(T);
             return (T)enumerator.Current;
         }
 
