@@ -46,6 +46,7 @@ namespace PTPresentation.ViewModels
             PersonComboBoxText = string.Empty;
             IsPersonComboBoxVisible = true;
             IsPersonComboBoxEnabled = true;
+            PersonIsTextBox = false;
 
             IsAccountOfficesComboBoxEnabled = true;
             IsAccountOfficesComboBoxEditable = false;
