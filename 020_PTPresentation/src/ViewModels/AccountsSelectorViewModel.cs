@@ -32,6 +32,7 @@ namespace PTPresentation.ViewModels
             PersonsSelectedIndex = -1;
             IsPersonTextBoxVisible = true;
             IsPersonTextBoxEnabled = true;
+            PersonIsTextBox = false;
 
             IsCommissionOverrideCheckBoxVisible = true;
             IsCommissionOverrideCheckBoxChecked = false;
