@@ -251,9 +251,9 @@ namespace PTPresentation.ViewModels
                         catch (Exception e)
                         {
                             ApplicationModel.AppMsgBox.LogErrorMsg("Unable to set strike from delta, cancelling operation", e);
-                            // If the delta conversion throws, the quote strike is set to the raw
-                            // box value. The flag is then rolled back below.
-                            OptionQuote.StrikePrice = (double)(strikeValue);
+                            // If the delta conversion throws, the quote is priced from the box's
+                            // delta again, as the flag is rolled back to delta mode below.
+                            OptionQuote.Delta = (PTOptionSide == BridgeTraderOptionType.Call ? 1 : -1) * (double)(strikeValue);
                             noError = false;
                         }
                     }
