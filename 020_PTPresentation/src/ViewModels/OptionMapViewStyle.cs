@@ -534,13 +534,13 @@ namespace PTPresentation.ViewModels
         /// From outside the class this value changes only through SetPropertyColor. The change
         /// still raises PropertyChanged on Instance.
         /// </summary>
-        private Color OrderStatusBorderColor
+        public Color OrderStatusBorderColor
         {
             get
             {
                 return orderStatusBorderColor;
             }
-            set
+            private set
             {
                 orderStatusBorderColor = value;
                 OnPropertyChanged("OrderStatusBorderColor");
