@@ -16,7 +16,7 @@ namespace PTPresentation.ViewModels
     public class OrderViewModel : ViewModel, FormViewModel {
         public OrderViewModel(BridgeTraderOrderType orderType, Models.Side side) {
             OrderTypes = Enum.GetValues(typeof(BridgeTraderOrderType)).Cast<BridgeTraderOrderType>().ToList();
-            OrderType = BridgeTraderOrderType.Limit;
+            OrderType = orderType;
             Side = side;
             OrderLifetime = Models.OrderLifetime.GoodUntilCancel;
             Amount = 1;
