@@ -173,7 +173,7 @@ namespace PTPresentation.ViewModels
             }
             else
             {
-                quoteViewModels.Move(QuoteViewModels.IndexOf(qvm), index);
+                quoteViewModels.Move(QuoteViewModels.IndexOf(qvm), Math.Min(index, QuoteViewModels.Count - 1));
                 Fire(qvm, PriceViewModelArgs.EventAction.Moved);
             }
         }
@@ -349,7 +349,7 @@ namespace PTPresentation.ViewModels
 
             IQuote quote = Quote;
 
-            if (quote != null || (orderType != BridgeTraderInterfaces.BridgeTraderOrderType.PeggedToMidrate))
+            if (quote != null || (orderType == BridgeTraderInterfaces.BridgeTraderOrderType.PeggedToMidrate))
             {
                 // pegged orders should work without a valid quote
                 double price = (quote != null) ? quote.Tick(side).Price : 0;
