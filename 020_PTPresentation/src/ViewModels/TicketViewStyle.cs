@@ -501,7 +501,7 @@ namespace PTPresentation.ViewModels
             set 
             { 
                 contingentHeaderTopGradientColor = value;
-                OnPropertyChanged("ContingentHeaderTopGradientColor");
+                OnPropertyChanged("ContingentHeaderBackgroundTopGradientColor");
             }
         }
 
@@ -515,7 +515,7 @@ namespace PTPresentation.ViewModels
             set 
             { 
                 contingentHeaderBottomGradientColor = value;
-                OnPropertyChanged("ContingentHeaderBottomGradientColor");
+                OnPropertyChanged("ContingentHeaderBackgroundBottomGradientColor");
             }
         }
 
@@ -585,7 +585,7 @@ namespace PTPresentation.ViewModels
             set 
             {
                 orderConfirmationDataBackgroundColor = value;
-                OnPropertyChanged("OrderConfirmationDataBackground");
+                OnPropertyChanged("OrderConfirmationDataBackgroundColor");
             }
         }
 
