@@ -64,14 +64,13 @@ namespace PTPresentation.Views
 			var cmd = c as RoutedCommand;
 			if (cmd != null)
 			{
+				Side side;
 				try
 				{
-					if (System.Enum.Parse(typeof(Side), cmd.Name) is Side side)
-					{
-						return f(side);
-					}
+					side = (Side)System.Enum.Parse(typeof(Side), cmd.Name);
 				}
-				catch (Exception) { }
+				catch (Exception) { return defaultValue; }
+				return f(side);
 			}
 			return defaultValue;
 		}
