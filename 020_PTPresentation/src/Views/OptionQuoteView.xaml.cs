@@ -561,8 +561,8 @@ namespace PTPresentation.Views
                     if (index >= count)
                     {
                         // Positions past the end of the chain are removed from the collection.
-                        if (index < items.Count)
-                            items.RemoveAt(index);
+                        while (i < items.Count)
+                            items.RemoveAt(items.Count - 1);
                     }
                     else
                     {
@@ -570,6 +570,8 @@ namespace PTPresentation.Views
                         // collection is shorter than the window.
                         if (i >= items.Count)
                             items.Add(new MutableOptionChainItem(q) { OptionChainItem = l[index], Spot = spot });
+                        else if (items[i].Instrument != q.Request.Instrument)
+                            items[i] = new MutableOptionChainItem(q) { OptionChainItem = l[index], Spot = spot };
                         else
                         {
                             items[i].OptionChainItem = l[index];
