@@ -162,7 +162,7 @@ namespace PTPresentation.Views
         {
             if (e != null)
             {
-                if (e.Command == OrderCommands.Buy)
+                if (e.Command == OrderCommands.Buy && dataContext != null)
                 {
                     if (dataContext.SelectedTab == TicketViewModel.Tabs.Cash)
                     {
@@ -177,7 +177,7 @@ namespace PTPresentation.Views
                         multilegBuyButtonClickBinder.InvokeMethod();
                     }
                 }
-                else if (e.Command == OrderCommands.Sell)
+                else if (e.Command == OrderCommands.Sell && dataContext != null)
                 {
                     if (dataContext.SelectedTab == TicketViewModel.Tabs.Cash)
                     {
@@ -192,21 +192,21 @@ namespace PTPresentation.Views
                         multilegSellButtonClickBinder.InvokeMethod();
                     }
                 }
-                else if (e.Command == OrderCommands.DepthBuy)
+                else if (e.Command == OrderCommands.DepthBuy && dataContext != null)
                 {
                     if (dataContext.SelectedTab == TicketViewModel.Tabs.MultiLeg)
                     {
                         multilegDepthBuyClickBinder.InvokeMethod();
                     }
                 }
-                else if (e.Command == OrderCommands.DepthSell)
+                else if (e.Command == OrderCommands.DepthSell && dataContext != null)
                 {
                     if (dataContext.SelectedTab == TicketViewModel.Tabs.MultiLeg)
                     {
                         multilegDepthSellClickBinder.InvokeMethod();
                     }
                 }
-                else if (e.Command == OrderCommands.DepthBuySell)
+                else if (e.Command == OrderCommands.DepthBuySell && dataContext != null)
                 {
                     if (dataContext.SelectedTab == TicketViewModel.Tabs.MultiLeg)
                     {
