@@ -287,6 +287,11 @@ namespace PTPresentation.Controls
 
 			strikeUpDownControl.ForeColor = GetDrawingColor(ViewModels.TicketViewStyle.Instance.LabelForegroundColor);
 
+            if (this.DataContext == null)
+            {
+                return;
+            }
+
             strikeUpDownControl.DecimalPlaces = ((PTPresentation.ViewModels.OrderTicketOptionsTabViewModel)this.DataContext).OptionsStrikeDecimalPlaces;
             strikeUpDownControl.Increment = ((PTPresentation.ViewModels.OrderTicketOptionsTabViewModel)this.DataContext).OptionsStrikeIncrement;
 
@@ -386,15 +391,14 @@ namespace PTPresentation.Controls
             // its On...Changed methods.
             upDownControlDataInitialized = true;
 
-            // DataContext was already cast above without a null check, so this test can only skip
-            // the subscription, not the casts. Each DataContext change adds another handler to the
-            // new view model and another handler to TicketViewStyle.Instance; the old ones are
-            // never removed.
+            // Each DataContext change leaves one handler on the view model and one on
+            // TicketViewStyle.Instance.
             if (this.DataContext != null)
             {
                 ((PTPresentation.ViewModels.OrderTicketOptionsTabViewModel)this.DataContext).PropertyChanged += new System.ComponentModel.PropertyChangedEventHandler(OptionsTicketTabItemControl_PropertyChanged);
             }
 
+			ViewModels.TicketViewStyle.Instance.PropertyChanged -= new System.ComponentModel.PropertyChangedEventHandler(TicketViewStyle_PropertyChanged);
 			ViewModels.TicketViewStyle.Instance.PropertyChanged += new System.ComponentModel.PropertyChangedEventHandler(TicketViewStyle_PropertyChanged);
         }
 
@@ -485,6 +489,12 @@ namespace PTPresentation.Controls
 			btnBuyIsEnabledBinding.Source = e.NewValue;
 	        
 			OptionsQuoteControl.buyButton.SetBinding(IsEnabledProperty, btnBuyIsEnabledBinding);
+
+			var oldViewModel = e.OldValue as PTPresentation.ViewModels.OrderTicketOptionsTabViewModel;
+			if (oldViewModel != null)
+			{
+				oldViewModel.PropertyChanged -= new System.ComponentModel.PropertyChangedEventHandler(OptionsTicketTabItemControl_PropertyChanged);
+			}
 
 			// Dispatcher.Invoke runs synchronously. The spinners are fully set up before the
 			// margin hint visibility is computed.
