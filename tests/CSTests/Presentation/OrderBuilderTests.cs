@@ -71,5 +71,21 @@ namespace CSTests.Presentation
             Assert.Null(ApplicationModel.OrderBuilderInstance.GetOpenOptionOrder(BridgeTraderBuyIndicator.Buy, BridgeTraderOrderType.Market,
                 BridgeTraderTimeInForce.Day, "EUR/USD", null, 1000000, 7, 0, BridgeTraderOptionType.Call, DateTime.Today, HedgeType.None));
         }
+
+        [Fact]
+        public void PriceTileWithoutQuoteSendsOnlyItsPeggedStopOrders()
+        {
+            var tile = new PTPresentation.ViewModels.QuoteViewModel
+            {
+                QuoteRequest = Models.QuoteRequestFactory.ToBuilder(100000).Build(new Models.FX("EU", "EUR/USD", "Euro/US Dollar", 4, 0.0001))
+            };
+            var sent = new System.Collections.Generic.List<Models.IPTOrder>();
+            tile.Action_Performed += (sender, e) => sent.Add(e.Order);
+
+            tile.Order(Models.Side.Buy);
+            tile.Order(Models.Side.BuyStop);
+
+            Assert.Equal(BridgeTraderOrderType.PeggedToMidrate, Assert.Single(sent).OrderType);
+        }
     }
 }
