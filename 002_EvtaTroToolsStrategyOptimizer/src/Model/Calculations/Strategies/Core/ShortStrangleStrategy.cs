@@ -59,9 +59,9 @@ namespace EvtaTro.Tools.StrategyOptimizer.Model.Calculations.Strategies.Core
 				}
 				var index1 = optionQuoteCollection.CallsAtTheMoneyIndexList[ptd.Tenor];
 				var index2 = optionQuoteCollection.PutsAtTheMoneyIndexList[ptd.Tenor];
-				// Starts one strike past the call at-the-money index, and the upper bound is the
-				// fixed 60, not the list length.
-				for (var i = index1 + 1; i < 60; i++)
+				// Starts one strike past the call at-the-money index and runs to the end of the
+				// call list.
+				for (var i = index1 + 1; i < calls.Count; i++)
 				{
 					if (i < 0 || i >= calls.Count)
 					{
