@@ -30,9 +30,10 @@ namespace EvtaTro.Tools.Common.Services.EvtaTroTrader
 
         public void ExecuteOrders(Order[] orders)
         {
-            // As in the decorator, the orders go as sender with null arguments, and a missing
-            // handler causes NullReferenceException.
-            Execute(orders, null);
+            // As in the decorator, the orders go as sender with null arguments when a handler
+            // is attached.
+            if (Execute != null)
+                Execute(orders, null);
         }
 
         public Symbol[] GetCompanySymbols()
