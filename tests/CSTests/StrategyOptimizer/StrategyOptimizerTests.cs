@@ -9,6 +9,7 @@ using EvtaTro.Tools.Common.Services.Language;
 using EvtaTro.Tools.Common.Services.Style;
 using EvtaTro.Tools.Common.UI.Data;
 using EvtaTro.Tools.StrategyOptimizer.Model.Calculations.Strategies;
+using EvtaTro.Tools.StrategyOptimizer.Model.Data;
 using EvtaTro.Tools.StrategyOptimizer.View.ViewModel;
 using EvtaTro.Tools.StrategyOptimizer.View.ViewModel.Helpers;
 using FxBPrices;
@@ -110,6 +111,48 @@ namespace CSTests.StrategyOptimizer
                 var orders = new OrderFactory(rows[0], Symbol, model.DoubleFormat).CreateFor(rows[0].Strategy);
                 Assert.All(orders, o => Assert.Contains(o.Tenor, new[] { "1MF", "3M" }));
                 Assert.All(orders, o => Assert.Equal(rows[0].Quantity, o.Quantity));
+            }
+            finally
+            {
+                File.Delete(config);
+                File.Delete(styles);
+            }
+        }
+
+        [Fact]
+        public void TheAnalysisGridsOfASizedRowAreForOneUnit()
+        {
+            var config = Path.GetTempFileName();
+            var styles = Path.GetTempFileName();
+            File.WriteAllText(config, "<PTConfiguration><language>en-US</language></PTConfiguration>");
+            File.WriteAllText(styles, "<PTWorkspace><styles/></PTWorkspace>");
+            try
+            {
+                var model = new StrategyOptimizerViewModel(CreateService(), new LanguageService(new DirectFilePathProvider(config)), new StyleService(styles));
+                model.Setup();
+                model.SelectedAvailableStrategy = model.AvailableStrategies.Where(s => s.StrategyType == StrategyType.LongCall).ToArray();
+                model.AddSelectedStrategy();
+                model.OnPriceSelected(model.Prices[40]);
+                model.OnDateSelected(Now.AddDays(20));
+                model.OnRiskSelected(new RiskData(-1, 10000, DoubleFormat.Currency, true));
+
+                model.OnOkayClick();
+
+                var row = model.TableOptimize.Rows[0];
+                Assert.True(row.Quantity > 1);
+                var ror = model.TableAnalysis.Rows;
+                model.OnAnalysisTypeChanged(AnalysisType.Premium);
+                var value = model.TableAnalysis.Rows;
+                model.OnAnalysisTypeChanged(AnalysisType.PL);
+                var pl = model.TableAnalysis.Rows;
+                double[] Values(AnalysisTableRow r) => new[] { r.Value1, r.Value2, r.Value3, r.Value4, r.Value5, r.Value6, r.Value7, r.Value8, r.Value9 };
+                // One unit's value less one unit's entry, over one unit's risk.
+                for (var i = 0; i < pl.Length; i++)
+                    for (var j = 0; j < AnalysisTable.NUM_VALUE_COLUMNS; j++)
+                    {
+                        Assert.Equal(Values(value[i])[j] - row.EntryCurrency / row.Quantity, Values(pl[i])[j], 6);
+                        Assert.Equal(Values(pl[i])[j] / (row.RiskCurrency / row.Quantity), Values(ror[i])[j], 9);
+                    }
             }
             finally
             {
