@@ -72,6 +72,19 @@ namespace CSTests.ToolsCommon
         }
 
         [Fact]
+        public void ADecoratorPassesTheOrdersOnToTheServiceItWraps()
+        {
+            var service = new OfflineService();
+            object sent = null;
+            service.Execute += (sender, e) => sent = sender;
+            var orders = new[] { new Order { Symbol = "EC", BuySell = BuySell.Buy, Type = Types.CALL, Quantity = 1, Strike = 1.5 } };
+
+            new EvtaTroTraderCachedService(service).ExecuteOrders(orders);
+
+            Assert.Same(orders, sent);
+        }
+
+        [Fact]
         public void StyleServiceReadsAndWritesBackASection()
         {
             var path = Path.GetTempFileName();
