@@ -1,0 +1,37 @@
+using System.Linq;
+using System.Windows.Forms;
+using DevExpress.XtraEditors;
+using EvtaTro.Tools.Common.UI.Data;
+using EvtaTro.Tools.Common.UI.DevEx.BindingHelpers;
+using EvtaTro.Tools.Common.UI.DevEx.Controls;
+using Xunit;
+
+namespace CSTests.ToolsCommon
+{
+    /// <summary>011's controls on a shown form (needs an X display).</summary>
+    public class ToolsCommonControlsTests
+    {
+        [Fact]
+        public void SpinningUpOnTheLastPriceKeepsItSelected()
+        {
+            // The strategy optimizer's target price editor, set up as it sets it up, on its last price.
+            var prices = new[] { new PriceData(0, 1.08), new PriceData(1, 1.085), new PriceData(2, 1.09) };
+            using (var form = new Form())
+            {
+                var control = new SpinLookUpEditControl();
+                form.Controls.Add(control);
+                form.Show();
+                control.SetupSpinLookUpEditPrice(prices, prices[2], null, DoubleFormat.FourDecimalDigits);
+
+                // The spin editor's first button steps up.
+                var spinUp = control.Controls.OfType<SpinEdit>().Single().Controls.OfType<Control>()
+                    .SelectMany(panel => panel.Controls.OfType<Button>()).First();
+                spinUp.PerformClick();
+
+                Assert.Equal(2, control.LookUpEdit.ItemIndex);
+                Assert.Same(prices[2], control.GetEditValue<PriceData>());
+            }
+        }
+
+    }
+}
