@@ -1,4 +1,7 @@
+using System;
+using System.Drawing;
 using System.Linq;
+using System.Threading;
 using System.Windows.Forms;
 using DevExpress.XtraEditors;
 using EvtaTro.Tools.Common.UI.Data;
@@ -33,5 +36,43 @@ namespace CSTests.ToolsCommon
             }
         }
 
+        [Fact]
+        public void DisposingARunningWaitingControlStopsItsAnimation()
+        {
+            // A tool closing while it works disposes its running indicator (ForceHideWorking).
+            using (var images = new ImageList())
+            using (var form = new Form())
+            {
+                images.Images.Add(new Bitmap(16, 16));
+                images.Images.Add(new Bitmap(16, 16));
+                var control = new WaitingControl { imgList = images, refreshRate = 10 };
+                form.Controls.Add(control);
+                form.Show();
+                try
+                {
+                    control.StartAnimation();
+                    var until = DateTime.Now.AddSeconds(10);
+                    while (control.BackgroundImage == null && DateTime.Now < until)
+                    {
+                        Application.DoEvents();
+                        Thread.Sleep(10);
+                    }
+                    Assert.NotNull(control.BackgroundImage);
+
+                    control.Dispose();
+                    control.BackgroundImage = null;
+                    for (var i = 0; i < 30; i++)
+                    {
+                        Application.DoEvents();
+                        Thread.Sleep(10);
+                    }
+                    Assert.Null(control.BackgroundImage);
+                }
+                finally
+                {
+                    control.StopAnimation();
+                }
+            }
+        }
     }
 }
