@@ -134,6 +134,7 @@ namespace EvtaTro.Tools.VolatilityPricingModel.UI.DevEx
             catch (Exception ex)
             {
                 LoggingService.Instance.Log(ex);
+                OnUnhandledException(ex);
             }
             finally
             {
