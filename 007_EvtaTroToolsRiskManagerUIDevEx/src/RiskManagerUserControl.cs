@@ -736,6 +736,7 @@ namespace EvtaTro.Tools.RiskManager.UI.DevEx
             catch (Exception ex)
             {
                 LoggingService.Instance.Log(ex);
+                OnUnhandledException(ex);
             }
         }
 
