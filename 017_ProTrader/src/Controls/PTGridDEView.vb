@@ -1408,8 +1408,8 @@ Public Class PTGridDEView
 #End Region
 
     Private Sub PTGridDEView_InvalidValueException(sender As Object, e As DevExpress.XtraEditors.Controls.InvalidValueExceptionEventArgs) Handles Me.InvalidValueException
-        ' Invalid editor input throws instead of being handled by the view.
-        e.ExceptionMode = DevExpress.XtraEditors.Controls.ExceptionMode.ThrowException
+        ' Invalid editor input shows the view's error prompt.
+        e.ExceptionMode = DevExpress.XtraEditors.Controls.ExceptionMode.DisplayError
     End Sub
 
     Private Sub ptGridNumericUpDown_Leave(ByVal sender As Object, ByVal e As System.EventArgs) Handles ptGridNumericUpDown.Leave
