@@ -499,9 +499,11 @@ namespace EvtaTro.Tools.StrategyOptimizer.View.ViewModel
                 this.OnPropertyChanged(CurrentTabProperty);
 
                 // The order placer is told whether the Analysis tab is now showing. This runs on
-                // every assignment, so m_OrderPlacer must already exist, which means Setup must
-                // have run first.
-                this.m_OrderPlacer.OnSelectedTabChanged(this.m_CurrentTab == StrategyOptimizerTab.Analysis);
+                // every assignment; before Setup has created m_OrderPlacer there is none to tell.
+                if (this.m_OrderPlacer != null)
+                {
+                    this.m_OrderPlacer.OnSelectedTabChanged(this.m_CurrentTab == StrategyOptimizerTab.Analysis);
+                }
             }
         }
 
