@@ -4,12 +4,15 @@ using BridgeTraderInterfaces;
 using EvtaTro.ProTrader.Model.Interfaces;
 using EvtaTro.Tools.Common.Calculations;
 using EvtaTro.Tools.Common.Data;
+using EvtaTro.Tools.Common.Interfaces;
 using EvtaTro.Tools.Common.Services.Common;
 using EvtaTro.Tools.Common.Services.EvtaTroTrader;
 using EvtaTro.Tools.Common.Services.Language;
 using EvtaTro.Tools.Common.Services.Style;
 using EvtaTro.Tools.Common.Services.Style.Data;
+using EvtaTro.Tools.Common.ViewModel;
 using FxBPricesInterfaces;
+using Models.Application;
 using Xunit;
 
 namespace CSTests.ToolsCommon
@@ -124,6 +127,44 @@ namespace CSTests.ToolsCommon
             {
                 File.Delete(path);
             }
+        }
+
+        /// <summary>A screen whose order placer gives the orders the test hands it.</summary>
+        class OrderingViewModel : ViewModelBase
+        {
+            readonly Order[] m_Orders;
+            public OrderingViewModel(IEvtaTroTraderService service, Order[] orders) : base(service, RiskManager.Answering.With<ILanguageService>((name, a) => null)) { m_Orders = orders; }
+            protected override IOrderPlacer GetOrderPlacer() => RiskManager.Answering.With<IOrderPlacer>((name, a) => name == "CreateOrders" ? m_Orders : null);
+        }
+
+        [Fact]
+        public void OrdersAreNotSentWhenAPriceCannotBeRead()
+        {
+            // A spot buy whose ask cannot be read from the company prices.
+            var sent = false;
+            var service = RiskManager.Answering.With<IEvtaTroTraderService>((name, a) =>
+            {
+                if (name == "get_PriceData") throw new InvalidOperationException("No quote");
+                if (name == "ExecuteOrders") sent = true;
+                return null;
+            });
+            var model = new OrderingViewModel(service, new[] { new Order { BuySell = BuySell.Buy, Symbol = "EURUSD", Quantity = 1, IsSpotOrder = true } });
+            string shown = null;
+            model.ShowMessage += (s, e) => shown = e.Message;
+            // The failed read is logged through the application's message box, which only the program creates.
+            var msgBox = typeof(ApplicationModel).GetField("msgBox", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static);
+            ApplicationModel.CreateMsgBox(false);
+            try
+            {
+                model.ExecuteOrders();
+            }
+            finally
+            {
+                msgBox.SetValue(null, null);
+            }
+
+            Assert.False(sent);
+            Assert.Equal("No quote", shown);
         }
     }
 }
