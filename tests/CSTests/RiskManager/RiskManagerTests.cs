@@ -13,6 +13,7 @@ using EvtaTro.Tools.Common.UI.Data;
 using EvtaTro.Tools.Common.ViewModel;
 using EvtaTro.Tools.RiskManager.Model.Calculations;
 using EvtaTro.Tools.RiskManager.Model.Calculations.Data;
+using EvtaTro.Tools.RiskManager.Model.Calculations.Utils.Simulated;
 using EvtaTro.Tools.RiskManager.Model.Data;
 using EvtaTro.Tools.RiskManager.Model.Data.Scenario;
 using EvtaTro.Tools.RiskManager.View.Utils;
@@ -168,6 +169,26 @@ namespace CSTests.RiskManager
             Assert.Equal(new[] { BuySell.Buy, BuySell.Buy, BuySell.Sell }, orders.Select(o => o.BuySell).ToArray());
             Assert.Equal(new[] { Types.CALL, Types.PUT, Types.CASH }, orders.Select(o => o.Type).ToArray());
             Assert.True(orders[2].IsSpotOrder);
+        }
+
+        [Fact]
+        public void SavingDoesNotWipeASimulatedFileThatCouldNotBeRead()
+        {
+            // Two stored positions, the second with a quantity that does not parse.
+            var path = System.IO.Path.GetTempFileName();
+            var stored = "\"0001\",\"EUR/USD\",\"1M\",\"BUY\",\"CALL\",\"1.0850\",\"0010\",\"0.0100\"\n" +
+                         "\"0002\",\"EUR/USD\",\"1M\",\"SELL\",\"PUT\",\"1.0800\",\"10.5\",\"0.0100\"\n";
+            System.IO.File.WriteAllText(path, stored);
+            try
+            {
+                var manager = new SimulatedFileManager(path, new[] { new SymbolData("EUR/USD", 1, "EURUSD") });
+                manager.WritePositions(manager.ReadPositions());
+                Assert.Equal(stored, System.IO.File.ReadAllText(path));
+            }
+            finally
+            {
+                System.IO.File.Delete(path);
+            }
         }
     }
 }
