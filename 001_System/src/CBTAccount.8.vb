@@ -14,47 +14,47 @@ Partial Public Class CBTAccount
     Partial Private Class COpenPositionsContainer
         Private m_bridgeTrader As IBridgeTrader      'parent BridgeTrader object. It holds a reference to 
         ' master positions and instruments
-        Private aXKCyMZyapOrUnONKErCyfilRWQe As Dictionary(Of Long, IBTPosition)       ' Keyed on IBTPosition.ID
+        Private m_positionsByOrderNumber As Dictionary(Of Long, IBTPosition)       ' Keyed on IBTPosition.ID
         'for accounts
         'note: the spot positions (IBTPosition where isSpot) hold the real time to maturity of these trades. This enables using the same datastructures when storing spot
         ' trades, particularly in VBNetDB where maturity is an acceptable key. When referencing IBTOpenPosition it is important to convert spots to the related IBTOpenPosion. 
         ' This is currently done in GetOpenPositions
-        Private uFWhDwzOHEgaaIbuvQJXpVNOlHdFb As List(Of IBTPosition)
-        Private SlucFRgbGPACBytQvhqnXyNsEzVl As List(Of IBTPosition)                         ' IBTPosition contains IBTOpenPosition plus IBTSpotPosition
-        Private sRdDjWkWfTBWNWBonjhDylINDERaA As Dictionary(Of Long, IBTOpenPosition)        ' contains only IBTOpenPosition and keyed on IBTPosition.ID
-        Private DGHmbTHbKEIAeBWDrPoxFGNLvNXsA As List(Of IBTOpenPosition)                       'contains only IBTOpenPosition
-        Private kfORVIotHZbgTEdIkAoSKIRnceUQ As Dictionary(Of String, List(Of IBTPosition))   ' Dictionary of position collections keyed on ISOCode and Maturity string (maturity "~~"
-        Private laNfFkMifGezvCSzVKLtAzCVgdjD As Dictionary(Of String, List(Of IBTPosition))   ' Dictionary of position collections keyed on ISOCode and ID string
-        Private palKYUhTxvSUVPIjDgLqaxPiCJLX As Dictionary(Of String, Integer)
-        Private SUFSdKkkEaEtUbStQNJLRimEHDRX As Dictionary(Of String, Integer)
-        Private XkDZmzIaPgBtTkkaLsRzBByjCAaQc As Dictionary(Of String, Integer)
-        Private oFQQRFClPxbJZKKBWfMfLibATMOV As Dictionary(Of String, BalanceTotals)
-        Private OavruEeNaNcjQFvFztTMHhOjToce As HashSet(Of String)
-        Private dHWFmzPlbMWysvjfZHNtjkwTqlzJ As HashSet(Of String)
-        Private jeIrkyQDsSKfhHtpTLPMOnjUDnjfA As Dictionary(Of CAccountProductKey, Double)
-        Private yuYdlwhHvGFhquiWciltpSXNEOfs As Dictionary(Of String, IBTAccountBalanceInfo)      'dictionary of balance info keyed on ID (ISOCode)
-        Private eMGEPNwslCOAuzxyiifwxEQFMFqQ As String 'id of the account a pertains to, used for debugging purposes
+        Private m_importedPositions As List(Of IBTPosition)
+        Private m_allPositions As List(Of IBTPosition)                         ' IBTPosition contains IBTOpenPosition plus IBTSpotPosition
+        Private m_groupPositionsByGroupOrderNumber As Dictionary(Of Long, IBTOpenPosition)        ' contains only IBTOpenPosition and keyed on IBTPosition.ID
+        Private m_groupPositions As List(Of IBTOpenPosition)                       'contains only IBTOpenPosition
+        Private m_positionsByAccount As Dictionary(Of String, List(Of IBTPosition))   ' Dictionary of position collections keyed on ISOCode and Maturity string (maturity "~~"
+        Private m_positionsByProduct As Dictionary(Of String, List(Of IBTPosition))   ' Dictionary of position collections keyed on ISOCode and ID string
+        Private m_instrumentCounts As Dictionary(Of String, Integer)
+        Private m_spotInstrumentCounts As Dictionary(Of String, Integer)
+        Private m_optionInstrumentCounts As Dictionary(Of String, Integer)
+        Private m_balanceTotalsByAccount As Dictionary(Of String, BalanceTotals)
+        Private m_demoAccountNumbers As HashSet(Of String)
+        Private m_accountNumbers As HashSet(Of String)
+        Private m_productMargins As Dictionary(Of CAccountProductKey, Double)
+        Private m_balanceInfoByAccount As Dictionary(Of String, IBTAccountBalanceInfo)      'dictionary of balance info keyed on ID (ISOCode)
+        Private m_currency As String 'id of the account a pertains to, used for debugging purposes
         Public ReadOnly LockObject As New Object
         Public Sub New(ByRef objBridgeTrader As IBridgeTrader)
             m_bridgeTrader = objBridgeTrader
-            aXKCyMZyapOrUnONKErCyfilRWQe = New Dictionary(Of Long, IBTPosition)
-            uFWhDwzOHEgaaIbuvQJXpVNOlHdFb = New List(Of IBTPosition)
-            SlucFRgbGPACBytQvhqnXyNsEzVl = New List(Of IBTPosition)
-            sRdDjWkWfTBWNWBonjhDylINDERaA = New Dictionary(Of Long, IBTOpenPosition)
-            DGHmbTHbKEIAeBWDrPoxFGNLvNXsA = New List(Of IBTOpenPosition)
-            kfORVIotHZbgTEdIkAoSKIRnceUQ = New Dictionary(Of String, List(Of IBTPosition))
-            laNfFkMifGezvCSzVKLtAzCVgdjD = New Dictionary(Of String, List(Of IBTPosition))
-            palKYUhTxvSUVPIjDgLqaxPiCJLX = New Dictionary(Of String, Integer)
-            SUFSdKkkEaEtUbStQNJLRimEHDRX = New Dictionary(Of String, Integer)
-            XkDZmzIaPgBtTkkaLsRzBByjCAaQc = New Dictionary(Of String, Integer)
-            oFQQRFClPxbJZKKBWfMfLibATMOV = New Dictionary(Of String, BalanceTotals)
-            OavruEeNaNcjQFvFztTMHhOjToce = New HashSet(Of String)
-            dHWFmzPlbMWysvjfZHNtjkwTqlzJ = New HashSet(Of String)
+            m_positionsByOrderNumber = New Dictionary(Of Long, IBTPosition)
+            m_importedPositions = New List(Of IBTPosition)
+            m_allPositions = New List(Of IBTPosition)
+            m_groupPositionsByGroupOrderNumber = New Dictionary(Of Long, IBTOpenPosition)
+            m_groupPositions = New List(Of IBTOpenPosition)
+            m_positionsByAccount = New Dictionary(Of String, List(Of IBTPosition))
+            m_positionsByProduct = New Dictionary(Of String, List(Of IBTPosition))
+            m_instrumentCounts = New Dictionary(Of String, Integer)
+            m_spotInstrumentCounts = New Dictionary(Of String, Integer)
+            m_optionInstrumentCounts = New Dictionary(Of String, Integer)
+            m_balanceTotalsByAccount = New Dictionary(Of String, BalanceTotals)
+            m_demoAccountNumbers = New HashSet(Of String)
+            m_accountNumbers = New HashSet(Of String)
             'dictionary holding required margin percentages by position side. This value is calculated when accounts are marked and required margin percentages are received from the counterparty
             ' The combination of ISOCode and Position Side are used for the keys of the dictionary
-            jeIrkyQDsSKfhHtpTLPMOnjUDnjfA = New Dictionary(Of CAccountProductKey, Double)
+            m_productMargins = New Dictionary(Of CAccountProductKey, Double)
 
-            yuYdlwhHvGFhquiWciltpSXNEOfs = New Dictionary(Of String, IBTAccountBalanceInfo)
+            m_balanceInfoByAccount = New Dictionary(Of String, IBTAccountBalanceInfo)
         End Sub
 
     End Class

@@ -11,22 +11,22 @@ Partial Public Class CBTAccount
     Partial Private Class COpenPositionsContainer
 #Region "Reset"
         Public Sub Clear()
-            aXKCyMZyapOrUnONKErCyfilRWQe.Clear()
-            uFWhDwzOHEgaaIbuvQJXpVNOlHdFb.Clear()
-            kfORVIotHZbgTEdIkAoSKIRnceUQ.Clear()
-            laNfFkMifGezvCSzVKLtAzCVgdjD.Clear()
-            SUFSdKkkEaEtUbStQNJLRimEHDRX.Clear()
-            sRdDjWkWfTBWNWBonjhDylINDERaA.Clear()
-            palKYUhTxvSUVPIjDgLqaxPiCJLX.Clear()
-            jeIrkyQDsSKfhHtpTLPMOnjUDnjfA.Clear()
-            SlucFRgbGPACBytQvhqnXyNsEzVl.Clear()
+            m_positionsByOrderNumber.Clear()
+            m_importedPositions.Clear()
+            m_positionsByAccount.Clear()
+            m_positionsByProduct.Clear()
+            m_spotInstrumentCounts.Clear()
+            m_groupPositionsByGroupOrderNumber.Clear()
+            m_instrumentCounts.Clear()
+            m_productMargins.Clear()
+            m_allPositions.Clear()
 
-            XkDZmzIaPgBtTkkaLsRzBByjCAaQc.Clear()
-            oFQQRFClPxbJZKKBWfMfLibATMOV.Clear()
-            yuYdlwhHvGFhquiWciltpSXNEOfs.Clear()
-            OavruEeNaNcjQFvFztTMHhOjToce.Clear()
-            dHWFmzPlbMWysvjfZHNtjkwTqlzJ.Clear()
-            DGHmbTHbKEIAeBWDrPoxFGNLvNXsA.Clear()
+            m_optionInstrumentCounts.Clear()
+            m_balanceTotalsByAccount.Clear()
+            m_balanceInfoByAccount.Clear()
+            m_demoAccountNumbers.Clear()
+            m_accountNumbers.Clear()
+            m_groupPositions.Clear()
         End Sub
 #End Region
 
@@ -42,19 +42,19 @@ Partial Public Class CBTAccount
             ' Per-account entries go first, including the cached balance summary, so the next
             ' summary request for these accounts rebuilds it.
             For Each accountNumber In accountNumbers
-                dHWFmzPlbMWysvjfZHNtjkwTqlzJ.Remove(accountNumber)
-                yuYdlwhHvGFhquiWciltpSXNEOfs.Remove(accountNumber)
-                oFQQRFClPxbJZKKBWfMfLibATMOV.Remove(accountNumber)
-                OavruEeNaNcjQFvFztTMHhOjToce.Remove(accountNumber)
+                m_accountNumbers.Remove(accountNumber)
+                m_balanceInfoByAccount.Remove(accountNumber)
+                m_balanceTotalsByAccount.Remove(accountNumber)
+                m_demoAccountNumbers.Remove(accountNumber)
 
-                kfORVIotHZbgTEdIkAoSKIRnceUQ.Remove(accountNumber)
+                m_positionsByAccount.Remove(accountNumber)
             Next
 
             ' Matching positions are only collected here and removed after the loop, so the
             ' collection is not modified while it is being enumerated.
             Dim OandPOpen As New List(Of IBTPosition)
             Dim newGroupPosition As New HashSet(Of CBTAccount.CAccountProductKey)
-            For Each opos In SlucFRgbGPACBytQvhqnXyNsEzVl
+            For Each opos In m_allPositions
                 If benchmark IsNot Nothing Then benchmark.Mark("decrement getposition")
                 Dim accnum As String = opos.AccountNumber
                 ' Contains is a linear scan of accountNumbers for every open position, and the
@@ -70,29 +70,29 @@ Partial Public Class CBTAccount
                         ' Only positions with a non-zero order number are taken out of the order
                         ' index, the option lists and the counters; the others leave only the main
                         ' list below.
-                        aXKCyMZyapOrUnONKErCyfilRWQe.Remove(opos.OrderNumber)
-                        uFWhDwzOHEgaaIbuvQJXpVNOlHdFb.Remove(opos)
+                        m_positionsByOrderNumber.Remove(opos.OrderNumber)
+                        m_importedPositions.Remove(opos)
 
                         Dim productname As String = opos.Product.Trim
                         ' A set, so an account and product pair shared by several positions is
                         ' removed once from the per-product margin entries.
                         newGroupPosition.Add(New CBTAccount.CAccountProductKey(accnum, productname))
                         Dim listGroupPositionOPT As List(Of IBTPosition) = Nothing
-                        If laNfFkMifGezvCSzVKLtAzCVgdjD.TryGetValue(productname, listGroupPositionOPT) Then
+                        If m_positionsByProduct.TryGetValue(productname, listGroupPositionOPT) Then
                             listGroupPositionOPT.Remove(opos)
                             ' An emptied list is dropped, so a product with no open options no
                             ' longer appears as a key.
                             If listGroupPositionOPT.Count = 0 Then
                                 'rimozione anche dell'elemento
-                                laNfFkMifGezvCSzVKLtAzCVgdjD.Remove(productname)
+                                m_positionsByProduct.Remove(productname)
                             End If
                         End If
 
-                        modBridgeTraderHelper.Decrement(palKYUhTxvSUVPIjDgLqaxPiCJLX, productname)
+                        modBridgeTraderHelper.Decrement(m_instrumentCounts, productname)
                         If opos.isSpot Then
-                            modBridgeTraderHelper.Decrement(SUFSdKkkEaEtUbStQNJLRimEHDRX, productname)
+                            modBridgeTraderHelper.Decrement(m_spotInstrumentCounts, productname)
                         ElseIf opos.isOption Then
-                            modBridgeTraderHelper.Decrement(XkDZmzIaPgBtTkkaLsRzBByjCAaQc, productname)
+                            modBridgeTraderHelper.Decrement(m_optionInstrumentCounts, productname)
                         End If
                     End If
 
@@ -104,29 +104,29 @@ Partial Public Class CBTAccount
             For Each opos In OandPOpen
                 If benchmark IsNot Nothing Then benchmark.Mark("decrement remove getposition")
                 Try
-                    SlucFRgbGPACBytQvhqnXyNsEzVl.Remove(opos)
+                    m_allPositions.Remove(opos)
                 Finally
                     If benchmark IsNot Nothing Then benchmark.Mark("decrement remove position")
                 End Try
             Next
 
             For Each key In newGroupPosition
-                jeIrkyQDsSKfhHtpTLPMOnjUDnjfA.Remove(key)
+                m_productMargins.Remove(key)
             Next
 
             'creazione variazione posizioni
             Dim newGPList As New List(Of IBTOpenPosition)
             ' Group positions are collected and removed after this loop, so the list is not
             ' changed while being enumerated.
-            For Each groupPos In DGHmbTHbKEIAeBWDrPoxFGNLvNXsA
+            For Each groupPos In m_groupPositions
                 If accountNumbers.Contains(groupPos.AccountNumber) Then
                     newGPList.Add(groupPos)
-                    sRdDjWkWfTBWNWBonjhDylINDERaA.Remove(groupPos.GroupOrderNumber)
+                    m_groupPositionsByGroupOrderNumber.Remove(groupPos.GroupOrderNumber)
                 End If
             Next
 
             For Each groupPos In newGPList
-                DGHmbTHbKEIAeBWDrPoxFGNLvNXsA.Remove(groupPos)
+                m_groupPositions.Remove(groupPos)
             Next
         End Sub
 
@@ -150,23 +150,23 @@ Partial Public Class CBTAccount
 
             ' The first position sets the base currency; any later position with a different one
             ' leaves it empty. Example: EUR, EUR gives EUR; EUR, USD gives "".
-            If Me.eMGEPNwslCOAuzxyiifwxEQFMFqQ Is Nothing Then
-                Me.eMGEPNwslCOAuzxyiifwxEQFMFqQ = position.BaseCurrency
-            ElseIf Me.eMGEPNwslCOAuzxyiifwxEQFMFqQ <> position.BaseCurrency Then
-                Me.eMGEPNwslCOAuzxyiifwxEQFMFqQ = ""
+            If Me.m_currency Is Nothing Then
+                Me.m_currency = position.BaseCurrency
+            ElseIf Me.m_currency <> position.BaseCurrency Then
+                Me.m_currency = ""
             End If
 
             Dim productname As String = position.Product.Trim
 
-            uFWhDwzOHEgaaIbuvQJXpVNOlHdFb.Add(position)
+            m_importedPositions.Add(position)
             ' Keyed by order number, so a second position with the same order number replaces the
             ' first in this index.
-            aXKCyMZyapOrUnONKErCyfilRWQe(position.OrderNumber) = position
+            m_positionsByOrderNumber(position.OrderNumber) = position
 
             ' A group order number of 0 or less gives no group position.
             If position.GroupOrderNumber > 0 Then
                 Dim GroupPosition As IBTOpenPosition = Nothing
-                If Me.sRdDjWkWfTBWNWBonjhDylINDERaA.TryGetValue(position.GroupOrderNumber, GroupPosition) Then
+                If Me.m_groupPositionsByGroupOrderNumber.TryGetValue(position.GroupOrderNumber, GroupPosition) Then
                     '19/11/2011 - upgrade Cumulo GPT
                     GroupPosition.Quantity += position.Quantity
                     GroupPosition.StopQuantityAvailable += position.StopQuantityAvailable
@@ -179,20 +179,20 @@ Partial Public Class CBTAccount
                     DirectCast(GroupPosition, CBTOpenPosition).BTL = m_bridgeTrader
                     GroupPosition.OrderNumber = position.GroupOrderNumber
 
-                    sRdDjWkWfTBWNWBonjhDylINDERaA(position.GroupOrderNumber) = GroupPosition
-                    DGHmbTHbKEIAeBWDrPoxFGNLvNXsA.Add(GroupPosition)
+                    m_groupPositionsByGroupOrderNumber(position.GroupOrderNumber) = GroupPosition
+                    m_groupPositions.Add(GroupPosition)
                 End If
             End If
 
             'Strutture sottostanti per alimentare il calcolo delle posizioni contabili
 
             'GPT - Default
-            modBridgeTraderHelper.Increment(palKYUhTxvSUVPIjDgLqaxPiCJLX, productname)
+            modBridgeTraderHelper.Increment(m_instrumentCounts, productname)
             If position.isSpot Then
-                modBridgeTraderHelper.Increment(SUFSdKkkEaEtUbStQNJLRimEHDRX, productname)
+                modBridgeTraderHelper.Increment(m_spotInstrumentCounts, productname)
                 p.expireDateStr = String.Empty
             ElseIf position.isOption Then
-                modBridgeTraderHelper.Increment(XkDZmzIaPgBtTkkaLsRzBByjCAaQc, productname)
+                modBridgeTraderHelper.Increment(m_optionInstrumentCounts, productname)
             End If
 
             ' Runs after the spot branch, so a spot position's expiry ends up as
@@ -209,16 +209,16 @@ Partial Public Class CBTAccount
 
             'GPT - Optiopns
             'Ma l'opzione può avere più posizioni aperte su uno stesso account, quindi non concatenate.
-            modBridgeTraderHelper.AddToCollection(laNfFkMifGezvCSzVKLtAzCVgdjD, productname, position)
+            modBridgeTraderHelper.AddToCollection(m_positionsByProduct, productname, position)
 
             Dim alk As New CBTAccount.CAccountProductKey(position.AccountNumber, productname)
 
             ' The account summary and the demo flag come only from the first position seen for the
             ' account.
-            If Not Me.oFQQRFClPxbJZKKBWfMfLibATMOV.ContainsKey(position.AccountNumber) Then
-                Me.oFQQRFClPxbJZKKBWfMfLibATMOV.Add(position.AccountNumber, New CBTAccount.BalanceTotals(p))
+            If Not Me.m_balanceTotalsByAccount.ContainsKey(position.AccountNumber) Then
+                Me.m_balanceTotalsByAccount.Add(position.AccountNumber, New CBTAccount.BalanceTotals(p))
                 If p.isDemo Then
-                    OavruEeNaNcjQFvFztTMHhOjToce.Add(position.AccountNumber)
+                    m_demoAccountNumbers.Add(position.AccountNumber)
                 End If
             End If
             p.multiplierStr = String.Empty
@@ -227,15 +227,15 @@ Partial Public Class CBTAccount
             p.CreditLine = Nothing
             p.EndBalance = Nothing
 
-            dHWFmzPlbMWysvjfZHNtjkwTqlzJ.Add(position.AccountNumber)
+            m_accountNumbers.Add(position.AccountNumber)
 
             'Strutture di comodo per notifiche cumulo specifico per prodotto
-            If Not Me.jeIrkyQDsSKfhHtpTLPMOnjUDnjfA.ContainsKey(alk) Then Me.jeIrkyQDsSKfhHtpTLPMOnjUDnjfA.Add(alk, modBridgeTraderHelper.ParseDouble(p.product_margin, 0))
+            If Not Me.m_productMargins.ContainsKey(alk) Then Me.m_productMargins.Add(alk, modBridgeTraderHelper.ParseDouble(p.product_margin, 0))
 
-            modBridgeTraderHelper.AddByAccount(kfORVIotHZbgTEdIkAoSKIRnceUQ, position)
+            modBridgeTraderHelper.AddByAccount(m_positionsByAccount, position)
 
             ' The position joins the main list last, after all indexes are updated.
-            SlucFRgbGPACBytQvhqnXyNsEzVl.Add(position)
+            m_allPositions.Add(position)
 
         End Sub
 #End Region
@@ -248,7 +248,7 @@ Partial Public Class CBTAccount
             Dim r As IEnumerable(Of IBTPosition) = Nothing
             ' A cached summary is returned as is; adding positions does not refresh it, only
             ' removing the account does.
-            If yuYdlwhHvGFhquiWciltpSXNEOfs.TryGetValue(accountNumber, balanceInfo) Then
+            If m_balanceInfoByAccount.TryGetValue(accountNumber, balanceInfo) Then
                 Return balanceInfo
             End If
             r = Me.GetPositions(accountNumber)
@@ -263,7 +263,7 @@ Partial Public Class CBTAccount
 
             balanceInfo = New CBTAccount.AccountBalanceInfo(Me.m_bridgeTrader, r, t)
 
-            yuYdlwhHvGFhquiWciltpSXNEOfs(accountNumber) = balanceInfo
+            m_balanceInfoByAccount(accountNumber) = balanceInfo
 
             Return balanceInfo
         End Function
@@ -279,7 +279,7 @@ Partial Public Class CBTAccount
         ''' Ritorna le posizioni di tutti gli account
         ''' </summary>
         Public Function ForAccount() As COpenPositionsContainer
-            Return Me.ForAccount(DirectCast(Me.uFWhDwzOHEgaaIbuvQJXpVNOlHdFb, IEnumerable(Of IBTPosition)))
+            Return Me.ForAccount(DirectCast(Me.m_importedPositions, IEnumerable(Of IBTPosition)))
         End Function
 
     End Class

@@ -13,43 +13,43 @@ Partial Public Class CBTAccount
 
         Public ReadOnly Property Positions As Dictionary(Of String, List(Of IBTPosition))
             Get
-                Return kfORVIotHZbgTEdIkAoSKIRnceUQ
+                Return m_positionsByAccount
             End Get
         End Property
 
         Public ReadOnly Property Currency As String
             Get
-                Return eMGEPNwslCOAuzxyiifwxEQFMFqQ
+                Return m_currency
             End Get
         End Property
 
         Public Function GetAllAccounts() As IEnumerable(Of String)
-            Return dHWFmzPlbMWysvjfZHNtjkwTqlzJ
+            Return m_accountNumbers
         End Function
 
         Public Function GetDemoAccounts() As IEnumerable(Of String)
-            Return OavruEeNaNcjQFvFztTMHhOjToce
+            Return m_demoAccountNumbers
         End Function
 
         Public Function GetProdAccounts() As IEnumerable(Of String)
-            Return dHWFmzPlbMWysvjfZHNtjkwTqlzJ.Except(OavruEeNaNcjQFvFztTMHhOjToce)
+            Return m_accountNumbers.Except(m_demoAccountNumbers)
         End Function
 
         Public Function ContainsAccount(ByVal accountNumber As String) As Boolean
-            Return dHWFmzPlbMWysvjfZHNtjkwTqlzJ.Contains(accountNumber)
+            Return m_accountNumbers.Contains(accountNumber)
         End Function
 
         Public Function GetAllPositions() As IEnumerable(Of IBTPosition)
-            Return SlucFRgbGPACBytQvhqnXyNsEzVl
+            Return m_allPositions
         End Function
 
         Public Function GetPositions() As IEnumerable(Of IBTOpenPosition)
-            Return SlucFRgbGPACBytQvhqnXyNsEzVl.OfType(Of IBTOpenPosition)().Where(Function(p) p.OrderNumber <> 0)
+            Return m_allPositions.OfType(Of IBTOpenPosition)().Where(Function(p) p.OrderNumber <> 0)
         End Function
 
         Public Function GetPositions(ByVal accountNumber As String) As IEnumerable(Of IBTPosition)
             Dim r As List(Of IBTPosition) = Nothing
-            kfORVIotHZbgTEdIkAoSKIRnceUQ.TryGetValue(accountNumber, r)
+            m_positionsByAccount.TryGetValue(accountNumber, r)
             Return r
         End Function
 
@@ -58,39 +58,39 @@ Partial Public Class CBTAccount
         End Function
 
         Public Function GetAllPositionsByAccount(ByVal accountNumbers As IEnumerable(Of String)) As IEnumerable(Of IBTPosition)
-            If accountNumbers Is Nothing Then Return SlucFRgbGPACBytQvhqnXyNsEzVl
+            If accountNumbers Is Nothing Then Return m_allPositions
             Return GetPositions(accountNumbers)
         End Function
 
         Public Function GetAllPositionsByProduct(ByVal products As IEnumerable(Of String)) As IEnumerable(Of IBTPosition)
-            If products Is Nothing Then Return SlucFRgbGPACBytQvhqnXyNsEzVl
-            Return SlucFRgbGPACBytQvhqnXyNsEzVl.Where(Function(p) products.Contains(p.Product.Trim))
+            If products Is Nothing Then Return m_allPositions
+            Return m_allPositions.Where(Function(p) products.Contains(p.Product.Trim))
         End Function
 
         Public Function OpenPosition(ByVal orderNumber As Long) As IBTOpenPosition
             Dim p As IBTPosition = Nothing
-            aXKCyMZyapOrUnONKErCyfilRWQe.TryGetValue(orderNumber, p)
+            m_positionsByOrderNumber.TryGetValue(orderNumber, p)
             Return TryCast(p, IBTOpenPosition)
         End Function
 
         Public Function AllPositions() As List(Of IBTOpenPosition)
-            Return SlucFRgbGPACBytQvhqnXyNsEzVl.OfType(Of IBTOpenPosition)().ToList()
+            Return m_allPositions.OfType(Of IBTOpenPosition)().ToList()
         End Function
 
         Public Function OpenPositions() As List(Of IBTOpenPosition)
-            Return DGHmbTHbKEIAeBWDrPoxFGNLvNXsA
+            Return m_groupPositions
         End Function
 
         Public Function Instruments() As IEnumerable(Of String)
-            Return palKYUhTxvSUVPIjDgLqaxPiCJLX.Keys
+            Return m_instrumentCounts.Keys
         End Function
 
         Public Function SpotInstruments() As IEnumerable(Of String)
-            Return SUFSdKkkEaEtUbStQNJLRimEHDRX.Keys
+            Return m_spotInstrumentCounts.Keys
         End Function
 
         Public Function OptionInstruments() As IEnumerable(Of String)
-            Return XkDZmzIaPgBtTkkaLsRzBByjCAaQc.Keys
+            Return m_optionInstrumentCounts.Keys
         End Function
 
         ''' <summary>
@@ -98,7 +98,7 @@ Partial Public Class CBTAccount
         ''' account, whose report rows (an order-number-0 row alone for an account without positions) carry its totals.
         ''' </summary>
         Public Function Currencies() As IEnumerable(Of String)
-            Return kfORVIotHZbgTEdIkAoSKIRnceUQ.Keys
+            Return m_positionsByAccount.Keys
         End Function
 
         Public Function CurrencyBalance(ByVal currencyCode As String) As IBTAccountBalanceInfo
@@ -106,12 +106,12 @@ Partial Public Class CBTAccount
         End Function
 
         Public Function BookedProfits() As Dictionary(Of CAccountProductKey, Double)
-            Return jeIrkyQDsSKfhHtpTLPMOnjUDnjfA
+            Return m_productMargins
         End Function
 
         Public Function GetBalanceTotals(ByVal accountNumber As String) As BalanceTotals
             Dim t As BalanceTotals = Nothing
-            oFQQRFClPxbJZKKBWfMfLibATMOV.TryGetValue(accountNumber, t)
+            m_balanceTotalsByAccount.TryGetValue(accountNumber, t)
             Return t
         End Function
 
@@ -120,8 +120,8 @@ Partial Public Class CBTAccount
             If positions IsNot Nothing Then
                 For Each p As IBTPosition In positions
                     ' The import cleared the totals and demo flag on the position; they are carried over from here.
-                    c.oFQQRFClPxbJZKKBWfMfLibATMOV(p.AccountNumber) = GetBalanceTotals(p.AccountNumber)
-                    If OavruEeNaNcjQFvFztTMHhOjToce.Contains(p.AccountNumber) Then c.OavruEeNaNcjQFvFztTMHhOjToce.Add(p.AccountNumber)
+                    c.m_balanceTotalsByAccount(p.AccountNumber) = GetBalanceTotals(p.AccountNumber)
+                    If m_demoAccountNumbers.Contains(p.AccountNumber) Then c.m_demoAccountNumbers.Add(p.AccountNumber)
                     c.ImportFromXml(p)
                 Next
             End If
