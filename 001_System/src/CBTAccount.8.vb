@@ -62,11 +62,11 @@ Partial Public Class CBTAccount
     'keyed on position side and ISOCode, this class holds the required margin percentage
     Private Class CAccountProductKey
         Implements IEquatable(Of CAccountProductKey)
-        Public ReadOnly DRAMNBEpCauibOYJMVodSCnnDFLdA As String
-        Public ReadOnly xIoeTDcYzfTvxnPJmmtbdtOggZRT As String
+        Public ReadOnly AccountNumber As String
+        Public ReadOnly Product As String
         Public Sub New(ByVal key1 As String, ByVal key2 As String)
-            DRAMNBEpCauibOYJMVodSCnnDFLdA = key1
-            xIoeTDcYzfTvxnPJmmtbdtOggZRT = key2
+            AccountNumber = key1
+            Product = key2
         End Sub
 
         Public Overrides Function Equals(ByVal other As Object) As Boolean
@@ -83,8 +83,8 @@ Partial Public Class CBTAccount
                 Return True
             End If
 
-            Return Me.DRAMNBEpCauibOYJMVodSCnnDFLdA = other.DRAMNBEpCauibOYJMVodSCnnDFLdA AndAlso
-Me.xIoeTDcYzfTvxnPJmmtbdtOggZRT = other.xIoeTDcYzfTvxnPJmmtbdtOggZRT
+            Return Me.AccountNumber = other.AccountNumber AndAlso
+Me.Product = other.Product
         End Function
         Public Overrides Function GetHashCode() As Integer
             ' Accumulating in a Long keeps the multiply-add from overflowing.
@@ -92,8 +92,8 @@ Me.xIoeTDcYzfTvxnPJmmtbdtOggZRT = other.xIoeTDcYzfTvxnPJmmtbdtOggZRT
             ' A Nothing key throws inside the Try, so the hash keeps only the terms added before
             ' it.
             Try
-                hash = hash * 23 + Me.DRAMNBEpCauibOYJMVodSCnnDFLdA.GetHashCode()
-                hash = hash * 23 + Me.xIoeTDcYzfTvxnPJmmtbdtOggZRT.GetHashCode()
+                hash = hash * 23 + Me.AccountNumber.GetHashCode()
+                hash = hash * 23 + Me.Product.GetHashCode()
             Catch ex As Exception
 
             End Try
