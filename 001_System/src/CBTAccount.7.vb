@@ -364,7 +364,7 @@ Partial Public Class CBTAccount
         Private ReadOnly m_products As HashSet(Of String)
 
         Private Function GetCurrentLiquidityInfo() As IAccountLiquidityInfo Implements IBTAccountBalanceInfo.GetCurrentLiquidityInfo
-            Return New hEOJieNYOtZbXLgfaXkmjfcSGwEo(Me)
+            Return New AccountLiquidityInfo(Me)
         End Function
         Private ReadOnly m_decimals As Integer
 

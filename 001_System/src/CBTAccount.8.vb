@@ -131,7 +131,7 @@ Me.Product = other.Product
             ' cast throws if GetCurrentLiquidityInfo returns any other IAccountLiquidityInfo. The
             ' flag needs a deficit at the raw initial margin and also a positive MarginAdjustment,
             ' since only then is dblInitialMargin above adjustedInitialMargin.
-            If DirectCast(objLiquidityInfo, hEOJieNYOtZbXLgfaXkmjfcSGwEo)(dblCreditLine, dblInitialMargin) AndAlso (dblInitialMargin > adjustedInitialMargin) Then
+            If DirectCast(objLiquidityInfo, AccountLiquidityInfo)(dblCreditLine, dblInitialMargin) AndAlso (dblInitialMargin > adjustedInitialMargin) Then
                 blnOverMinMargin = True
             End If
 
@@ -175,7 +175,7 @@ Me.Product = other.Product
 
         End Function
 
-        Private Class hEOJieNYOtZbXLgfaXkmjfcSGwEo
+        Private Class AccountLiquidityInfo
             Implements IAccountLiquidityInfo
 
             ''' <summary>
