@@ -9,8 +9,8 @@ Partial Public Class CBridgeTrader
     Implements IDisposable
     Implements IBTConnector
 
-    Private sEIgERDirLqYBmfJKpMuaxKNfiwXA As Boolean
-    Private ObPudsCvzXaRlDPaJDteGZBRGmUOA As FxBPricesInterfaces.ISymbolCollection
+    Private m_LoggedInWithPassword As Boolean
+    Private m_Symbols As FxBPricesInterfaces.ISymbolCollection
 
     Private ReadOnly Property ChatURL() As String Implements IBridgeTrader.ChatURL
         Get
@@ -157,14 +157,14 @@ Partial Public Class CBridgeTrader
         Get
             ' Symbols are fetched once and then reused. If the fetch returns Nothing, nothing is
             ' cached, so the next call fetches again.
-            If Me.ObPudsCvzXaRlDPaJDteGZBRGmUOA Is Nothing Then
+            If Me.m_Symbols Is Nothing Then
                 Try
-                    Me.ObPudsCvzXaRlDPaJDteGZBRGmUOA = m_BTConnector.GetAllSymbols
+                    Me.m_Symbols = m_BTConnector.GetAllSymbols
                 Catch ex As Exception
                     Throw New Exception("Can not obtain symbols from Bridge Trader. Check connectivity to BT", ex)
                 End Try
             End If
-            If Me.ObPudsCvzXaRlDPaJDteGZBRGmUOA Is Nothing Then Return Nothing
+            If Me.m_Symbols Is Nothing Then Return Nothing
             ''''''''''''''''''
             ' Optimize search
             Dim id As Integer
@@ -173,14 +173,14 @@ Partial Public Class CBridgeTrader
             If Integer.TryParse(s, id) Then
                 Dim i As Integer
                 ' The collection is read from index 1 through Count.
-                For i = 1 To Me.ObPudsCvzXaRlDPaJDteGZBRGmUOA.Count
-                    If Me.ObPudsCvzXaRlDPaJDteGZBRGmUOA(i).ID = id Then
-                        Return Me.ObPudsCvzXaRlDPaJDteGZBRGmUOA(i)
+                For i = 1 To Me.m_Symbols.Count
+                    If Me.m_Symbols(i).ID = id Then
+                        Return Me.m_Symbols(i)
                     End If
                 Next
             End If
             ' Names are looked up in upper case, so callers may pass any case.
-            Return Me.ObPudsCvzXaRlDPaJDteGZBRGmUOA(s.ToUpper)
+            Return Me.m_Symbols(s.ToUpper)
         End Get
     End Property
 
@@ -292,7 +292,7 @@ Partial Public Class CBridgeTrader
         Call Me.LoginToSite(AppName, "", UserID, Password)
         ' The flag is set only after LoginToSite returns. A failed login leaves it unchanged, and
         ' a session login never sets it.
-        Me.sEIgERDirLqYBmfJKpMuaxKNfiwXA = True
+        Me.m_LoggedInWithPassword = True
     End Sub
 
     Private Sub LoginWithSession(ByVal AppName As String, ByVal SessionID As String) Implements IBridgeTrader.LoginWithSession

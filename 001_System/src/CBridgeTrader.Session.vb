@@ -74,7 +74,7 @@ Partial Public Class CBridgeTrader
     Private Sub ResetSession(ByVal keepStats As Boolean)
         m_xmlResponses = Nothing
         m_xmlTabs = Nothing
-        ObPudsCvzXaRlDPaJDteGZBRGmUOA = Nothing
+        m_Symbols = Nothing
     End Sub
 
     Private Sub OnDaysReloaded()
