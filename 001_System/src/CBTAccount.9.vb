@@ -279,7 +279,7 @@ Partial Public Class CBTAccount
         ''' Ritorna le posizioni di tutti gli account
         ''' </summary>
         Public Function ForAccount() As COpenPositionsContainer
-            Return Me.ForAccount(DirectCast(Me.m_importedPositions, IEnumerable(Of IBTPosition)))
+            Return Me.ForAccount(Me.m_importedPositions)
         End Function
 
     End Class
