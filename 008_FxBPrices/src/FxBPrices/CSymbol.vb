@@ -113,48 +113,48 @@ Public Class CSymbol
         ' A zero or empty value is never written. On import, a missing value falls back to its
         ' InitializeDefaults value, so zeros and empty strings round-trip.
         If _XMLFormat = 0 Then
-            n = CreateElement(r, TmBuyTLyPwubmJfGMPVjoPeeBXwl)
-            If _ID <> 0 Then AppendNumberElement(r, n, ZJCXVaelJbYHXBqzVSOnHBTBvufY, _ID)
-            If Len(_Symbol) > 0 Then AppendTextElement(r, n, VghpIKcZYLiFMYyzPRzEcuzDkgRB, _Symbol)
-            If Len(_SymbolLongName) > 0 Then AppendTextElement(r, n, OTIdyKcKvKnnXDWroAbphRzfWLqPA, _SymbolLongName)
-            If Len(_DRateFlag) > 0 Then AppendTextElement(r, n, ZCzYmyJicBhJPqoeHwrDvHJbQWMS, _DRateFlag)
-            If Len(_FRateFlag) > 0 Then AppendTextElement(r, n, zWZSUCPfYQaDOfxBBMdnFsdqlclQA, _FRateFlag)
-            If _DXWeight <> 0 Then AppendNumberElement(r, n, MtBWoQntcmuezHNtzmnMcilPaxfgA, _DXWeight)
-            If _FSMultiplier <> 0 Then AppendNumberElement(r, n, NwPbJiLBqTlronAJeGHjgZsKwqBpA, _FSMultiplier)
-            If Len(_FSSymbol) > 0 Then AppendTextElement(r, n, WHJsjqFGOVaXudnPGWHrQvJzLlpRA, _FSSymbol)
-            If _FSUseReciprocal Then AppendNumberElement(r, n, xlXYxmlVsxJtWnUSpAFoIoMrmQxJ, CDbl(""))
-            If Len(_ProcessClass) > 0 Then AppendTextElement(r, n, KpFfETDfmkirKMndCeXLBqEvcAosA, _ProcessClass)
-            If _SortKey <> 0 Then AppendNumberElement(r, n, lmoBQxAXEOVVCBVsWaAvbRpbqZBEb, _SortKey)
-            If Len(_TFSymbol) > 0 Then AppendTextElement(r, n, vNVCzMHLwOFubfMfnUXQgFQBVBlZb, _TFSymbol)
-            If _DecimalPlaces <> 4 Then AppendTextElement(r, n, aaRkvDuljlWJOjjQzxyKCSpyekBp, CStr(_DecimalPlaces))
-            If Len(_ArielSymbol) > 0 Then AppendTextElement(r, n, wDWeJZxzqIvtZMlBKTDTXMPBBMxi, _ArielSymbol)
+            n = CreateElement(r, SymElemRoot)
+            If _ID <> 0 Then AppendNumberElement(r, n, SymElemID, _ID)
+            If Len(_Symbol) > 0 Then AppendTextElement(r, n, SymElemSymbol, _Symbol)
+            If Len(_SymbolLongName) > 0 Then AppendTextElement(r, n, SymElemSymbolLongName, _SymbolLongName)
+            If Len(_DRateFlag) > 0 Then AppendTextElement(r, n, SymElemDRateFlag, _DRateFlag)
+            If Len(_FRateFlag) > 0 Then AppendTextElement(r, n, SymElemFRateFlag, _FRateFlag)
+            If _DXWeight <> 0 Then AppendNumberElement(r, n, SymElemDXWeight, _DXWeight)
+            If _FSMultiplier <> 0 Then AppendNumberElement(r, n, SymElemFSMultiplier, _FSMultiplier)
+            If Len(_FSSymbol) > 0 Then AppendTextElement(r, n, SymElemFSSymbol, _FSSymbol)
+            If _FSUseReciprocal Then AppendNumberElement(r, n, SymElemFSUseReciprocal, CDbl(""))
+            If Len(_ProcessClass) > 0 Then AppendTextElement(r, n, SymElemProcessClass, _ProcessClass)
+            If _SortKey <> 0 Then AppendNumberElement(r, n, SymElemSortKey, _SortKey)
+            If Len(_TFSymbol) > 0 Then AppendTextElement(r, n, SymElemTFSymbol, _TFSymbol)
+            If _DecimalPlaces <> 4 Then AppendTextElement(r, n, SymElemDecimalPlaces, CStr(_DecimalPlaces))
+            If Len(_ArielSymbol) > 0 Then AppendTextElement(r, n, SymElemArielSymbol, _ArielSymbol)
             ' The asset type is written whenever it is not negative, including the default 0.
-            If _AssetType >= 0 Then AppendNumberElement(r, n, oDetWLTsUTLYOznZUsfUEyKWAhwp, CInt(_AssetType))
-            If Len(_SymbolDescription) > 0 Then AppendTextElement(r, n, HYJpBAskPuKoIrTEdtnKFnUHZJrH, _SymbolDescription)
-            If Len(_BaseCurrency) > 0 Then AppendTextElement(r, n, fYkKDVtZTCrFBmIhZxFdqusAfru, _BaseCurrency)
+            If _AssetType >= 0 Then AppendNumberElement(r, n, SymElemAssetType, CInt(_AssetType))
+            If Len(_SymbolDescription) > 0 Then AppendTextElement(r, n, SymElemSymbolDescription, _SymbolDescription)
+            If Len(_BaseCurrency) > 0 Then AppendTextElement(r, n, SymElemBaseCurrency, _BaseCurrency)
             ' IDs are joined with commas, so an ID that contains a comma will not split back into
             ' the same list.
-            If _ProcessSourceIDs.Count > 0 Then AppendTextElement(r, n, XABklziMNvOSwUQiCOJBYdtXaCGs, Join(_ProcessSourceIDs.ToArray, ","))
+            If _ProcessSourceIDs.Count > 0 Then AppendTextElement(r, n, SymElemProcessSourceIDs, Join(_ProcessSourceIDs.ToArray, ","))
         Else
-            n = CreateElement(r, wKhCOCFHCvchQCWjewwNxJYIwRICB)
-            If _ID <> 0 Then SetAttribute(n, GZWNHpgLGcWAiBcvLDqUuWGCHXgP, _ID)
-            If Len(_Symbol) > 0 Then SetAttribute(n, sbYFHQqkuLOpLQgMGnMQBlsbKiJV, _Symbol)
-            If Len(_SymbolLongName) > 0 Then SetAttribute(n, SLbEFqAhVdSfEkfWsAwOxEPXosQCA, _SymbolLongName)
-            If Len(_DRateFlag) > 0 Then SetAttribute(n, XGodolcIfsAffKGBaeuOrnAbapjP, _DRateFlag)
-            If Len(_FRateFlag) > 0 Then SetAttribute(n, vjIaISCgPkzGcptWWagsgoOxMczh, _FRateFlag)
-            If _DXWeight <> 0 Then SetAttribute(n, ffFBbzRWcyIQtiFuxlDvhQyAUCHlc, _DXWeight)
-            If _FSMultiplier <> 0 Then SetAttribute(n, lrskhkUQXimevDpgXYhqnJshfOYR, _FSMultiplier)
-            If Len(_FSSymbol) > 0 Then SetAttribute(n, dowsUQfLgyxpPVOArWkgbDQcEWwK, _FSSymbol)
-            If _FSUseReciprocal Then SetAttribute(n, lJOCSLuAMNCHnJWahUgGiYvrzNTfA, "")
-            If Len(_ProcessClass) > 0 Then SetAttribute(n, mKfEqHbusbeMgiGbKjjgwybgoCNMA, _ProcessClass)
-            If _SortKey <> 0 Then SetAttribute(n, OxpNARRIhmaBOdgxbWldEqZoPwQE, _SortKey)
-            If Len(_TFSymbol) > 0 Then SetAttribute(n, VEkamNSkZSkfAFUQZuqhpIHlkVPo, _TFSymbol)
-            If _DecimalPlaces <> 4 Then SetAttribute(n, WqjCeFeZQSEiQVfAhQWPfWWWCWXw, _DecimalPlaces)
-            If Len(_ArielSymbol) > 0 Then SetAttribute(n, WVFpQLtHWOASEkAINVhTHNZMKmGCb, _ArielSymbol)
-            If _AssetType >= 0 Then SetAttribute(n, ZaGDNNPuyhBSwNyEcfoUwIUWSTHn, _AssetType)
-            If Len(_SymbolDescription) > 0 Then SetAttribute(n, mAvEevBdWFbSlEWgGfwdxKIpBjVR, _SymbolDescription)
-            If Len(_BaseCurrency) > 0 Then SetAttribute(n, TZAPzuDCXofhRfwiQGulqgNCqKLfb, _BaseCurrency)
-            If _ProcessSourceIDs.Count > 0 Then SetAttribute(n, UtHxGgavyguKXytDwBTXVeWcoxQK, Join(_ProcessSourceIDs.ToArray, ","))
+            n = CreateElement(r, SymAttrRoot)
+            If _ID <> 0 Then SetAttribute(n, SymAttrID, _ID)
+            If Len(_Symbol) > 0 Then SetAttribute(n, SymAttrSymbol, _Symbol)
+            If Len(_SymbolLongName) > 0 Then SetAttribute(n, SymAttrSymbolLongName, _SymbolLongName)
+            If Len(_DRateFlag) > 0 Then SetAttribute(n, SymAttrDRateFlag, _DRateFlag)
+            If Len(_FRateFlag) > 0 Then SetAttribute(n, SymAttrFRateFlag, _FRateFlag)
+            If _DXWeight <> 0 Then SetAttribute(n, SymAttrDXWeight, _DXWeight)
+            If _FSMultiplier <> 0 Then SetAttribute(n, SymAttrFSMultiplier, _FSMultiplier)
+            If Len(_FSSymbol) > 0 Then SetAttribute(n, SymAttrFSSymbol, _FSSymbol)
+            If _FSUseReciprocal Then SetAttribute(n, SymAttrFSUseReciprocal, "")
+            If Len(_ProcessClass) > 0 Then SetAttribute(n, SymAttrProcessClass, _ProcessClass)
+            If _SortKey <> 0 Then SetAttribute(n, SymAttrSortKey, _SortKey)
+            If Len(_TFSymbol) > 0 Then SetAttribute(n, SymAttrTFSymbol, _TFSymbol)
+            If _DecimalPlaces <> 4 Then SetAttribute(n, SymAttrDecimalPlaces, _DecimalPlaces)
+            If Len(_ArielSymbol) > 0 Then SetAttribute(n, SymAttrArielSymbol, _ArielSymbol)
+            If _AssetType >= 0 Then SetAttribute(n, SymAttrAssetType, _AssetType)
+            If Len(_SymbolDescription) > 0 Then SetAttribute(n, SymAttrSymbolDescription, _SymbolDescription)
+            If Len(_BaseCurrency) > 0 Then SetAttribute(n, SymAttrBaseCurrency, _BaseCurrency)
+            If _ProcessSourceIDs.Count > 0 Then SetAttribute(n, SymAttrProcessSourceIDs, Join(_ProcessSourceIDs.ToArray, ","))
         End If
         Return n
     End Function
@@ -168,48 +168,48 @@ Public Class CSymbol
         InitializeDefaults()
         If Not n Is Nothing Then
             ' The layout is detected from the root name. Any other root is read as child elements.
-            If n.Name = wKhCOCFHCvchQCWjewwNxJYIwRICB Then
+            If n.Name = SymAttrRoot Then
                 For Each a In n.Attributes
                     b = a.Name
-                    If b = GZWNHpgLGcWAiBcvLDqUuWGCHXgP Then
+                    If b = SymAttrID Then
                         _ID = ParseInt32Safe(a.Value)
-                    ElseIf b = sbYFHQqkuLOpLQgMGnMQBlsbKiJV Then
+                    ElseIf b = SymAttrSymbol Then
                         _Symbol = a.Value
-                    ElseIf b = SLbEFqAhVdSfEkfWsAwOxEPXosQCA Then
+                    ElseIf b = SymAttrSymbolLongName Then
                         _SymbolLongName = a.Value
-                    ElseIf b = XGodolcIfsAffKGBaeuOrnAbapjP Then
+                    ElseIf b = SymAttrDRateFlag Then
                         _DRateFlag = a.Value
-                    ElseIf b = ffFBbzRWcyIQtiFuxlDvhQyAUCHlc Then
+                    ElseIf b = SymAttrDXWeight Then
                         _DXWeight = ParseInt16Safe(a.Value)
-                    ElseIf b = vjIaISCgPkzGcptWWagsgoOxMczh Then
+                    ElseIf b = SymAttrFRateFlag Then
                         _FRateFlag = a.Value
-                    ElseIf b = lrskhkUQXimevDpgXYhqnJshfOYR Then
+                    ElseIf b = SymAttrFSMultiplier Then
                         ' Text that is not a number gives a multiplier of 0, which also makes
                         ' PipSize 0.
                         _FSMultiplier = ParseDoubleOrDefault(a.Value, 0)
-                    ElseIf b = dowsUQfLgyxpPVOArWkgbDQcEWwK Then
+                    ElseIf b = SymAttrFSSymbol Then
                         _FSSymbol = a.Value
-                    ElseIf b = lJOCSLuAMNCHnJWahUgGiYvrzNTfA Then
+                    ElseIf b = SymAttrFSUseReciprocal Then
                         _FSUseReciprocal = CBool(a.Value)
-                    ElseIf b = mKfEqHbusbeMgiGbKjjgwybgoCNMA Then
+                    ElseIf b = SymAttrProcessClass Then
                         _ProcessClass = a.Value
-                    ElseIf b = OxpNARRIhmaBOdgxbWldEqZoPwQE Then
+                    ElseIf b = SymAttrSortKey Then
                         _SortKey = ParseInt16Safe(a.Value)
-                    ElseIf b = VEkamNSkZSkfAFUQZuqhpIHlkVPo Then
+                    ElseIf b = SymAttrTFSymbol Then
                         _TFSymbol = a.Value
-                    ElseIf b = WqjCeFeZQSEiQVfAhQWPfWWWCWXw Then
+                    ElseIf b = SymAttrDecimalPlaces Then
                         _DecimalPlaces = ParseInt32Safe(a.Value)
-                    ElseIf b = WVFpQLtHWOASEkAINVhTHNZMKmGCb Then
+                    ElseIf b = SymAttrArielSymbol Then
                         _ArielSymbol = a.Value
-                    ElseIf b = ZaGDNNPuyhBSwNyEcfoUwIUWSTHn Then
+                    ElseIf b = SymAttrAssetType Then
                         ' CInt throws on text that is not numeric, unlike the Parse…Safe helpers
                         ' used for the other numbers.
                         _AssetType = CInt(a.Value)
-                    ElseIf b = mAvEevBdWFbSlEWgGfwdxKIpBjVR Then
+                    ElseIf b = SymAttrSymbolDescription Then
                         _SymbolDescription = a.Value
-                    ElseIf b = TZAPzuDCXofhRfwiQGulqgNCqKLfb Then
+                    ElseIf b = SymAttrBaseCurrency Then
                         _BaseCurrency = a.Value
-                    ElseIf b = UtHxGgavyguKXytDwBTXVeWcoxQK Then
+                    ElseIf b = SymAttrProcessSourceIDs Then
                         ' Split turns empty text into a single empty entry.
                         s = a.Value.Split(","c)
                         ' Adapter wraps the split array, so the list is fixed-size and Add or
@@ -220,41 +220,41 @@ Public Class CSymbol
             Else
                 For Each c In n.ChildNodes
                     b = c.Name
-                    If b = ZJCXVaelJbYHXBqzVSOnHBTBvufY Then
+                    If b = SymElemID Then
                         _ID = ParseInt32Safe(c.InnerText)
-                    ElseIf b = VghpIKcZYLiFMYyzPRzEcuzDkgRB Then
+                    ElseIf b = SymElemSymbol Then
                         _Symbol = c.InnerText
-                    ElseIf b = OTIdyKcKvKnnXDWroAbphRzfWLqPA Then
+                    ElseIf b = SymElemSymbolLongName Then
                         _SymbolLongName = c.InnerText
-                    ElseIf b = ZCzYmyJicBhJPqoeHwrDvHJbQWMS Then
+                    ElseIf b = SymElemDRateFlag Then
                         _DRateFlag = c.InnerText
-                    ElseIf b = MtBWoQntcmuezHNtzmnMcilPaxfgA Then
+                    ElseIf b = SymElemDXWeight Then
                         _DXWeight = ParseInt16Safe(c.InnerText)
-                    ElseIf b = zWZSUCPfYQaDOfxBBMdnFsdqlclQA Then
+                    ElseIf b = SymElemFRateFlag Then
                         _FRateFlag = c.InnerText
-                    ElseIf b = NwPbJiLBqTlronAJeGHjgZsKwqBpA Then
+                    ElseIf b = SymElemFSMultiplier Then
                         _FSMultiplier = ParseDoubleOrDefault(c.InnerText, 0)
-                    ElseIf b = WHJsjqFGOVaXudnPGWHrQvJzLlpRA Then
+                    ElseIf b = SymElemFSSymbol Then
                         _FSSymbol = c.InnerText
-                    ElseIf b = xlXYxmlVsxJtWnUSpAFoIoMrmQxJ Then
+                    ElseIf b = SymElemFSUseReciprocal Then
                         _FSUseReciprocal = CBool(c.InnerText)
-                    ElseIf b = KpFfETDfmkirKMndCeXLBqEvcAosA Then
+                    ElseIf b = SymElemProcessClass Then
                         _ProcessClass = c.InnerText
-                    ElseIf b = lmoBQxAXEOVVCBVsWaAvbRpbqZBEb Then
+                    ElseIf b = SymElemSortKey Then
                         _SortKey = ParseInt16Safe(c.InnerText)
-                    ElseIf b = vNVCzMHLwOFubfMfnUXQgFQBVBlZb Then
+                    ElseIf b = SymElemTFSymbol Then
                         _TFSymbol = c.InnerText
-                    ElseIf b = aaRkvDuljlWJOjjQzxyKCSpyekBp Then
+                    ElseIf b = SymElemDecimalPlaces Then
                         _DecimalPlaces = ParseInt32Safe(c.InnerText)
-                    ElseIf b = wDWeJZxzqIvtZMlBKTDTXMPBBMxi Then
+                    ElseIf b = SymElemArielSymbol Then
                         _ArielSymbol = c.InnerText
-                    ElseIf b = oDetWLTsUTLYOznZUsfUEyKWAhwp Then
+                    ElseIf b = SymElemAssetType Then
                         _AssetType = CInt(c.InnerText)
-                    ElseIf b = HYJpBAskPuKoIrTEdtnKFnUHZJrH Then
+                    ElseIf b = SymElemSymbolDescription Then
                         _SymbolDescription = c.InnerText
-                    ElseIf b = fYkKDVtZTCrFBmIhZxFdqusAfru Then
+                    ElseIf b = SymElemBaseCurrency Then
                         _BaseCurrency = c.InnerText
-                    ElseIf b = XABklziMNvOSwUQiCOJBYdtXaCGs Then
+                    ElseIf b = SymElemProcessSourceIDs Then
                         s = c.InnerText.Split(","c)
                         _ProcessSourceIDs = ArrayList.Adapter(s)
                     End If
