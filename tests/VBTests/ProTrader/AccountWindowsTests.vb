@@ -5,7 +5,7 @@ Imports ProTrader.Forms
 Imports Xunit
 
 ''' <summary>
-''' The account windows (jobs 12, 13, 16) against the server stand-in, opened as PTFormMain's toolstrip items open them
+''' The account windows (balances, dealer summaries, deal feed) against the server stand-in, opened as PTFormMain's toolstrip items open them
 ''' (PTFormMain docks them in its workspace; here each is shown on its own), over the signed-in fixtures.
 ''' </summary>
 Public MustInherit Class AccountWindows
@@ -26,7 +26,7 @@ Public Class AccountWindowsTests
     End Sub
 
     ''' <summary>
-    ''' Job 12. PTFormAccounts can't be built under Mono: its account selector's list items (Models.PTListItem) carry a WPF
+    ''' PTFormAccounts can't be built under Mono: its account selector's list items (Models.PTListItem) carry a WPF
     ''' TextAlignment. So this goes through the calls its Update button and UpdateRows make: the user's account reloaded,
     ''' Balances, and each balance's account, balance, required margin and cash excess.
     ''' </summary>
@@ -59,7 +59,7 @@ Public Class DealerAccountWindowsTests
     End Sub
 
     ''' <summary>
-    ''' Job 13. The dealer summaries, opened from the dealer toolstrip, hold a customer's spot and option buys placed by
+    ''' The dealer summaries, opened from the dealer toolstrip, hold a customer's spot and option buys placed by
     ''' the dealer for that account, on the dealer's side: the customer's buy is the dealer's short.
     ''' </summary>
     <Fact>
@@ -109,7 +109,7 @@ Public Class DealerAccountWindowsTests
     End Sub
 
     ''' <summary>
-    ''' PTFormAccounts opened by the dealer (its Update button's and UpdateRows' calls, as for job 12): one balance per
+    ''' PTFormAccounts opened by the dealer (its Update button's and UpdateRows' calls, as for the user's balances): one balance per
     ''' account the dealer sees, each with that account's own balance, an account without positions too.
     ''' </summary>
     <Fact>
@@ -143,7 +143,7 @@ Public Class DealerAccountWindowsTests
     End Sub
 
     ''' <summary>
-    ''' Job 16. The deal feed, opened from the deal flow toolstrip, gets a row for a deal the stand-in pushes to the
+    ''' The deal feed, opened from the deal flow toolstrip, gets a row for a deal the stand-in pushes to the
     ''' application's transaction listing (wired to DealCreated and started as CreateBridgeTraderObject and Login do).
     ''' </summary>
     <Fact>
