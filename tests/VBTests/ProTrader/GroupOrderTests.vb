@@ -17,7 +17,7 @@ Public Class GroupOrderTests
     End Sub
 
     ''' <summary>
-    ''' Job 10: PTFormGroupOrder lists the balances of the account its office number names (one row per account); two group
+    ''' PTFormGroupOrder lists the balances of the account its office number names (one row per account); two group
     ''' orders of two products, each sent as it sends them (ProcessOrderForm with GetOrderInputs: one order per row with a
     ''' size, under a group number of the dealer's), reach each account of the group and are two group positions in the
     ''' dealer's reloaded account (CBTAccount builds one per GroupOrderNumber, copying its first position through XML)
