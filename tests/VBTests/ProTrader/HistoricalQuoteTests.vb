@@ -13,7 +13,7 @@ Public Class SignedInForHistoryCollection
 End Class
 
 ''' <summary>
-''' The historical quote windows (jobs 4 and 6) against the server stand-in, opened as PTFormMain's History strip opens
+''' The historical quote windows (cash and option quotes) against the server stand-in, opened as PTFormMain's History strip opens
 ''' them (PTFormMain docks them in its workspace; here each is shown on its own).
 ''' </summary>
 <Collection("ProTrader signed in for history")>
@@ -29,7 +29,7 @@ Public Class HistoricalQuoteTests
     End Function
 
     ''' <summary>
-    ''' Job 4. EUR/USD chosen in the window's row (what its symbol combo writes), then Update at the picker's first value
+    ''' PTFormHistoricalCashQuote: EUR/USD chosen in the window's row (what its symbol combo writes), then Update at the picker's first value
     ''' (the server time) and at a date 30 days back: the past row holds that date and its own price, the day's prices until
     ''' then around it and the change from the day's close; Update again gives the same price. A pip is worth the contract
     ''' size (the data file's 100,000 for EUR/USD) times 0.0001 dollars, today and then.
@@ -62,7 +62,7 @@ Public Class HistoricalQuoteTests
     End Sub
 
     ''' <summary>
-    ''' Issue 32.5. The window asked six times, half a second apart, for a moment of the live walk (after the test began) a
+    ''' The historical cash quote window asked six times, half a second apart, for a moment of the live walk (after the test began) a
     ''' few seconds ago within the current minute (the walk steps every half second) shows that moment, the same bid and the
     ''' same day's high and low until then each time. GBP/USD, whose live prices this program hasn't loaded: the prices
     ''' client answers a time after its first load from its own record of them.
@@ -89,7 +89,7 @@ Public Class HistoricalQuoteTests
     End Sub
 
     ''' <summary>
-    ''' Job 6. PTFormHistoricalOptionQuotes can't be built under Mono: PTFormCashQuoteExp's constructor and the expiry tabs
+    ''' PTFormHistoricalOptionQuotes can't be built under Mono: PTFormCashQuoteExp's constructor and the expiry tabs
     ''' (PTApplication.GetSymbolExpiries) use Models.PTListItem, whose WPF TextAlignment field doesn't load. So this makes the
     ''' calls of its Update for EUR/USD at a date 30 days back: PTApplication.GetHistoricPrice (GetHistoricPrice), the prices'
     ''' ConfiguredTenors (what GetSymbolExpiries lists as tabs), and the first tab's historical calls (UpdateGrid's
