@@ -148,7 +148,7 @@ Public Class MainWindowTests
     End Sub
 End Class
 
-''' <summary>Sign-in refused and log-off (job 1), on a session of its own since log-off ends it.</summary>
+''' <summary>Sign-in refused and log-off, on a session of its own since log-off ends it.</summary>
 Public Class SignInAndLogOffTests
     <Fact>
     Public Sub WrongPasswordReadsAsInvalidAndLogOffEndsTheSession()
