@@ -30,7 +30,7 @@ Public Class MarketWindowsTests
     End Sub
 
     ''' <summary>
-    ''' Job 5. PTFormOptionQuotes and PTFormOptionQuotesSheet can't be made under Mono: PTFormCashQuoteExp's constructor
+    ''' PTFormOptionQuotes and PTFormOptionQuotesSheet can't be made under Mono: PTFormCashQuoteExp's constructor
     ''' lists the company symbols as PTListItem, whose WPF TextAlignment property Mono can't load. This is their grids'
     ''' data path (UpdateGrid, UpdateOptionGrid): the first expiry's tenor as GetSymbolExpiries reads it and the range
     ''' PricesDataProvider gives for the type chosen, read strike by strike. There is a tab per tenor the stand-in sends,
@@ -52,10 +52,10 @@ Public Class MarketWindowsTests
     End Sub
 
     ''' <summary>
-    ''' Job 7. PTFormOptionMap hosts the WPF OptionMapView and can't be made under Mono, nor can its product list
+    ''' PTFormOptionMap hosts the WPF OptionMapView and can't be made under Mono, nor can its product list
     ''' (Models.Products.ProductList holds PTListItem). These are CreateExpiryLabels' calls for the first product that
     ''' list holds once PTPresentationAdapters.UpdateProductList fills it from the company's symbols at the main
-    ''' window's load (issue 20.3), subscribed as the price thread subscribes them; the expiries are the tenors
+    ''' window's load, subscribed as the price thread subscribes them; the expiries are the tenors
     ''' GetSymbolExpiries lists for ExpiryList. Per expiry, the 10 and 25 delta puts, ATM, 25 and 10 delta calls.
     ''' </summary>
     <Fact>
@@ -86,7 +86,7 @@ Public Class MarketWindowsTests
     End Sub
 
     ''' <summary>
-    ''' Job 8. The OptionQuant window opened as PTFormMain's Tools item opens it (OpenWindow: registered in the workspace
+    ''' The OptionQuant window opened as PTFormMain's Tools item opens it (OpenWindow: registered in the workspace
     ''' and docked). When shown it reads the report optionquantfx and updateRow makes a row of each FXpair; the main
     ''' window's status bar shows the report's time. (The trade advice follows the market: it may change between reads.)
     ''' A spot side advised to trade has its nets worked from the report's levels and the pair's price (a buy's ask, a sell's
@@ -135,10 +135,10 @@ Public Class MarketWindowsTests
     End Sub
 
     ''' <summary>
-    ''' Job 9. A daily chart opened as the quote windows' "show chart" menu opens it (PTChartManager.LaunchChart: a
+    ''' A daily chart opened as the quote windows' "show chart" menu opens it (PTChartManager.LaunchChart: a
     ''' PTFormChartFX registered in the workspace and docked) loads its history, a bar a day, each dated at its day's end.
     ''' Live prices, fed to the application as its price thread feeds them, move today's bar, which the chart dates by its
-    ''' latest price; no bar opens before its day's end (20.7). The user's EUR/USD position and pending order each draw
+    ''' latest price; no bar opens before its day's end. The user's EUR/USD position and pending order each draw
     ''' a line at their price: the fill, the price asked.
     ''' </summary>
     <Fact>
@@ -176,7 +176,7 @@ Public Class MarketWindowsTests
     End Sub
 
     ''' <summary>
-    ''' 20.7. After each live price the chart merges its live copy into its bars; a bar opened while the chart holds fewer
+    ''' After each live price the chart merges its live copy into its bars; a bar opened while the chart holds fewer
     ''' bars than it asked for (a tick chart, a short history) comes after the updated last bar and doesn't replace it.
     ''' </summary>
     <Fact>
