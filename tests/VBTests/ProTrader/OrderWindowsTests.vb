@@ -38,7 +38,7 @@ Public Class OrderWindowsTests
     End Function
 
     ''' <summary>
-    ''' Job 10: the types PTFormOrder.FillOrderTypeCombo and FillExtCombos offer from PRODUCT_SETTINGS/ALLOW_POSITION_TYPES,
+    ''' The types PTFormOrder.FillOrderTypeCombo and FillExtCombos offer from PRODUCT_SETTINGS/ALLOW_POSITION_TYPES,
     ''' and a stop order good until cancel sent as ProcessOrderForm sends it, waiting as a pending order.
     ''' </summary>
     <Fact>
@@ -59,7 +59,7 @@ Public Class OrderWindowsTests
     End Sub
 
     ''' <summary>
-    ''' Job 11: the ticket's RFQ (PTTicketMultilegOptionsTabManager.DealableRequestChanged): the legs GetMultilegOrderInputData
+    ''' The ticket's RFQ (PTTicketMultilegOptionsTabManager.DealableRequestChanged): the legs GetMultilegOrderInputData
     ''' builds go to QuoteRequest; QuoteResponseReceived takes the answer only when dealable and tradeable, and
     ''' SubmitQuoteOrder executes the quoted orders (ProcessMultilegOrder's ExecuteAsync).
     ''' </summary>
@@ -107,7 +107,7 @@ Public Class OrderWindowsTests
     End Sub
 
     ''' <summary>
-    ''' Job 14: PTFormOpenPositions' rows (rowData) for a position and a pending limit, the limit's showing its requested
+    ''' PTFormOpenPositions' rows (rowData) for a position and a pending limit, the limit's showing its requested
     ''' price; close-selected (a market close from createCloseOrder for the position, a cancel for the pending limit) sent
     ''' by the PTFormOrderResult window openOrderResultsForm shows for the window's account: its rows name the product and
     ''' side of the positions they act on, the close's fill is the closed position's price, and the cancel, which has no
@@ -155,7 +155,7 @@ Public Class OrderWindowsTests
     End Sub
 
     ''' <summary>
-    ''' Job 15: PTFormClosedCancelledPositions "after" a date: GetClosedPositions asks for AllNewerThanDate from the
+    ''' PTFormClosedCancelledPositions "after" a date: GetClosedPositions asks for AllNewerThanDate from the
     ''' picker's date, and createRows keeps the rows dated after it, the close's row holding its fill (col.closed).
     ''' </summary>
     <Fact>
