@@ -49,7 +49,7 @@ Public Class PTOrderTests
     End Sub
 
     ''' <summary>
-    ''' Job 11: the ticket's cost and margin panes for a market order: ProcessOrderTicket's preview order, sent as GFD as
+    ''' The ticket's cost and margin panes for a market order: ProcessOrderTicket's preview order, sent as GFD as
     ''' the ticket sends every market order, estimated as PTTicketTabManager.UpdateMarginSummary estimates it.
     ''' </summary>
     <Fact>
@@ -68,7 +68,7 @@ Public Class PTOrderTests
         Assert.Equal(0.0, info.BalanceAdjustment)
     End Sub
 
-    ''' <summary>Job 10: a pending limit's order-type text (Format.FormatOrderType, the positions windows' order type cell) keeps its requested price's digits.</summary>
+    ''' <summary>A pending limit's order-type text (Format.FormatOrderType, the positions windows' order type cell) keeps its requested price's digits.</summary>
     <Fact>
     Public Sub APendingLimitShowsItsRequestedPrice()
         Dim status = Placed(mApp.App, Sub(o) o.OpenOrder(BridgeTraderBuyIndicator.Buy, BridgeTraderOrderType.Limit, BridgeTraderTimeInForce.GTC, "EURUSD", 1.06474, 1,
