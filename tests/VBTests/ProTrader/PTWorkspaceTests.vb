@@ -60,7 +60,7 @@ Public Class PTWorkspaceTests
 End Class
 
 ''' <summary>
-''' Job 2: New from the Dealer template, as PTFormMain's New loads PTFormNew's choice (PTWorkspace.LoadFromTemplate) and
+''' New from the Dealer template, as PTFormMain's New loads PTFormNew's choice (PTWorkspace.LoadFromTemplate) and
 ''' shows it, but the style pushes into the WPF views (Load's styles, ShowWorkspace's ApplyStyles): the template read as
 ''' Load reads it, then shown.
 ''' </summary>
