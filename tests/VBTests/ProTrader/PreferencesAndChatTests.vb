@@ -16,7 +16,7 @@ Public Class TradingDefaultsWindowTests
     End Sub
 
     ''' <summary>
-    ''' Job 20. The settings toolstrip's trading defaults (shown here, not as a dialog): an order size, stop-limit gap and
+    ''' The settings toolstrip's trading defaults (shown here, not as a dialog): an order size, stop-limit gap and
     ''' mode entered and OK pressed, PTFormMain saves the configuration, and one loaded from the user's folder holds them.
     ''' </summary>
     <Fact>
@@ -61,7 +61,7 @@ Public Class TraderChatFormTests
     End Sub
 
     ''' <summary>
-    ''' Job 21. The chat window as the main window's Chat opens it: the workspace's show makes it (GetSingleton), and its
+    ''' The chat window as the main window's Chat opens it: the workspace's show makes it (GetSingleton), and its
     ''' constructor's worker logs in at the settings' chat port, where no chat server runs (the error is logged); its control is
     ''' pointed at the stand-in's port and the form's own SetLoginInfo run again. A message sent in the docked window reaches
     ''' support, and the receipt comes back. Closed by "close all", support's reply waits on the status bar's chat indicator,
