@@ -42,7 +42,7 @@ Public Class SessionTests
     End Sub
 
     ''' <summary>
-    ''' Job 1 outside a Debug build: PTApplication.Login signs in under the program's name, "ProTrader", whose site the
+    ''' Sign-in outside a Debug build: PTApplication.Login signs in under the program's name, "ProTrader", whose site the
     ''' program's config file gives (appSettings). Under xunit with -appdomains denied the process's config file is the
     ''' runner's (xunit.console.exe.config); the setting is put into its appSettings for this test, pointing at its own
     ''' stand-in. Mono keeps them in one writable collection once System.Web's configuration is in place, as the
