@@ -357,10 +357,10 @@ namespace EvtaTro.Tools.Common.Services.EvtaTroTrader
 
         public ArrayList BestPriceOptionFeeds(string symbol)
         {
-            // The user ID is passed where the configuration call takes a company ID.
-            int companyID = Convert.ToInt32(m_BridgeTrader.UserID);
+            // The configuration call takes the account number, here the user's own.
+            int accountNumber = Convert.ToInt32(m_BridgeTrader.UserID);
 
-            ArrayList bestPriceOptionFeeds = m_BridgeTrader.RemotingClient.Configuration().GetConfigurationArrayList(companyID, symbol, "PRODUCT_SETTINGS", "BEST_PRICE_OPTION_FEEDS", "");
+            ArrayList bestPriceOptionFeeds = m_BridgeTrader.RemotingClient.Configuration().GetConfigurationArrayList(accountNumber, symbol, "PRODUCT_SETTINGS", "BEST_PRICE_OPTION_FEEDS", "");
 
             return bestPriceOptionFeeds;
         }
