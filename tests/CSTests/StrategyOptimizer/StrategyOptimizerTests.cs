@@ -59,7 +59,7 @@ namespace CSTests.StrategyOptimizer
                 : name.StartsWith("GetConfiguration") ? a[4] : (object)null;
             var remote = Fake.Of<IFxBPricesRemote2>(answer);
             prices = new CCompanyPrices(ref remote);
-            // The service sees these prices with two gaps of 008 bridged (reported): the configured tenors keep the settings'
+            // The service sees these prices with two gaps of 008 bridged: the configured tenors keep the settings'
             // own names (008 renames them "1.Data", "2.Data"..., which no settings lookup resolves), and the last price is
             // the mid (the prices XML has no last price).
             var spot = Fake.Of<IPrices>((name, a) => name == "get_PriceData" && (PriceValueTypes)a[0] == PriceValueTypes.Last
