@@ -79,8 +79,8 @@ namespace CSTests.StrategyOptimizer
         static object Call<T>(T target, string name, object[] a) =>
             typeof(T).GetMethods().First(m => m.Name == name && m.GetParameters().Length == a.Length).Invoke(target, a);
 
-        [Fact]
-        public void BestStrategiesForATargetComeInRateOfReturnOrderWithinTheRisk()
+        /// <summary>Runs the test on a strategy optimizer set up over the service, in English and with no saved styles.</summary>
+        static void WithViewModel(IEvtaTroTraderService service, Action<StrategyOptimizerViewModel> test)
         {
             var config = Path.GetTempFileName();
             var styles = Path.GetTempFileName();
@@ -88,8 +88,22 @@ namespace CSTests.StrategyOptimizer
             File.WriteAllText(styles, "<PTWorkspace><styles/></PTWorkspace>");
             try
             {
-                var model = new StrategyOptimizerViewModel(CreateService(), new LanguageService(new DirectFilePathProvider(config)), new StyleService(styles));
+                var model = new StrategyOptimizerViewModel(service, new LanguageService(new DirectFilePathProvider(config)), new StyleService(styles));
                 model.Setup();
+                test(model);
+            }
+            finally
+            {
+                File.Delete(config);
+                File.Delete(styles);
+            }
+        }
+
+        [Fact]
+        public void BestStrategiesForATargetComeInRateOfReturnOrderWithinTheRisk()
+        {
+            WithViewModel(CreateService(), model =>
+            {
                 model.SelectedAvailableStrategy = model.AvailableStrategies
                     .Where(s => s.StrategyType == StrategyType.LongCall || s.StrategyType == StrategyType.LongCallSpread || s.StrategyType == StrategyType.LongPut).ToArray();
                 model.AddSelectedStrategy();
@@ -111,25 +125,14 @@ namespace CSTests.StrategyOptimizer
                 var orders = new OrderFactory(rows[0], Symbol, model.DoubleFormat).CreateFor(rows[0].Strategy);
                 Assert.All(orders, o => Assert.Contains(o.Tenor, new[] { "1MF", "3M" }));
                 Assert.All(orders, o => Assert.Equal(rows[0].Quantity, o.Quantity));
-            }
-            finally
-            {
-                File.Delete(config);
-                File.Delete(styles);
-            }
+            });
         }
 
         [Fact]
         public void TheAnalysisGridsOfASizedRowAreForOneUnit()
         {
-            var config = Path.GetTempFileName();
-            var styles = Path.GetTempFileName();
-            File.WriteAllText(config, "<PTConfiguration><language>en-US</language></PTConfiguration>");
-            File.WriteAllText(styles, "<PTWorkspace><styles/></PTWorkspace>");
-            try
+            WithViewModel(CreateService(), model =>
             {
-                var model = new StrategyOptimizerViewModel(CreateService(), new LanguageService(new DirectFilePathProvider(config)), new StyleService(styles));
-                model.Setup();
                 model.SelectedAvailableStrategy = model.AvailableStrategies.Where(s => s.StrategyType == StrategyType.LongCall).ToArray();
                 model.AddSelectedStrategy();
                 model.OnPriceSelected(model.Prices[40]);
@@ -153,26 +156,15 @@ namespace CSTests.StrategyOptimizer
                         Assert.Equal(Values(value[i])[j] - row.EntryCurrency / row.Quantity, Values(pl[i])[j], 6);
                         Assert.Equal(Values(pl[i])[j] / (row.RiskCurrency / row.Quantity), Values(ror[i])[j], 9);
                     }
-            }
-            finally
-            {
-                File.Delete(config);
-                File.Delete(styles);
-            }
+            });
         }
 
         [Fact]
         public void AFarTargetValuesEachSpreadAtItsOwnStrikes()
         {
-            var config = Path.GetTempFileName();
-            var styles = Path.GetTempFileName();
-            File.WriteAllText(config, "<PTConfiguration><language>en-US</language></PTConfiguration>");
-            File.WriteAllText(styles, "<PTWorkspace><styles/></PTWorkspace>");
-            try
+            var service = CreateService();
+            WithViewModel(service, model =>
             {
-                var service = CreateService();
-                var model = new StrategyOptimizerViewModel(service, new LanguageService(new DirectFilePathProvider(config)), new StyleService(styles));
-                model.Setup();
                 model.SelectedAvailableStrategy = model.AvailableStrategies.Where(s => s.StrategyType == StrategyType.ShortPutSpread).ToArray();
                 model.AddSelectedStrategy();
                 // Target 1.0751, the bottom of the ladder: the highest strikes around the last price lie above the target's strikes.
@@ -193,12 +185,7 @@ namespace CSTests.StrategyOptimizer
                 Assert.NotEmpty(model.TableOptimize.Rows);
                 Assert.All(model.TableOptimize.Rows, r => Assert.Equal(
                     Close(r.Leg1Tenor, r.Strike.PlusValue, PriceValueTypes.Bid) - Close(r.Leg2Tenor, r.Strike.MinusValue, PriceValueTypes.Ask), r.Exit, 9));
-            }
-            finally
-            {
-                File.Delete(config);
-                File.Delete(styles);
-            }
+            });
         }
     }
 }
