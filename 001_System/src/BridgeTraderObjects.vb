@@ -159,14 +159,14 @@ Public Class CLiquidityProviders
         objXmlDoc.LoadXml(xml)
 
         SyncLock lpList.SyncRoot
-            ' The row list must be the document's first child node. A leading XML declaration or
-            ' comment would be taken instead, and no rows would load.
-            For i = 0 To objXmlDoc.ChildNodes(0).ChildNodes.Count - 1
+            ' The row list is the document's root element. A leading XML declaration or comment
+            ' is passed over.
+            For i = 0 To objXmlDoc.DocumentElement.ChildNodes.Count - 1
 
                 ' Each row is parsed in its own Try. A row missing any element or holding an
                 ' unconvertible value is skipped, and the rest still load.
                 Try
-                    xmlnode = objXmlDoc.ChildNodes(0).ChildNodes(i)
+                    xmlnode = objXmlDoc.DocumentElement.ChildNodes(i)
 
                     lpRow.lpID = xmlnode.SelectSingleNode("lpid").InnerText
                     lpRow.lpName = xmlnode.SelectSingleNode("lpname").InnerText
