@@ -36,14 +36,15 @@ Public Class CAccountInfoList
                             If s.Name = ProtectedWithCyberLock.StringsRepository.GetString(3245568500UL) OrElse s.Name = ProtectedWithCyberLock.StringsRepository.GetString(3955539378UL) Then
                                 data = New Dictionary(Of String, String)
                                 ' One element form carries its fields as attributes; the other
-                                ' carries them as child elements, read until the reader runs out
-                                ' of nodes.
+                                ' carries them as child elements, read until the record's own
+                                ' end element.
                                 If s.Name = ProtectedWithCyberLock.StringsRepository.GetString(1117774248UL) Then
                                     While s.MoveToNextAttribute()
                                         data.Add(s.Name, s.Value)
                                     End While
                                 Else
-                                    While s.Read()
+                                    Dim recordDepth As Integer = s.Depth, recordIsEmpty As Boolean = s.IsEmptyElement
+                                    While Not recordIsEmpty AndAlso s.Read() AndAlso s.Depth > recordDepth
                                         If s.IsStartElement Then
                                             ' A repeated child element name makes Add throw, which
                                             ' aborts the whole load.
