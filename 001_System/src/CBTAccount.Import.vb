@@ -74,6 +74,10 @@ Partial Public Class CBTAccount
                     ' Only accounts that appear in the feed lose their open positions; all other
                     ' accounts keep theirs.
                     RemoveOpenPositionsForAccounts(accounts, bm)
+                    For Each row In openPositions.Rows
+                        bm?.Mark("mobjOpenPositionsContainer.ImportFromXml index:" & row.AccountNumber & ";item:" & row.Product)
+                        mobjOpenPositionsContainer.ImportFromXml(row)
+                    Next
                 End If
                 bm?.Mark("End SyncLock mobjOpenPositionsContainer.SyncRoot")
             End SyncLock
@@ -201,7 +205,7 @@ Partial Public Class CBTAccount
             exMsg = New Exception("Failed to refresh closec/cancelled positons, for " & RequestDate.ToShortDateString, ex)
             Throw exMsg
         End Try
-        Return ArrayList.Adapter(list)
+        Return ArrayList.Adapter(If(list, New List(Of IBTPosition)))
     End Function
 
     Private Function OptionSummary(Product As String) As List(Of IBTAccountProductSummary) Implements IBTAccount.OptionSummary
