@@ -77,10 +77,10 @@ Partial Public Class CBTAccount
 
         SyncLock objContainer.SyncRoot
             For Each objPosition In objContainer.AllPositions()
-                ' This searches AllPositions without an isOpen check, so any position matching
-                ' both the group order number and the account number can be returned. The first
+                ' This searches AllPositions with an isOpen check, so only a still-open position
+                ' matching both the group order number and the account number can be returned. The first
                 ' match wins.
-                If objPosition.GroupOrderNumber = GroupOrderNumber And objPosition.AccountNumber = AccountNumber Then
+                If objPosition.GroupOrderNumber = GroupOrderNumber And objPosition.AccountNumber = AccountNumber And objPosition.isOpen Then
                     objResult = objPosition
                     Exit For
                 End If
