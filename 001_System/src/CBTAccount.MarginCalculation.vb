@@ -180,6 +180,7 @@ Partial Public Class CBTAccount
                         If IBTP.isSpot Or (IBTP.isOpen And IBTP.isSell Or IBTP.isClose And IBTP.isBuy) And UseFixedMargin Then
                             If Not IBTP.isSpot Then
                                 Volatility = 0
+                                CurrentPrice = UnderlyingBasis
                             Else
                                 CurrentPrice = UnderlyingBasis
                             End If
@@ -303,7 +304,7 @@ Partial Public Class CBTAccount
                         ScenarioVolatility = 0.00001
                     End If
 
-                    If Not IBTP.isSpot Then
+                    If Not IBTP.isSpot AndAlso PriceAtExpiry.OptionQuote IsNot Nothing Then
                         CType(PriceAtExpiry.OptionQuote, COptionQuote).OverrideUnderlyingValue = ScenarioPrice
                         ' The forward is set equal to the scenario price, so the move applies to
                         ' both inputs.
