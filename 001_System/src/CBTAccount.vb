@@ -134,6 +134,7 @@ Partial Public Class CBTAccount
     End Property
     Public ReadOnly Property MaxAccountLastUpdated() As Date
         Get
+            If mobjOpenPositionsContainer Is Nothing Then Return mdtmMaxAccountLastUpdated
             SyncLock mobjOpenPositionsContainer.LockObject
                 Return mdtmMaxAccountLastUpdated
             End SyncLock
