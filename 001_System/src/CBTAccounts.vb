@@ -65,12 +65,14 @@ Public Class CBTAccounts
     ''' </summary>
     Public Function GetOpenPosition(ByVal orderNumber As String) As IBTOpenPosition
         Dim ret As IBTOpenPosition = Nothing
+        SyncLock DirectCast(mAccounts, ICollection).SyncRoot
         For Each acc As IBTAccount In Me.mAccounts.Values
             If acc.OpenPosition(Long.Parse(orderNumber)) IsNot Nothing Then
                 ret = acc.OpenPosition(Long.Parse(orderNumber))
                 Exit For
             End If
         Next
+        End SyncLock
         Return ret
     End Function
 
