@@ -150,7 +150,7 @@
                 Case FxBPricesInterfaces.GreekValueTypes.Theta
                     If isBuy Then direction = -1
                 Case FxBPricesInterfaces.GreekValueTypes.Rho
-                    If (isBuy And isCall) Or (isSell And isPut) Then direction = -1
+                    If (isSell And isCall) Or (isBuy And isPut) Then direction = -1
                 Case FxBPricesInterfaces.GreekValueTypes.DeltaPercent
                     If (isSell And isCall) Or (isBuy And isPut) Then direction = -1
                 Case FxBPricesInterfaces.GreekValueTypes.Vega
