@@ -25,9 +25,9 @@ Public Class CBTPerson
         Try
             m_xdoc = New XmlDocument
             m_xdoc.LoadXml(xml)
-            ' The document's first node is taken as the profile, and one with no children counts
-            ' as empty. A leading XML declaration is such a node, so it is rejected here too.
-            If m_xdoc.ChildNodes(0).ChildNodes.Count = 0 Then
+            ' The document's root element is taken as the profile, and one with no children counts
+            ' as empty.
+            If m_xdoc.DocumentElement.ChildNodes.Count = 0 Then
                 Loadedit = True
             End If
         Catch ex As Exception
