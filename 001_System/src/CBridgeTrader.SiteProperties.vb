@@ -254,11 +254,10 @@ Partial Public Class CBridgeTrader
                 ' With no office given, accounts of person type 2 are collected. Otherwise only
                 ' type 1 accounts of that office are collected.
                 If String.IsNullOrEmpty(OfficeNumber) AndAlso scanningAccount.PersonType = 2 Then
-                    ' SortedList.Add throws when the key is already present, so a person number
-                    ' seen twice raises an error.
-                    personNumbers.Add(scanningAccount.PersonNumber, scanningAccount.PersonNumber)
+                    ' A person number seen twice is kept only once.
+                    personNumbers(scanningAccount.PersonNumber) = scanningAccount.PersonNumber
                 ElseIf scanningAccount.OfficeNumber = LimitOfficeNumber AndAlso scanningAccount.PersonType = 1 Then
-                    personNumbers.Add(scanningAccount.PersonNumber, scanningAccount.PersonNumber)
+                    personNumbers(scanningAccount.PersonNumber) = scanningAccount.PersonNumber
                 End If
             End While
         End If
