@@ -177,12 +177,12 @@ Partial Public Class CBridgeTrader
                     'Try DST configuration
                     dtClose = dtClose.AddHours(hOffset)
                     bDst = True
-                    ' This compares against midnight plus the offset, before the time of day is
+                    ' This compares against midnight plus the offset, after the time of day is
                     ' added.
+                    dtClose += New TimeSpan(hClose, mClose, sClose)
                     If referenceDate >= dtClose Then
                         dtClose = dtClose.AddDays(1)
                     End If
-                    dtClose += New TimeSpan(hClose, mClose, sClose)
                 End If
             ElseIf fxCalendar.StartsWith("H") Then
                 If referenceDate >= dtClose Then
@@ -314,7 +314,7 @@ Partial Public Class CBridgeTrader
                 oneLocale.Country = XmlHelperSimpleGetValue(Node, XML_TAG_LABEL_BRIDGE_LOCALES_COUNTRY, "")
 
                 strCart = "en"
-                strCart = XmlHelperSimpleGetValue(Node, XML_TAG_LABEL_BRIDGE_LOCALES_LANG, "")
+                strCart = XmlHelperSimpleGetValue(Node, XML_TAG_LABEL_BRIDGE_LOCALES_LANG, strCart)
                 oneLocale.Language = strCart
 
                 m_locales(im) = oneLocale
