@@ -85,8 +85,8 @@ Partial Public Class CBridgeTrader
                     End If
                     ' Nothing and empty both leave the clerk override out.
                     If l.ClerkOverride Is Nothing Then
-                    ElseIf l.ClerkOverride.Length > 0 Then
-                        x = x & "&admin_override=" & l.ClerkOverride
+                    ElseIf l.ClerkOverride.Trim.Length > 0 Then
+                        x = x & "&admin_override=" & HttpUtility.UrlEncode(l.ClerkOverride.Trim)
                     End If
                     If l.CommissionOverride IsNot Nothing Then
                         x = x & "&fees=" & ToStringValue(l.CommissionOverride, 0)
@@ -109,7 +109,7 @@ Partial Public Class CBridgeTrader
                     End If
                     x = x & "&order_type=" & CInt(gpt(y.OrderType, y.TimeInForce))
                     If Not IsNullOrWhiteSpace(y.ClerkOverride) Then
-                        x = x & "&admin_override=" & y.ClerkOverride.Trim
+                        x = x & "&admin_override=" & HttpUtility.UrlEncode(y.ClerkOverride.Trim)
                     End If
                     If y.CommissionOverride IsNot Nothing Then
                         x = x & "&fees=" & ToStringValue(y.CommissionOverride, 0)
@@ -143,7 +143,7 @@ Partial Public Class CBridgeTrader
                     ' The single close sends its type under order_movements, not order_type.
                     x = x & "&order_movements=" & CInt(gpt(z.OrderType, z.TimeInForce))
                     If Not IsNullOrWhiteSpace(z.ClerkOverride) Then
-                        x = x & "&admin_override=" & z.ClerkOverride.Trim
+                        x = x & "&admin_override=" & HttpUtility.UrlEncode(z.ClerkOverride.Trim)
                     End If
                     x = x & "&Price=" & ToStringValue(z.RequestedPrice, 0)
                     If z.CommissionOverride IsNot Nothing Then
