@@ -122,7 +122,11 @@ Public Class CFXBStats
     End Sub
 
     Public Sub SendHeartbeat()
-        RecordEvent("", CType(mBridgetrader, CBridgeTrader).AppName, "Heartbeat", "", 1)
+        If mBridgetrader IsNot Nothing Then
+            RecordEvent("", CType(mBridgetrader, CBridgeTrader).AppName, "Heartbeat", "", 1)
+        Else
+            RecordEvent("", mLogin.AppName, "Heartbeat", "", 1)
+        End If
     End Sub
 
     Public Function SerializeAndClear(ByVal sessionEnd As Boolean) As String
@@ -130,7 +134,11 @@ Public Class CFXBStats
             If sessionEnd = True Then
                 ' The session-end stat is added inside the lock so it goes out in the same batch
                 ' that is about to be cleared.
-                m_mibevanStats.Add(New CFXBStatSession(mBridgetrader, False))
+                If mBridgetrader IsNot Nothing Then
+                    m_mibevanStats.Add(New CFXBStatSession(mBridgetrader, False))
+                ElseIf mLogin IsNot Nothing Then
+                    m_mibevanStats.Add(New CFXBStatSession(mLogin, False))
+                End If
             End If
 
             Return Serialize(True)
@@ -317,13 +325,13 @@ Public Class CFXBStatSession
     <DataMember(Name:="sessstart")> Public isSessionStart As Boolean
 
     Sub New(ByRef bridgeTrader As IBridgeTrader, ByVal isStart As Boolean)
-        MyBase.New(bridgeTrader, "SessionEnd")
+        MyBase.New(bridgeTrader, If(isStart, "SessionStart", "SessionEnd"))
         Me.isSessionStart = isStart
     End Sub
 
     'special version for when user not logged in and events need queueing until login achieved
     Friend Sub New(ByRef account As CFXBStats.LoginInfo, ByVal isStart As Boolean)
-        MyBase.New(account, "SessionStart")
+        MyBase.New(account, If(isStart, "SessionStart", "SessionEnd"))
         Me.isSessionStart = isStart
     End Sub
 End Class
