@@ -35,7 +35,7 @@ Public Class COrderOptionLeg
     ''' to zero.
     ''' </summary>
     <JsonRequired()> <DataMember(Name:="qty")> Private _quantity As Integer
-    <JsonRequired()> <DataMember(Name:="requested_price", EmitDefaultValue:=False)> Private _requestedPrice As Double? = Nothing
+    <DataMember(Name:="requested_price", EmitDefaultValue:=False)> Private _requestedPrice As Double? = Nothing
     ''' <summary>
     ''' Left out while Nothing. AllOrderLegsFilled treats Nothing as a leg that has not been filled.
     ''' </summary>
