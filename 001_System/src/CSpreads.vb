@@ -21,8 +21,8 @@ Public Class CSpreads
 			' Spot Spreads
 			sb.Append("<Spread AccountName=""" & AccountNumber & """ " &
 					  "BridgeTransactionType=""0"" " &
-					  "Ask=""" & SpotAskIncrement(AccountNumber, llItem.Symbol) & """ " &
-					  "Bid=""" & SpotBidIncrement(AccountNumber, llItem.Symbol) & """ " &
+					  "Ask=""" & SpotAskIncrement(AccountNumber, llItem.Symbol).ToString(System.Globalization.CultureInfo.InvariantCulture) & """ " &
+					  "Bid=""" & SpotBidIncrement(AccountNumber, llItem.Symbol).ToString(System.Globalization.CultureInfo.InvariantCulture) & """ " &
 					  "Id=""" & llItem.Id & """ " &
 					  "Symbol=""" & llItem.Symbol & """/>")
 
@@ -30,8 +30,8 @@ Public Class CSpreads
 			sb.Append("<Spread " &
 					  "AccountName=""" & AccountNumber & """ " &
 					  "BridgeTransactionType=""1"" " &
-					  "Ask=""" & OptionAskIncrement(AccountNumber, llItem.Symbol) & """ " &
-					  "Bid=""" & OptionBidIncrement(AccountNumber, llItem.Symbol) & """ " &
+					  "Ask=""" & OptionAskIncrement(AccountNumber, llItem.Symbol).ToString(System.Globalization.CultureInfo.InvariantCulture) & """ " &
+					  "Bid=""" & OptionBidIncrement(AccountNumber, llItem.Symbol).ToString(System.Globalization.CultureInfo.InvariantCulture) & """ " &
 					  "Id=""" & llItem.Id & """ " &
 					  "Symbol=""" & llItem.Symbol & """ />")
 			sb.Append("</SpreadInfo>")
@@ -145,6 +145,7 @@ Public Class CSpreads
 		Dim igs As SpreadEntry = Nothing
 
 		' Get the symbol key
+		If Not mSymbolLookup.ContainsKey(BridgeSymbol) Then Return 0
 		Dim bridgeSymbolKey As SymbolKey = GetSymbolKey(BridgeSymbol)
 		Dim accountNumberValues As AccountSpreads = Nothing
 		Dim txnTypeValues As TxnTypeSpreads = Nothing
@@ -185,9 +186,9 @@ Public Class CSpreads
 		End If
 
 		If PriceValueType = FxBPricesInterfaces.PriceValueTypes.AskValue Then
-			result = igs.Bid
-		Else
 			result = igs.Ask
+		Else
+			result = igs.Bid
 		End If
 
 		Return result
