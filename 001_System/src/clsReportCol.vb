@@ -29,11 +29,13 @@ Public Class CReportCatCol
     Friend Sub UnLoad()
         ' There is nothing to wait for when no load was started or the callback has already
         ' cleared the handle.
-        If RLazInit Is Nothing Then Exit Sub
-        Do Until RLazInit.IsCompleted
+        Dim myResult As IAsyncResult = RLazInit
+        If myResult Is Nothing Then Exit Sub
+        Do Until myResult.IsCompleted
         Loop
         ' EndInvoke needs the same IAsyncResult and the same arguments as BeginInvoke.
-        aLzInit.EndInvoke(CType(RLazInit.AsyncState, BridgeTraderInterfaces.IBridgeTrader), RLazInit)
+        Dim myDelegate As DLazInit = CType(CType(myResult, System.Runtime.Remoting.Messaging.AsyncResult).AsyncDelegate, DLazInit)
+        myDelegate.EndInvoke(CType(myResult.AsyncState, BridgeTraderInterfaces.IBridgeTrader), myResult)
     End Sub
     Private Sub lzInitCallback(ByVal s As System.IAsyncResult)
         ' The state must be a CBridgeTrader, or this cast throws.
