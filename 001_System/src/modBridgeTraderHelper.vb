@@ -658,6 +658,8 @@ Public Module modBridgeTraderHelper
                 BridgeTraderTimeInForce_From_PositionType = BridgeTraderTimeInForce.FillOrKill
             Case BridgeTraderInterfaces.BridgeTraderPositionType.FXCSell
                 BridgeTraderTimeInForce_From_PositionType = BridgeTraderTimeInForce.Good
+            Case BridgeTraderInterfaces.BridgeTraderPositionType.FXCBuy
+                BridgeTraderTimeInForce_From_PositionType = BridgeTraderTimeInForce.Day
             Case BridgeTraderInterfaces.BridgeTraderPositionType.FXCDMABuy
                 BridgeTraderTimeInForce_From_PositionType = BridgeTraderTimeInForce.ImmediateOrCancel
             Case BridgeTraderInterfaces.BridgeTraderPositionType.FXCDMASell
