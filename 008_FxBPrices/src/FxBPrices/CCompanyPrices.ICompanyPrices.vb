@@ -121,10 +121,12 @@ Partial Public Class CCompanyPrices
         ' Clearing the resolver keeps DTDs and external entities in the input from being fetched.
         tmpXmlDoc.XmlResolver = Nothing
         Dim tmpXmlNode As XmlNode = Nothing
-        tmpXmlDoc.LoadXml(Xml)
+        If Len(Xml) > 0 Then
+            tmpXmlDoc.LoadXml(Xml)
+        End If
         If tmpXmlDoc.ChildNodes.Count > 0 Then
-            ' Only the document's first child is treated as the company-prices root.
-            tmpXmlNode = tmpXmlDoc.ChildNodes(0)
+            ' Only the document element is treated as the company-prices root.
+            tmpXmlNode = tmpXmlDoc.DocumentElement
         End If
         If Len(Xml) > 0 Then
             MergeXmlNodes(tmpXmlNode, IsUpdate)
