@@ -118,7 +118,7 @@ Partial Public Class CCompanyPrices
                         If Int32.TryParse(parts(0), id) Then
                             value = 1
                             If parts.Length > 1 Then
-                                If Not Double.TryParse(parts(1), value) Then value = 1
+                                If Not Double.TryParse(parts(1), System.Globalization.NumberStyles.Float Or System.Globalization.NumberStyles.AllowThousands, System.Globalization.CultureInfo.InvariantCulture, value) Then value = 1
                             End If
                             Me.m_cahceconfig.PricesById(id) = value
                         End If
