@@ -139,14 +139,14 @@ Public Class CCompanyPricesCol
         If (Len(Xml) > 0) Then
             ClearItems()
             doc.LoadXml(Xml)
-            If doc.ChildNodes.Count > 0 Then
-                If doc.ChildNodes(0).Name = RootNodeName Then
-                    lastIndex = doc.ChildNodes(0).ChildNodes.Count - 1
+            If doc.DocumentElement IsNot Nothing Then
+                If doc.DocumentElement.Name = RootNodeName Then
+                    lastIndex = doc.DocumentElement.ChildNodes.Count - 1
                     For index = 0 To lastIndex
                         ' Each child of the root becomes one entry sharing this collection's
                         ' remote and option flag.
                         prices = New CCompanyPrices(m_Remote, m_CompanyPricesOption)
-                        prices.MergeXmlNodes(doc.ChildNodes(0).ChildNodes(index), True)
+                        prices.MergeXmlNodes(doc.DocumentElement.ChildNodes(index), True)
                         m_Items.Add(prices)
                     Next
                 End If
