@@ -85,12 +85,18 @@ Public Class CDataFeedsCollection
       If IsNumeric(Index) Then
          index1 = Index
       Else
+         If Not DataFeedNamesMapping.ContainsKey(Index) Then
+            Throw New System.Collections.Generic.KeyNotFoundException("No data feed has this name.")
+         End If
          index1 = DataFeedNamesMapping.Item(Index)
       End If
       Return CType(existinDataFeeds(index1), CDataFeed)
    End Function
 
    Public Function ItemBySourceID(ByVal SourceID As Integer) As CDataFeed
+      If Not DataFeedSourceIDMapping.ContainsKey(SourceID) Then
+         Throw New System.Collections.Generic.KeyNotFoundException("No data feed has this source number.")
+      End If
       Dim index1 As Integer = DataFeedSourceIDMapping.Item(SourceID)
       Return CType(existinDataFeeds(index1), CDataFeed)
    End Function
