@@ -135,7 +135,9 @@ Partial Public Class COptionQuote
             End If
             SetAttribute(r, NOUIAcccountOptionStrikeNode, Me.Strike)
             SetAttribute(r, NOUIAcccountOptionStrikeStatusNode, Me.strikeStatus.ToString)
-            SetAttribute(r, NOUIAcccountOptionSpotRateNode, Me.settings.SpotRate.ToString(m_CurrencyConverterFormat))
+            If Not Me.settings Is Nothing Then
+                SetAttribute(r, NOUIAcccountOptionSpotRateNode, Me.settings.SpotRate.ToString(m_CurrencyConverterFormat))
+            End If
             ' A zero reference price is left out of the node.
             If Me.ReferencePrice <> 0 Then
                 SetAttribute(r, NOUIAcccountOptionReferencePriceNode, Me.ReferencePrice)
