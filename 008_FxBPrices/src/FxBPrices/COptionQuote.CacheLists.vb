@@ -125,12 +125,12 @@ Namespace FxBPrices
             Public Overloads Function Equals(other As DateOrTextKey) As Boolean
                 If other Is Nothing Then Return False
 
-                ' A key holding text compares on text alone. Otherwise only the dates are
-                ' compared.
+                ' A key holding text compares on text alone. Otherwise the dates are compared
+                ' and the other key must hold no text.
                 If Me._textValue Is Nothing Then
-                    If Me._dateValue <> other.DateValue Then Return False
+                    If Not Nullable.Equals(Me._dateValue, other.DateValue) OrElse other.TextValue IsNot Nothing Then Return False
                 Else
-                    If Me._textValue <> other.TextValue Then Return False
+                    If Not String.Equals(Me._textValue, other.TextValue) Then Return False
                 End If
 
                 Return True
@@ -205,6 +205,7 @@ Namespace FxBPrices
                 If x.settingsDateStale AndAlso y.settingsDateStale AndAlso x.settingsDate > y.settingsDate Then Return -1
 
                 If Not y.settingsDateStale AndAlso Not x.volatility.Status = genericStatus.Success AndAlso y.volatility.Status = genericStatus.Success Then Return 1
+                If Not x.settingsDateStale AndAlso Not y.volatility.Status = genericStatus.Success AndAlso x.volatility.Status = genericStatus.Success Then Return -1
 
                 If x.deltaStatus = genericStatus.Success And Not y.deltaStatus = genericStatus.Success Then Return -1
                 If Not x.deltaStatus = genericStatus.Success And y.deltaStatus = genericStatus.Success Then Return 1
