@@ -433,7 +433,7 @@ Partial Public Class COptionQuote
         ' Strike equal to spot gives 0 for both.
         If vol = 0 Then
 
-            If internalOptionType = fxbo_Call Then
+            If optionType = fxbo_Call Then
 
                 If strike >= spot Then
 
