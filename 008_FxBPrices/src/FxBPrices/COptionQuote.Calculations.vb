@@ -71,8 +71,8 @@ Partial Public Class COptionQuote
         d2 = d1 - vsqrt_T
 
         ' The decay term carries no phi, so it is still applied when the guard above has zeroed
-        ' phi.
-        Return (phi * (rf * e_rf_t * S * NormalCdf(phi * d1) - rd * e_rd_t * x * NormalCdf(phi * d2)) - e_rf_t * S * v * NormalPdf(d1) / (2 * Sqrt(t))) / dt
+        ' phi, unless no time remains.
+        Return (phi * (rf * e_rf_t * S * NormalCdf(phi * d1) - rd * e_rd_t * x * NormalCdf(phi * d2)) - If(t > 0, e_rf_t * S * v * NormalPdf(d1) / (2 * Sqrt(t)), 0)) / dt
     End Function
 
     Private Function CalcVega(ByVal optType As fxbOptionType, ByVal S As Double, ByVal x As Double, _
