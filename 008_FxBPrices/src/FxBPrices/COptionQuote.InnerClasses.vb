@@ -75,9 +75,9 @@ Partial Public Class COptionQuote : Implements IDisposable, FxBPricesInterfaces.
             Dim VRDeposito As COptionQuote.IRValues = Nothing
             Dim VRBondVuolo As COptionQuote.IRValues = Nothing
 
-            ' When neither side carries both Secondary and Tertiary, the result has Nothing for
+            ' Unless both sides carry Secondary and Tertiary, the result has Nothing for
             ' both. Callers must handle a result holding only Primary.
-            If (Induro.Secondary IsNot Nothing AndAlso Induro.Tertiary IsNot Nothing) Or (Straniero.Secondary IsNot Nothing AndAlso Straniero.Tertiary IsNot Nothing) Then
+            If (Induro.Secondary IsNot Nothing AndAlso Induro.Tertiary IsNot Nothing) AndAlso (Straniero.Secondary IsNot Nothing AndAlso Straniero.Tertiary IsNot Nothing) Then
                 VRDeposito = New FxBPrices.COptionQuote.IRValues(Induro.Secondary.Domestic, Straniero.Secondary.Foreign)
                 VRBondVuolo = New FxBPrices.COptionQuote.IRValues(Induro.Tertiary.Domestic, Straniero.Tertiary.Foreign)
             End If
