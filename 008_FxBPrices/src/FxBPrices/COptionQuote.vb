@@ -137,14 +137,15 @@ Partial Public Class COptionQuote
             UnsetOverrideFeeds()
             Exit Sub
         End If
-        _feedSettingsCache = New ArrayList
+        Dim s_feeds As New ArrayList
         Dim v = Split(FeedsCSV, ",")
         For k = 0 To v.Length - 1
             Dim h = v(k)
-            ' Each item must convert with CInt; "1,,2" throws on the empty item after earlier
-            ' items were already added to the new list.
-            _feedSettingsCache.Add(CInt(h))
+            ' Each item must convert with CInt; "1,,2" throws on the empty item and the
+            ' previous overrides stay in place.
+            s_feeds.Add(CInt(h))
         Next
+        _feedSettingsCache = s_feeds
     End Sub
 
     ''' <summary>
