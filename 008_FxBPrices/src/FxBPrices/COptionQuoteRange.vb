@@ -213,7 +213,7 @@ Public Class COptionQuoteRange
 
         Get
             ' A Date of Nothing is Date.MinValue when no quote can be built.
-            Dim Q As IOptionQuote = Me.Item(1)
+            Dim Q As IOptionQuote = Me.Item(If((Not m_Deltas Is Nothing AndAlso m_Deltas.Length > 0) OrElse (Not m_Strikes Is Nothing AndAlso m_Strikes.Length > 0), 0, 1))
             If (Not Q Is Nothing) Then Return Q.ExpirationDate
             Return Nothing
         End Get
@@ -421,7 +421,7 @@ Public Class COptionQuoteRange
     End Sub
     Public Property ExpirationTenor As String Implements IOptionQuoteRange.ExpirationTenor
         Get
-            Dim Q As IOptionQuote = Me.Item(1)
+            Dim Q As IOptionQuote = Me.Item(If((Not m_Deltas Is Nothing AndAlso m_Deltas.Length > 0) OrElse (Not m_Strikes Is Nothing AndAlso m_Strikes.Length > 0), 0, 1))
             If (Not Q Is Nothing) Then Return Q.ExpirationTenor
             Return ""
         End Get
