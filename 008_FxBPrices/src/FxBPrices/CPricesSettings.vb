@@ -229,6 +229,7 @@ PostLoc:
             Dim _FXF As FxBXMLFormat
             Dim mDoc1 As New XmlDocument
             Dim mDoc2 As New XmlDocument
+            Dim _Adjusted As Boolean
 
             SyncLock mLock
                 ' Both documents must use the same layout for MergeXmlDocuments to compare them.
@@ -245,7 +246,8 @@ PostLoc:
                 ' A nonzero day adjustment is raised by one while this side is built and lowered
                 ' again at the end. A value of 2, for example, is exported as 3 here. A zero value
                 ' is left alone both times.
-                If _SettingsData(SettingValueTypes.OptionExpirationDayAdjustment, True) <> 0 Then
+                _Adjusted = _SettingsData(SettingValueTypes.OptionExpirationDayAdjustment, True) <> 0
+                If _Adjusted Then
                     Me(SettingValueTypes.OptionExpirationDayAdjustment) = Me(SettingValueTypes.OptionExpirationDayAdjustment) + 1
                 End If
 
@@ -268,7 +270,7 @@ PostLoc:
                     End If
                 End If
 
-                If _SettingsData(SettingValueTypes.OptionExpirationDayAdjustment, True) <> 0 Then
+                If _Adjusted Then
                     Me(SettingValueTypes.OptionExpirationDayAdjustment) = Me(SettingValueTypes.OptionExpirationDayAdjustment) - 1
                 End If
 
@@ -388,6 +390,8 @@ PostLoc:
 
                         End Select
                     Next
+
+                    NextBusinessDay()
                 Else
                     For Each xNode In r.ChildNodes
                         Select Case CStr(xNode.Name)
@@ -465,7 +469,12 @@ PostLoc:
             ' The date is moved only when the day adjustment is positive and the date has no time
             ' of day. A date that already carries a time is left as it is.
             If Me(SettingValueTypes.OptionExpirationDayAdjustment) > 0 And mExpirationDate.Date = mExpirationDate Then
-                mExpirationDate = DirectCast(mCalendar, CFXCalendar).AdjustDate(mExpirationDate)
+                Dim s As Date = DirectCast(mCalendar, CFXCalendar).AdjustDate(mExpirationDate)
+                If s <> mExpirationDate Then
+                    mSnapshot = Nothing
+                    IncreaseVersionNumber()
+                End If
+                mExpirationDate = s
             End If
         End Sub
 
