@@ -98,8 +98,8 @@ Public Class CSymbol
             ' With no resolver, external DTDs and entities are not fetched while loading.
             Doc.XmlResolver = Nothing
             Doc.LoadXml(Xml)
-            If Doc.ChildNodes.Count > 0 OrElse Doc.ChildNodes(0).Attributes.Count > 0 Then
-                Node = Doc.ChildNodes(0)
+            If Doc.DocumentElement IsNot Nothing Then
+                Node = Doc.DocumentElement
             End If
             ' A Nothing node only resets the fields to their defaults.
             ParseXmlNode(Node)
