@@ -79,11 +79,11 @@ Namespace FxBPrices
             document.LoadXml(Xml)
 
             If document.ChildNodes.Count > 0 Then
-                root = document.ChildNodes(0)
+                root = document.DocumentElement
 
-                If document.ChildNodes(0).Attributes.Count > 0 Then
+                If root.Attributes.Count > 0 Then
                     ' The root's first attribute is read as the integer value of the format.
-                    Me.ISymbolCollection_XMLFormat = CType(CInt(document.ChildNodes(0).Attributes.Item(0).Value), FxBPricesInterfaces.FxBXMLFormat)
+                    Me.ISymbolCollection_XMLFormat = CType(CInt(root.Attributes.Item(0).Value), FxBPricesInterfaces.FxBXMLFormat)
                 End If
             Else
                 root = Nothing
@@ -91,7 +91,9 @@ Namespace FxBPrices
                 End If
             End If
 
+            SyncLock Me.lock
             Me.NameToSymbol = New Hashtable
+            Me.LongNameToSymbol = New Hashtable
             Me.listSymbolTranslate = New ArrayList
             Me.listSymbolTranslate.Add(vbNullString)
             If Not root Is Nothing Then
@@ -105,6 +107,7 @@ Namespace FxBPrices
                     ISymbolCollection_Add(Symbol)
                 Next
             End If
+            End SyncLock
         End Sub
 
         Private ReadOnly Property ISymbolCollection_Item(ByVal Index As Object) As FxBPricesInterfaces.ISymbol Implements FxBPricesInterfaces.ISymbolCollection.Item
