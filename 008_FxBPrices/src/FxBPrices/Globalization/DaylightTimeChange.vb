@@ -158,12 +158,14 @@ Namespace FxBPrices.Globalization
                     retval = retval.AddDays(Me._dayOfWeek - retval.DayOfWeek)
                 End If
                 'Calculate the appropriate day of month based on the Occurrence value.
-                retval = retval.AddDays(NUM_DAYS_IN_WEEK * Me._dayOfWeekIndex)
+                Dim weeks As Integer = Me._dayOfWeekIndex
+                If (retval.Day + NUM_DAYS_IN_WEEK * weeks > Date.DaysInMonth(year, Me._month)) Then weeks -= 1
+                retval = retval.AddDays(NUM_DAYS_IN_WEEK * weeks)
                 'The last occurrence of a specified Day of the Week in any give month is not
                 ' always the 5th occurrence.  Keep moving one week back until the month is matched.
                 While (retval.Month > Me._month)
-                    ' Example: first Sunday on March 5 with index 4 gives 5 + 28 = April 2, so the
-                    ' loop steps back one week to March 26.
+                    ' Example: first Sunday on March 5 with index 4 would give 5 + 28 = April 2, so the
+                    ' check above already adds one week less, giving March 26.
                     retval = retval.AddDays(-NUM_DAYS_IN_WEEK)
                 End While
                 'Add the Time Of Day values to the retval.
