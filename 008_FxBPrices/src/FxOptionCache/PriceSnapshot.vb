@@ -80,8 +80,8 @@ Friend Class PriceSnapshot
 
 
     ''' <summary>
-    ''' Dictionaries are replaced and the text and date fields go through their setters. Digits and
-    ''' the revision counters keep their values through a reset.
+    ''' Dictionaries are replaced and the text and date fields go through their setters. Digits keeps
+    ''' its value through a reset; clearing stored prices or modifiers advances both revisions.
     ''' </summary>
     Private Sub Reset()
         SyncLock Me._syncRoot
@@ -94,6 +94,11 @@ Friend Class PriceSnapshot
             Me.ValueTime = System.DateTime.FromOADate(0)
             Me.Source = ""
             Me.Symbol = ""
+            If (Me._values IsNot Nothing AndAlso Me._values.Count > 0) OrElse (Me._modifiers IsNot Nothing AndAlso Me._modifiers.Count > 0) Then
+                Me.IncrementModifierRevision()
+                Me.IncrementValueRevision()
+            End If
+            Me._snapshot = Nothing
             Me._values = New Dictionary(Of FxBPricesInterfaces.PriceValueTypes, System.Double)
             Me._spotCaches = Nothing
             Me._modifiers = New Dictionary(Of FxBPricesInterfaces.PriceModifierTypes, Double)
