@@ -45,6 +45,7 @@ Namespace FxBPrices
                     QuotesByKey.Clear()
                     PendingIds = Nothing
                     ExpiredIds = Nothing
+                    ResetQuotes()
                     High = Nothing
                     Low = Nothing
                     Version = Nothing
