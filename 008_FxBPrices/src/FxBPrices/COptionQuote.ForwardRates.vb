@@ -50,7 +50,7 @@ Namespace FxBPrices
                         If vol2 = 0 Then
                             vol2 = 0.1
                         End If
-                        Dim mx = by(0) * Math.Sqrt(mat2.calendar / rate.daysInYear)
+                        Dim mx = by(1) * Math.Sqrt(mat2.calendar / rate.daysInYear)
                         Return vol2 * atthevol / (vol2 * atthevol + mat2.volweight) * mx / Math.Sqrt(atthevol / rate.daysInYear)
                     End If
             End Select
