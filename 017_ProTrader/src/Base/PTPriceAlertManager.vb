@@ -58,7 +58,7 @@ Public Class PTPriceAlertManager
             If (Not mRunning) Then Return
             If (Not Lock()) Then Return
             Dim _alert As PTPriceAlert
-            For Each _alert In mAlerts
+            For Each _alert In New ArrayList(mAlerts)
                 Try
                     If (mRunning) Then
                         ' Only alerts whose popup has not been shown are checked. This class never
