@@ -19,6 +19,7 @@ Namespace Base
         Protected mUpdateThread As System.Threading.Thread
         Protected mUpdateThreadStarted As Boolean = False
         Protected mRunning As Boolean
+        Private ReadOnly mStartLock As New Object
         Protected Event OnUpdateThreadExit()
         Protected MustOverride Sub DoQueryAndRaiseEvent()
 
@@ -125,9 +126,11 @@ Namespace Base
         Public Sub Register()
             System.Threading.Interlocked.Increment(mClients)
             mDoAnUpdate = True
-            If Not mUpdateThreadStarted Then
-                BeginUpdate()
-            End If
+            SyncLock mStartLock
+                If Not mUpdateThreadStarted Then
+                    BeginUpdate()
+                End If
+            End SyncLock
         End Sub
 
         Public Sub Unregister()
@@ -135,7 +138,9 @@ Namespace Base
         End Sub
 
         Public Sub BeginUpdate()
-            mRunning = True
+            If Not mRunning AndAlso mUpdateThread.IsAlive Then
+                mUpdateThread.Join()
+            End If
             If mUpdateThread.ThreadState = Threading.ThreadState.Aborted Or mUpdateThread.ThreadState = Threading.ThreadState.Stopped Then
                 CreateUpdateThread()
             End If
