@@ -65,8 +65,8 @@ Namespace Base
         ''' </summary>
         Public Sub AddReference(ByVal shortName As String)
             Dim symbol As PTSymbol
+            If Not Lock() Then Exit Sub
             Try
-                Lock()
                 For Each symbol In mSymbols
                     If (symbol.shortName = shortName) Then
                         symbol.refCount += 1
@@ -88,8 +88,8 @@ Namespace Base
         ''' </summary>
         Public Sub RemoveReference(ByVal shortName As String)
             Dim symbol As PTSymbol
+            If Not Lock() Then Exit Sub
             Try
-                Lock()
                 For Each symbol In mSymbols
                     If symbol.shortName = shortName Then
                         symbol.refCount -= 1
@@ -133,7 +133,7 @@ Namespace Base
         Public Function PopSymbolToSubscribe() As String
             Dim ret As String = ""
             Dim symbol As PTSymbol
-            Lock()
+            If Not Lock() Then Return ret
             For Each symbol In mSymbols
                 If Not symbol.registered Then
                     symbol.registered = True
@@ -149,7 +149,7 @@ Namespace Base
         Public Function PopSymbolToUnSubscribe() As String
             Dim ret As String = ""
             Dim symbol As PTSymbol
-            Lock()
+            If Not Lock() Then Return ret
             For Each symbol In mRemovedSymbols
                 ret = symbol.shortName
                 ' Exit For directly after Remove keeps the enumerator from moving on after the
@@ -166,8 +166,13 @@ Namespace Base
         ''' Also discards any queued unsubscriptions.
         ''' </summary>
         Public Sub Reset()
-            mSymbols.Clear()
-            mRemovedSymbols.Clear()
+            If Not Lock() Then Exit Sub
+            Try
+                mSymbols.Clear()
+                mRemovedSymbols.Clear()
+            Finally
+                Unlock()
+            End Try
         End Sub
 
         Public Sub DebugWrite()
