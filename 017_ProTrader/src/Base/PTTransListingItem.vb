@@ -196,7 +196,7 @@ Namespace Base
                 If ptMiddleName <> "" Then name = name & ptMiddleName & " "
                 If ptFamilyName <> "" Then name = name & ptFamilyName
 
-                If ptSuffix <> "" Then name = name & " " & ptSuffix
+                If ptSuffix <> "" Then name = (name.TrimEnd & " " & ptSuffix).Trim
 
                 Return name
             End Get
