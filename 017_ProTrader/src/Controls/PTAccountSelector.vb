@@ -350,6 +350,7 @@ Namespace Controls
         End Sub
 
         Protected Overrides Sub OnVisibleChanged(ByVal e As EventArgs)
+            MyBase.OnVisibleChanged(e)
             SetComboSizes()
         End Sub
 
@@ -448,9 +449,9 @@ Namespace Controls
 			' validate only when the dropdowns enabled
 			' may need to look at the saved text(for account manager) also
 			' if person is set to all
-            If Not mAccountManager.PersonIsEnabled OrElse Not mAccountManager.PersonIsTextBox Then
-                ' Validation applies only when the person entry is enabled and is a text box.
-                ' Otherwise it passes.
+            If Not mAccountManager.PersonIsEnabled Then
+                ' Validation applies only when the person entry is enabled, as the text box or the
+                ' combo box. Otherwise it passes.
                 Return True
             ElseIf mAccountManager.AllPersonsSelected Then
                 ' Choosing all persons skips the name checks.
