@@ -211,17 +211,18 @@ Namespace Controls
             SyncLock m_lock
                 If m_dtUpdates IsNot Nothing Then
 
-                    ' When the chart table is empty, nothing is merged and the updates are simply
-                    ' dropped.
-                    If m_dtFinancial.Rows.Count > 0 Then
+                    ' When the chart table or the updates copy is empty, nothing is merged and the
+                    ' updates are simply dropped.
+                    If m_dtFinancial.Rows.Count > 0 AndAlso m_dtUpdates.Rows.Count > 0 Then
                         'first remove the duplicates in the new rows of the financialDT
                         ' Leading chart rows are deleted until the first row's Date matches the
                         ' first update row. The rows the copy then holds beyond the chart's are the
                         ' bars opened since; they are appended after the updated last bar. For
                         ' example, chart D1..D5 and updates D2..D6: D1 goes, D5 goes, then updates
                         ' rows 3 and 4 (D5, D6) are added, giving D2..D6. Updates D1..D6 (no bar
-                        ' dropped) give D1..D6 the same way.
-                        While m_dtFinancial.Rows(0)("Date").Equals(m_dtUpdates.Rows(0)("Date")) = False
+                        ' dropped) give D1..D6 the same way. The last bar is kept, so a copy whose first
+                        ' date the chart doesn't hold (its one bar's date moved by a quote) replaces it.
+                        While m_dtFinancial.Rows.Count > 1 AndAlso m_dtFinancial.Rows(0)("Date").Equals(m_dtUpdates.Rows(0)("Date")) = False
                             m_dtFinancial.Rows(0).Delete()
                         End While
                         Dim intNumNewRows As Integer = m_dtUpdates.Rows.Count - m_dtFinancial.Rows.Count
