@@ -130,7 +130,7 @@ Partial Public Class PTDateTimePicker
         End If
         Dim cellElement As CalendarCellElement = TryCast(e.Element, CalendarCellElement)
         ' Keeps the selection highlight only on the cell that matches Value.
-        If cellElement IsNot Nothing AndAlso cellElement.Date <> Me.Value Then
+        If cellElement IsNot Nothing AndAlso cellElement.Date.Date <> Me.Value.Date Then
             cellElement.Selected = False
         End If
     End Sub
