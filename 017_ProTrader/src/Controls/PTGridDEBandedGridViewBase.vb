@@ -215,7 +215,7 @@ Namespace Controls
                     'when the datasaource is changing can throw an error (e.g. "index out of range")
                     GridControl.BeginInvoke(
                         New MethodInvoker(
-                            Sub() DataClear()))
+                            Sub() DataClear(clearColumns)))
                     Exit Sub
                 End If
 
@@ -409,6 +409,7 @@ Namespace Controls
                         Me.Events.AddHandler(showRowCellMenuKey, src.Events(showRowCellMenuKey))
                         Me.Events.AddHandler(linkCellClickedKey, src.Events(linkCellClickedKey))
                         Me.Events.AddHandler(hoverRowCellKey, src.Events(hoverRowCellKey))
+                        Me.Events.AddHandler(spinEditClickCellKey, src.Events(spinEditClickCellKey))
                     End If
                 Finally
                     Me.EndUpdate()
@@ -677,7 +678,7 @@ Namespace Controls
             If e.Column.VisibleIndex = 0 And Me.OptionsDetail.SmartDetailExpandButtonMode <> DetailExpandButtonMode.AlwaysEnabled Then
                 If Me.OptionsDetail.SmartDetailExpandButtonMode = DetailExpandButtonMode.CheckAllDetails Then
                     masterRowIsEmpty = True
-                    For i As Integer = 0 To GetRelationCount(e.RowHandle)
+                    For i As Integer = 0 To GetRelationCount(e.RowHandle) - 1
                         If Not IsMasterRowEmptyEx(e.RowHandle, i) Then
                             masterRowIsEmpty = False
                             Exit For
@@ -712,9 +713,9 @@ Namespace Controls
                     If (MouseOverRowHandle = e.RowHandle) And (MouseOverColumnFieldName = e.Column.FieldName) Then
                         myStyle = FontStyle.Underline
                     End If
-                    ' The font is rebuilt on every paint. Regular replaces any bold or italic, and
+                    ' The font is taken from the paint cache on every paint. Regular replaces any bold or italic, and
                     ' only the hovered link cell is underlined.
-                    e.Appearance.Font = New Font(e.Appearance.Font, myStyle)
+                    e.Appearance.Font = e.Cache.GetFont(e.Appearance.Font, myStyle)
                 End If
             End If
 
@@ -1378,7 +1379,7 @@ Namespace Controls
 
             ' update Row font
             Dim fReferenceRow As PTXmlFont = m_style.fontRow
-            If (SaveRowFont Is Nothing) OrElse (SaveRowFont IsNot fReferenceRow) Then
+            If (SaveRowFont Is Nothing) OrElse (SaveRowFont <> fReferenceRow) Then
                 appearance.Row.Font = fReferenceRow.ToFont
                 SaveRowFont = New Font(fReferenceRow.ToFont, fReferenceRow.style)
                 needRepaint = True
@@ -1390,7 +1391,7 @@ Namespace Controls
             End If
             ' update Header font
             Dim fReferenceHeader As PTXmlFont = m_style.fontHeader
-            If (SaveHeaderFont Is Nothing) OrElse (SaveHeaderFont IsNot fReferenceHeader) Then
+            If (SaveHeaderFont Is Nothing) OrElse (SaveHeaderFont <> fReferenceHeader) Then
                 appearance.BandPanel.Font = fReferenceHeader.ToFont
                 RefreshBandList()
                 SaveHeaderFont = New Font(fReferenceHeader.ToFont, fReferenceHeader.style)

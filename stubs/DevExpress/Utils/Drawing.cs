@@ -1,5 +1,6 @@
 // Stand-in for DevExpress.Utils.Drawing of the DevExpress WinForms library (not the vendor's code): drawing arguments and caches.
 using System;
+using System.Collections.Generic;
 using System.Drawing;
 
 namespace DevExpress.Utils.Drawing
@@ -15,6 +16,17 @@ namespace DevExpress.Utils.Drawing
         public void FillRectangle(Brush brush, Rectangle r) => Graphics.FillRectangle(brush, r);
         public Brush GetSolidBrush(Color color) => new SolidBrush(color);
         public Pen GetPen(Color color) => new Pen(color);
+        // Fonts are made once for each font and style and shared by every cache.
+        static readonly Dictionary<Tuple<Font, FontStyle>, Font> fonts = new Dictionary<Tuple<Font, FontStyle>, Font>();
+        public Font GetFont(Font font, FontStyle style)
+        {
+            lock (fonts)
+            {
+                var key = Tuple.Create(font, style);
+                if (!fonts.TryGetValue(key, out var made)) fonts[key] = made = new Font(font, style);
+                return made;
+            }
+        }
         public void Dispose() { }
     }
 
