@@ -185,7 +185,8 @@ Namespace Controls
           ' Combo box cells open their dropdown in a single click.
           If TypeOf hi.Column.RealColumnEdit Is DevExpress.XtraEditors.Repository.RepositoryItemComboBox Then
             CType(View, GridView).ShowEditor()
-            TryCast(View.ActiveEditor, DevExpress.XtraEditors.ComboBoxEdit).ShowPopup()
+            Dim combo As DevExpress.XtraEditors.ComboBoxEdit = TryCast(View.ActiveEditor, DevExpress.XtraEditors.ComboBoxEdit)
+            If Not combo Is Nothing Then combo.ShowPopup()
           Else
             Dim cellType As Object = View(View.MouseOverColumnFieldName, "cellType")
             ' The same link test as the hand cursor, so only cells that showed the hand raise the
