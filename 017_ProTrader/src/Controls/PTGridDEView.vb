@@ -263,7 +263,6 @@ Public Class PTGridDEView
             strSort &= keyValPair.Key & " " & keyValPair.Value & ","
         Next keyValPair
         DataSourceDataTable.DefaultView.Sort = strSort.Substring(0, strSort.Length - 1)
-        m_dsUnderlying = CType(DataSource.defaultview.totable, DataSet)
         MyBase.EndSort()  'To get the arro.ws on the columns
     End Sub
 #End Region
@@ -614,7 +613,7 @@ Public Class PTGridDEView
             Dim aPersistentKeyFound As Boolean = False
             xmlGrid.columns.Items.Clear()
             If GridControl.InvokeRequired Then
-                GridControl.BeginInvoke(New dlgLoadSave(AddressOf Save), New Object() {xmlGrid}) : Exit Sub
+                GridControl.Invoke(New dlgLoadSave(AddressOf Save), New Object() {xmlGrid}) : Exit Sub
             Else
                 With DataSourceDataTable
                     SyncLock CType(.Rows.SyncRoot, Object)
@@ -1200,7 +1199,7 @@ Public Class PTGridDEView
                     Dim dataRow As DataRow = aGrid.GetDataRow(mInfo.RowHandle)
                     ' The underlying value is flipped directly in the DataRow, not through the
                     ' editor value.
-                    If dataRow(mInfo.Column.FieldName) = True Then
+                    If Not IsDBNull(dataRow(mInfo.Column.FieldName)) AndAlso dataRow(mInfo.Column.FieldName) = True Then
                         dataRow(mInfo.Column.FieldName) = False
                     Else
                         dataRow(mInfo.Column.FieldName) = True
@@ -1222,10 +1221,11 @@ Public Class PTGridDEView
 
         'SC:Get DevExpress to draw their default platform specific borders but then we need to put up ours, trying a smaller size
         info.Bounds = New Rectangle(info.Bounds.Left, info.Bounds.Top + 2, info.Bounds.Width, info.Bounds.Height - 2)
-        Dim aStringFormat As New StringFormat()
-        aStringFormat.LineAlignment = StringAlignment.Center
-        aStringFormat.Alignment = StringAlignment.Center
-        painter.Button.DrawCaption(info, Caption, appearance.Font, SystemBrushes.ControlText, info.Bounds, aStringFormat)
+        Using aStringFormat As New StringFormat()
+            aStringFormat.LineAlignment = StringAlignment.Center
+            aStringFormat.Alignment = StringAlignment.Center
+            painter.Button.DrawCaption(info, Caption, appearance.Font, SystemBrushes.ControlText, info.Bounds, aStringFormat)
+        End Using
     End Sub
 
     Public Function GetObjectState(ByVal rowHandle As Integer, ByVal fieldToCheck As String) As ObjectState
@@ -1318,6 +1318,7 @@ Public Class PTGridDEView
                 If rowToDel IsNot Nothing Then
                     SyncLock DataSourceDataTable.Rows.SyncRoot
                         DataSourceDataTable.Rows.Remove(rowToDel)
+                        ClearMatchCaches()
                     End SyncLock
                     ' Raised after the lock is released, so handlers can touch the table without
                     ' re-entering it.
@@ -1382,6 +1383,9 @@ Public Class PTGridDEView
             ' string.
             If dataRow.Item(Me.FocusedColumn.FieldName) IsNot Nothing AndAlso Not Object.Equals(dataRow.Item(Me.FocusedColumn.FieldName), DBNull.Value) Then currentVal = CStr(dataRow.Item(Me.FocusedColumn.FieldName))
             dataRow.Item(Me.FocusedColumn.FieldName) = aCombo.EditValue
+            SyncLock DataSourceDataTable.Rows.SyncRoot
+                If m_matchingColumns.Contains(Me.FocusedColumn.FieldName) Then ClearMatchCaches()
+            End SyncLock
             Me.ResetValueComparisonStatuses(Me.FocusedRowHandle)
             RaiseEvent SymbolComboValueChanged(Me, New SymbolComboEventArgs(currentVal, CStr(aCombo.EditValue), Me.FocusedRowHandle))
         End If
