@@ -50,7 +50,7 @@ Public Class PTRadDock
     Public Event EditWindowCaptionClick As EventHandler
 
     Protected Overrides Sub OnDockWindowAdded(e As DockWindowEventArgs)
-        ' Each window's resize raises Changed; OnDockWindowClosed detaches this handler.
+        ' Each window's resize raises Changed; OnDockWindowRemoved and OnDockWindowClosed detach this handler.
         AddHandler e.DockWindow.Resize, AddressOf DockWindow_ReSize
 
         MyBase.OnDockWindowAdded(e)
@@ -59,6 +59,7 @@ Public Class PTRadDock
     End Sub
 
     Protected Overrides Sub OnDockWindowRemoved(ByVal e As Telerik.WinControls.UI.Docking.DockWindowEventArgs)
+        RemoveHandler e.DockWindow.Resize, AddressOf DockWindow_ReSize
         MyBase.OnDockWindowRemoved(e)
         RaiseEvent Changed(Me, New EventArgs)
     End Sub
