@@ -4,7 +4,7 @@ Partial Class PTWaitButton
 
     'UserControl overrides dispose to clean up the component list.
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
-        Me.WaitControl.Dispose()
+        If disposing Then Me.WaitControl.Dispose()
         If disposing AndAlso components IsNot Nothing Then
             components.Dispose()
         End If
