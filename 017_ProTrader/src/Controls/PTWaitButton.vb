@@ -72,7 +72,7 @@ Public Class PTWaitButton
     ''' </summary>
     Public Sub SetEnabledThreaded(ByVal enabled As Boolean)
         If Me.IsDisposed Then Exit Sub
-        If Not Me.IsHandleCreated AndAlso Not Me.FindForm.IsHandleCreated Then Exit Sub
+        If Not Me.IsHandleCreated AndAlso (Me.FindForm Is Nothing OrElse Not Me.FindForm.IsHandleCreated) Then Exit Sub
         ' Marshals through the top-level control when it has a live handle, otherwise through this
         ' control; the call re-enters this method on the UI thread.
         If Me.InvokeRequired Then
