@@ -589,13 +589,13 @@ Namespace Forms
                     isValid = False
                 End If
             End If
-            If isValid AndAlso (validation And PTControlValidation.nonNegative) Then
+            If isValid AndAlso (validation And PTControlValidation.nonNegative) = PTControlValidation.nonNegative Then
                 If StrToInt(aControl.Text) < 0 Then
                     errorMsg = "error.value.cannot.be.negative"
                     isValid = False
                 End If
             End If
-            If isValid AndAlso (validation And PTControlValidation.positive) Then
+            If isValid AndAlso (validation And PTControlValidation.positive) = PTControlValidation.positive Then
                 If StrToInt(aControl.Text) <= 0 Then
                     errorMsg = "error.invalid.value"
                     isValid = False
@@ -638,9 +638,9 @@ Namespace Forms
             Dim d As Decimal = upDownCtrl.Value
             Dim min As Decimal = upDownCtrl.Minimum
             ' Drop Minimum to 0 so Value can be forced to 0, then restore d, which makes the
-            ' control redraw. For example, Value 5 and Minimum 1 go to 0 and 0, then 5 and 1. This
-            ' only works when d >= 0, because a negative d is out of range while Minimum is 0.
-            upDownCtrl.Minimum = 0
+            ' control redraw. For example, Value 5 and Minimum 1 go to 0 and 0, then 5 and 1. When
+            ' d is negative, Minimum drops to d instead, so d stays in range.
+            upDownCtrl.Minimum = Math.Min(0D, d)
             upDownCtrl.Value = 0
             upDownCtrl.Value = d
             upDownCtrl.Minimum = min
