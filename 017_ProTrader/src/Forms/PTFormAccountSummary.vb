@@ -241,9 +241,9 @@ Public Class PTFormAccountSummary
         Catch ex As Exception
             mMsgBox.LogErrorMsg("ptformaccountsummary_updaterows", ex)
         Finally
-            ' This runs on every exit, including the early Returns above. It is the only place
-            ' that re-enables the button after UpdateAccountGrid or ButtonUpdate_Click_SameAccount
-            ' disables it.
+            ' This runs on every exit, including the early Returns above. It re-enables the
+            ' button after UpdateAccountGrid or ButtonUpdate_Click_SameAccount disables it, except
+            ' when validation or the reload request fails, which re-enable it themselves.
             Me.EnableUpdateButton(ButtonUpdate, True)
         End Try
     End Sub
@@ -481,13 +481,14 @@ Public Class PTFormAccountSummary
 
     ''' <summary>
     ''' Asks the account to reload without touching the grid. The button stays disabled until
-    ''' UpdateRows runs again.
+    ''' UpdateRows runs again, or is enabled at once if the reload request fails.
     ''' </summary>
     Private Sub ButtonUpdate_Click_SameAccount()
         Try
             ButtonUpdate.Enabled = False
             mAccount.Reload()
         Catch ex As Exception
+            Me.EnableUpdateButton(ButtonUpdate, True)
             mMsgBox.ErrorMsg(ex)
         Finally
             Me.Cursor = Cursors.Default
@@ -515,6 +516,7 @@ Public Class PTFormAccountSummary
             End If
 
             If Not AccountSelector.Validateperson(False) Then
+                Me.EnableUpdateButton(ButtonUpdate, True)
                 Return
             End If
 
