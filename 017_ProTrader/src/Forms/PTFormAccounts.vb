@@ -35,6 +35,8 @@ Public Class PTFormAccounts
     Private m_lastUpdate As DateTime = System.DateTime.UtcNow.AddSeconds(-100)
     Private FormViewMenu As New ContextMenu()
     Private mFormView As Boolean
+    Private mBoldCellFont As Font
+    Private mItalicCellFont As Font
 #End Region
 
 #Region " Public Authorable properties "
@@ -216,6 +218,7 @@ Public Class PTFormAccounts
     End Sub
 
     Private Sub m_t_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles m_ProductUpdateTimer.Elapsed
+        If mClosing OrElse Me.IsDisposed Then Exit Sub
         UpdateRows(False, True, False)
     End Sub
 
@@ -573,9 +576,9 @@ Public Class PTFormAccounts
             End If
 
             If vertfieldname = "col.current.balance" Then
-                e.Appearance.Font = New Font(e.Appearance.Font, FontStyle.Bold)
+                e.Appearance.Font = GetCellFont(mBoldCellFont, e.Appearance.Font, FontStyle.Bold)
             ElseIf vertfieldname = "col.required.margin" Or vertfieldname = "col.cash.excess" Or vertfieldname = "col.margin.deficit.percent" Then
-                e.Appearance.Font = New Font(e.Appearance.Font, FontStyle.Italic)
+                e.Appearance.Font = GetCellFont(mItalicCellFont, e.Appearance.Font, FontStyle.Italic)
             End If
         Else
             If fn = "col.margin.deficit.percent" Then
@@ -621,6 +624,19 @@ Public Class PTFormAccounts
 
     Private Sub GridViewMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         formView = False
+    End Sub
+
+    Private Function GetCellFont(ByRef cache As Font, ByVal baseFont As Font, ByVal style As FontStyle) As Font
+        If cache Is Nothing OrElse Not cache.FontFamily.Equals(baseFont.FontFamily) OrElse cache.Size <> baseFont.Size OrElse cache.Unit <> baseFont.Unit Then
+            If cache IsNot Nothing Then cache.Dispose()
+            cache = New Font(baseFont, style)
+        End If
+        Return cache
+    End Function
+
+    Private Sub PTFormAccounts_Disposed(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Disposed
+        If mBoldCellFont IsNot Nothing Then mBoldCellFont.Dispose()
+        If mItalicCellFont IsNot Nothing Then mItalicCellFont.Dispose()
     End Sub
 
 
@@ -685,6 +701,8 @@ Public Class PTFormAccounts
                     ' Unsubscribed so later account events do not reach a closed form.
                     RemoveHandler mAccount.Update, AddressOf Account_OnUpdate
                 End If
+
+                m_ProductUpdateTimer.Stop()
 
                 AccountSelector.Dispose()
 
@@ -771,6 +789,7 @@ Public Class PTFormAccounts
             ButtonUpdate.Enabled = False
             mAccount.Reload()
         Catch ex As Exception
+            ButtonUpdate.Enabled = True
             mMsgBox.ErrorMsg(ex)
         Finally
             Cursor = Cursors.Default
@@ -799,6 +818,7 @@ Public Class PTFormAccounts
 
             ' 2023.05.09 Bug#6333, prevent Operator-Symbol-Name error if no account selected
             If Not AccountSelector.Validateperson(False) Then
+                EnableUpdateButton(Me.ButtonUpdate, True)
                 Exit Sub
             End If
 
