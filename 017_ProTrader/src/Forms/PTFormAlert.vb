@@ -266,7 +266,7 @@ Public Class PTFormAlert
             Next
             ' The strike must lie inside the range UpdateStrike set. NumericUpDown throws for a
             ' Value outside Minimum..Maximum.
-            NumericUpDownStrike.Value = CDec(Alert.strike)
+            NumericUpDownStrike.Value = Math.Max(NumericUpDownStrike.Minimum, Math.Min(NumericUpDownStrike.Maximum, CDec(Alert.strike)))
         End If
         ' A saved alert keeps its own price. Clearing mSetDefaultPrice stops price updates from
         ' overwriting it with the market suggestion.
@@ -366,6 +366,11 @@ Public Class PTFormAlert
             Dim expiryDate As DateTime
             Dim optionType As fxbOptionType
             Dim optionQuote As FxBPricesInterfaces.IOptionQuote
+            If cboExpiry.SelectedIndex < 0 Then
+                ask = -1
+                bid = -1
+                Exit Sub
+            End If
             expiryDate = CType(cboExpiry.SelectedItem, PTListItem(Of ExpiryDisplay)).valueObject.expiryDate
             If RadioButtonCall.Checked Then
                 optionType = fxbOptionType.Call_Type
