@@ -155,7 +155,7 @@ Public Class PTFormCashQuoteExp
         For rPtr As Integer = 0 To PTQuoteGridView.DataRowCount - 1
             Dim lSymID As Integer
             ' Rows whose symID does not parse as an integer are skipped rather than matched.
-            If Integer.TryParse(PTQuoteGridView.GetRowCellValue(rPtr, "symID").ToString(), lSymID) _
+            If Integer.TryParse(Convert.ToString(PTQuoteGridView.GetRowCellValue(rPtr, "symID")), lSymID) _
             AndAlso lSymID = Symbol.ID Then
                 Return True
             End If
@@ -353,7 +353,7 @@ Public Class PTFormCashQuoteExp
         Dim unsupportedCurrencies As New HashSet(Of String)
 
         For rPtr As Integer = 0 To PTQuoteGridView.RowCount - 1
-            Dim shortSymbol As String
+            Dim shortSymbol As String = Nothing
             Try
                 Dim symbol As String = PTQuoteGridView.GetRowCellDisplayText(rPtr, "col.cross.rate")
                 ' Blank cross-rate cells, such as newly added empty rows, are skipped.
