@@ -250,9 +250,11 @@ Partial Public Class PTFormChartFX
                 endDate = startDate.AddMinutes(1)
 
             Case PriceBarDurationCommandIDs.TwoMinutes
+                startDate = New Date(startDate.Year, startDate.Month, startDate.Day, startDate.Hour, startDate.Minute - (startDate.Minute Mod 2), 0)
                 endDate = startDate.AddMinutes(2)
 
             Case PriceBarDurationCommandIDs.FiveMinutes
+                startDate = New Date(startDate.Year, startDate.Month, startDate.Day, startDate.Hour, startDate.Minute - (startDate.Minute Mod 5), 0)
                 endDate = startDate.AddMinutes(5)
 
             Case PriceBarDurationCommandIDs.FifteenMinutes
@@ -323,12 +325,17 @@ Partial Public Class PTFormChartFX
             readyForRealTimeUpdates = False
             companyPrices = ApplicationModel.FxbRemoteCurrent.CompanyPrices(mSymbol)
 
-            ' On this early exit only the form cursor and the product combo are restored. Menus,
-            ' toolbar, chart and the chart cursor keep the loading state set above.
+            ' On this early exit the cursors, menus, toolbar, chart, real-time updates and the
+            ' product combo are restored from the loading state set above.
             If companyPrices Is Nothing Then
                 ' History Failure, Exit Function
                 ' Set GUI back to normal mode
                 Me.Cursor = Cursors.Default
+                SetDefaultCursor()
+                EnableMenuAndToolbarItems(True)
+                Me.ChartFXChart.Enabled = Me.ChartFXChart.HasData
+                If Not Me.ChartFXChart.HasData Then SetNoHistoryChartText()
+                readyForRealTimeUpdates = True
                 EnableProductSelection()
                 Exit Sub
 
@@ -421,7 +428,7 @@ Partial Public Class PTFormChartFX
 
                     Dim price As ICompanyPrices = prices(rowIndex)
 
-                    ChartFXChart.AddData(price)
+                    Me.Invoke(New MethodInvoker(Sub() ChartFXChart.AddData(price)))
 
                     ' The latest TradeDate is tracked by comparison, so bar order in the result
                     ' does not matter.
