@@ -293,6 +293,7 @@ Partial Public Class PTFormChartFX
             Try
                 aIcon = New System.Drawing.Icon(iconfile)
                 Me.DataGridToolStripButton.Image = aIcon.ToBitmap
+                aIcon.Dispose()
                 ' The menu item shares the toolbar button's bitmap instead of converting the icon
                 ' again.
                 Me.ToolsDataGridMenuItem.Image = Me.DataGridToolStripButton.Image
@@ -307,6 +308,7 @@ Partial Public Class PTFormChartFX
             Try
                 aIcon = New System.Drawing.Icon(iconfile)
                 Me.PrintToolStripButton.Image = aIcon.ToBitmap
+                aIcon.Dispose()
             Catch ex As Exception
 
             End Try
@@ -317,6 +319,7 @@ Partial Public Class PTFormChartFX
             Try
                 aIcon = New System.Drawing.Icon(iconfile)
                 Me.ZoomInToolStripButton.Image = aIcon.ToBitmap
+                aIcon.Dispose()
                 Me.ToolsZoomInMenuItem.Image = Me.ZoomInToolStripButton.Image
             Catch ex As Exception
 
@@ -328,6 +331,7 @@ Partial Public Class PTFormChartFX
             Try
                 aIcon = New System.Drawing.Icon(iconfile)
                 Me.DrawingFeaturesToolStripDropDownButton.Image = aIcon.ToBitmap
+                aIcon.Dispose()
                 Me.ContextMenuDrawingFeatures.Image = Me.DrawingFeaturesToolStripDropDownButton.Image
             Catch ex As Exception
 
@@ -339,6 +343,7 @@ Partial Public Class PTFormChartFX
             Try
                 aIcon = New System.Drawing.Icon(iconfile)
                 Me.StudiesToolStripDropDownButton.Image = aIcon.ToBitmap
+                aIcon.Dispose()
                 Me.ContextMenuStudies.Image = Me.StudiesToolStripDropDownButton.Image
             Catch ex As Exception
 
@@ -350,6 +355,7 @@ Partial Public Class PTFormChartFX
             Try
                 aIcon = New System.Drawing.Icon(iconfile)
                 Me.LegendBoxToolStripButton.Image = aIcon.ToBitmap
+                aIcon.Dispose()
                 Me.ViewLegendBoxMenuItem.Image = Me.LegendBoxToolStripButton.Image
                 Me.ContextMenuLegendBox.Image = Me.LegendBoxToolStripButton.Image
             Catch ex As Exception
@@ -362,6 +368,7 @@ Partial Public Class PTFormChartFX
             Try
                 aIcon = New System.Drawing.Icon(iconfile)
                 Me.ClipboardCopyToolStripDropDownButton.Image = aIcon.ToBitmap
+                aIcon.Dispose()
             Catch ex As Exception
 
             End Try
@@ -372,6 +379,7 @@ Partial Public Class PTFormChartFX
             Try
                 aIcon = New System.Drawing.Icon(iconfile)
                 Me.ChartTypeLineToolbarMenuItem.Image = aIcon.ToBitmap
+                aIcon.Dispose()
                 Me.ChartTypeLineMenuItem.Image = Me.ChartTypeLineToolbarMenuItem.Image
             Catch ex As Exception
 
@@ -383,6 +391,7 @@ Partial Public Class PTFormChartFX
             Try
                 aIcon = New System.Drawing.Icon(iconfile)
                 Me.ChartTypeHiLowCloseToolbarMenuItem.Image = aIcon.ToBitmap
+                aIcon.Dispose()
                 Me.ChartTypeHiLowCloseMenuItem.Image = Me.ChartTypeHiLowCloseToolbarMenuItem.Image
             Catch ex As Exception
 
@@ -394,6 +403,7 @@ Partial Public Class PTFormChartFX
             Try
                 aIcon = New System.Drawing.Icon(iconfile)
                 Me.ChartTypeOpenHiLowCloseToolbarMenuItem.Image = aIcon.ToBitmap
+                aIcon.Dispose()
                 Me.ChartTypeOpenHiLowCloseMenuItem.Image = Me.ChartTypeOpenHiLowCloseToolbarMenuItem.Image
             Catch ex As Exception
 
@@ -405,6 +415,7 @@ Partial Public Class PTFormChartFX
             Try
                 aIcon = New System.Drawing.Icon(iconfile)
                 Me.ChartTypeCandlestickToolbarMenuItem.Image = aIcon.ToBitmap
+                aIcon.Dispose()
                 Me.ChartTypeCandlestickMenuItem.Image = Me.ChartTypeCandlestickToolbarMenuItem.Image
             Catch ex As Exception
 
