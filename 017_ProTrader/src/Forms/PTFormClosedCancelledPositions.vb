@@ -39,7 +39,7 @@ Public Class PTFormClosedCancelledPositions
   ''' </summary>
   Private mClosedPosAnchorDate As Date
   ''' <summary>
-  ''' This is replaced on a pool thread by GetClosedPositions and read by createRows.
+  ''' This is replaced on the UI thread once GetClosedPositions has fetched, and read by createRows.
   ''' </summary>
   Private mPositions As ArrayList
   Private mClosedCanceledActivated As Boolean = False
@@ -134,7 +134,7 @@ Public Class PTFormClosedCancelledPositions
   End Sub
 
   ''' <summary>
-  ''' This is called from the pool thread after a fetch, and from the UI thread for local filtering
+  ''' This is called on the UI thread, after a fetch and for local filtering
   ''' and language changes. The Finally re-enables the filter controls on every exit, including the
   ''' early returns.
   ''' </summary>
@@ -446,7 +446,10 @@ Public Class PTFormClosedCancelledPositions
       Dim newAccount As IBTAccount = Nothing
 
       If AccountSelector.Visible Then
-        If AccountSelector.Validateperson(False) = False Then Return
+        If AccountSelector.Validateperson(False) = False Then
+          EnableFilterUpdateControls(True)
+          Return
+        End If
         ' Changing the account moves the Update handler to the new account and fetches at once.
         If mAccount Is Nothing OrElse (AccountSelector.Visible AndAlso mAccount.AccountNumber <> mAccountManager.SelectedPerson) Then
           newAccount = Main.ptApplication.bridgeTrader.Accounts.GetAccount(mAccountManager.SelectedPerson)
@@ -471,6 +474,7 @@ Public Class PTFormClosedCancelledPositions
       End If
     Catch ex As Exception
       Me.Cursor = Cursors.Default
+      EnableFilterUpdateControls(True)
       mMsgBox.ErrorMsg(ex)
     Finally
       Me.Cursor = Cursors.Default
@@ -520,10 +524,14 @@ Public Class PTFormClosedCancelledPositions
         Case dtSelections.On_
           coverageType = BridgeTraderReportCoverages.SpecificDate
       End Select
+      Dim positions As ArrayList
       Using accountClosedPosBenchmark As IBenchmarkingSection = ApplicationModel.CreateBenchmarkingSection(m_updateGridBM, String.Format("closedpositions-{0}-{1}-{2}", mAccount.AccountNumber, coverageType, mClosedPosAnchorDate))
-        mPositions = mAccount.ClosedCancelledPositions(mClosedPosAnchorDate, coverageType)
+        positions = mAccount.ClosedCancelledPositions(mClosedPosAnchorDate, coverageType)
       End Using
-      createRows(forceBestFit)
+      Me.Invoke(New MethodInvoker(Sub()
+                                    mPositions = positions
+                                    createRows(forceBestFit)
+                                  End Sub))
     Catch ex As Exception
       mMsgBox.LogErrorMsg("PTFormClosedCancelledPositions.GetClosedPositions", ex)
     End Try
@@ -581,7 +589,7 @@ Public Class PTFormClosedCancelledPositions
 
     Private Delegate Sub dlgEnableFilter(ByVal bEnable As Boolean)
     ''' <summary>
-    ''' createRows calls this from its Finally on the pool thread, so the call is marshalled with a
+    ''' This may be called from a non-UI thread, so the call is marshalled with a
     ''' synchronous Invoke before it touches any control.
     ''' </summary>
     Private Sub EnableFilterUpdateControls(ByVal bEnable As Boolean)
