@@ -428,8 +428,8 @@ Public Class PTFormConfiguration
             Models.Application.ApplicationModel.Logger.WriteToLog(Me.GetType.ToString() & ".CloseDockWindow", LoggerConstants.LogLevel.Info)
         End If
     End Sub
-    Private m_filterConfigName As String = mStrings.GetValue("label.all.uppercase")
-    Private m_filterClassification As String = mStrings.GetValue("label.all.uppercase")
+    Private m_filterConfigName As String = "ALL"
+    Private m_filterClassification As String = "ALL"
 
     Private m_initializingLPID As Integer = Integer.MinValue
 
