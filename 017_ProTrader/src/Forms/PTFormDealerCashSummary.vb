@@ -126,7 +126,7 @@ Public Class PTFormDealerCashSummary
                                     Dim row As Controls.PTGridRow = Nothing 'Summary row with columns attached
                                     ' Rows are built per product and base currency. The same pair
                                     ' is used as the match key when merging.
-                                    If Not gridMap.TryGetValue(ac + pd.BaseCurrency, row) Then
+                                    If Not gridMap.TryGetValue(pd.Product + pd.BaseCurrency, row) Then
                                         Using ApplicationModel.CreateBenchmarkingSection(bm, "addrow")
                                             row = New Controls.PTGridRow
                                             row("col.product") = pd.Product
@@ -225,7 +225,9 @@ Public Class PTFormDealerCashSummary
     Protected Overrides Function HasSymbolForUpdate(Symbol As FxBPricesInterfaces.ISymbol) As Boolean
         ' Price updates matter only for symbols whose long name is a summary key. That same name
         ' is passed to UpdateGrid as the product filter.
-        For Each ac In mSummaries.Keys
+        Dim summaries = mSummaries
+        If summaries Is Nothing Then Return False
+        For Each ac In summaries.Keys
             If ac = Symbol.SymbolLongName Then Return True
         Next
         Return False
