@@ -102,6 +102,10 @@ Public Class PTFormFinder
         End If
     End Sub
 
+    Private Sub PTFormFinder_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+        RemoveHandler Main.ptApplication.OnPriceInitializationProgress, AddressOf Application_OnPriceInitializationProgress
+    End Sub
+
     ''' <summary>
     ''' The list is rebuilt before the base update.
     ''' </summary>
