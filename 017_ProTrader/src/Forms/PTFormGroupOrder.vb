@@ -117,7 +117,7 @@ Public Class PTFormGroupOrder
                         If (theOpenPosition IsNot Nothing) Then
                             oInput.order_number = theOpenPosition.OrderNumber
                         End If
-                    ElseIf (PtGridView.GetRowCellValue(i, "col.order.number").ToString.Length > 1) Then
+                    ElseIf (PtGridView.GetRowCellValue(i, "col.order.number").ToString.Length > 0) Then
                         oInput.order_number = CLng(PtGridView.GetRowCellValue(i, "col.order.number"))
                     Else
                         oInput.order_number = 0
