@@ -135,8 +135,11 @@ Public Class PTFormHistoricalOptionQuotes
                 Exit Sub
             End If
 
+            Dim shortName As String
+            shortName = Models.Application.ApplicationModel.SymbolShortName(PTQuoteGridView.GetRowCellDisplayText(0, "col.cross.rate"))
+
             'Get the historic price in a separate thread (thus avoid freezing the form)
-            ThreadPool.QueueUserWorkItem(AddressOf GetHistoricPrice, forceBestFit)
+            ThreadPool.QueueUserWorkItem(AddressOf GetHistoricPrice, New Object() {forceBestFit, shortName, DateTimePicker.Value})
 
         Catch ex As Exception
             Me.Cursor = Cursors.Default
@@ -145,16 +148,31 @@ Public Class PTFormHistoricalOptionQuotes
     End Sub
 
     Private Sub GetHistoricPrice(ByVal state As Object)
+        ' state holds forceBestFit, the symbol short name and the picked date, read on the UI thread.
+        Dim args As Object() = CType(state, Object())
+        Dim forceBestFit As Boolean = CType(args(0), Boolean)
+        Dim companyPrice As FxBPricesInterfaces.ICompanyPrices = Nothing
+        Dim fetchError As Exception = Nothing
         Try
-            ' state is the boxed forceBestFit passed to QueueUserWorkItem.
-            Dim forceBestFit As Boolean = CType(state, Boolean)
-
-            Dim companyPrice As FxBPricesInterfaces.ICompanyPrices
-            Dim shortName As String
-            shortName = Models.Application.ApplicationModel.SymbolShortName(PTQuoteGridView.GetRowCellDisplayText(0, "col.cross.rate"))
-
             'only the selected price for Historic prices (data is not changing outside this form)
-            companyPrice = Main.Main.ptApplication.GetHistoricPrice(shortName, DateTimePicker.Value)
+            companyPrice = Main.Main.ptApplication.GetHistoricPrice(CStr(args(1)), CType(args(2), Date))
+        Catch ex As Exception
+            fetchError = ex
+        End Try
+        Try
+            Me.BeginInvoke(New Action(Of FxBPricesInterfaces.ICompanyPrices, Boolean, Exception)(AddressOf ApplyHistoricPrice), companyPrice, forceBestFit, fetchError)
+        Catch ex As InvalidOperationException
+            ' The form is closed; there is nothing left to show.
+        End Try
+    End Sub
+
+    Private Sub ApplyHistoricPrice(ByVal companyPrice As FxBPricesInterfaces.ICompanyPrices, ByVal forceBestFit As Boolean, ByVal fetchError As Exception)
+        Try
+            If fetchError IsNot Nothing Then
+                mMsgBox.ErrorMsg(fetchError)
+                Exit Sub
+            End If
+
             ' No price for the date clears the grid instead of leaving another date's values.
             If companyPrice Is Nothing Then
                 ClearGrid()
@@ -173,6 +191,9 @@ Public Class PTFormHistoricalOptionQuotes
             UpdateData(mCurrentPrice.SymbolLongName, mCurrentCompanyPrices, False, forceBestFit)
 
         Catch ex As Exception
+            mMsgBox.ErrorMsg(ex)
+        Finally
+            Me.Cursor = Cursors.Default
         End Try
     End Sub
 
