@@ -76,6 +76,9 @@ Public Class PTFormLiquidityProviders
             ' uses for an empty mouse-over row.
             If (rowHandle = Integer.MinValue) Then Exit Sub
             contextMenus = DirectCast(sender, PTGridDEBandedGridViewBase).ContextMenu.MenuItems
+            For Each menu As MenuItem In contextMenus
+                If CType(menu.Tag, String) = "Enabled" OrElse CType(menu.Tag, String) = "Show Configuration" Then menu.Visible = False
+            Next
             ' If LPID cannot be read, thisID stays -1, so only an LP with ID -1 could match.
             Dim thisID As Int32 = -1
             Try
@@ -96,8 +99,8 @@ Public Class PTFormLiquidityProviders
                             Else
                                 menu.Text = "Enable " + lp.lpName
                             End If
-                            ' Items are made visible only when an LP matches, and nothing here
-                            ' hides them again.
+                            ' Items are made visible only when an LP matches; they are hidden
+                            ' before the lookup.
                             menu.Visible = True
                         ElseIf CType(menu.Tag, String) = "Show Configuration" Then
                             menu.Text = "Show Configuration for " + lp.lpName
