@@ -27,6 +27,7 @@ Public Class PTFormLogin
     Dim mStrings As PTStrings = Main.Strings
     Dim mOKClicked As DateTime
     Dim mLoginResult As Base.PTApplication.LoginResult
+    Dim mCancelWhenLoginEnds As Boolean
 
     Private loginView As PTPresentation.Controls.LoginScreen
     Private loginViewModel As New PTPresentation.ViewModels.LoginViewModel
@@ -206,10 +207,15 @@ Public Class PTFormLogin
     End Sub
     ''' <summary>
     ''' Runs on the UI thread. Each outcome adds a suffix to SuccessLabel (canceled, failed,
-    ''' success, success-bad), and the timing is recorded for every one of them.
+    ''' success, success-bad), and the timing is recorded for every one of them. A Cancel pressed
+    ''' during the login is carried out here instead.
     ''' </summary>
     Private Sub bgwLogin_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles bgwLogin.RunWorkerCompleted
         'This method is Invoked on the main UI thread
+        If mCancelWhenLoginEnds Then
+            CancelClick(Me, EventArgs.Empty)
+            Return
+        End If
         Dim SuccessLabel As String, bSucess As Boolean
         SuccessLabel = "login-"
         Dim lastTime As Integer
@@ -333,10 +339,16 @@ Public Class PTFormLogin
 
     ''' <summary>
     ''' The form closes even if disposing the application throws. The error is logged and written to
-    ''' the label first.
+    ''' the label first. A cancel while bgwLogin still runs Login on the application is carried out
+    ''' when the worker completes, so the application is not disposed under it.
     ''' </summary>
     Overridable Sub CancelClick(ByVal sender As System.Object, ByVal e As EventArgs)
 
+        If bgwLogin.IsBusy Then
+            mCancelWhenLoginEnds = True
+            loginViewModel.CancelEnabled = False
+            Return
+        End If
         Try
             Models.Application.ApplicationModel.Logger.WriteToLog("Cancelled login", LOG_INFO)
             Me.Cursor = Cursors.WaitCursor
