@@ -533,7 +533,7 @@ Public Class PTFormOpenPositions
                                         ' At most the first matching row is used. An order number
                                         ' that is already present updates that row rather than
                                         ' adding a duplicate.
-                                        Dim dataRowMatch() As DataRow = m_dsClosePendings.Tables(0).Select(String.Format("{0} = {1}", "col.order.number", pos.OrderNumber))
+                                        Dim dataRowMatch() As DataRow = m_dsClosePendings.Tables(0).Select(String.Format("[{0}] = {1}", "col.order.number", pos.OrderNumber))
 
                                         'Add new datarow if we haven't already stored the dataet reference
                                         Dim rowDataClosePending As DataRow
@@ -570,7 +570,7 @@ Public Class PTFormOpenPositions
                                 End If
                             End Using
                         Catch ex As Exception
-
+                            mMsgBox.LogErrorMsg("ptformopenpositions_createrows_position", ex)
                         End Try
                     Next
 
@@ -1446,6 +1446,8 @@ Public Class PTFormOpenPositions
         ' Is a real row selected?
         If dataRow IsNot Nothing Then
 
+            mSelectedPosition = CType(dataRow("pos"), IBTOpenPosition)
+
             ' Order actions are offered only to users allowed cash or option trading. The chart
             ' item is offered to everyone.
             If PTUser.currentUser.AllowCashTrading Or PTUser.currentUser.AllowOptionTrading Then
@@ -1461,7 +1463,6 @@ Public Class PTFormOpenPositions
                     End If
                 Next
 
-                mSelectedPosition = CType(dataRow("pos"), IBTOpenPosition)
                 Dim openPosTitle As New MenuItem()
                 AddHandler openPosTitle.DrawItem, AddressOf OnDrawItem
                 AddHandler openPosTitle.MeasureItem, AddressOf OnMeasureItem
@@ -1503,8 +1504,9 @@ Public Class PTFormOpenPositions
                 e.DrawBackground()
                 ' The title is drawn bold at 80% of the menu font, so 8.25 pt gives 6.6 pt.
                 Dim size As Single = CSng(e.Font.Size * 0.8)
-                Dim subHeaderFont As New Font(e.Font.FontFamily, size, FontStyle.Bold, e.Font.Unit)
-                e.Graphics.DrawString(menuItem.Text, subHeaderFont, Brushes.Black, e.Bounds)
+                Using subHeaderFont As New Font(e.Font.FontFamily, size, FontStyle.Bold, e.Font.Unit)
+                    e.Graphics.DrawString(menuItem.Text, subHeaderFont, Brushes.Black, e.Bounds)
+                End Using
             End If
         End If
     End Sub
