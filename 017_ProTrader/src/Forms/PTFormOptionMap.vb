@@ -585,6 +585,7 @@ Namespace Forms
                 CType(ticketForm, IOrderForm).DisplayForm()
 
             Catch ex As Exception
+                mMsgBox.ErrorMsg(ex)
             End Try
         End Sub
 
@@ -761,6 +762,10 @@ Namespace Forms
             End If
             Try
                 RemoveHandler mMapViewModel.ProductSelectionChanged, AddressOf OnProductSelectionChanged
+                RemoveHandler mApplication.OnPriceInitializationProgress, AddressOf Application_OnPriceInitializationProgress
+                If mAccount IsNot Nothing Then
+                    RemoveHandler mAccount.Update, AddressOf Account_OnUpdate
+                End If
 
                 'set update speed to default value.
                 If Not (String.IsNullOrEmpty(mProduct)) Then
