@@ -411,6 +411,8 @@ Public Class PTFormOptionQuant
 
                 End If
                 row("SpotTradeable") = "sell"
+            Else
+                row("SpotTradeable") = "no"
             End If
 
             row("SpotTrendStyle") = spotTrendCellStyle
@@ -845,10 +847,12 @@ Public Class PTFormOptionQuant
                     Dim iNumMonths As Integer = 0
                     Dim dtExpirationDate As Date
                     Try
-                        ' This relies on the VB conversion of the displayed expiration text. Text
-                        ' that cannot be read as a date throws here and is reported as an invalid
-                        ' expiration.
-                        dtExpirationDate = row("OptionExpiration").ToString()
+                        ' The expiration text is read with the English date parser, as in the
+                        ' single-leg path. Text that cannot be read as a date throws here and is
+                        ' reported as an invalid expiration.
+                        If Not FxBPrices.modSharedFunctions.TryParseDateEnglish(row("OptionExpiration").ToString(), dtExpirationDate) Then
+                            Throw New Exception("invalid date format")
+                        End If
                         iNumMonths = dtExpirationDate.Month
                     Catch ex As Exception
                         If Not suppressErrors Then mMsgBox.ErrorMsg("invalid.expiration")
