@@ -803,6 +803,7 @@ Public Class PTFormOptionQuotes
             Me.Cursor = Cursors.WaitCursor
 
             If mCurrentCompanyPrices Is Nothing Then
+                Me.Cursor = Cursors.Default
                 Exit Sub
             End If
 
@@ -917,7 +918,9 @@ Public Class PTFormOptionQuotes
                 TabPage.ForeColor = Main.workspace.styles.tabStyle.fontUnselectedTab.foreColor.ToColor
                 TabPage.Font = Main.workspace.styles.tabStyle.fontUnselectedTab.ToFont
             End If
-            TabControlExpiries.Text = TabControlExpiries.TabPages(TabControlExpiries.SelectedTabPageIndex).Text
+            If TabControlExpiries.SelectedTabPageIndex >= 0 Then
+                TabControlExpiries.Text = TabControlExpiries.TabPages(TabControlExpiries.SelectedTabPageIndex).Text
+            End If
         Next
     End Sub
 
@@ -947,7 +950,7 @@ Public Class PTFormOptionQuotes
                 ' Any column other than col.ask is treated as the bid side, and isBuy follows the
                 ' same choice.
                 Dim ask As Boolean = (PtGridOptionView.FocusedColumn.FieldName = "col.ask")
-                Dim strike As Double = CType(PtGridOptionView.GetFocusedRowCellValue("col.strike"), Double)
+                Dim strike As Double = CType(PtGridOptionView.GetRowCellValue(PtGridOptionView.MenuShownForRowHandle, "col.strike"), Double)
                 Try
                     If ask Then
                         price = CType(PtGridOptionView.GetRowCellValue(PtGridOptionView.MenuShownForRowHandle, "col.ask"), Double)
