@@ -185,7 +185,7 @@ Partial Public Class PTFormOptionQuotesSheet
         Dim expiryIx = GetExpiryForColumn(e.col)
         Dim optQuote = DirectCast(Me.PtGridOptionView.GetRowCellValue(e.rowHandle, $"oq-{expiryIx}"), IOptionQuote)
         ' Only a price whose status is Valid for the clicked side opens a ticket.
-        If optQuote.Status(priceType) <> PriceDataStatus.Valid Then Exit Sub
+        If optQuote Is Nothing OrElse optQuote.Status(priceType) <> PriceDataStatus.Valid Then Exit Sub
 
         Dim optt As fxbOptionType
         If Me.RadioButtonCalls.Checked Then
@@ -213,7 +213,9 @@ Partial Public Class PTFormOptionQuotesSheet
                 r.Inflate(-1, -1)
                 e.Cache.FillRectangle(BackBrush, r)
                 Dim cr = e.Info.CaptionRect
-                e.Appearance.DrawString(e.Cache, e.Band.Caption, cr, New SolidBrush(e.Band.AppearanceHeader.ForeColor))
+                Using ForeBrush As Brush = New SolidBrush(e.Band.AppearanceHeader.ForeColor)
+                    e.Appearance.DrawString(e.Cache, e.Band.Caption, cr, ForeBrush)
+                End Using
                 e.Handled = True
             End Using
         End If
@@ -285,8 +287,8 @@ Partial Public Class PTFormOptionQuotesSheet
                 m_currentSelectedExpiryTab.selectedExpiryIndex = expiryNum
             End If
 
-            ' Overwritten on each pass, so the decimals of the last expiry in the list apply to
-            ' all rows.
+            ' Overwritten on each pass; populatePriceTable sets the selected expiry's decimals
+            ' when it rebuilds the strikes.
             m_currentSelectedExpiryTab.strikeDecimals = Models.Application.ApplicationModel.GetStrikeDecimalPlaces(expiryStr, expiry.expiryDate)
             expiryNum += 1
         Next
@@ -503,6 +505,7 @@ Partial Public Class PTFormOptionQuotesSheet
                 ' 1.0851.
                 Dim ccy1Rate = (mCurrentPrice.PriceData(PriceValueTypes.Bid) + mCurrentPrice.PriceData(PriceValueTypes.Ask)) / 2.0
                 Dim expiry = m_expiries(m_currentSelectedExpiryTab.selectedExpiryIndex)
+                m_currentSelectedExpiryTab.strikeDecimals = Models.Application.ApplicationModel.GetStrikeDecimalPlaces(Me.PTQuoteGridView.GetRowCellDisplayText(0, "col.cross.rate"), expiry.expiryDate)
                 Dim optionRange As IOptionQuoteRange
                 If optt = fxbOptionType.Call Then
                     optionRange = PricesDataProvider.CurrentOptionQuoteRange(fxbOptionType.Call, expiry.tenor, mCurrentCompanyPrices)
@@ -740,8 +743,8 @@ Partial Public Class PTFormOptionQuotesSheet
             Dim visibleRows = Me.PtGridOptionDE.VisibleRowsCount() - 1
             ' Puts the ATM row near the middle of the view. Example: atmRow 20 with 11 visible
             ' rows gives visibleRows 10 and top row 15. CInt rounds halves to even, and the top
-            ' row is never set below 1.
-            Dim topRow = Math.Max(1, CInt(m_currentSelectedExpiryTab.atmRow - visibleRows / 2))
+            ' row is never set below 0.
+            Dim topRow = Math.Max(0, CInt(m_currentSelectedExpiryTab.atmRow - visibleRows / 2))
 
             PtGridOptionView.TopRowIndex = topRow
             ' Cleared only once centering has happened. A request made while the grid is hidden,
@@ -853,7 +856,7 @@ Partial Public Class PTFormOptionQuotesSheet
             If hoverRowHandle = Integer.MinValue Then Exit Sub
             Dim clickedColumn = PtGridOptionView.FocusedColumn
             Dim isAsk = (GetFieldNameForColumn(clickedColumn) = "col.ask")
-            Dim strikePrice As Double = CDbl(Me.PtGridOptionView.GetFocusedRowCellValue("col.strike"))
+            Dim strikePrice As Double = CDbl(Me.PtGridOptionView.GetRowCellValue(hoverRowHandle, "col.strike"))
             Dim qPrice = Utilities.Conversion.StrToDouble(Me.PtGridOptionView.GetRowCellValue(hoverRowHandle, clickedColumn).ToString)
             With alert
                 .productLongName = TryCast(Me.PTQuoteGridView.GetRowCellValue(0, "col.cross.rate"), String)
@@ -864,7 +867,7 @@ Partial Public Class PTFormOptionQuotesSheet
                 ' The ask column makes a buy alert; any other column makes a sell alert.
                 .isBuy = isAsk
                 .price = qPrice
-                If mCurrentCompanyPrices IsNot Nothing Then
+                If mCurrentCompanyPrices IsNot Nothing AndAlso (isAsk OrElse GetFieldNameForColumn(clickedColumn) = "col.bid") Then
                     .expiry = mCurrentCompanyPrices.Settings.PricesSettings(GetQuoteExpiry(clickedColumn), Main.ptApplication.bridgeTrader.ServerDateTime()).ExpirationDate
                 End If
             End With
