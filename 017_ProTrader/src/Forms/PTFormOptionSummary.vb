@@ -472,7 +472,7 @@ Namespace Forms
         ''' UpdateGrid filters on when called for a single product.
         ''' </summary>
         Protected Overrides Function HasSymbolForUpdate(Symbol As FxBPricesInterfaces.ISymbol) As Boolean
-            If mSummaries.Keys.Contains(Symbol.SymbolLongName) Then
+            If mSummaries IsNot Nothing AndAlso mSummaries.Keys.Contains(Symbol.SymbolLongName) Then
                 Return True
             End If
             Return False
