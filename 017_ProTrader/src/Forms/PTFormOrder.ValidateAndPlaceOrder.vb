@@ -660,9 +660,10 @@ Namespace Forms
                             UpdateWithProcessOrderFormResults(buyOrSell, orderQty, newReqPrice)
                         End If
                     Catch ex As Exception
-                        ' Errors inside are alerted and not rethrown, so the form reset below
-                        ' still runs.
+                        ' Errors inside are alerted and not rethrown, and the form is reset for
+                        ' every outcome.
                         AlertException(ex)
+                        If msgResult.Result = MsgBoxResult.Yes Then ResetForm()
                     End Try
                 End If
             Catch exOut As Exception
