@@ -360,7 +360,7 @@ Namespace Forms
             End If
 
             ' A docked form sizes its floating host window, and only when it floats and has a tab
-            ' strip. Otherwise the form's own client height is set to ButtonTop, which leaves out
+            ' strip. Otherwise the form's own client height is set to HeightPanel, which includes
             ' the status label and account panel.
             If Not IsNothing(Me.Tag) AndAlso TypeOf Me.Tag Is FormSettings Then
                 Dim setting As FormSettings = CType(Me.Tag, FormSettings)
@@ -368,7 +368,7 @@ Namespace Forms
                     setting.AssociatedDockWindow.FloatingParent.ClientSize = New Size(setting.AssociatedDockWindow.FloatingParent.ClientSize.Width, HeightPanel)
                 End If
             Else
-                Me.ClientSize = New Size(Me.ClientSize.Width, ButtonTop)
+                Me.ClientSize = New Size(Me.ClientSize.Width, HeightPanel)
             End If
         End Sub
 
