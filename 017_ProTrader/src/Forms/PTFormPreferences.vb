@@ -147,8 +147,10 @@ Public Class PTFormPreferences
         item.extraControls.Add(windowStyleCheckBoxControl)
         windowStyleCheckBoxControl.Tag = "lbl.win.style.use.look.and.feel"
         windowStyleCheckBoxControl.Checked = mWorkspace.styles.window.useLookAndFeel
-        windowStyleCheckBoxControl.Width = CInt(windowStyleCheckBoxControl.CreateGraphics().MeasureString(windowStyleCheckBoxControl.Text, windowStyleCheckBoxControl.Font).Width)
-        windowStyleCheckBoxControl.Height = CInt(windowStyleCheckBoxControl.CreateGraphics().MeasureString(windowStyleCheckBoxControl.Text, windowStyleCheckBoxControl.Font).Height) * 2
+        Using g As System.Drawing.Graphics = windowStyleCheckBoxControl.CreateGraphics()
+            windowStyleCheckBoxControl.Width = CInt(g.MeasureString(windowStyleCheckBoxControl.Text, windowStyleCheckBoxControl.Font).Width)
+            windowStyleCheckBoxControl.Height = CInt(g.MeasureString(windowStyleCheckBoxControl.Text, windowStyleCheckBoxControl.Font).Height) * 2
+        End Using
         ' Click is used rather than CheckedChanged. Setting Checked from the workspace value above
         ' therefore does not run the handler or enable Apply.
         AddHandler windowStyleCheckBoxControl.Click, AddressOf WindowStyle_UseLookAndFeel_Click
@@ -1642,6 +1644,8 @@ Public Class PTFormPreferences
     Private Sub CreateStyles()
 
         Dim key As String = "title.styles"
+        TreeView.Nodes.Clear()
+        mSelectedPanel = Nothing
         mStyles = TreeView.Nodes.Add(key, mStrings.GetValue(key))
 
         ' Cleared first, so panels from an earlier build are neither shown nor saved by
