@@ -448,6 +448,8 @@ Namespace Forms
                     mModalForms.Remove(Me)
                 End If
                 MyBase.OnFormClosing(e)
+                ' A FormClosing handler that cancels keeps the window open, and so not closing.
+                If e.Cancel Then mClosing = False
             Catch ex As Exception
                 mMsgBox.LogErrorMsg(ex)
             End Try

@@ -28,8 +28,8 @@ Partial Public MustInherit Class PTFormPrices
             AddHandler Main.ptApplication.OnApplicationUpdateSettings, AddressOf OnPricesSettingsUpdate
         End If
 
-        ' Registered regardless of handleConfigurationEvents and removed in OnClosing.
-        AddHandler Main.ptApplication.OnApplicationUpdatePrice, AddressOf FormUpdatePrice
+        ' Registered regardless of handleConfigurationEvents and removed in OnFormClosing.
+        If Main.ptApplication IsNot Nothing Then AddHandler Main.ptApplication.OnApplicationUpdatePrice, AddressOf FormUpdatePrice
 
     End Sub
 
@@ -58,16 +58,17 @@ Partial Public MustInherit Class PTFormPrices
     Protected MustOverride Sub OnFormUpdatePriceCore(ByVal companyPrice As MibeVanPricesInterfaces.ICompanyPrices)
 
 
-    Protected Overrides Sub OnClosing(ByVal e As System.ComponentModel.CancelEventArgs)
+    Protected Overrides Sub OnFormClosing(ByVal e As FormClosingEventArgs)
 
-        RemoveHandler Main.ptApplication.OnApplicationUpdatePrice, AddressOf FormUpdatePrice
+        MyBase.OnFormClosing(e)
+        If e.Cancel Then Return
+        If Main.ptApplication IsNot Nothing Then RemoveHandler Main.ptApplication.OnApplicationUpdatePrice, AddressOf FormUpdatePrice
         If mHandleConfigurationEvents AndAlso Main.ptApplication IsNot Nothing Then
             ' Also removed in Dispose. Removing a handler that is no longer attached has no
             ' effect, so the second removal is harmless.
             RemoveHandler Main.ptApplication.OnConfigurationUpdate, AddressOf OnConfigurationUpdate
             RemoveHandler Main.ptApplication.OnApplicationUpdateSettings, AddressOf OnPricesSettingsUpdate
         End If
-        MyBase.OnClosing(e)
     End Sub
 
     Protected Overridable Function UpdatePriceWhenNotVisible() As Boolean
@@ -122,10 +123,11 @@ Partial Public MustInherit Class PTFormPrices
             Try
                 OnFormUpdatePriceCore(CP)
             Catch ex As Exception
+                mMsgBox.LogErrorMsg("PriceUpdate", ex)
             End Try
 
             ' This removal must run even when the override throws, which is why the exception
-            ' above is swallowed. Otherwise the symbol would stay marked and never update again.
+            ' above is caught. Otherwise the symbol would stay marked and never update again.
             SyncLock m_symbolLock
                 m_updatingSymbol.Remove(CP.Symbol.SymbolLongName)
             End SyncLock
