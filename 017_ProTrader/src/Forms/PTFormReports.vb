@@ -89,7 +89,7 @@ Public Class PTFormReports
                 ' cboItem only records whether the category's display name is in the list. If it
                 ' is not, the first listed category is used instead.
                 For Each row As PTListItem(Of Base.PTReports.PTReportCategory) In cboCategory.Items
-                    If category.name = row.display Then
+                    If category IsNot Nothing AndAlso category.name = row.display Then
                         cboItem = New PTListItem(Of Base.PTReports.PTReportCategory)(category, category.name)
                         Exit For
                     End If
@@ -100,7 +100,10 @@ Public Class PTFormReports
                     category = cboItem.valueObject
                 End If
                 cboCategory.Text = category.name
-                cboType.Text = category.GetReport("8").name
+                Dim report As Base.PTReports.PTReport = category.GetReport("8")
+                If report IsNot Nothing Then
+                    cboType.Text = report.name
+                End If
             Else
                 cboCategory.SelectedIndex = 0
             End If
@@ -362,6 +365,9 @@ Public Class PTFormReports
 
             If mRunContractSpecification Then
                 RunContractSpecification()
+                If String.IsNullOrEmpty(mReportURL) Then
+                    EnableButtons(True)
+                End If
                 Exit Sub
             End If
 
