@@ -75,6 +75,7 @@ Partial Public Class PTFormTransListing
     End Sub
 
     Private mNewTransStyle As PTNewTransactionStyle
+    Private mNewTransFont As Font
     Private mWaveFile As New PTWaveFile
     Private mMinimumDateAdded As DateTime
 
@@ -462,7 +463,15 @@ Partial Public Class PTFormTransListing
         If CType(PtGridView.GetDataRow(e.RowHandle)("col.row.timestamp"), DateTime) > mMinimumDateAdded Then
             If DateTime.UtcNow.Subtract(CType(PtGridView.GetDataRow(e.RowHandle)("col.row.timestamp"), DateTime)).TotalSeconds < mNewTransStyle.displayPeriodInSec Then
                 e.Appearance.ForeColor = mNewTransStyle.fontForeColor.ToColor
-                e.Appearance.Font = New Font(e.Appearance.Font, mNewTransStyle.GetFontStyle)
+                Dim newStyle As FontStyle = mNewTransStyle.GetFontStyle
+                If mNewTransFont Is Nothing OrElse mNewTransFont.Style <> newStyle _
+                   OrElse mNewTransFont.Name <> e.Appearance.Font.Name _
+                   OrElse mNewTransFont.Size <> e.Appearance.Font.Size _
+                   OrElse mNewTransFont.Unit <> e.Appearance.Font.Unit Then
+                    If mNewTransFont IsNot Nothing Then mNewTransFont.Dispose()
+                    mNewTransFont = New Font(e.Appearance.Font, newStyle)
+                End If
+                e.Appearance.Font = mNewTransFont
             End If
         End If
     End Sub
