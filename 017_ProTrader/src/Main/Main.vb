@@ -283,7 +283,7 @@ Module Main
         Finally
             ' Finally also runs after Exit Try (missing templates folder) and after a failed
             ' start, so the new-version offer and the download still happen in those cases.
-            If ptApplication.NewVersionAvailable Then
+            If Not ptApplication Is Nothing AndAlso ptApplication.NewVersionAvailable Then
                 DownloadApplication("error.invalid.version.download.new")
             End If
             StartDownload(strAppName)
@@ -301,7 +301,9 @@ Module Main
 
             Try
                 ApplicationModel.Logger.WriteToLog("Disposing application", LoggerConstants.LogLevel.FINE)
-                ptApplication.Dispose()
+                If Not ptApplication Is Nothing Then
+                    ptApplication.Dispose()
+                End If
 
                 ApplicationModel.Logger.CleanLogFiles()
                 ' Detach application exceptions handlers
