@@ -146,12 +146,12 @@ Module Conversion
     End Function
 
     ''' <summary>
-    ''' Scans backwards from the second-to-last character and cuts after the first digit found, e.g.
+    ''' Scans backwards from the last character and cuts after the first digit found, e.g.
     ''' "12.5ab" gives "12.5". With no such digit the text comes back unchanged.
     ''' </summary>
     Public Function StrTrimTrailingText(ByVal value As String) As String
 
-        For idx As Integer = value.Length - 2 To 0 Step -1
+        For idx As Integer = value.Length - 1 To 0 Step -1
             If IsNumeric(value.Substring(idx, 1)) Then
                 StrTrimTrailingText = value.Substring(0, idx + 1)
                 Exit Function
