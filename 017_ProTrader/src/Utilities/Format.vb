@@ -156,7 +156,7 @@ Module Format
         ' Forwards and options show an expiry. Only options also show a strike.
         If Not pos.isSpot Then
             If pos.isOption Then
-                varToolTip.AppendLine(String.Format("{0} : {1}", Strings.GetValue("col.strike").Replace(vbCrLf, ""), FormatPrice(pos.Strike, pos.Product)))
+                varToolTip.AppendLine(String.Format("{0} : {1}", Strings.GetValue("col.strike").Replace(vbCrLf, ""), FormatStrike(pos.Strike, pos.Product, pos.ExpirationDate)))
             End If
             varToolTip.AppendLine(String.Format("{0} : {1}", Strings.GetValue("col.expiry").Replace(vbCrLf, ""), DateTimeToShortStr(pos.ExpirationDate)))
         End If
