@@ -255,6 +255,7 @@ Public MustInherit Class PTAccountsManagerBase(Of TPerson) : Implements IDisposa
 
             If value Then
                 'hook up account info updates
+                RemoveHandler mApplication.OnAccountInfoUpdate, AddressOf OnOfficeListingUpdated
                 AddHandler mApplication.OnAccountInfoUpdate, AddressOf OnOfficeListingUpdated
 
             Else
@@ -320,7 +321,7 @@ Public MustInherit Class PTAccountsManagerBase(Of TPerson) : Implements IDisposa
         Set(ByVal value As Boolean)
             If mPersonIsTextBox Then
                 mDataProvider.IsPersonTextBoxVisible = value
-                mDataProvider.IsPersonComboBoxVisible = Not value
+                mDataProvider.IsPersonComboBoxVisible = False
             Else
                 mDataProvider.IsPersonTextBoxVisible = False
                 mDataProvider.IsPersonComboBoxVisible = value
@@ -637,9 +638,9 @@ Public MustInherit Class PTAccountsManagerBase(Of TPerson) : Implements IDisposa
             Dim synchObj = DirectCast(mDataProvider, ISynchronizeInvoke)
 
             If synchObj.InvokeRequired Then
-                ' BeginInvoke is asynchronous: xmlAccount is filled after Save returns when called
-                ' off the provider's thread.
-                synchObj.BeginInvoke(New Action(Of PTXmlAccount)(AddressOf Me.Save), New Object() {xmlAccount})
+                ' Invoke blocks until xmlAccount is filled on the provider's thread when called
+                ' off that thread.
+                synchObj.Invoke(New Action(Of PTXmlAccount)(AddressOf Me.Save), New Object() {xmlAccount})
                 Exit Sub
             End If
         End If
