@@ -1208,9 +1208,9 @@ Namespace Utilities
                                 fxbOptionType = FxBPricesInterfaces.fxbOptionType.FxbotPUT
                             End If
                             Dim operationType As Models.PTOrderOperationType
-                            ' In the option path, Sell maps to Straddle just as Straddle does.
+                            ' In the option path, Buy maps to Straddle just as Straddle does.
                             ' Every other side maps to Strangle.
-                            If (order.Side = Models.Side.Straddle) OrElse (order.Side = Models.Side.Sell) Then
+                            If (order.Side = Models.Side.Straddle) OrElse (order.Side = Models.Side.Buy) Then
                                 operationType = Models.PTOrderOperationType.Straddle
                             Else
                                 operationType = Models.PTOrderOperationType.Strangle
@@ -1322,7 +1322,7 @@ Namespace Utilities
 
                     ' The quote taken here stays in optionQuote. UpdateDaysToExpiry reads it on
                     ' every later timer tick, until the next price update replaces it.
-                    Me.optionQuote = priceCalls.Item(0)
+                    Me.optionQuote = priceCalls.Item(1)
 
                     ' Create list with count = number of available strikes
                     Dim sortedStrikes As New Dictionary(Of Double, PricePairPair)
@@ -1453,7 +1453,9 @@ Namespace Utilities
             ''' </summary>
             Private Sub OnConfigurationUpdate()
                 Dim quoteCurrency As String = ShortName(ViewModel)
-                OnUpdateSettings(Models.Application.ApplicationModel.FxbRemoteCurrent.CompanyPrices(quoteCurrency))
+                Dim currentPrices As FxBPricesInterfaces.ICompanyPrices = Models.Application.ApplicationModel.FxbRemoteCurrent.CompanyPrices(quoteCurrency)
+                If currentPrices Is Nothing Then Exit Sub
+                OnUpdateSettings(currentPrices)
             End Sub
 
         End Class
@@ -1746,9 +1748,10 @@ Namespace Utilities
                 Dim serverTime As DateTime = Main.ptApplication.GetServerTime()
                 Dim expirys = Main.ptApplication.expiryList(instrument.ID)
 
-                Dim dtOptionExpiration = expirys(0).valueObject.expiryDate
-
                 If (expirys Is Nothing) Then Return Nothing
+                If Not expirys.Any() Then Return instruments
+
+                Dim dtOptionExpiration = expirys(0).valueObject.expiryDate
                 For Each pair As Models.PTListItem(Of Models.Application.ExpiryDisplay) In expirys
                     Dim expiry As Models.Application.ExpiryDisplay = pair.valueObject
                     If (companyPrices IsNot Nothing) Then
