@@ -426,12 +426,14 @@ Public Class PTTicketMultilegOptionsTabManager
         Dim isSuccess As Boolean = False
         Dim bankError As Boolean = False
         Dim strError As String = String.Empty
+        Dim isMatched As Boolean = False
 
         Try
             If Not (e.Orders Is Nothing) Then
                 ' Matches either the streaming request's id or the id of an indicative order being
                 ' executed.
                 If e.Orders.ClientOrdersID.Equals(multilegViewModel.ClientOrdersIdGuid) OrElse e.Orders.ClientOrdersID.Equals(formOrderTicketView.ExecutingIndicativeClientOrdersId) Then
+                    isMatched = True
                     If e.Orders.Count > 0 AndAlso Not e.Orders.Item(0).ExecutionResult Is Nothing Then
 
                         ' A bank exception message is logged whether or not the execution
@@ -464,10 +466,12 @@ Public Class PTTicketMultilegOptionsTabManager
         Catch ex As Exception
             ApplicationModel.AppMsgBox.DebugMsg(ex, New StackFrame(0).GetMethod().Name)
         Finally
-            ' Runs even when the event was not matched or handling failed, so the in-progress flag
-            ' is always cleared and the buttons re-enabled.
-            formOrderTicketView.EnableOrderInProgressFlag(False)
-            formOrderTicketView.BuySellButtonEnabled()
+            ' Runs even when handling of a matched event failed, so the in-progress flag is
+            ' cleared and the buttons re-enabled for this ticket's orders.
+            If isMatched Then
+                formOrderTicketView.EnableOrderInProgressFlag(False)
+                formOrderTicketView.BuySellButtonEnabled()
+            End If
 
             'If success clear the buttons right away
             If isSuccess Then
@@ -1222,17 +1226,17 @@ Public Class PTTicketMultilegOptionsTabManager
             Dim dvm As DepthLevelViewModel = depthArray(ctr2)
             lotSize = dvm.QuoteSizeDouble * 1000000
             If remainingQty <= lotSize Then
-                weightedQty += remainingQty * CDbl(dvm.QuotePrice)
+                weightedQty += remainingQty * dvm.QuotePriceDouble
                 Exit For
             Else
                 'move on to the next bracket
                 If ctr2 < depthArray.Count - 1 Then
-                    weightedQty += lotSize * CDbl(dvm.QuotePrice)
+                    weightedQty += lotSize * dvm.QuotePriceDouble
                     remainingQty = remainingQty - lotSize
                 Else
                     ' The last row takes the remaining quantity even when it is larger than the
                     ' row's size.
-                    weightedQty += remainingQty * CDbl(dvm.QuotePrice)
+                    weightedQty += remainingQty * dvm.QuotePriceDouble
                     remainingQty = 0
                 End If
             End If
