@@ -162,9 +162,9 @@ Public Class PTTicketOptionsTabManager
 
                 Dim expiry As New ExpiryDisplay
                 expiry.tenor = formOrderTicketView.Tenor
-                ' Tenor must be a string CDate can parse here. The list holds just this one
+                ' The expiry date comes from the open position. The list holds just this one
                 ' expiry.
-                expiry.expiryDate = CDate(formOrderTicketView.Tenor)
+                expiry.expiryDate = expDate
                 expiry.expiryDateString = DateTimeToStr(expiry.expiryDate, ProTrader.Main.Main.Strings.GetValue("other.format.option.sheet.date.pattern"))
 
                 Dim expiryListItem As New PTListItem(Of ExpiryDisplay)(expiry, expiry.expiryDateString)
@@ -534,7 +534,7 @@ Public Class PTTicketOptionsTabManager
                 End If
             End If
         Catch ex As Exception
-
+            ApplicationModel.AppMsgBox.LogErrorMsg(ex)
         End Try
     End Sub
 
@@ -990,7 +990,7 @@ Public Class PTTicketOptionsTabManager
 
     Public ReadOnly Property thereIsNoOfferThisExpiry() As Boolean
         Get
-            If Not IsOption OrElse mOptionQuoteRow Is Nothing Then Return False
+            If Not IsOption Then Return False
             If mOptionQuoteRow Is Nothing Then Return True
 
             Return mOptionQuoteRow.noOfferThisExpiry
