@@ -87,13 +87,15 @@ Namespace workspace
                 unselectedStyle = New PTRadControlFillStyleData()
             End If
 
-            ' font and its foreColor are only ever created together here, and only when font is
+            ' font is created here when it is Nothing, and its foreColor whenever that is
             ' Nothing.
             If unselectedStyle.font Is Nothing Then
                 unselectedStyle.font = New PTXmlFont()
                 ' Arial 8.25 pt regular. The Byte argument is the GDI character set, and False
                 ' turns gdiVerticalFont off.
                 unselectedStyle.font.SetFrom(New Font("Arial", 8.25, FontStyle.Regular, GraphicsUnit.Point, CType(1, Byte), False))
+            End If
+            If unselectedStyle.font.foreColor Is Nothing Then
                 unselectedStyle.font.foreColor = New PTXmlColor(SystemColors.ControlText)
             End If
             If unselectedStyle.gradientStyle Is Nothing Then
@@ -135,6 +137,8 @@ Namespace workspace
             If selectedStyle.font Is Nothing Then
                 selectedStyle.font = New PTXmlFont()
                 selectedStyle.font.SetFrom(New Font("Arial", 8.25, FontStyle.Regular, GraphicsUnit.Point, CType(1, Byte), False))
+            End If
+            If selectedStyle.font.foreColor Is Nothing Then
                 selectedStyle.font.foreColor = New PTXmlColor(SystemColors.ControlText)
             End If
             If selectedStyle.gradientStyle Is Nothing Then
