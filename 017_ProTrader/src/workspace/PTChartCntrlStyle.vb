@@ -12,13 +12,13 @@ Public Class PTChartCntrlStyle
     Public backgroundBottomGradientColor As PTXmlColor
 
     Public Sub Initialize() Implements IPTStyle.Initialize
-        ' The title colour is created only together with a new font, yet Reset calls
+        ' The title colour is created whenever it is missing, since Reset calls
         ' titleFont.foreColor.SetFrom, which needs that colour to be non-Nothing.
         If (titleFont Is Nothing) Then
             titleFont = New PTXmlFont
             titleFont.SetFrom(New Font("Arial", 10))
-            titleFont.foreColor = New PTXmlColor(Color.Black)
         End If
+        If (titleFont.foreColor Is Nothing) Then titleFont.foreColor = New PTXmlColor(Color.Black)
         If (backgroundTopGradientColor Is Nothing) Then backgroundTopGradientColor = New PTXmlColor(255, 182, 187, 198)
         If (backgroundBottomGradientColor Is Nothing) Then backgroundBottomGradientColor = New PTXmlColor(Color.White)
     End Sub
