@@ -25,14 +25,14 @@ Namespace workspace
                 autoHideSelectedStyle = New PTRadControlFillStyleData
             End If
 
-            ' The text colour is set only together with a new font. A font that is already present
-            ' keeps its own foreColor, even if that is Nothing.
+            ' The text colour is set whenever it is missing, also for a font that is already present,
+            ' since Reset calls SetFrom on it.
             If autoHideSelectedStyle.font Is Nothing Then
                 autoHideSelectedStyle.font = New PTXmlFont
                 ' 8.25! is a Single literal, measured in points because of GraphicsUnit.Point.
                 autoHideSelectedStyle.font.SetFrom(New System.Drawing.Font("Segoe UI", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(1, Byte)))
-                autoHideSelectedStyle.font.foreColor = New PTXmlColor(255, 80, 80, 80)
             End If
+            If autoHideSelectedStyle.font.foreColor Is Nothing Then autoHideSelectedStyle.font.foreColor = New PTXmlColor(255, 80, 80, 80)
 
             ' Each nullable field is tested with HasValue rather than compared to zero, so an
             ' explicit 0 set elsewhere stays in place.
@@ -82,8 +82,8 @@ Namespace workspace
             If autoHideUnselectedStyle.font Is Nothing Then
                 autoHideUnselectedStyle.font = New PTXmlFont
                 autoHideUnselectedStyle.font.SetFrom(New System.Drawing.Font("Segoe UI", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(1, Byte)))
-                autoHideUnselectedStyle.font.foreColor = New PTXmlColor(255, 80, 80, 80)
             End If
+            If autoHideUnselectedStyle.font.foreColor Is Nothing Then autoHideUnselectedStyle.font.foreColor = New PTXmlColor(255, 80, 80, 80)
 
             ' Solid here, unlike the selected auto-hide record and all docked and floating
             ' records, which use Linear. The gradient fields below are still filled so the record
@@ -131,8 +131,8 @@ Namespace workspace
             If dockedSelectedStyle.font Is Nothing Then
                 dockedSelectedStyle.font = New PTXmlFont
                 dockedSelectedStyle.font.SetFrom(New System.Drawing.Font("Segoe UI", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(1, Byte)))
-                dockedSelectedStyle.font.foreColor = New PTXmlColor(255, 80, 80, 80)
             End If
+            If dockedSelectedStyle.font.foreColor Is Nothing Then dockedSelectedStyle.font.foreColor = New PTXmlColor(255, 80, 80, 80)
 
             If Not dockedSelectedStyle.gradientStyle.HasValue Then
                 dockedSelectedStyle.gradientStyle = GradientStyles.Linear
@@ -179,8 +179,8 @@ Namespace workspace
             If dockedUnselectedStyle.font Is Nothing Then
                 dockedUnselectedStyle.font = New PTXmlFont
                 dockedUnselectedStyle.font.SetFrom(New System.Drawing.Font("Segoe UI", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(1, Byte)))
-                dockedUnselectedStyle.font.foreColor = New PTXmlColor(255, 80, 80, 80)
             End If
+            If dockedUnselectedStyle.font.foreColor Is Nothing Then dockedUnselectedStyle.font.foreColor = New PTXmlColor(255, 80, 80, 80)
 
             If Not dockedUnselectedStyle.gradientStyle.HasValue Then
                 dockedUnselectedStyle.gradientStyle = GradientStyles.Linear
@@ -227,8 +227,8 @@ Namespace workspace
             If floatingSelectedStyle.font Is Nothing Then
                 floatingSelectedStyle.font = New PTXmlFont
                 floatingSelectedStyle.font.SetFrom(New System.Drawing.Font("Segoe UI", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(1, Byte)))
-                floatingSelectedStyle.font.foreColor = New PTXmlColor(255, 80, 80, 80)
             End If
+            If floatingSelectedStyle.font.foreColor Is Nothing Then floatingSelectedStyle.font.foreColor = New PTXmlColor(255, 80, 80, 80)
 
             If Not floatingSelectedStyle.gradientStyle.HasValue Then
                 floatingSelectedStyle.gradientStyle = GradientStyles.Linear
@@ -273,8 +273,8 @@ Namespace workspace
             If floatingUnselectedStyle.font Is Nothing Then
                 floatingUnselectedStyle.font = New PTXmlFont
                 floatingUnselectedStyle.font.SetFrom(New System.Drawing.Font("Segoe UI", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(1, Byte)))
-                floatingUnselectedStyle.font.foreColor = New PTXmlColor(255, 80, 80, 80)
             End If
+            If floatingUnselectedStyle.font.foreColor Is Nothing Then floatingUnselectedStyle.font.foreColor = New PTXmlColor(255, 80, 80, 80)
 
             If Not floatingUnselectedStyle.gradientStyle.HasValue Then
                 floatingUnselectedStyle.gradientStyle = GradientStyles.Linear
