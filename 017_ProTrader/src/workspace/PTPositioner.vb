@@ -130,7 +130,7 @@ Namespace workspace
 
             ' For a 300x200 form, a 200x250 preferred size and a 1000x150 dock, a 300x150 area is
             ' centred on the dock in screen coordinates.
-            Dim floatBounds As Rectangle = DockHelper.CenterRect(radDock.RectangleToScreen(radDock.Bounds), desiredSize)
+            Dim floatBounds As Rectangle = DockHelper.CenterRect(radDock.RectangleToScreen(radDock.ClientRectangle), desiredSize)
 
             ' Keep window within the boundaries of the screen
             Dim targetScreen As Screen = Screen.FromControl(radDock)
@@ -161,7 +161,7 @@ Namespace workspace
 
 
         Private Function DockAndAutoHide(ByVal form As Form, ByVal position As DockPosition) As DockWindow
-            Dim dockWindow As HostWindow = radDock.DockControl(form, DockPosition.Left)
+            Dim dockWindow As HostWindow = radDock.DockControl(form, position)
             dockWindow.DockState = DockState.AutoHide
             Return dockWindow
         End Function
