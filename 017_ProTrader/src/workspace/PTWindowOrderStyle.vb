@@ -118,7 +118,7 @@ Public Class PTWindowOrderStyle
         foreColorMainLabelText.SetFrom(Color.Black)
         foreColorLegAnalyticsText.SetFrom(Color.Navy)
         backColorOrderControls.SetFrom(255, 245, 245, 245)
-        backColorDataDisplayBorder.SetFrom(255, 160, 160, 160)
+        backColorDataDisplayBorder.SetFrom(Color.Black)
         backColorDataDisplayTopGradientColor.SetFrom(255, 245, 245, 245)
         backColorDataDisplayBottomGradientColor.SetFrom(255, 211, 211, 211)
         foreColorDataDisplayText.SetFrom(Color.Black)
