@@ -386,9 +386,9 @@ Public Class PTWorkspace
         ' Chargement pour déterminer la version d'enregistrement du fichier de paramètres.
         Dim serializer As New Xml.Serialization.XmlSerializer(GetType(PersistentWorkspaceVersion))
         Dim pws1 As PersistentWorkspaceVersion
-        ' The default access for this FileStream is ReadWrite, so the file must be writable even
-        ' when nothing needs fixing.
-        Using fs As New IO.FileStream(fileName, IO.FileMode.Open)
+        ' The file is opened for reading only, so it need not be writable when nothing needs
+        ' fixing.
+        Using fs As New IO.FileStream(fileName, IO.FileMode.Open, IO.FileAccess.Read)
             pws1 = CType(serializer.Deserialize(fs), PersistentWorkspaceVersion)
         End Using
 
@@ -523,12 +523,15 @@ Public Class PTWorkspace
     End Function
 
     ''' <summary>
-    ''' Sets the first revision element in document order to 1 and leaves version as it was. For
+    ''' Raises the first revision element in document order to 1 if it is lower, and leaves version as it was. For
     ''' example, 2.0 becomes 2.1, so a file fixed once passes IsPreviousTo(2, 1) next time.
     ''' </summary>
     Private Shared Sub UpdateVersionAndSave(ByVal doc As Xml.XmlDocument, ByVal fileName As String)
         Dim revisionElements As Xml.XmlNodeList = doc.GetElementsByTagName("revision")
-        If revisionElements IsNot Nothing AndAlso revisionElements.Count > 0 Then revisionElements(0).InnerXml = "1"
+        If revisionElements IsNot Nothing AndAlso revisionElements.Count > 0 Then
+            Dim currentRevision As Integer
+            If Not Integer.TryParse(revisionElements(0).InnerXml, currentRevision) OrElse currentRevision < 1 Then revisionElements(0).InnerXml = "1"
+        End If
         doc.Save(fileName)
     End Sub
 
