@@ -112,7 +112,7 @@ Namespace workspace
             If height > 0 Then target.Height = height
             If width > 0 Then target.Width = width
             ' widthFromWorkspace receives the stored width as it is, including zero.
-            If TypeOf Me.Form Is Forms.PTForm Then
+            If TypeOf target Is Forms.PTForm Then
                 CType(target, Forms.PTForm).widthFromWorkspace = width
             End If
         End Sub
