@@ -248,7 +248,7 @@ Namespace workspace
                 If Not dockWin.Equals(ptDockWindow) Then
                     'Since ptDockWindow is a placeholder we compare the name of that 
                     'placeholder window with the name of all the other stored in dockWindows
-                    If TypeOf (ptDockWindow) Is DockWindowPlaceholder Then
+                    If TypeOf (dockWin) Is DockWindowPlaceholder Then
                         'Compare the DockWindowName property of Placeholder windows
                         If (CType(dockWin, DockWindowPlaceholder).DockWindowName.Equals(ptDockWindowPlaceholder.DockWindowName, StringComparison.InvariantCulture)) Then
 
@@ -348,12 +348,12 @@ Namespace workspace
                 'Windows contain only one form but form can sit on multiple windows
                 If Not e.DockWindow Is Nothing AndAlso Not e.DockWindow.CloseAction = DockWindowCloseAction.Hide AndAlso e.DockWindow.Controls.Count > 0 Then
                     current_form = CType(e.DockWindow.Controls.Item(0), Form)
-                    Me.FormClosed(current_form)
 
                     ' The chat form is taken out of its window before RemoveWindow, so it is not
                     ' disposed with the window. Its size and settings are reset for the next time it
                     ' is docked, which then goes as its first docking went.
                     If TypeOf current_form Is PTFormTraderChat Then
+                        Me.FormClosed(current_form)
                         'Don't dispose of the PTFormTraderChat
                         'Remove the Form and "Minimize" it, so remove it from the PTRadDockWindow
                         e.DockWindow.Controls.RemoveAt(0)
@@ -379,10 +379,14 @@ Namespace workspace
                             'for an attempt to load a use a disposed of form. So we check if we cancelled the close first
                             'The blocking does not happen for PTFormTraderChat. It would be unfair to the user for the chat server to not always receive messages.
                             If CType(current_form.Tag, FormSettings).IsFormCloseCancelled Then
+                                If Not Pers Is Nothing Then
+                                    AddHandler Pers.Changed, AddressOf IPeristence_Changed
+                                End If
                                 e.Cancel = True
                                 Return
                             End If
                         End If
+                        Me.FormClosed(current_form)
                         ' This is reached only when the close was not cancelled. The window is
                         ' removed from the dock first, and the form is disposed last.
                         CType(sender, RadDock).RemoveWindow(e.DockWindow)
@@ -476,7 +480,7 @@ Namespace workspace
                     ' The mapper id and title-edited flag are copied from the entry on every
                     ' lookup. The loop ends only when the form carries FormSettings; otherwise
                     ' later entries are still checked.
-                    If Not foundForm.Tag Is Nothing AndAlso TypeOf (foundForm.Tag) Is Forms.FormSettings Then
+                    If Not foundForm Is Nothing AndAlso Not foundForm.Tag Is Nothing AndAlso TypeOf (foundForm.Tag) Is Forms.FormSettings Then
                         CType(foundForm.Tag, Forms.FormSettings).DockWorkspaceWindowMapperId = win.dockWorkspaceWindowMapperId
                         CType(foundForm.Tag, Forms.FormSettings).IsTitleEdited = win.dockWorkspaceWindowTitleEdited
                         Exit For
@@ -741,7 +745,7 @@ Namespace workspace
 
                     ' A form whose settings allow titles to follow the language shows its
                     ' PTForm.Title; otherwise the saved window caption is kept. When the saved
-                    ' caption is empty, the form must be a PTForm for the cast below.
+                    ' caption is empty, a PTForm shows its Title and any other form keeps its text.
                     If Not String.IsNullOrEmpty(dockWin.Text) Then
                         If TypeOf dockForm Is PTForm AndAlso FormSettings.AllowWindowTitleChangeOnLanguageChange(CType(dockForm, PTForm).Tag) Then
                             dockForm.Text = CType(dockForm, PTForm).Title
@@ -749,7 +753,9 @@ Namespace workspace
                             dockForm.Text = dockWin.Text
                         End If
                     Else
-                        dockForm.Text = CType(dockForm, PTForm).Title
+                        If TypeOf dockForm Is PTForm Then
+                            dockForm.Text = CType(dockForm, PTForm).Title
+                        End If
                     End If
 
                     'Add (and open) the form to the window.
