@@ -243,8 +243,8 @@ End Class
 
 Public Class PTXmlFont
 	''' <summary>
-	''' Only SetFrom sets this. Because it is private, XML serialization neither writes nor reads
-	''' it.
+	''' SetFrom sets this; when it is still zero, PointSize works it out from the stored font. Because
+	''' it is private, XML serialization neither writes nor reads it.
 	''' </summary>
 	Private m_sizeInPoints As Single
 
@@ -263,6 +263,14 @@ Public Class PTXmlFont
 		Me.style = aFont.Style
 		Me.m_sizeInPoints = aFont.SizeInPoints
 	End Sub
+	Private Function PointSize() As Single
+		If Me.m_sizeInPoints = 0 Then
+			Using aFont As Font = ToFont()
+				Me.m_sizeInPoints = aFont.SizeInPoints
+			End Using
+		End If
+		Return Me.m_sizeInPoints
+	End Function
 	Public Function ToFont() As Font
 		' When no character set was stored, 1 is passed.
 		Return New Drawing.Font(Me.fontFamily, Me.size, Me.style, Me.graphicsUnit, Me.charSet.GetValueOrDefault(1), False)
@@ -274,7 +282,7 @@ Public Class PTXmlFont
 	Public Function IsEqual(ByRef aFont As Drawing.Font) As Boolean
 		If aFont Is Nothing Then Return False
 		If Me.fontFamily <> aFont.FontFamily.Name Then Return False
-		If Me.m_sizeInPoints <> aFont.SizeInPoints Then Return False
+		If Me.PointSize <> aFont.SizeInPoints Then Return False
 		If Me.style <> aFont.Style Then Return False
 		Return True
 	End Function
@@ -292,7 +300,11 @@ Public Class PTXmlFont
 		End If
 		' The other side is rebuilt as a Font so both are compared in points.
 		Dim aFont As Font = obj.ToFont
-		Return (Me.IsEqual(aFont))
+		Try
+			Return (Me.IsEqual(aFont))
+		Finally
+			aFont.Dispose()
+		End Try
 	End Function
 
 	Public Overrides Function GetHashCode() As Integer
@@ -303,7 +315,7 @@ Public Class PTXmlFont
 			Else
 				hash = hash * 23 + Me.fontFamily.GetHashCode
 			End If
-			hash = hash * 23 + Me.m_sizeInPoints.GetHashCode
+			hash = hash * 23 + Me.PointSize.GetHashCode
 			hash = (hash * 23) + Me.style.GetHashCode
 		Catch ex As Exception
 
