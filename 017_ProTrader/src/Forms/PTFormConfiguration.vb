@@ -310,16 +310,16 @@ Public Class PTFormConfiguration
             If Not currentRow("col.cfg.value").ToString.ToLower.Contains("enable") Or
                currentRow("col.cfg.value").ToString.ToLower.Contains("disable") Then
                 e.Appearance.ForeColor = Color.Gray
-                e.Appearance.Font = New Font(e.Appearance.Font, FontStyle.Italic)
+                e.Appearance.Font = e.Cache.GetFont(e.Appearance.Font, FontStyle.Italic)
             ElseIf lpRow.dealerEnabled = 0 Then
                 e.Appearance.ForeColor = Color.Gray
-                e.Appearance.Font = New Font(e.Appearance.Font, FontStyle.Italic)
+                e.Appearance.Font = e.Cache.GetFont(e.Appearance.Font, FontStyle.Italic)
             ElseIf lpRow.serviceReady = 0 Then
                 e.Appearance.ForeColor = Color.Red
-                e.Appearance.Font = New Font(e.Appearance.Font, FontStyle.Bold)
+                e.Appearance.Font = e.Cache.GetFont(e.Appearance.Font, FontStyle.Bold)
             Else
                 e.Appearance.ForeColor = Color.Green
-                e.Appearance.Font = New Font(e.Appearance.Font, FontStyle.Regular)
+                e.Appearance.Font = e.Cache.GetFont(e.Appearance.Font, FontStyle.Regular)
             End If
         End If
     End Sub
