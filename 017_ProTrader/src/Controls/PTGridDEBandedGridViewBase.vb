@@ -593,7 +593,7 @@ Namespace Controls
         ''' <returns></returns>
         ''' <remarks></remarks>
         Protected Overrides Function RaiseGetRowCellStyle(ByVal rowHandle As Integer, ByVal column As GridColumn, ByVal state As GridRowCellState, ByVal appearance As AppearanceObject) As AppearanceObject
-            If Style.fontRow IsNot Nothing Then appearance.Font = CType(Style.fontRow.ToFont, Font)
+            If Style.fontRow IsNot Nothing Then appearance.Font = If(SaveRowFont, Style.fontRow.ToFont)
             If EnableOddEven Then
                 ' Parity follows the row handle. Group rows have negative handles, and -1 Mod 2 is
                 ' -1, not 0, so they take the odd-row colours.
@@ -632,7 +632,7 @@ Namespace Controls
 
             ' The header font is reapplied on every draw except while a popup is showing.
             If Not ShowingPopup Then
-                bargs.Band.AppearanceHeader.Font = CType(Me.Style.fontHeader.ToFont, Font)
+                bargs.Band.AppearanceHeader.Font = If(SaveHeaderFont, Me.Style.fontHeader.ToFont)
                 bargs.Band.AppearanceHeader.Options.UseFont = True
 
                 Dim anyFilters As Boolean = False
