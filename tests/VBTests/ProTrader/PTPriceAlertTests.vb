@@ -52,4 +52,41 @@ Public Class PTPriceAlertTests
         Assert.Equal(New PTPriceAlert() {buyAbove, sellBelow}, reached.OrderBy(Function(a) a.isBuy = False).ToArray())
         Assert.False(notYet.popupShown)
     End Sub
+
+    ''' <summary>
+    ''' A TargetReached handler that takes its alert out of the manager at once: the manager stays usable, and the list it
+    ''' is given after that is checked.
+    ''' </summary>
+    <Fact>
+    Public Sub AHandlerThatRemovesItsAlertLeavesTheManagerWorking()
+        Dim remote As IFxBPricesRemote2 = ApplicationModel.FxbRemoteCurrent
+        remote.Subscribe("EURUSD")
+        Dim prices As IPrices = remote.CompanyPrices("EURUSD").Prices
+        Dim ask As Double = prices.PriceData(PriceValueTypes.Ask), bid As Double = prices.PriceData(PriceValueTypes.Bid)
+        Dim first As PTPriceAlert = Alert(True, ask - 0.005, ask - 0.01, bid - 0.01)
+        Dim second As PTPriceAlert = Alert(False, bid + 0.005, ask + 0.01, bid + 0.01)
+
+        Dim reached As New ConcurrentQueue(Of PTPriceAlert)
+        Dim manager As New PTPriceAlertManager(mApp.App)
+        AddHandler manager.TargetReached, Sub(s, e)
+                                              manager.RemoveAlert(e.Alert)
+                                              reached.Enqueue(e.Alert)
+                                          End Sub
+        manager.Update(New ArrayList From {first})
+        mApp.StartPrices()
+        Try
+            Dim deadline As Date = Date.UtcNow.AddSeconds(20)
+            Do While reached.Count < 1 AndAlso Date.UtcNow < deadline
+                Threading.Thread.Sleep(100)
+            Loop
+            manager.Update(New ArrayList From {second})
+            Do While reached.Count < 2 AndAlso Date.UtcNow < deadline
+                Threading.Thread.Sleep(100)
+            Loop
+        Finally
+            mApp.StopPrices()
+            manager.Dispose()
+        End Try
+        Assert.Equal(New PTPriceAlert() {first, second}, reached.ToArray())
+    End Sub
 End Class
