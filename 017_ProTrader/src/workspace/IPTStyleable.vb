@@ -100,16 +100,16 @@ Namespace workspace
             If fontHeader Is Nothing Then
                 fontHeader = New PTXmlFont
                 fontHeader.SetFrom(New Font("Arial", mDefaultFontSize))
-                ' The fore colour is set only when the font is created here, so a loaded font
-                ' keeps whatever colour it came with.
-                fontHeader.foreColor = New PTXmlColor(Color.Black)
             End If
+            ' A loaded font keeps the colour it came with; one that came without gets the default,
+            ' since Reset calls SetFrom on it.
+            If fontHeader.foreColor Is Nothing Then fontHeader.foreColor = New PTXmlColor(Color.Black)
 
             If fontRow Is Nothing Then
                 fontRow = New PTXmlFont
                 fontRow.SetFrom(New Font("Arial", mDefaultFontSize))
-                fontRow.foreColor = New PTXmlColor(Color.Black)
             End If
+            If fontRow.foreColor Is Nothing Then fontRow.foreColor = New PTXmlColor(Color.Black)
 
             ' Every default here is repeated in Reset, so a changed default has to be changed in
             ' both.
