@@ -146,13 +146,13 @@ Public Class PTCashCntrlStyle
         If mainHeaderFont Is Nothing Then
             mainHeaderFont = New PTXmlFont
             mainHeaderFont.fontFamily = "Microsoft Sans Serif"
-            mainHeaderFont.foreColor = New PTXmlColor(Color.Black)
         End If
+        If mainHeaderFont.foreColor Is Nothing Then mainHeaderFont.foreColor = New PTXmlColor(Color.Black)
         If bidAskHeaderFont Is Nothing Then
             bidAskHeaderFont = New PTXmlFont
             bidAskHeaderFont.fontFamily = "Microsoft Sans Serif"
-            bidAskHeaderFont.foreColor = New PTXmlColor(Color.Black)
         End If
+        If bidAskHeaderFont.foreColor Is Nothing Then bidAskHeaderFont.foreColor = New PTXmlColor(Color.Black)
         If bidAskHyperlinkHoverColor Is Nothing Then bidAskHyperlinkHoverColor = New PTXmlColor(Color.DarkRed)
         If cashQuoteItemBackground Is Nothing Then cashQuoteItemBackground = New PTXmlColor(255, 244, 244, 244)
         If quoteHeaderBackground Is Nothing Then quoteHeaderBackground = New PTXmlColor(255, 221, 221, 221)
@@ -164,38 +164,38 @@ Public Class PTCashCntrlStyle
         If optionBelowTheMoneyFont Is Nothing Then
             optionBelowTheMoneyFont = New PTXmlFont
             optionBelowTheMoneyFont.fontFamily = "Microsoft Sans Serif"
-            optionBelowTheMoneyFont.foreColor = New PTXmlColor(Color.Black)
         End If
+        If optionBelowTheMoneyFont.foreColor Is Nothing Then optionBelowTheMoneyFont.foreColor = New PTXmlColor(Color.Black)
         If optionAboveTheMoneyFont Is Nothing Then
             optionAboveTheMoneyFont = New PTXmlFont
             optionAboveTheMoneyFont.fontFamily = "Microsoft Sans Serif"
-            optionAboveTheMoneyFont.foreColor = New PTXmlColor(Color.Black)
         End If
+        If optionAboveTheMoneyFont.foreColor Is Nothing Then optionAboveTheMoneyFont.foreColor = New PTXmlColor(Color.Black)
         If strikeFont Is Nothing Then
             strikeFont = New PTXmlFont
             strikeFont.fontFamily = "Tahoma"
-            strikeFont.foreColor = New PTXmlColor(Color.Black)
         End If
+        If strikeFont.foreColor Is Nothing Then strikeFont.foreColor = New PTXmlColor(Color.Black)
         If quoteTitleFont Is Nothing Then
             quoteTitleFont = New PTXmlFont
             quoteTitleFont.fontFamily = "Microsoft Sans Serif"
-            quoteTitleFont.foreColor = New PTXmlColor(Color.Black)
         End If
+        If quoteTitleFont.foreColor Is Nothing Then quoteTitleFont.foreColor = New PTXmlColor(Color.Black)
         If quoteButtonHeaderFont Is Nothing Then
             quoteButtonHeaderFont = New PTXmlFont
             quoteButtonHeaderFont.fontFamily = "Microsoft Sans Serif"
-            quoteButtonHeaderFont.foreColor = New PTXmlColor(Color.Black)
         End If
+        If quoteButtonHeaderFont.foreColor Is Nothing Then quoteButtonHeaderFont.foreColor = New PTXmlColor(Color.Black)
         If quoteButtonFont Is Nothing Then
             quoteButtonFont = New PTXmlFont
             quoteButtonFont.fontFamily = "Tahoma"
-            quoteButtonFont.foreColor = New PTXmlColor(Color.Black)
         End If
+        If quoteButtonFont.foreColor Is Nothing Then quoteButtonFont.foreColor = New PTXmlColor(Color.Black)
         If quoteSpreadFont Is Nothing Then
             quoteSpreadFont = New PTXmlFont
             quoteSpreadFont.fontFamily = "Microsoft Sans Serif"
-            quoteSpreadFont.foreColor = New PTXmlColor(Color.White)
         End If
+        If quoteSpreadFont.foreColor Is Nothing Then quoteSpreadFont.foreColor = New PTXmlColor(Color.White)
 
         If backColorQuoteButtonRfsTop Is Nothing Then backColorQuoteButtonRfsTop = New PTXmlColor(Color.Orange)
         If backColorQuoteButtonRfsBottom Is Nothing Then backColorQuoteButtonRfsBottom = New PTXmlColor(Color.WhiteSmoke)
