@@ -266,22 +266,23 @@ Public Class PTCalendarStyle
             todayBorderColor = New PTXmlColor(255, 44, 98, 139)
         End If
         ' A new font gets only its family and fore colour here. Its other settings keep whatever
-        ' PTXmlFont gives a new instance. A font that was loaded is kept whole.
+        ' PTXmlFont gives a new instance. A font that was loaded is kept whole, but one without a
+        ' fore colour gets this default, since Reset calls SetFrom on it.
         If bodyFont Is Nothing Then
             bodyFont = New PTXmlFont
             bodyFont.fontFamily = "Microsoft Sans Serif"
-            bodyFont.foreColor = New PTXmlColor(Color.Black)
         End If
+        If bodyFont.foreColor Is Nothing Then bodyFont.foreColor = New PTXmlColor(Color.Black)
         If headerFont Is Nothing Then
             headerFont = New PTXmlFont
             headerFont.fontFamily = "Microsoft Sans Serif"
-            headerFont.foreColor = New PTXmlColor(Color.White)
         End If
+        If headerFont.foreColor Is Nothing Then headerFont.foreColor = New PTXmlColor(Color.White)
         If weekNameFont Is Nothing Then
             weekNameFont = New PTXmlFont
             weekNameFont.fontFamily = "Microsoft Sans Serif"
-            weekNameFont.foreColor = New PTXmlColor(Color.Black)
         End If
+        If weekNameFont.foreColor Is Nothing Then weekNameFont.foreColor = New PTXmlColor(Color.Black)
     End Sub
 
     ''' <summary>
