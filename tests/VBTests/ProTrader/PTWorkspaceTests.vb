@@ -57,6 +57,58 @@ Public Class PTWorkspaceTests
             IO.File.Delete(file)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub StylesStoredWithoutFontColoursResetToTheirDefaults()
+        ' A workspace file whose fonts were stored without a colour, as older files have them: each style section read back,
+        ' filled in by its Initialize as Load does, then reset as PTWorkspaceStyles.Reset resets it before the WPF push.
+        Dim doc As New Xml.XmlDocument
+        doc.LoadXml(BlankWorkspace().SaveToString())
+        For Each colour As Xml.XmlNode In doc.SelectNodes("//*[fontFamily]/foreColor").Cast(Of Xml.XmlNode)().ToList()
+            colour.ParentNode.RemoveChild(colour)
+        Next
+        Dim styles As PTWorkspaceStyles
+        Using reader As New IO.StringReader(doc.OuterXml)
+            styles = CType(New XmlSerializer(GetType(PTWorkspace.PersistentWorkspace)).Deserialize(reader), PTWorkspace.PersistentWorkspace).styles
+        End Using
+        For Each section As FieldInfo In GetType(PTWorkspaceStyles).GetFields().Where(Function(f) GetType(IPTStyle).IsAssignableFrom(f.FieldType))
+            Dim style As IPTStyle = CType(section.GetValue(styles), IPTStyle)
+            style.Initialize()
+            style.Reset()
+        Next
+
+        ' The styles are those of a new workspace, every font colour back.
+        Dim reset As PTWorkspace = BlankWorkspace()
+        Dim blank As String = reset.SaveToString()
+        Workspace(reset).styles = styles
+        Assert.Equal(blank, reset.SaveToString())
+    End Sub
+
+    <Fact>
+    Public Sub RepairingAnOldElementNameKeepsTheStoredRevision()
+        ' A workspace saved at revision 2 that still names the order form's cost summary colour as older versions did: the
+        ' load repairs the name in the file and leaves the revision as stored.
+        Dim doc As New Xml.XmlDocument
+        doc.LoadXml(BlankWorkspace().SaveToString())
+        doc.SelectSingleNode("/PTWorkspace/revision").InnerText = "2"
+        Dim colour As Xml.XmlNode = doc.SelectSingleNode("//orderForm/costSummaryPanelBackgroundColor")
+        Dim oldName As Xml.XmlElement = doc.CreateElement("CostSummaryPanelBackgroundColor")
+        oldName.InnerXml = colour.InnerXml
+        colour.ParentNode.ReplaceChild(oldName, colour)
+        Dim file As String = IO.Path.GetTempFileName()
+        Try
+            doc.Save(file)
+            Run(BlankWorkspace(), "ApplyBackwardCompatibility", file)
+
+            Dim repaired As New Xml.XmlDocument
+            repaired.Load(file)
+            Assert.Equal("2", repaired.SelectSingleNode("/PTWorkspace/revision").InnerText)
+            Assert.NotNull(repaired.SelectSingleNode("//orderForm/costSummaryPanelBackgroundColor"))
+            Assert.Null(repaired.SelectSingleNode("//orderForm/CostSummaryPanelBackgroundColor"))
+        Finally
+            IO.File.Delete(file)
+        End Try
+    End Sub
 End Class
 
 ''' <summary>
