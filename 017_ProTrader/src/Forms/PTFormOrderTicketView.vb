@@ -2439,6 +2439,7 @@ Partial Public Class PTFormOrderTicketView
                     End If
                 Catch ex As Exception
                     Me.AlertException(ex)
+                    If priceAlertResult.Result = MsgBoxResult.Yes Then Me.ResetForm()
                 End Try
             End If
 
