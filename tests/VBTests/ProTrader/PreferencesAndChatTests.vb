@@ -49,6 +49,37 @@ Public Class TradingDefaultsWindowTests
     End Sub
 End Class
 
+<Collection("ProTrader signed in")>
+Public Class PreferencesWindowTests
+    ''' <summary>
+    ''' The settings toolstrip's display preferences (shown here, not as a dialog), the main window open, a panel shown
+    ''' and Reload's rebuild of the tree made as UpdatePreferences makes it once the styles are reloaded (the reload
+    ''' itself pushes the styles into WPF views, which Mono can't load): the tree holds one styles root, and an edit
+    ''' made in a panel reached through it is what OK saves to the workspace.
+    ''' </summary>
+    <Fact>
+    Public Sub AnEditAfterReloadIsSaved()
+        Open()
+        Try
+            Using form As New PTFormPreferences(False, False)
+                form.Show()
+                form.TreeView.SelectedNode = form.TreeView.Nodes(0).Nodes("title.style.window")
+                Run(form, "CreateStyles")
+                form.TreeView.SelectedNode = CType(Member(form, "mStyles"), TreeNode).Nodes("title.style.window")
+                Dim root As TreeNode = Assert.Single(form.TreeView.Nodes.Cast(Of TreeNode))
+                form.TreeView.SelectedNode = root.Nodes("title.style.window")
+                Dim toolBorder As Boolean = AppMain.workspace.styles.window.toolBorder
+                ' The panel's last plain checkbox is its tool border item.
+                form.PanelRight.Controls.OfType(Of CheckBox).Last(Function(c) c.Tag Is Nothing).Checked = Not toolBorder
+                form.ButtonOK.PerformClick()
+                Assert.Equal(Not toolBorder, AppMain.workspace.styles.window.toolBorder)
+            End Using
+        Finally
+            CloseMain()
+        End Try
+    End Sub
+End Class
+
 <Collection("ProTrader cash trader signed in")>
 Public Class TraderChatFormTests
     Implements IClassFixture(Of ChatServerStandIn)
