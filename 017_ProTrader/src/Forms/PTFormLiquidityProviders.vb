@@ -251,7 +251,7 @@ Public Class PTFormLiquidityProviders
             ' connection colour.
             If CInt(PtGridView.GetRowCellValue(e.RowHandle, "dealer_enabled")) = 0 Then
                 e.Appearance.ForeColor = Color.Gray
-                e.Appearance.Font = New Font(e.Appearance.Font, FontStyle.Italic)
+                e.Appearance.Font = e.Cache.GetFont(e.Appearance.Font, FontStyle.Italic)
             Else
                 e.Appearance.ForeColor = Color.Green
                 If e.Column.FieldName = "col.lp.connection.status" Then
@@ -259,7 +259,7 @@ Public Class PTFormLiquidityProviders
                     ' service is down.
                     If CInt(PtGridView.GetRowCellValue(e.RowHandle, "service_ready")) = 0 Then
                         e.Appearance.ForeColor = Color.Red
-                        e.Appearance.Font = New Font(e.Appearance.Font, FontStyle.Bold)
+                        e.Appearance.Font = e.Cache.GetFont(e.Appearance.Font, FontStyle.Bold)
                     End If
                 End If
             End If

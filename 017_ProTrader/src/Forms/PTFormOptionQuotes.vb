@@ -998,7 +998,7 @@ Public Class PTFormOptionQuotes
         ' row handles, so the highlight lines up only while the grid order matches the order of
         ' qr.
         If e.RowHandle + 1 = mAtTheMoneyRow Or e.RowHandle + 1 = mAtTheMoneyRow + 1 Then
-            e.Appearance.Font = New Font(e.Appearance.Font, FontStyle.Bold)
+            e.Appearance.Font = e.Cache.GetFont(e.Appearance.Font, FontStyle.Bold)
             ' Bid and ask cells keep their higher/lower colour. They take the ATM colour only when
             ' they are still in the plain row colour. All other columns always take it.
             If (e.Column.FieldName <> "col.bid" AndAlso e.Column.FieldName <> "col.ask") OrElse e.Appearance.ForeColor = Main.workspace.styles.grid.fontRow.foreColor Then
@@ -1006,7 +1006,7 @@ Public Class PTFormOptionQuotes
             End If
         End If
         If e.Column.FieldName = "col.strike" Then
-            e.Appearance.Font = New Font(e.Appearance.Font, FontStyle.Bold)
+            e.Appearance.Font = e.Cache.GetFont(e.Appearance.Font, FontStyle.Bold)
         End If
 
     End Sub

@@ -227,7 +227,7 @@ Partial Public Class PTFormOptionQuotesSheet
         ' that is rows 1 and 2, strikes 1.09 and 1.10. This holds only while the ascending strike
         ' sort keeps grid order equal to the strike list order.
         If e.RowHandle + 1 = m_currentSelectedExpiryTab.atmRow Or e.RowHandle + 1 = m_currentSelectedExpiryTab.atmRow + 1 Then
-            e.Appearance.font = New Font(e.Appearance.Font, FontStyle.Bold)
+            e.Appearance.font = e.Cache.GetFont(e.Appearance.Font, FontStyle.Bold)
             ' Bid and ask cells keep a colour set elsewhere unless it is still the plain row
             ' colour. All other cells take the ATM colour.
             If (Fieldname <> "col.bid" AndAlso Fieldname <> "col.ask") OrElse e.Appearance.ForeColor = Main.workspace.styles.grid.fontRow.foreColor Then
@@ -235,7 +235,7 @@ Partial Public Class PTFormOptionQuotesSheet
             End If
         End If
         If Fieldname = "col.strike" Then
-            e.Appearance.font = New Font(e.Appearance.Font, FontStyle.Bold)
+            e.Appearance.font = e.Cache.GetFont(e.Appearance.Font, FontStyle.Bold)
         End If
     End Sub
 
