@@ -135,6 +135,66 @@ Public Class MarketWindowsTests
     End Sub
 
     ''' <summary>
+    ''' OptionQuant's spot cell is a trade button (a click builds the order: a sell for "sell", else a buy) only where the
+    ''' report advises a buy or a sell; a row whose advice is missing or a word the window doesn't know isn't tradeable.
+    ''' </summary>
+    <Fact>
+    Public Sub OptionQuantOffersNoSpotTradeWithoutABuyOrSellAdvice()
+        Dim pair As Xml.XmlNode = PTFormOptionQuant.GetQuantXML().SelectSingleNode("//FXpair")
+        Using window As New PTFormOptionQuant(False, True)
+            For Each advice As String In {"", "hold"}
+                pair("SpotTrade").InnerText = advice
+                Assert.Equal("no", Run(window, "updateRow", pair).Item("SpotTradeable").ToString())
+            Next
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' A strategy of several legs in the report (a call spread: Option1 bought, Option2 sold) becomes one order a leg, at its
+    ''' strike and the report's expiry, also where the culture writes dates day first (the window shows the expiry month
+    ''' first). The orders are those a click on the strategy's cell gives the order result window.
+    ''' </summary>
+    <Fact>
+    Public Sub AnOptionQuantSpreadOrdersEachLegAtTheReportsExpiryInADayFirstCulture()
+        Dim pair As Xml.XmlNode = PTFormOptionQuant.GetQuantXML().SelectSingleNode("//FXpair")
+        ' The report's expiry, on a weekday (options are priced to one) whose day isn't its month (that reads the same
+        ' either way round).
+        Dim expiry As Date = Weekday(Date.ParseExact(pair("Option1Expiration").InnerText, "yyyyMMdd", Globalization.CultureInfo.InvariantCulture))
+        If expiry.Day = expiry.Month Then expiry = Weekday(expiry.AddDays(1))
+        pair("Option1Expiration").InnerText = expiry.ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture)
+        Dim strike As Double = Math.Round(Val(pair("Last").InnerText), 2), upper As Double = Math.Round(strike + 0.01, 2)
+        pair("OptionTrade").InnerText = "call spread"
+        For Each leg In {(1, "buy", strike), (2, "sell", upper)}
+            For Each field In {("PC", "call"), ("BS", leg.Item2), ("Strike", leg.Item3.ToString(Globalization.CultureInfo.InvariantCulture))}
+                Dim name As String = "Option" & leg.Item1 & field.Item1
+                If pair(name) Is Nothing Then pair.AppendChild(pair.OwnerDocument.CreateElement(name))
+                pair(name).InnerText = field.Item2
+            Next
+        Next
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-GB")
+        Try
+            Using window As New PTFormOptionQuant(False, True)
+                ' The row as the grid holds it, copied cell by cell as PTOptionQuantGridView_MouseUp copies it.
+                Dim view As Object = Member(window, "PTOptionQuantGridView")
+                view.AddData(Run(window, "updateRow", pair), False)
+                Dim shown As System.Data.DataRow = view.GetDataRow(0), row As New ProTrader.Controls.PTGridRow
+                For Each column As System.Data.DataColumn In shown.Table.Columns
+                    row(column.ColumnName) = shown(column)
+                Next
+                Dim orders As IEnumerable = CType(Run(window, "createIndependantOrders", 1, "OptionTrade", row, True), IEnumerable)
+                Assert.NotNull(orders)
+                Dim legs As List(Of BridgeTraderInterfaces.IOrderOpenOption) = orders.Cast(Of BridgeTraderInterfaces.IOrderOpenOption)().ToList()
+                Assert.Equal({strike, upper}, legs.Select(Function(o) Math.Round(o.Strike, 5)))
+                Assert.Equal({True, False}, legs.Select(Function(o) o.BuyIndicator = BridgeTraderInterfaces.BridgeTraderBuyIndicator.Buy))
+                Assert.All(legs, Sub(o) Assert.Equal(expiry, o.ExpireDate.Date))
+            End Using
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' A daily chart opened as the quote windows' "show chart" menu opens it (PTChartManager.LaunchChart: a
     ''' PTFormChartFX registered in the workspace and docked) loads its history, a bar a day, each dated at its day's end.
     ''' Live prices, fed to the application as its price thread feeds them, move today's bar, which the chart dates by its
