@@ -38,7 +38,7 @@ namespace BridgeTraderServer
         }
 
         /// <summary>A tenor's expiry from a day: that many days on, a weekend moved to the Monday after.</summary>
-        static DateTime Expiry(DateTime from, string tenor)
+        internal static DateTime Expiry(DateTime from, string tenor)
         {
             var d = from.Date.AddDays(Math.Round(Pricing.TenorDays(tenor)));
             return d.AddDays(d.DayOfWeek == DayOfWeek.Saturday ? 2 : d.DayOfWeek == DayOfWeek.Sunday ? 1 : 0);

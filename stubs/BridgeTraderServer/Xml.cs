@@ -176,7 +176,7 @@ namespace BridgeTraderServer
                 var pairs = m.Symbols.Where(s => !s.Cfd).Select(s =>
                 {
                     var set = m.TenorFor(s, today.AddDays(Pricing.TenorDays("1M")));
-                    var expiry = today.AddDays(Pricing.TenorDays(set.Name));
+                    var expiry = PricesXml.Expiry(today, set.Name);
                     double Round(double v) => Math.Round(v, s.Decimals);
                     double Net(double price) => Math.Round(m.ToAccountCurrency(s, price * set.ContractSize, m.BaseCurrency), 2);
                     double low = s.History.Min(t => t.Bid), high = s.History.Max(t => t.Ask);
