@@ -146,8 +146,8 @@ Partial Public Class CCompanySettingsCollection
         If Len(Xml) > 0 Then
             Doc.LoadXml(Xml)
             If Doc.ChildNodes.Count > 0 Then
-                If Doc.ChildNodes(0).Attributes.Count > 0 Then
-                    Node = Doc.ChildNodes(0)
+                If Doc.DocumentElement.Attributes.Count > 0 Then
+                    Node = Doc.DocumentElement
                     ImportSettingsNode(Node, Replace)
                 End If
             End If

@@ -302,10 +302,10 @@ PostLoc:
                 mDoc.XmlResolver = Nothing
                 mDoc.LoadXml(Expr)
 
-                ' The document's first child is taken as the settings node. A leading declaration
-                ' or comment would be read in its place.
+                ' The document element is taken as the settings node, past any leading
+                ' declaration or comment.
                 If mDoc.ChildNodes.Count > 0 Then
-                    mTheNode = mDoc.ChildNodes(0)
+                    mTheNode = mDoc.DocumentElement
                 End If
 
                 ReadXmlNode(mTheNode, clear)

@@ -390,10 +390,9 @@ Friend Class PriceSnapshot
             If xml.Length > 0 Then
                 doc.LoadXml(xml)
                 If doc.ChildNodes.Count > 0 Then
-                    ' ChildNodes(0) is the first node of any kind, so the text must begin with the
-                    ' price node itself; a leading declaration or comment would be passed on in
-                    ' its place.
-                    node = doc.ChildNodes().Item(0)
+                    ' The document element is the price node, past any leading declaration or
+                    ' comment.
+                    node = doc.DocumentElement
                 End If
             End If
             ReadXmlNode(node, resetFirst)
