@@ -97,7 +97,7 @@ Partial Public Class COptionQuote
                 SetAttribute(r, NOUIAcccountOptionPriceSelectedNode, Me.original_raw)
             End If
             SetAttribute(r, NOUIAcccountOptionPriceDataValueNode, Me.value.Trader)
-            SetAttribute(r, NOUIAcccountOptionPriceDataTimeNode, Me._cachedSettingsDate.ToString(m_ConversionTimeFormat))
+            SetAttribute(r, NOUIAcccountOptionPriceDataTimeNode, Me._cachedSettingsDate.ToString(m_debugTimeFormat))
             SetAttribute(r, NOUIAcccountOptionStatusCodeNode, Me.feedInfoUsed.BaseID)
             SetAttribute(r, NOUIAcccountOptionFeedNameNode, Me.feedInfoUsed.ShortName)
             SetAttribute(r, NOUIAcccountOptionPriceFilteredNode, IIf(Me.FilteredOut, 1, 0))
