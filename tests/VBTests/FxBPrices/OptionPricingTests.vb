@@ -113,4 +113,29 @@ Public Class OptionPricingTests
         Assert.InRange(rates.Domestic, 0.021, 0.039)
         Assert.InRange(rates.Foreign, 0.011, 0.029)
     End Sub
+
+    <Fact>
+    Public Sub ARangeOfOneStrikeGivesTheExpiryOfItsQuote()
+        Dim range As IOptionQuoteRange = New COptionQuoteRange(_prices, ValueDate)
+        range.Strikes = {Strike}
+        range.ExpirationDate = Expiry
+        Assert.Equal(Expiry, range.ExpirationDate)
+    End Sub
+
+    <Fact>
+    Public Sub ADiffExportLeavesADayAdjustmentOfMinusOneAsItWas()
+        ' The export raises a day adjustment by one while it builds the diff, then lowers it again.
+        Dim settings As IPricesSettings = _prices.Settings.PricesSettings("3M", ValueDate)
+        settings.SettingsData(SettingValueTypes.OptionExpirationDayAdjustment) = -1
+        _prices.ImportXml(PricesXml.Replace("0.1""", "0.12"""))
+        settings.ExportXmlDiff(_prices.Settings.PricesSettings("3M", ValueDate))
+        Assert.Equal(-1.0, settings.SettingsData(SettingValueTypes.OptionExpirationDayAdjustment))
+    End Sub
+
+    <Fact>
+    Public Sub CompanyPricesImportPassesOverEmptyTextAndALeadingXmlDeclaration()
+        _prices.ImportXml("")
+        _prices.ImportXml("<?xml version=""1.0"" encoding=""utf-8""?>" & PricesXml.Replace("0.1""", "0.12"""))
+        Assert.Equal(0.12, _prices.Settings.PricesSettings("3M", ValueDate).SettingsData(SettingValueTypes.VolatilityPercent))
+    End Sub
 End Class

@@ -21,4 +21,14 @@ Public Class SymbolCollectionTests
         Assert.Equal({"3", "5"}, s.ProcessSourceIDs.Cast(Of String)())
         Assert.Equal("JPY", s.CCY2)
     End Sub
+
+    <Fact>
+    Public Sub ImportingAgainReplacesTheSymbolsAndTheirLongNames()
+        Dim symbols As ISymbolCollection = New CSymbolCollection
+        symbols.ImportXML("<Symbols><Symbol><Symbol>EURUSD</Symbol><SymbolLongName>Euro</SymbolLongName></Symbol></Symbols>")
+        ' Text saved to a file begins with an XML declaration.
+        symbols.ImportXML("<?xml version=""1.0"" encoding=""utf-8""?><Symbols><Symbol><Symbol>EURUSD</Symbol><SymbolLongName>EUR/USD</SymbolLongName></Symbol></Symbols>")
+        Assert.Equal("EURUSD", symbols.Item("EUR/USD").Symbol)
+        Assert.Null(symbols.Item("Euro"))
+    End Sub
 End Class
