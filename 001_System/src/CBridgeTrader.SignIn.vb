@@ -121,7 +121,7 @@ Partial Public Class CBridgeTrader
             Try
                 Log("Storing response", LogLevel.Information, False)
 
-                l_xnode = m_xmlResponses.ChildNodes(0).ChildNodes(0)
+                l_xnode = m_xmlResponses.DocumentElement.ChildNodes(0)
 
                 l_resp = XmlHelperSimpleGetValue(l_xnode, "TabCategories", "")
                 ' The categories arrive HTML-encoded inside the XML and must be decoded before
@@ -135,7 +135,7 @@ Partial Public Class CBridgeTrader
             Try
                 Log("Storing tabs", LogLevel.Information, False)
 
-                l_xnode = m_xmlResponses.ChildNodes(0).ChildNodes(0)
+                l_xnode = m_xmlResponses.DocumentElement.ChildNodes(0)
                 l_resp = XmlHelperSimpleGetValue(l_xnode, "Tabs", "")
 
                 l_resp = HttpUtility.HtmlDecode(l_resp)
