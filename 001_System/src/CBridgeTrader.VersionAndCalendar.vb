@@ -302,7 +302,7 @@ Partial Public Class CBridgeTrader
 
             xmlLocales.LoadXml(s)
 
-            For Each Node As XmlNode In xmlLocales.ChildNodes(0).ChildNodes
+            For Each Node As XmlNode In xmlLocales.DocumentElement.ChildNodes
                 ' The array grows by one slot per node. With no nodes, m_locales keeps its
                 ' previous contents.
                 If im = 0 Then
