@@ -57,7 +57,7 @@ Public Class CSpreads
 			xmlDoc.XmlResolver = Nothing
 			xmlDoc.LoadXml(xmlText)
 
-			For Each child As XmlNode In xmlDoc.ChildNodes.Item(0).ChildNodes
+			For Each child As XmlNode In xmlDoc.DocumentElement.ChildNodes
 
 				Dim symbol As String = ""
 				Dim BridgeTraderTransType As Integer = 0
