@@ -65,7 +65,7 @@ Public Class CReportCatCol
             ' Categories are the children of the document's root element. Category IDs act as
             ' keys, so a repeated ID reuses the existing category and its report is added to it
             ' rather than to a new one.
-            For Each myCatNode As XmlNode In myXML.ChildNodes(0).ChildNodes
+            For Each myCatNode As XmlNode In myXML.DocumentElement.ChildNodes
                 myReport = Nothing
                 ' If the lookup fails, myReport stays Nothing and a new category is created.
                 Try
