@@ -33,6 +33,20 @@ Public Class AccountTests
     End Sub
 
     <Fact>
+    Public Sub ReloadOfTheFeedsAccountsTakesTheirNewPositions()
+        Using calendar As New CFXCalendar(False, IO.Path.GetTempPath())
+            Using account As New CBTAccount("1001", SessionTests.SignedIn(calendar))
+                account.ImportXml("<queryresults>" & Row(11, "BUY", 2, 1.1, -4) & "</queryresults>", True, Nothing)
+                ' A reload of only the accounts in the feed replaces their positions with the feed's.
+                account.ImportXml("<queryresults>" & Row(11, "BUY", 2, 1.1, -4) & Row(13, "SELL", 3, 1.12, -6) & "</queryresults>", False, Nothing)
+                Dim acct As IBTAccount = account
+                Assert.Equal(2, acct.OpenPositions().Count)
+                Assert.Equal(3, acct.OpenPosition(13).Quantity)
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub CommissionIsTheConfiguredRateWithItsMinimum()
         Using calendar As New CFXCalendar(False, IO.Path.GetTempPath())
             Dim bt = SessionTests.SignedIn(calendar)
