@@ -46,6 +46,26 @@ Public Class AccountTests
         End Using
     End Sub
 
+    ''' <summary>An account whose closed and cancelled deals report comes back empty.</summary>
+    Private Class AccountWithEmptyDealsReport
+        Inherits CBTAccount
+        Public Sub New(bt As IBridgeTrader)
+            MyBase.New("1001", bt)
+        End Sub
+        Protected Overrides Function GetClosedPositions(RequestDate As Date, DateCoverage As BridgeTraderReportCoverages) As String
+            Return ""
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub EmptyDealsReportGivesNoClosedPositions()
+        Using calendar As New CFXCalendar(False, IO.Path.GetTempPath())
+            Using account As New AccountWithEmptyDealsReport(SessionTests.SignedIn(calendar))
+                Assert.Empty(DirectCast(account, IBTAccount).ClosedCancelledPositions(Date.Today, BridgeTraderReportCoverages.Completed))
+            End Using
+        End Using
+    End Sub
+
     <Fact>
     Public Sub CommissionIsTheConfiguredRateWithItsMinimum()
         Using calendar As New CFXCalendar(False, IO.Path.GetTempPath())
