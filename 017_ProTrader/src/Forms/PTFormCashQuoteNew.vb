@@ -227,6 +227,7 @@ Partial Public Class PTFormCashQuoteNew
         Next
 
         adapters.Clear()
+        RemoveHandler Main.Main.ptApplication.OnPriceInitializationProgress, AddressOf Application_OnPriceInitializationProgress
     End Sub
 
     Public Sub LoadCashControls(ByRef listXmlCashControlsTemp As ArrayList)

@@ -154,6 +154,7 @@ Partial Public Class PTFormChartFX
             If (mAccount IsNot Nothing) Then
                 RemoveHandler mAccount.Update, AddressOf Account_OnUpdate
             End If
+            RemoveHandler ProTrader.Main.Main.ptApplication.OnPriceInitializationProgress, AddressOf Application_OnPriceInitializationProgress
         Finally
             Base.PTLockHelper.Release("OptionQuoteAdapter.FormClosing_Release", mMonitorLock)
         End Try

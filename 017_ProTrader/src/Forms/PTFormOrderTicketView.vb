@@ -2841,6 +2841,7 @@ Partial Public Class PTFormOrderTicketView
             If Not orderTicketViewModel Is Nothing Then RemoveHandler orderTicketViewModel.ProductSelectionChanged, AddressOf OnProductSelectionChanged
 
             If Not mAccount Is Nothing Then RemoveHandler mAccount.Update, AddressOf Account_OnUpdate
+            RemoveHandler ProTrader.Main.Main.ptApplication.OnPriceInitializationProgress, AddressOf Application_OnPriceInitializationProgress
             If mProduct IsNot Nothing AndAlso mProduct.Length > 0 Then
                 ' Pairs with ThrottleRemove in OnProductSelectionChanged. The shown product's
                 ' throttling is restored to default when the ticket closes.
