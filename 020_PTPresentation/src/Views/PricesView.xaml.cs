@@ -376,10 +376,10 @@ namespace PTPresentation.Views
 			if (sender != null)
 			{
 				MenuItem menuItem = e.OriginalSource as MenuItem;
-				var qvMZodel = (sender as Control).DataContext as IQuoteViewModel;
-				if (qvMZodel != null)
+				var quoteViewModel = (sender as Control).DataContext as IQuoteViewModel;
+				if (quoteViewModel != null)
 				{
-					var InstrumentID = qvMZodel.QuoteRequest.Instrument.ID;
+					var InstrumentID = quoteViewModel.QuoteRequest.Instrument.ID;
 					if (menuItem != null)
 					{
 						if (menuItem.Tag != null && menuItem.Tag is PriceBarDurationCommandIDs)
