@@ -15,7 +15,7 @@ namespace PTPresentation.Util
     {
         public IList<IValueConverter> Chain { get; set; }
 
-        public IList UggChain
+        public IList UntypedChain
         {
             get
             {
