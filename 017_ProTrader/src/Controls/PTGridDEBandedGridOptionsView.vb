@@ -27,9 +27,9 @@ Namespace Controls
       Set(ByVal value As Boolean)
         ' OnChanged is raised only when the value differs, with the old and new values.
         If AutoSynchronizeDetailsLayout <> value Then
-          Dim aooldValue As Boolean = AutoSynchronizeDetailsLayout
+          Dim oldValue As Boolean = AutoSynchronizeDetailsLayout
           autoSynchronizeDetailsLayout_Renamed = value
-          OnChanged(New BaseOptionChangedEventArgs("AutoSynchronizeDetailsLayout", aooldValue, AutoSynchronizeDetailsLayout))
+          OnChanged(New BaseOptionChangedEventArgs("AutoSynchronizeDetailsLayout", oldValue, AutoSynchronizeDetailsLayout))
         End If
       End Set
     End Property
