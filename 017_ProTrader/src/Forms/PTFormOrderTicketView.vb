@@ -370,7 +370,7 @@ Partial Public Class PTFormOrderTicketView
                         Case 0, 1
                             If multilegOptionsTabManager.MultilegOptionViewModel.IsMultilegEnabled Then
                                 maxWidth = multilegTabOneLegDefaultFormWidth
-                                extraHeight = Math.Max(500, currentHeight)
+                                extraHeight = Math.Max(multilegTabOneLegDefaultFormHeight, currentHeight)
                             Else
                                 ' One leg with multileg disabled uses the cash minimum less 40 at
                                 ' width 370. A SPOT strategy adds 30 to the height.
