@@ -2413,11 +2413,11 @@ Partial Public Class PTFormOrderTicketView
                 Try
                     ' Index 3 is the originally requested price. When the trader accepts, it is
                     ' replaced by the settled price from the result at index 4.
-                    Dim newPrice As Double = CDbl(CType(priceAlertResult.ExtraData, Object())(3))
+                    Dim newPrice As Double = CDbl(priceAlertResult.ExtraData(3))
 
                     If (priceAlertResult.Result = MsgBoxResult.Yes) Then
-                        Dim resubmitOrders As IOrders = CType(CType(priceAlertResult.ExtraData, Object())(0), IOrders)
-                        newPrice = CType(CType(priceAlertResult.ExtraData, Object())(4), IOrderResult).SettledPrice
+                        Dim resubmitOrders As IOrders = CType(priceAlertResult.ExtraData(0), IOrders)
+                        newPrice = CType(priceAlertResult.ExtraData(4), IOrderResult).SettledPrice
                         UpdateCursor(Cursors.WaitCursor)
 
                         ' The new price is written only when exactly one open or close order is
@@ -2432,8 +2432,8 @@ Partial Public Class PTFormOrderTicketView
                     Else
                         ' The side was boxed as an enum, so it goes through Integer before the
                         ' cast back.
-                        Dim orderBuyOrSell As BridgeTraderBuyIndicator = CType(CInt(CType(priceAlertResult.ExtraData, Object())(1)), BridgeTraderBuyIndicator)
-                        Dim orderQty As Long = CLng(CType(priceAlertResult.ExtraData, Object())(2))
+                        Dim orderBuyOrSell As BridgeTraderBuyIndicator = CType(CInt(priceAlertResult.ExtraData(1)), BridgeTraderBuyIndicator)
+                        Dim orderQty As Long = CLng(priceAlertResult.ExtraData(2))
 
                         UpdateWithProcessOrderTicketResults(orderBuyOrSell, orderQty, newPrice)
                     End If
