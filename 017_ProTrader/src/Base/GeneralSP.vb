@@ -52,7 +52,7 @@ Public Class PTInternet
     ' Nested Types
     Private Class RequestState
         ' Fields
-        Public BufferRead As Byte() = New Byte(1024) {}
+        Public BufferRead As Byte() = New Byte(BUFFER_SIZE) {}
         Public Ex As Exception = Nothing
         Public isComplete As Boolean = False
         Public Request As HttpWebRequest
