@@ -82,8 +82,7 @@ namespace EvtaTro.Tools.Common.Calculations
                 // A last price of zero is treated as 1, so the ATM strike is never zero.
                 if (last == 0)
                     last = 1;
-                double nearest = NearestStrikeIncrement(last);
-                return nearest;
+                return NearestStrikeIncrement(last);
             }
         }
 

@@ -378,8 +378,7 @@ namespace EvtaTro.Tools.Common.Services.EvtaTroTrader
             strikeIncrement = evtaTroTraderService.GetPricesSettingsService(symbol, rootTenor).GetStrikeIncrement();
             // Convert.ToInt32 rounds halves to even, so a price exactly between two strikes goes
             // to the even multiple.
-            var strike = Convert.ToInt32(last/strikeIncrement)*strikeIncrement;
-            return strike;
+            return Convert.ToInt32(last/strikeIncrement)*strikeIncrement;
         }
 
         public static double GetPricingIncrement(double last, double volatility, double domesticInterest,
