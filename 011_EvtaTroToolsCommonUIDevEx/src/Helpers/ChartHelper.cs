@@ -25,8 +25,7 @@ namespace EvtaTro.Tools.Common.UI.DevEx.Helpers
         {
             // Unbound series with no data members set; callers fill points themselves, for example
             // through UpdateSeries.
-            var series = new Series {View = GetLineView(), Label = {Visible = false}};
-            return series;
+            return new Series {View = GetLineView(), Label = {Visible = false}};
         }
 
         public static Series GetLineViewSeries(Color color)
