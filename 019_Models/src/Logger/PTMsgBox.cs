@@ -311,8 +311,7 @@ namespace Models.Logger
         public bool Question(string resTitle, string resQuestion,
             bool noAsDefault)
         {
-            var rtnRslt = this.Question(resTitle, resQuestion, noAsDefault, MessageBoxConstants.MessageType.Message);
-            return rtnRslt;
+            return this.Question(resTitle, resQuestion, noAsDefault, MessageBoxConstants.MessageType.Message);
         }
 
         /// <summary>
