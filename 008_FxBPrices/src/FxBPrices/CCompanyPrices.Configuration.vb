@@ -127,8 +127,7 @@ Partial Public Class CCompanyPrices
     End Function
     Friend Function GetDayCache(ByVal dtDateDebut As Date, ByVal dtDateFin As Date, Optional ByVal bShowError As Boolean = True) As CFXCalendar.dteDayCache
         Dim clsPaire As ISymbol = Symbol
-        Dim dteCache As CFXCalendar.dteDayCache = DirectCast(Calendar, CFXCalendar)(dtDateDebut, dtDateFin, clsPaire.CCY1, clsPaire.CCY2)
-        Return dteCache
+        Return DirectCast(Calendar, CFXCalendar)(dtDateDebut, dtDateFin, clsPaire.CCY1, clsPaire.CCY2)
     End Function
     Friend Function GetSettingsDate(ByVal lConfigurationType As Integer) As Date
 
