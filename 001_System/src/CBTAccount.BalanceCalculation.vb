@@ -206,7 +206,7 @@ Partial Public Class CBTAccount
                     pricesImpl = DirectCast(prices, CPrices)
                     ' For example, bid 1.1000 and ask 1.1002 give 1.1001; the result is cached per
                     ' product for this call.
-                    midPrice = (pricesImpl.gpd(PriceValueTypes.Bid, True, True, False) + pricesImpl.gpd(PriceValueTypes.Ask, True, True, False)) / 2
+                    midPrice = (pricesImpl.GetPriceFromSource(PriceValueTypes.Bid, True, True, False) + pricesImpl.GetPriceFromSource(PriceValueTypes.Ask, True, True, False)) / 2
                 Catch ex As Exception
                     Throw New Exception("" & product, ex)
                 End Try

@@ -158,7 +158,7 @@ Namespace FxBPrices
         End Function
 
         ''' <summary>A price from the source the flags pick: trader (unadjusted), site core, site or as quoted.</summary>
-        Public Function gpd(ByVal priceType As PriceValueTypes, ByVal site As Boolean, ByVal core As Boolean, ByVal unadjusted As Boolean) As Double
+        Public Function GetPriceFromSource(ByVal priceType As PriceValueTypes, ByVal site As Boolean, ByVal core As Boolean, ByVal unadjusted As Boolean) As Double
             If unadjusted Then Return GetUnadjustedPrice(priceType)
             If core Then Return GetCorePrice(priceType)
             If site Then Return GetBasePrice(priceType)
