@@ -30,9 +30,9 @@ Partial Public Class COptionQuote
                             ' The settings date comes from the feed used for the sort price type
                             ' and must equal the current value date.
                             If thisCOP.GetSettingsDate(Me.feedInfoUsed(Me.priceTypeForSort)) = settings.ValueDate Then
-                                Dim slsordscs As ICompanyPrices = coq._companyPrices
-                                Dim df As IFXCalendar = slsordscs.Calendar
-                                Dim coqSymbol As ISymbol = slsordscs.Symbol
+                                Dim companyPrices As ICompanyPrices = coq._companyPrices
+                                Dim df As IFXCalendar = companyPrices.Calendar
+                                Dim coqSymbol As ISymbol = companyPrices.Symbol
                                 Dim baseC As String = coqSymbol.CCY1
                                 Dim termC As String = coqSymbol.CCY2
                                 ' Both instants are mapped to a calendar day for this currency
