@@ -221,13 +221,13 @@ Partial Public Class CBridgeTrader
     Private Sub IBridgeTrader_ConfigureFxBRemoteByRef(ByRef FxBRemote As IFxBPricesRemote2) Implements IBridgeTrader.ConfigureFxBRemoteByRef
         ' The flag is read again from the settings on every call, so a reconfigured remote gets
         ' the current value.
-        _asisms = GetBoolConfValue(m_xmlResponses, AskAboveBidIsMinimumSpreadTag, False)
+        _askAboveBidIsMinimumSpread = GetBoolConfValue(m_xmlResponses, AskAboveBidIsMinimumSpreadTag, False)
         If Not (FxBRemote Is Nothing) Then
             ' The remote must actually be a CPricesRemote. Any other implementation of the
             ' interface fails this cast.
             CType(CType(FxBRemote, FxBPrices.CPricesRemote), FxBRemotingClient.FxBRemotingClient).ExternalLogger = mLogger
             With CType(FxBRemote, FxBPrices.CPricesRemote)
-                .AskAboveBidIsMinimumSpread = Me._asisms
+                .AskAboveBidIsMinimumSpread = Me._askAboveBidIsMinimumSpread
             End With
         End If
     End Sub

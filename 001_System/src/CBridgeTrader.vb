@@ -50,7 +50,7 @@ Partial Public Class CBridgeTrader
   Private m_FullName As String
   Private m_Calendar As IFXCalendar
   Private m_Cache As Dictionary(Of CacheKeys, Object)
-  Public _asisms As Boolean = False
+  Public _askAboveBidIsMinimumSpread As Boolean = False
   Friend m_ServerVersion As System.Version
   Private Const BufferLength As Integer = 1024
   Private m_OrderEvents As New Dictionary(Of Guid, System.Threading.AutoResetEvent)
