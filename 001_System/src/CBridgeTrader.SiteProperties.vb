@@ -225,7 +225,7 @@ Partial Public Class CBridgeTrader
         If Not (FxBRemote Is Nothing) Then
             ' The remote must actually be a CPricesRemote. Any other implementation of the
             ' interface fails this cast.
-            CType(CType(FxBRemote, FxBPrices.CPricesRemote), FxBRemotingClient.FxBRemotingClient).ExternalLogger = mLogger
+            CType(FxBRemote, FxBPrices.CPricesRemote).ExternalLogger = mLogger
             With CType(FxBRemote, FxBPrices.CPricesRemote)
                 .AskAboveBidIsMinimumSpread = Me._askAboveBidIsMinimumSpread
             End With

@@ -39,7 +39,7 @@ Public Class CReportCatCol
     End Sub
     Private Sub lzInitCallback(ByVal s As System.IAsyncResult)
         ' The state must be a CBridgeTrader, or this cast throws.
-        CType(CType(s.AsyncState, BridgeTraderInterfaces.IBridgeTrader), CBridgeTrader).Log("Lesen der Reports beendet", MidebexLogger.LogLevel.Debug, False)
+        CType(s.AsyncState, CBridgeTrader).Log("Lesen der Reports beendet", MidebexLogger.LogLevel.Debug, False)
         aLzInit = Nothing
         RLazInit = Nothing
     End Sub
