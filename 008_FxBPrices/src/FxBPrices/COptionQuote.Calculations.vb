@@ -11,8 +11,7 @@ Partial Public Class COptionQuote
     Private Function ResolveSymbol() As CSymbol
         If _companyPrices IsNot Nothing Then
             If Symbol IsNot Nothing Then
-                Dim sym As ISymbol = SymbolObject
-                Return sym
+                Return SymbolObject
             Else
                 Return Nothing
             End If

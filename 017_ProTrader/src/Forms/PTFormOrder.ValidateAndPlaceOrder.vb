@@ -634,10 +634,10 @@ Namespace Forms
                     Try
                         ' This starts as the original requested price, which is what the No path
                         ' reports.
-                        Dim newReqPrice As Double = CDbl(CType(msgResult.ExtraData, Object())(3))
+                        Dim newReqPrice As Double = CDbl(msgResult.ExtraData(3))
                         If msgResult.Result = MsgBoxResult.Yes Then
-                            Dim orders As IOrders = CType(CType(msgResult.ExtraData, Object())(0), IOrders)
-                            newReqPrice = CType(CType(msgResult.ExtraData, Object())(4), IOrderResult).SettledPrice
+                            Dim orders As IOrders = CType(msgResult.ExtraData(0), IOrders)
+                            newReqPrice = CType(msgResult.ExtraData(4), IOrderResult).SettledPrice
                             UpdateCursor(Cursors.WaitCursor)
                             ' The new price is written only for group forms or a single order.
                             ' Several individual orders are resubmitted at their old prices. All
@@ -655,8 +655,8 @@ Namespace Forms
                             End If
                             mOrder.BTLPlaceOrder(orders, Nothing, True)
                         Else
-                            Dim buyOrSell As BridgeTraderBuyIndicator = CType(CType(msgResult.ExtraData, Object())(1), BridgeTraderBuyIndicator)
-                            Dim orderQty As Long = CLng(CType(msgResult.ExtraData, Object())(2))
+                            Dim buyOrSell As BridgeTraderBuyIndicator = CType(msgResult.ExtraData(1), BridgeTraderBuyIndicator)
+                            Dim orderQty As Long = CLng(msgResult.ExtraData(2))
                             UpdateWithProcessOrderFormResults(buyOrSell, orderQty, newReqPrice)
                         End If
                     Catch ex As Exception
