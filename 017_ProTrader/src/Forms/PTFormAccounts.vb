@@ -35,8 +35,6 @@ Public Class PTFormAccounts
     Private m_lastUpdate As DateTime = System.DateTime.UtcNow.AddSeconds(-100)
     Private FormViewMenu As New ContextMenu()
     Private mFormView As Boolean
-    Private mBoldCellFont As Font
-    Private mItalicCellFont As Font
 #End Region
 
 #Region " Public Authorable properties "
@@ -576,9 +574,9 @@ Public Class PTFormAccounts
             End If
 
             If vertfieldname = "col.current.balance" Then
-                e.Appearance.Font = GetCellFont(mBoldCellFont, e.Appearance.Font, FontStyle.Bold)
+                e.Appearance.Font = e.Cache.GetFont(e.Appearance.Font, FontStyle.Bold)
             ElseIf vertfieldname = "col.required.margin" Or vertfieldname = "col.cash.excess" Or vertfieldname = "col.margin.deficit.percent" Then
-                e.Appearance.Font = GetCellFont(mItalicCellFont, e.Appearance.Font, FontStyle.Italic)
+                e.Appearance.Font = e.Cache.GetFont(e.Appearance.Font, FontStyle.Italic)
             End If
         Else
             If fn = "col.margin.deficit.percent" Then
@@ -624,19 +622,6 @@ Public Class PTFormAccounts
 
     Private Sub GridViewMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         formView = False
-    End Sub
-
-    Private Function GetCellFont(ByRef cache As Font, ByVal baseFont As Font, ByVal style As FontStyle) As Font
-        If cache Is Nothing OrElse Not cache.FontFamily.Equals(baseFont.FontFamily) OrElse cache.Size <> baseFont.Size OrElse cache.Unit <> baseFont.Unit Then
-            If cache IsNot Nothing Then cache.Dispose()
-            cache = New Font(baseFont, style)
-        End If
-        Return cache
-    End Function
-
-    Private Sub PTFormAccounts_Disposed(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Disposed
-        If mBoldCellFont IsNot Nothing Then mBoldCellFont.Dispose()
-        If mItalicCellFont IsNot Nothing Then mItalicCellFont.Dispose()
     End Sub
 
 
