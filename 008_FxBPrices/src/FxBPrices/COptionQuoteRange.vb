@@ -187,6 +187,16 @@ Public Class COptionQuoteRange
     End Property
 
     ''' <summary>
+    ''' Given deltas or strikes count from 0; the generated ladder counts from 1.
+    ''' </summary>
+    Private ReadOnly Property FirstIndex As Integer
+        Get
+            If (Not m_Deltas Is Nothing AndAlso m_Deltas.Length > 0) OrElse (Not m_Strikes Is Nothing AndAlso m_Strikes.Length > 0) Then Return 0
+            Return 1
+        End Get
+    End Property
+
+    ''' <summary>
     ''' Delta mode outranks strike mode, which outranks the generated ladder of Size entries.
     ''' </summary>
     Private ReadOnly Property Count As Integer Implements IOptionQuoteRange.Count
@@ -213,7 +223,7 @@ Public Class COptionQuoteRange
 
         Get
             ' A Date of Nothing is Date.MinValue when no quote can be built.
-            Dim Q As IOptionQuote = Me.Item(If((Not m_Deltas Is Nothing AndAlso m_Deltas.Length > 0) OrElse (Not m_Strikes Is Nothing AndAlso m_Strikes.Length > 0), 0, 1))
+            Dim Q As IOptionQuote = Me.Item(FirstIndex)
             If (Not Q Is Nothing) Then Return Q.ExpirationDate
             Return Nothing
         End Get
@@ -421,7 +431,7 @@ Public Class COptionQuoteRange
     End Sub
     Public Property ExpirationTenor As String Implements IOptionQuoteRange.ExpirationTenor
         Get
-            Dim Q As IOptionQuote = Me.Item(If((Not m_Deltas Is Nothing AndAlso m_Deltas.Length > 0) OrElse (Not m_Strikes Is Nothing AndAlso m_Strikes.Length > 0), 0, 1))
+            Dim Q As IOptionQuote = Me.Item(FirstIndex)
             If (Not Q Is Nothing) Then Return Q.ExpirationTenor
             Return ""
         End Get
