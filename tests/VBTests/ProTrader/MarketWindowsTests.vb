@@ -157,9 +157,9 @@ Public Class MarketWindowsTests
     <Fact>
     Public Sub AnOptionQuantSpreadOrdersEachLegAtTheReportsExpiryInADayFirstCulture()
         Dim pair As Xml.XmlNode = PTFormOptionQuant.GetQuantXML().SelectSingleNode("//FXpair")
-        ' The report's expiry, on a weekday (options are priced to one) whose day isn't its month (that reads the same
+        ' The report's expiry (a weekday: options are priced to one), on a day that isn't its month (that reads the same
         ' either way round).
-        Dim expiry As Date = Weekday(Date.ParseExact(pair("Option1Expiration").InnerText, "yyyyMMdd", Globalization.CultureInfo.InvariantCulture))
+        Dim expiry As Date = Date.ParseExact(pair("Option1Expiration").InnerText, "yyyyMMdd", Globalization.CultureInfo.InvariantCulture)
         If expiry.Day = expiry.Month Then expiry = Weekday(expiry.AddDays(1))
         pair("Option1Expiration").InnerText = expiry.ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture)
         Dim strike As Double = Math.Round(Val(pair("Last").InnerText), 2), upper As Double = Math.Round(strike + 0.01, 2)
@@ -253,6 +253,24 @@ Public Class MarketWindowsTests
         chart.SyncUpdateswithChartData()
         Assert.Equal({day, day.AddDays(1), day.AddDays(2)}, BarDates(chart))
         Assert.Equal(1.18, CDbl(bars.Rows(1).Item("Close")))
+    End Sub
+
+    ''' <summary>
+    ''' A chart that holds a single bar: a live quote in that bar moves the bar's date to the quote's time, as the chart
+    ''' window's price update does, and the merge of the live copy keeps the chart's bar with the quote in it.
+    ''' </summary>
+    <Fact>
+    Public Sub AChartWithOneBarKeepsItWhenALiveQuoteMovesTheBarsDate()
+        Dim chart As Object = New ProTrader.Controls.PTChartFX()
+        Dim bars As Object = chart.DataSource
+        Dim day As New Date(2026, 1, 5)
+        bars.Rows.Add(day, 1.1, 1.2, 1.0, 1.15, Date.MinValue)
+        Dim live As Object = chart.UpdatesDT
+        live.Rows(0).Item("Date") = day.AddHours(10)
+        live.Rows(0).Item("Close") = 1.18
+        chart.SyncUpdateswithChartData()
+        Assert.Equal(1, CInt(bars.Rows.Count))
+        Assert.Equal(1.18, CDbl(bars.Rows(0).Item("Close")))
     End Sub
 
     ''' <summary>The window of this kind that PTFormMain's workspace group registered last.</summary>

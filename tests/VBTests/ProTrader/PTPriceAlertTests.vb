@@ -75,14 +75,9 @@ Public Class PTPriceAlertTests
         manager.Update(New ArrayList From {first})
         mApp.StartPrices()
         Try
-            Dim deadline As Date = Date.UtcNow.AddSeconds(20)
-            Do While reached.Count < 1 AndAlso Date.UtcNow < deadline
-                Threading.Thread.Sleep(100)
-            Loop
+            WaitFor(Function() reached.Count >= 1, 20)
             manager.Update(New ArrayList From {second})
-            Do While reached.Count < 2 AndAlso Date.UtcNow < deadline
-                Threading.Thread.Sleep(100)
-            Loop
+            WaitFor(Function() reached.Count >= 2, 20)
         Finally
             mApp.StopPrices()
             manager.Dispose()

@@ -158,8 +158,7 @@ Public Class AccountMarginTests
                 put.OptionType = BridgeTraderOptionType.Put
                 put.Strike = 1.1
                 ' A month on, a weekend moved to the Monday after: the price settings refuse a weekend expiry.
-                Dim expiry As Date = Date.UtcNow.Date.AddDays(30)
-                put.ExpireDate = expiry.AddDays(If(expiry.DayOfWeek = DayOfWeek.Saturday, 2, If(expiry.DayOfWeek = DayOfWeek.Sunday, 1, 0)))
+                put.ExpireDate = Weekday(Date.UtcNow.Date.AddDays(30))
                 Assert.InRange(account.EstimatedBalanceInfo("1001", New ArrayList From {spot, put}, True, 1.1).MarginAdjustment, 3000.0, 4400.0)
             End Sub)
     End Sub
