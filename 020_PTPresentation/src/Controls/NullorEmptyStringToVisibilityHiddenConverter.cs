@@ -11,7 +11,7 @@ namespace PTPresentation.Controls
     public class NullorEmptyStringToVisibilityHiddenConverter : IValueConverter
     {
         /// <summary>
-        /// Only an empty string hides the element; null stays visible.
+        /// A null or empty string hides the element.
         /// </summary>
         public object Convert(object value, Type targetType, object parameter, System.Globalization.CultureInfo culture)
         {
@@ -23,7 +23,7 @@ namespace PTPresentation.Controls
             }
             else
             {
-                return Visibility.Visible;
+                return Visibility.Hidden;
             }
         }
 
