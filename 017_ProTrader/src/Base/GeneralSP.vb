@@ -133,10 +133,21 @@ Public Class PTInternet
             request.BeginGetResponse(New AsyncCallback(AddressOf RespCallback), response)
             SynchronizationContext.SetSynchronizationContext(callerContext)
 
-            ' Blocks the calling thread, polling every 100 ms. RespCallback and ReadCallBack must
-            ' set isComplete on every path, success or exception, or this loop never ends.
+            ' Blocks the calling thread, polling every 100 ms, until RespCallback or ReadCallBack
+            ' sets isComplete or no data has come for the request's Timeout; then the request is
+            ' aborted and fails as a synchronous request's timeout does.
+            Dim waitedMs As Integer = 0
+            Dim receivedLength As Integer = 0
             While Not response.isComplete
+                If response.RequestData.Length <> receivedLength Then
+                    receivedLength = response.RequestData.Length
+                    waitedMs = 0
+                ElseIf waitedMs >= request.Timeout Then
+                    request.Abort()
+                    Throw New WebException("The operation has timed out", WebExceptionStatus.Timeout)
+                End If
                 Thread.Sleep(100)
+                waitedMs += 100
             End While
             returnString = response.RequestData.ToString()
             exp = response.Ex

@@ -119,6 +119,25 @@ Public Class MainWindowTests
         End Try
     End Sub
 
+    ''' <summary>A server that sends the reply's head and then stalls in its body: the request gives up at its timeout with an empty reply.</summary>
+    <Fact>
+    Public Sub UrlRequestToAServerStallingInTheBodyEndsAtItsTimeout()
+        Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        listener.Start()
+        Try
+            listener.AcceptTcpClientAsync().ContinueWith(Sub(accepted)
+                                                             Dim head As Byte() = Text.Encoding.ASCII.GetBytes("HTTP/1.1 200 OK" & vbCrLf & "Content-Length: 100" & vbCrLf & vbCrLf & "<a>")
+                                                             accepted.Result.GetStream().Write(head, 0, head.Length)
+                                                         End Sub)
+            Dim url As String = "http://127.0.0.1:" & CType(listener.LocalEndpoint, Net.IPEndPoint).Port & "/servlets/ProTraderUpdateRoute?sessID=1"
+            Dim reply = Threading.Tasks.Task.Run(Function() New PTInternet().GetURLAsString(url, 1, True))
+            Assert.True(reply.Wait(10000), "still waiting after 10 s")
+            Assert.Equal("", reply.Result)
+        Finally
+            listener.Stop()
+        End Try
+    End Sub
+
     ''' <summary>A reached alert's notification answered with Reset: the alert fires again; Dismiss removes it.</summary>
     <Fact>
     Public Sub ResetAlertFiresAgain()
