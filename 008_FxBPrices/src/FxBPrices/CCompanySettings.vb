@@ -357,7 +357,7 @@ Partial Public Class CCompanySettings
                 ' This branch never reaches the price book and does not check gotAccount. A
                 ' missing account or value gives 0, including when cp is Nothing.
                 Try
-                    Dim val As Double = cp.GetConfigurationDouble(FIXName, theSymbol, "FieldValues", "[4096]", Double.MinValue, #9/9/9999#)
+                    Dim val As Double = cp.GetConfigurationDouble(FIXName, theSymbol, "FieldValues", "[34]", Double.MinValue, #9/9/9999#)
                     If (Double.IsNaN(val) = False) And (val > Double.MinValue) Then
                         Return val
                     End If

@@ -110,3 +110,17 @@ Friend Class Fake
         Return New System.Runtime.Remoting.Messaging.ReturnMessage(r, Nothing, 0, c.LogicalCallContext, c)
     End Function
 End Class
+
+Public Class CompanySettingsTests
+    <Xunit.Fact>
+    Public Sub TheFixSequenceNumberIsReadFromItsOwnFieldNotTheFullDepthOne()
+        ' The account's FieldValues configuration holds the full depth in [4096] and the FIX MsgSeqNum (tag 34) in [34].
+        Dim link As IBridgeTrader = Fake.Of(Of IBridgeTrader)(Function(name, a) If(name = "get_UserID", "1001",
+            If(name = "GetConfigurationDouble", If(CStr(a(3)) = "[4096]", 5.0, If(CStr(a(3)) = "[34]", 42.0, a(4))), If(name.StartsWith("GetConfiguration"), a(4), Nothing))))
+        Dim prices As ICompanyPrices = New CCompanyPrices(New FxBPricesTestRemote(New CFXCalendar(False, IO.Path.GetTempPath()),
+            "<Symbols><Symbol><ID>1</ID><Symbol>EURUSD</Symbol><SymbolLongName>EUR/USD</SymbolLongName></Symbol></Symbols>", link))
+        prices.ImportXml("<CompanyPrices><Price Symbol=""EURUSD"" Bid=""1.0999"" Offer=""1.1001""/></CompanyPrices>")
+        Xunit.Assert.Equal(5.0, prices.Settings.GetSAMData(SAMDataValues.sdFullDepth))
+        Xunit.Assert.Equal(42.0, prices.Settings.GetSAMData(SAMDataValues.sdFixMessageSequenceNumber))
+    End Sub
+End Class
