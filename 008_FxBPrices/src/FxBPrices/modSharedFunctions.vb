@@ -165,7 +165,10 @@ Public Module modSharedFunctions
 
             If lPosT = 0 Or InStr(sInput, "-") = 0 Then
                 If InStr(sInput, "/") <> 0 Then
-                    sDate = sInput
+                    ' A slash date is month/day/year, with any time after its first space.
+                    sDate = Replace(sInput, "/", " ")
+                    lPosT = InStr(sInput, " ")
+                    If lPosT > 0 Then s = Mid(sInput, lPosT + 1)
                 Else
                     s = sInput
                 End If

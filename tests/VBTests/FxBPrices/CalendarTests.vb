@@ -34,4 +34,13 @@ Public Class CalendarTests
         End Using
         IO.File.Delete(dir & "<separator><days file>")
     End Sub
+
+    <Fact>
+    Public Sub AnExportedExpiryWithSlashesImportsAgain()
+        ' The export writes the date as the culture does, month/day/year, with its time after a space.
+        Dim source As FxBPricesInterfaces.IPricesSettings = New CPricesSettings(Nothing), copy As FxBPricesInterfaces.IPricesSettings = New CPricesSettings(Nothing)
+        source.ImportXml("<PS ExpirationDate=""3 22 2027 +22:30:00 -""/>")
+        copy.ImportXml(source.ExportXml())
+        Assert.Equal(#3/22/2027 10:30:00 PM#, copy.ExpirationDate)
+    End Sub
 End Class
