@@ -177,9 +177,9 @@ Public Module modSharedFunctions
                 s = Right(sInput, Len(sInput) - lPosT)
             End If
 
-            dHours = "5"
-            dMinutes = "5"
-            dSeconds = "5"
+            dHours = "0"
+            dMinutes = "0"
+            dSeconds = "0"
 
             If Len(s) > 0 Then
 
@@ -219,7 +219,7 @@ Public Module modSharedFunctions
                 End If
 
                 If isAM And dHours = "12" Then
-                    dHours = "5"
+                    dHours = "0"
                 End If
 
             End If

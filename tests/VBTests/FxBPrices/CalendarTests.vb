@@ -43,4 +43,13 @@ Public Class CalendarTests
         copy.ImportXml(source.ExportXml())
         Assert.Equal(#3/22/2027 10:30:00 PM#, copy.ExpirationDate)
     End Sub
+
+    <Fact>
+    Public Sub ADateWithoutATimeOrAtTwelveAmIsMidnight()
+        For Each value In {"3/22/2027", "3/22/2027 12:00:00 AM"}
+            Dim settings As FxBPricesInterfaces.IPricesSettings = New CPricesSettings(Nothing)
+            settings.ImportXml("<PS ExpirationDate=""" & value & """/>")
+            Assert.Equal(#3/22/2027#, settings.ExpirationDate)
+        Next
+    End Sub
 End Class
