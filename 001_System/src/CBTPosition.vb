@@ -765,8 +765,8 @@ Imports System.ComponentModel
 		End If
 		If OrderClose.CommissionOverride > 0 Then
 			Me.Fees = Val(OrderClose.CommissionOverride)
+			Me.m_blnCommissionOverride = True
 		End If
-		Me.m_blnCommissionOverride = True
 		Me.OpenExchangeRate = OpenOrder.OpenExchangeRate
 		Me.CloseExchangeRate = ExchangeRate
 		Me.value_currency = value_curr

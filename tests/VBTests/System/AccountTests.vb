@@ -79,6 +79,23 @@ Public Class AccountTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub CloseWithoutCommissionOverrideTakesTheConfiguredCommission()
+        Using calendar As New CFXCalendar(False, IO.Path.GetTempPath())
+            Dim bt = SessionTests.SignedIn(calendar)
+            Dim rows = {New FxBRemotingClient.ConfigurationRow With {.Category = "COMMLOT", .Tag = "SPOTCLOSE", .Value = "3"}}
+            GetType(BTRemotingClient).GetField("m_configuration", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(bt.RemotingClient, New CConfiguration(rows))
+            Dim close As IOrderClose = New COrderClose
+            close.Quantity = 2
+            close.OrderType = BridgeTraderOrderType.Market
+            close.TimeInForce = BridgeTraderTimeInForce.Day
+            Dim position As New CBTOpenPosition
+            position.ImportOpenOrder(close, DirectCast(NewSpotPosition(bt, 100000), IBTOpenPosition), bt, Date.Today, 1, "USD")
+            ' 3 a lot for closing spot, x 2 lots.
+            Assert.Equal(6.0, position.Fees, 10)
+        End Using
+    End Sub
+
     Private Shared Function Setting(key As String, value As String) As FxBRemotingClient.ConfigurationRow
         Return New FxBRemotingClient.ConfigurationRow With {.Category = key, .Tag = "SPOTOPEN", .Value = value}
     End Function
