@@ -70,19 +70,28 @@ Partial Public Class CBridgeTrader
             If Not s Is Nothing Then
                 l_ID = s.ClientOrdersID
                 'please note that this event and this variable are local and have not the same name of the asynchronous method resident on the server
-                Dim l_WaitHandle As System.Threading.AutoResetEvent = m_OrderEvents.Item(l_ID)
-                ' The result is stored before Set so the waiting thread finds it as soon as it
-                ' wakes.
-                m_PendingOrders.Item(l_ID) = s
-                m_OrderEvents.Remove(s.ClientOrdersID)
+                Dim l_WaitHandle As System.Threading.AutoResetEvent
+                SyncLock m_OrderEvents
+                    l_WaitHandle = m_OrderEvents.Item(l_ID)
+                    ' The result is stored before Set so the waiting thread finds it as soon as it
+                    ' wakes.
+                    SyncLock m_PendingOrders
+                        m_PendingOrders.Item(l_ID) = s
+                    End SyncLock
+                    m_OrderEvents.Remove(s.ClientOrdersID)
+                End SyncLock
                 l_WaitHandle.Set()
                 RecordTiming("", "Executing orders finished", CType(s, COrders).PerformanceVariable, _
                 CType(s, COrders).PerformanceLabel, _
                 CType(s, COrders).PerformanceStart, _
                 Date.UtcNow)
 
-            ElseIf m_OrderEvents.ContainsKey(l_ID) Then
-                'Some exception in ExecuteAsync made the receive fail
+            Else
+                SyncLock m_OrderEvents
+                    If m_OrderEvents.ContainsKey(l_ID) Then
+                        'Some exception in ExecuteAsync made the receive fail
+                    End If
+                End SyncLock
             End If
 
         Catch ex As Exception
@@ -128,7 +137,9 @@ Partial Public Class CBridgeTrader
 
                 ' The handle must be registered under ClientOrdersID before ExecuteAsync so that
                 ' ExecuteAsyncCompleted can find it; async remote calls register none.
-                m_OrderEvents.Item(s.ClientOrdersID) = WaitHandle
+                SyncLock m_OrderEvents
+                    m_OrderEvents.Item(s.ClientOrdersID) = WaitHandle
+                End SyncLock
 
             Else
 
@@ -149,12 +160,14 @@ Partial Public Class CBridgeTrader
 
                 ' The lookup overwrites s (ByRef) with the orders stored by ExecuteAsyncCompleted,
                 ' so callers receive the returned instance, not the one they sent.
-                If m_PendingOrders.TryGetValue(s.ClientOrdersID, s) Then
-                    m_PendingOrders.Remove(s.ClientOrdersID)
-                Else
-                    LogMessage("OPTR35GDGBV", ElsymLogger.LogLevel.ERR, False)
-                    Throw New Exception(My.Resources.Str_NoPriceProvidedbythePriceProviderfortheCurrencyPair)
-                End If
+                SyncLock m_PendingOrders
+                    If m_PendingOrders.TryGetValue(s.ClientOrdersID, s) Then
+                        m_PendingOrders.Remove(s.ClientOrdersID)
+                    Else
+                        LogMessage("OPTR35GDGBV", ElsymLogger.LogLevel.ERR, False)
+                        Throw New Exception(My.Resources.Str_NoPriceProvidedbythePriceProviderfortheCurrencyPair)
+                    End If
+                End SyncLock
 
             End If
 
