@@ -440,18 +440,18 @@ Public Class PTStrings
         Public Shared Function GetCodeWithSystemCountry(ByVal code As String, ByVal system As String) As String
             ' A developer-language code maps to the empty culture name, the same invariant culture
             ' the constructor picks for that language. For any other code, the original text is
-            ' echoed back unchanged only when neither string is five characters long. If either
-            ' one is five characters, the position-based branch below runs. Neither argument may
-            ' be Nothing: And evaluates both operands, so Length is read on each.
+            ' echoed back unchanged when system is not five characters long (a neutral or
+            ' invariant system culture has no country to take). Otherwise the position-based
+            ' branch below runs. Neither argument may be Nothing.
             If IsDeveloperLanguage(code) Then
                 Return ""
-            ElseIf code.Length <> 5 And system.Length <> 5 Then
-                ' only the language was specified, so return it back out.
+            ElseIf system.Length <> 5 Then
+                ' the system culture names no country, so return the code back out.
                 Return code
             Else
                 ' This branch expects the xx-YY shape: two language letters, a separator at index
-                ' 2 and two country letters at index 3. So code needs at least two characters and
-                ' system at least five, or Substring raises ArgumentOutOfRangeException. The
+                ' 2 and two country letters at index 3. So code needs at least two characters, or
+                ' Substring raises ArgumentOutOfRangeException. The
                 ' language comparison is case-sensitive, so "FR-FR" against "fr-CA" counts as a
                 ' different language and returns code.
                 Dim codeLang As String = code.Substring(0, 2)

@@ -27,6 +27,11 @@ Namespace Strings
             Assert.Contains("BridgeTrader", New PTStrings("en-US").GetValueWithParms(PTStrings.Paragraph.chartQuoteDisclaimer1, "BridgeTrader"))
         End Sub
 
+        <Fact>
+        Public Sub CultureCodeWithANeutralSystemCultureIsKept()
+            Assert.Equal("fr-FR", PTStrings.LanguageCodes.GetCodeWithSystemCountry("fr-FR", "fr"))
+        End Sub
+
         Public Sub Dispose() Implements IDisposable.Dispose
             Thread.CurrentThread.CurrentCulture = savedCulture
             Thread.CurrentThread.CurrentUICulture = savedUICulture
