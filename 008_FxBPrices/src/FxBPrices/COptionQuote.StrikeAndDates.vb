@@ -155,7 +155,7 @@ Partial Public Class COptionQuote : Implements IDisposable
             If Me._cachedExpiryOffset Is Nothing Then
                 Dim settings As IPricesSettings = Me.lookupModel0Cache
                 ' A keyed expiration takes the time of day from the settings' own expiration date.
-                If Me._expiration.TextValue IsNot Nothing Then Return settings.ExpirationDate.TimeOfDay
+                If Me._expiration.TextValue IsNot Nothing AndAlso settings IsNot Nothing Then Return settings.ExpirationDate.TimeOfDay
                 If settings IsNot Nothing Then Return DirectCast(settings, CPricesSettings)(Me._expiration.DateValue.GetValueOrDefault(DateTime.MinValue))
             End If
             ' With no cached value and no settings, this gives midnight.

@@ -115,6 +115,13 @@ Public Class OptionPricingTests
     End Sub
 
     <Fact>
+    Public Sub ATenorExpiryWithNoSettingsHasAMidnightCutTime()
+        Dim q As IOptionQuote = New COptionQuote(New CCompanyPrices(New FxBPricesTestRemote(New CFXCalendar(False, IO.Path.GetTempPath()), SymbolsXml)), Nothing)
+        q.ExpirationTenor = "3M"
+        Assert.Equal(TimeSpan.Zero, q.CutTime)
+    End Sub
+
+    <Fact>
     Public Sub ARangeOfOneStrikeGivesTheExpiryOfItsQuote()
         Dim range As IOptionQuoteRange = New COptionQuoteRange(_prices, ValueDate)
         range.Strikes = {Strike}
