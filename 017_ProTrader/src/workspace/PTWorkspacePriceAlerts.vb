@@ -138,10 +138,10 @@ Public Class PTWorkspacePriceAlerts
 
         Dim formAlert As Forms.PTFormAlerts = CType(source, Forms.PTFormAlerts)
         Dim grid As New PTXmlGrid
-        ' Compares a fresh snapshot of the form's grid with the saved one.
+        ' Compares a fresh snapshot of the form's grid with the saved one; with none saved, they differ.
         CType(source, Forms.PTFormAlerts).PtGridView.Save(grid)
 
-        If Not Me.xmlGrid.IsEqual(grid) Then Return False
+        If Me.xmlGrid Is Nothing OrElse Not Me.xmlGrid.IsEqual(grid) Then Return False
 
         Return True
 

@@ -138,11 +138,11 @@ Namespace workspace
             '
             Dim frm As PTFormOptionSummary = CType(source, PTFormOptionSummary)
             ' Snapshots the live grid and accounts into new objects, so comparing never alters
-            ' what is stored. The locals shadow the fields, hence Me. for the stored copies. Both
-            ' fields must already be set.
+            ' what is stored. The locals shadow the fields, hence Me. for the stored copies. With no
+            ' stored grid the layouts differ; xmlAccount must already be set.
             Dim xmlGrid As New PTXmlGrid
             frm.PTOptionSummaryGridView.Save(xmlGrid)
-            If Not Me.xmlGrid.IsEqual(xmlGrid) Then
+            If Me.xmlGrid Is Nothing OrElse Not Me.xmlGrid.IsEqual(xmlGrid) Then
                 Return False
             End If
             Dim xmlAccount As New PTXmlAccount
@@ -199,7 +199,7 @@ Namespace workspace
             ' Me. reaches the stored one.
             Dim xmlGrid As New PTXmlGrid
             frm.PTAccountSummaryGridView.Save(xmlGrid)
-            If Not Me.xmlGrid.IsEqual(xmlGrid) Then
+            If Me.xmlGrid Is Nothing OrElse Not Me.xmlGrid.IsEqual(xmlGrid) Then
                 Return False
             End If
             Dim xmlAccount As New PTXmlAccount
@@ -336,11 +336,11 @@ Namespace workspace
             ' now compare the window specific objects
             '
             Dim frm As PTFormCashQuoteExp = CType(source, PTFormCashQuoteExp)
-            ' Compares a fresh snapshot of the live grid against the stored layout. Requires
-            ' xmlGrid to be set.
+            ' Compares a fresh snapshot of the live grid against the stored layout; with none
+            ' stored, they differ.
             Dim xmlGrid As New PTXmlGrid
             frm.PTQuoteGridView.Save(xmlGrid)
-            Return Me.xmlGrid.IsEqual(xmlGrid)
+            Return Me.xmlGrid IsNot Nothing AndAlso Me.xmlGrid.IsEqual(xmlGrid)
         End Function
 
     End Class
@@ -485,11 +485,11 @@ Namespace workspace
             ' now compare the window specific objects
             '
             Dim frm As PTFormClosedCancelledPositions = CType(source, PTFormClosedCancelledPositions)
-            ' Fresh snapshots keep the comparison from changing stored state. Both fields must
-            ' already be set.
+            ' Fresh snapshots keep the comparison from changing stored state. With no stored grid
+            ' the layouts differ; xmlAccount must already be set.
             Dim xmlGrid As New PTXmlGrid
             frm.PTClosedPositionsGridView.Save(xmlGrid)
-            If Not Me.xmlGrid.IsEqual(xmlGrid) Then
+            If Me.xmlGrid Is Nothing OrElse Not Me.xmlGrid.IsEqual(xmlGrid) Then
                 Return False
             End If
             Dim xmlAccount As New PTXmlAccount
@@ -533,7 +533,7 @@ Namespace workspace
             Dim frm As PTFormConfiguration = CType(source, PTFormConfiguration)
             Dim xmlGrid As New PTXmlGrid
             frm.PtGridView.Save(xmlGrid)
-            If Not Me.xmlGrid.IsEqual(xmlGrid) Then
+            If Me.xmlGrid Is Nothing OrElse Not Me.xmlGrid.IsEqual(xmlGrid) Then
                 Return False
             End If
             Return True
@@ -576,7 +576,7 @@ Namespace workspace
             Dim frm As PTFormDealerCashSummary = CType(source, PTFormDealerCashSummary)
             Dim xmlGrid As New PTXmlGrid
             frm.PTDealerCashSummaryGridView.Save(xmlGrid)
-            If Not Me.xmlGrid.IsEqual(xmlGrid) Then
+            If Me.xmlGrid Is Nothing OrElse Not Me.xmlGrid.IsEqual(xmlGrid) Then
                 Return False
             End If
             Return True
@@ -622,7 +622,7 @@ Namespace workspace
             Dim frm As PTFormDealerOptionSummary = CType(source, PTFormDealerOptionSummary)
             Dim xmlGrid As New PTXmlGrid
             frm.PTDealerOptionSummaryGridView.Save(xmlGrid)
-            If Not Me.xmlGrid.IsEqual(xmlGrid) Then
+            If Me.xmlGrid Is Nothing OrElse Not Me.xmlGrid.IsEqual(xmlGrid) Then
                 Return False
             End If
             Return True
@@ -666,7 +666,7 @@ Namespace workspace
             Dim frm As PTFormTransListing = CType(source, PTFormTransListing)
             Dim xmlGrid As New PTXmlGrid
             frm.PtGridView.Save(xmlGrid)
-            If Not Me.xmlGrid.IsEqual(xmlGrid) Then
+            If Me.xmlGrid Is Nothing OrElse Not Me.xmlGrid.IsEqual(xmlGrid) Then
                 Return False
             End If
             Return True

@@ -42,7 +42,7 @@ Namespace workspace
                 ' so the result depends on PTXmlGrid.IsEqual.
                 Dim gd As New PTXmlGrid
                 .PTQuoteGridView.Save(gd)
-                If Not xmlGrid.IsEqual(gd) Then Return False
+                If xmlGrid Is Nothing OrElse Not xmlGrid.IsEqual(gd) Then Return False
 
             End With
 

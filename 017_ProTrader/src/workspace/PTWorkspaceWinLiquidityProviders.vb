@@ -40,7 +40,7 @@ Namespace workspace
                 ' PTXmlGrid.IsEqual.
                 Dim gd As New PTXmlGrid
                 .PtGridView.Save(gd)
-                If Not xmlGrid.IsEqual(gd) Then Return False
+                If xmlGrid Is Nothing OrElse Not xmlGrid.IsEqual(gd) Then Return False
             End With
 
             Return True

@@ -41,8 +41,8 @@ Namespace workspace
         End Sub
 
         ''' <summary>
-        ''' Both the grid and the account must match. The stored objects are created only by
-        ''' SetFrom, so SetFrom must have run first.
+        ''' Both the grid and the account must match; with no stored grid they differ. The stored
+        ''' account must already be set.
         ''' </summary>
         Public Overrides Function IsEqual(ByRef source As System.Windows.Forms.Form) As Boolean
             If Not MyBase.IsEqual(source) Then Return False
@@ -50,7 +50,7 @@ Namespace workspace
             With DirectCast(source, PTFormOpenPositions)
                 Dim gd As New PTXmlGrid
                 .PTOpenPositionsGridView.Save(gd)
-                If Not xmlGrid.IsEqual(gd) Then Return False
+                If xmlGrid Is Nothing OrElse Not xmlGrid.IsEqual(gd) Then Return False
 
                 Dim acct As New PTXmlAccount
                 .AccountManager.Save(acct)

@@ -147,3 +147,23 @@ Public Class WorkspaceTemplateTests
         End Try
     End Sub
 End Class
+
+''' <summary>A workspace's window entries compared with the open windows, as PTWorkspaceWindow.IsEqual does for a save.</summary>
+<Collection("ProTrader signed in")>
+Public Class WorkspaceWindowCompareTests
+    Public Sub New(app As SignedInProTrader)
+    End Sub
+
+    <Fact>
+    Public Sub WindowsSavedWithoutAGridLayoutDiffer()
+        For Each win As PTWorkspaceWindow In {New PTWorkspacePriceAlerts, New PTWorkspaceWinHistoricalCashQuotes}
+            Using form As Windows.Forms.Form = If(TypeOf win Is PTWorkspacePriceAlerts, New ProTrader.Forms.PTFormAlerts(False, True), New ProTrader.Forms.PTFormHistoricalCashQuote(False, True))
+                win.SetFrom(form)
+                Assert.True(win.IsEqual(form))
+                ' As a workspace file without the window's xmlGrid loads it.
+                win.GetType().GetField("xmlGrid").SetValue(win, Nothing)
+                Assert.False(win.IsEqual(form))
+            End Using
+        Next
+    End Sub
+End Class
