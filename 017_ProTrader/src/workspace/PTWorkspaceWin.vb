@@ -89,11 +89,11 @@ Public Class PTWorkspaceWinOptionQuotes
             Return False
         End If
 
-        ' A fresh snapshot of the live grid is taken so the comparison does not change the stored
-        ' grid.
+        ' A fresh snapshot of the live option grid is taken so the comparison does not change the
+        ' stored option grid; with none stored, they differ.
         Dim newXmlGrid As New PTXmlGrid
         psource.PtGridOptionView.Save(newXmlGrid)
-        Return xmlGrid.IsEqual(newXmlGrid)
+        Return xmlOptionGrid IsNot Nothing AndAlso xmlOptionGrid.IsEqual(newXmlGrid)
 
     End Function
 

@@ -166,4 +166,22 @@ Public Class WorkspaceWindowCompareTests
             End Using
         Next
     End Sub
+
+    ''' <summary>
+    ''' PTFormOptionQuotes can't be made under Mono (see MarketWindowsTests): its grids stand in for it, the option grid
+    ''' laid out unlike the quote grid.
+    ''' </summary>
+    <Fact>
+    Public Sub AnUnchangedOptionQuotesWindowIsEqual()
+        Dim form = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(ProTrader.Forms.PTFormOptionQuotes)), ProTrader.Forms.PTFormOptionQuotes)
+        Using alerts As New ProTrader.Forms.PTFormAlerts(False, True)
+            form.PTQuoteGridView = New ProTrader.Controls.PTGridDEView
+            form.PtGridOptionView = alerts.PtGridView
+            form.RadioButtonPuts = New Windows.Forms.RadioButton
+            form.TabControlExpiries = New DevExpress.XtraTab.XtraTabControl
+            Dim win As New PTWorkspaceWinOptionQuotes
+            win.SetFrom(form)
+            Assert.True(win.IsEqual(form))
+        End Using
+    End Sub
 End Class
