@@ -63,8 +63,9 @@ Namespace workspace
         End Sub
 
         ''' <summary>
-        ''' Expects xmlGrid and xmlAccount to be set, either by SetFrom or by a loaded template,
-        ''' before it is called.
+        ''' Expects xmlAccount to be set, either by SetFrom or by a loaded template, before it is
+        ''' called. The grid is compared as SetFrom stores it: the layout kept aside in form view,
+        ''' a snapshot of the live grid otherwise; a missing layout equals only a missing one.
         ''' </summary>
         Public Overrides Function IsEqual(ByRef source As System.Windows.Forms.Form) As Boolean
             '
@@ -77,7 +78,12 @@ Namespace workspace
             ' now compare the window specific objects
             '
             Dim frm As PTFormAccounts = CType(source, PTFormAccounts)
-            If Not Me.xmlGrid.IsEqual(frm.SavedGridView) Then
+            Dim xmlGrid As PTXmlGrid = frm.SavedGridView
+            If Not frm.formView Then
+                xmlGrid = New PTXmlGrid
+                frm.PTAccountGridView.Save(xmlGrid)
+            End If
+            If If(Me.xmlGrid Is Nothing OrElse xmlGrid Is Nothing, Me.xmlGrid IsNot xmlGrid, Not Me.xmlGrid.IsEqual(xmlGrid)) Then
                 Return False
             End If
             ' The local shadows the field of the same name, so Me.xmlAccount is needed to reach

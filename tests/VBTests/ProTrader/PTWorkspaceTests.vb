@@ -184,4 +184,15 @@ Public Class WorkspaceWindowCompareTests
             Assert.True(win.IsEqual(form))
         End Using
     End Sub
+
+    ''' <summary>
+    ''' PTFormAccounts can't be made under Mono (see AccountWindowsTests): its grid stands in for it, in grid view, against
+    ''' an entry saved in form view with no layout kept aside.
+    ''' </summary>
+    <Fact>
+    Public Sub AnAccountsWindowSavedWithoutALayoutDiffersInGridView()
+        Dim form = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(ProTrader.Forms.PTFormAccounts)), ProTrader.Forms.PTFormAccounts)
+        form.PTAccountGridView = New ProTrader.Controls.PTGridDEView
+        Assert.False(New PTWorkspaceWinAccounts With {.formView = True}.IsEqual(form))
+    End Sub
 End Class
