@@ -106,7 +106,7 @@ Namespace Forms
                 If (New String() {BridgeTraderSpotCommon.optionTakeProfit, BridgeTraderSpotCommon.spotTakeProfit, BridgeTraderSpotCommon.optionMarketIfTouched}).Any(Function(s As String) br.Contains(s)) Then
                     .Add(New PTListItem(Of BridgeTraderOrderType)(BridgeTraderOrderType.limit, mStrings.GetValue("lbl.order.limit")))
                 End If
-                Dim extType As String() = {CStr(ControlVerticalMargin), CStr(11), CStr(9), CStr(12)}
+                Dim extType As String() = {CStr(10), CStr(11), CStr(9), CStr(12)}
                 ' Enable "Excercise" only for Commodities for Option Close
                 If mOperation = PTOrderOperationType.closeOption And extType.Any(Function(s As String) br.Contains(s)) Then
                     .Add(New PTListItem(Of BridgeTraderOrderType)(BridgeTraderOrderType.excercise, mStrings.GetValue("lbl.order.excercise")))
