@@ -63,9 +63,9 @@ Namespace workspace
         End Sub
 
         ''' <summary>
-        ''' Expects xmlAccount to be set, either by SetFrom or by a loaded template, before it is
-        ''' called. The grid is compared as SetFrom stores it: the layout kept aside in form view,
-        ''' a snapshot of the live grid otherwise; a missing layout equals only a missing one.
+        ''' With no stored xmlAccount the windows differ. The grid is compared as SetFrom stores it:
+        ''' the layout kept aside in form view, a snapshot of the live grid otherwise; a missing
+        ''' layout equals only a missing one.
         ''' </summary>
         Public Overrides Function IsEqual(ByRef source As System.Windows.Forms.Form) As Boolean
             '
@@ -91,7 +91,7 @@ Namespace workspace
             ' state.
             Dim xmlAccount As New PTXmlAccount
             frm.AccountManager.Save(xmlAccount)
-            Return Me.xmlAccount.IsEqual(xmlAccount)
+            Return Me.xmlAccount IsNot Nothing AndAlso Me.xmlAccount.IsEqual(xmlAccount)
         End Function
 
     End Class
@@ -145,7 +145,7 @@ Namespace workspace
             Dim frm As PTFormOptionSummary = CType(source, PTFormOptionSummary)
             ' Snapshots the live grid and accounts into new objects, so comparing never alters
             ' what is stored. The locals shadow the fields, hence Me. for the stored copies. With no
-            ' stored grid the layouts differ; xmlAccount must already be set.
+            ' stored grid or account the windows differ.
             Dim xmlGrid As New PTXmlGrid
             frm.PTOptionSummaryGridView.Save(xmlGrid)
             If Me.xmlGrid Is Nothing OrElse Not Me.xmlGrid.IsEqual(xmlGrid) Then
@@ -153,7 +153,7 @@ Namespace workspace
             End If
             Dim xmlAccount As New PTXmlAccount
             frm.AccountManager.Save(xmlAccount)
-            Return Me.xmlAccount.IsEqual(xmlAccount)
+            Return Me.xmlAccount IsNot Nothing AndAlso Me.xmlAccount.IsEqual(xmlAccount)
         End Function
 
     End Class
@@ -210,7 +210,7 @@ Namespace workspace
             End If
             Dim xmlAccount As New PTXmlAccount
             frm.AccountManager.Save(xmlAccount)
-            Return Me.xmlAccount.IsEqual(xmlAccount)
+            Return Me.xmlAccount IsNot Nothing AndAlso Me.xmlAccount.IsEqual(xmlAccount)
         End Function
 
     End Class
@@ -492,7 +492,7 @@ Namespace workspace
             '
             Dim frm As PTFormClosedCancelledPositions = CType(source, PTFormClosedCancelledPositions)
             ' Fresh snapshots keep the comparison from changing stored state. With no stored grid
-            ' the layouts differ; xmlAccount must already be set.
+            ' or account the windows differ.
             Dim xmlGrid As New PTXmlGrid
             frm.PTClosedPositionsGridView.Save(xmlGrid)
             If Me.xmlGrid Is Nothing OrElse Not Me.xmlGrid.IsEqual(xmlGrid) Then
@@ -500,7 +500,7 @@ Namespace workspace
             End If
             Dim xmlAccount As New PTXmlAccount
             frm.AccountManager.Save(xmlAccount)
-            Return Me.xmlAccount.IsEqual(xmlAccount)
+            Return Me.xmlAccount IsNot Nothing AndAlso Me.xmlAccount.IsEqual(xmlAccount)
         End Function
     End Class
     ''' <summary>

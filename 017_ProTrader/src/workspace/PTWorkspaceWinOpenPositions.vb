@@ -41,8 +41,7 @@ Namespace workspace
         End Sub
 
         ''' <summary>
-        ''' Both the grid and the account must match; with no stored grid they differ. The stored
-        ''' account must already be set.
+        ''' Both the grid and the account must match; with no stored grid or account they differ.
         ''' </summary>
         Public Overrides Function IsEqual(ByRef source As System.Windows.Forms.Form) As Boolean
             If Not MyBase.IsEqual(source) Then Return False
@@ -54,7 +53,7 @@ Namespace workspace
 
                 Dim acct As New PTXmlAccount
                 .AccountManager.Save(acct)
-                If Not xmlAccount.IsEqual(acct) Then Return False
+                If xmlAccount Is Nothing OrElse Not xmlAccount.IsEqual(acct) Then Return False
             End With
 
             Return True

@@ -195,4 +195,32 @@ Public Class WorkspaceWindowCompareTests
         form.PTAccountGridView = New ProTrader.Controls.PTGridDEView
         Assert.False(New PTWorkspaceWinAccounts With {.formView = True}.IsEqual(form))
     End Sub
+
+    ''' <summary>
+    ''' The windows storing an account selection, their forms stood in by their grid and an account manager over a
+    ''' selector that answers nothing (the forms can't be made under Mono, see AccountWindowsTests).
+    ''' </summary>
+    <Fact>
+    Public Sub WindowsSavedWithoutAnAccountSelectionDiffer()
+        Dim cases As (PTWorkspaceWindow, Type, String, String)() = {
+            (New PTWorkspaceWinOpenPositions, GetType(ProTrader.Forms.PTFormOpenPositions), "PTOpenPositionsGridView", "_AccountManager"),
+            (New PTWorkspaceWinAccounts, GetType(ProTrader.Forms.PTFormAccounts), "PTAccountGridView", "mAccountManager"),
+            (New PTWorkspaceWinAccountOptionsSummary, GetType(ProTrader.Forms.PTFormOptionSummary), "PTOptionSummaryGridView", "_AccountManager"),
+            (New PTWorkspaceWinAccountSummary, GetType(ProTrader.Forms.PTFormAccountSummary), "PTAccountSummaryGridView", "mAccountManager"),
+            (New PTWorkspaceWinClosedCancelledPositons, GetType(ProTrader.Forms.PTFormClosedCancelledPositions), "PTClosedPositionsGridView", "mAccountManager")}
+        Dim flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic
+        For Each c In cases
+            Dim win As PTWorkspaceWindow = c.Item1
+            Dim form = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(c.Item2), Windows.Forms.Form)
+            c.Item2.GetProperty(c.Item3, flags).SetValue(form, New ProTrader.Controls.PTGridDEView)
+            Dim manager As Object = Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(ProTrader.Utilities.PTAccountSelectorManager))
+            GetType(ProTrader.Utilities.PTAccountsManagerBase(Of String)).GetField("mDataProvider", flags).SetValue(manager, Fake.Of(Of Models.Accounts.IAccountManagerDataProvider(Of String))(Function(n, a) Nothing))
+            c.Item2.GetField(c.Item4, flags).SetValue(form, manager)
+            win.SetFrom(form)
+            Assert.True(win.IsEqual(form))
+            ' As a workspace file without the window's xmlAccount loads it.
+            win.GetType().GetField("xmlAccount").SetValue(win, Nothing)
+            Assert.False(win.IsEqual(form), c.Item2.Name)
+        Next
+    End Sub
 End Class
