@@ -2,7 +2,7 @@ Imports EvtaTro.ProTrader.Model.Interfaces
 Namespace Controls
 ''' <summary>
 ''' Shows one image from the list at a time, chosen by which traffic kind was most active since the
-''' previous tick; the image changes on a background thread.
+''' previous tick; a background thread picks the image and the UI thread shows it.
 ''' </summary>
 Public Class PTActivityControl
 #Region "private variables"
@@ -299,10 +299,14 @@ Public Class PTActivityControl
             End Select
 
             ' Only reassigns the image when the frame differs, so an idle state does not set the
-            ' same image every tick.
+            ' same image every tick. Once the control has a handle the frame is set on the UI thread.
             If Not currentIndex = mCurrentIndex Then
-                Me.BackgroundImage = Nothing
-                Me.BackgroundImage = mImageList.Images(mCurrentIndex)
+                Dim frame As Integer = mCurrentIndex
+                Dim showFrame As MethodInvoker = Sub()
+                                                     Me.BackgroundImage = Nothing
+                                                     Me.BackgroundImage = mImageList.Images(frame)
+                                                 End Sub
+                If Me.InvokeRequired Then Me.BeginInvoke(showFrame) Else showFrame()
             End If
 
             threadState = activeState

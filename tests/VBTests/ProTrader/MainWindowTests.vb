@@ -165,6 +165,34 @@ Public Class MainWindowTests
             CloseMain()
         End Try
     End Sub
+
+    ''' <summary>The status strip's activity indicator: its animation thread's frames are shown on the thread that owns the control.</summary>
+    <Fact>
+    Public Sub TheActivityIndicatorShowsItsFramesOnItsOwnThread()
+        Using control As New FrameWatch(), images As New ImageList()
+            images.Images.Add(New Drawing.Bitmap(1, 1))
+            control.SetImages(images)
+            Assert.NotEqual(IntPtr.Zero, control.Handle)
+            control.StartAnimation()
+            Dim until As Date = Date.Now.AddSeconds(10)
+            While control.FrameThreads.IsEmpty AndAlso Date.Now < until
+                Application.DoEvents()
+                Threading.Thread.Sleep(10)
+            End While
+            control.StopAnimation()
+            Assert.Equal({Threading.Thread.CurrentThread.ManagedThreadId}, control.FrameThreads.Distinct())
+        End Using
+    End Sub
+
+    Private Class FrameWatch
+        Inherits ProTrader.Controls.PTActivityControl
+        Public ReadOnly FrameThreads As New Concurrent.ConcurrentQueue(Of Integer)
+
+        Protected Overrides Sub OnBackgroundImageChanged(e As EventArgs)
+            FrameThreads.Enqueue(Threading.Thread.CurrentThread.ManagedThreadId)
+            MyBase.OnBackgroundImageChanged(e)
+        End Sub
+    End Class
 End Class
 
 ''' <summary>Sign-in refused and log-off, on a session of its own since log-off ends it.</summary>
