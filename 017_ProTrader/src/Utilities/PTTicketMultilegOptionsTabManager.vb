@@ -1258,7 +1258,7 @@ Public Class PTTicketMultilegOptionsTabManager
             Dim dc As COptionQuote.accountOptionDataCache = depthArray(ctr2)
 
             If dc IsNot Nothing Then
-                lotSize = CInt(Math.Ceiling(Rnd() * 5)) * 1000000
+                lotSize = dc.size * 1000000
                 If remainingQty <= lotSize Then
                     weightedQty += remainingQty * dc.value.Trader
                     Exit For
@@ -1290,7 +1290,7 @@ Public Class PTTicketMultilegOptionsTabManager
             Dim dc As COptionQuote.accountOptionDataCache = depthArray(ctr2)
 
             If dc IsNot Nothing Then
-                lotSize = CInt(Math.Ceiling(Rnd() * 5)) * 1000000
+                lotSize = dc.size * 1000000
                 If remainingQty <= lotSize Then
                     weightedQty += remainingQty * dc.volatility.Trader
                     Exit For

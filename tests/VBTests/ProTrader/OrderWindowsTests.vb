@@ -107,6 +107,30 @@ Public Class OrderWindowsTests
     End Sub
 
     ''' <summary>
+    ''' The multileg ticket's VWAP (UpdateData) of leg 1's quantity over its option depth, each row taking its size in
+    ''' millions and the last the rest: 3,000,000 over a 1m row at 0.01 (volatility 10%) and a 5m row at 0.02 (20%).
+    ''' </summary>
+    <Fact>
+    Public Sub TheTicketsVWAPTakesEachDepthRowsSize()
+        Dim depth As New FxBPrices.COptionQuote.accountOptionDataCacheList
+        For Each level In {(1.0, 0.01, 0.1), (5.0, 0.02, 0.2)}
+            Dim row As Object = Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(FxBPrices.COptionQuote.accountOptionDataCache))
+            row.GetType().GetField("size").SetValue(row, level.Item1)
+            row.GetType().GetField("value").SetValue(row, FxBPrices.COptionQuote.priceDataLevels.Create(Nothing, level.Item2, Nothing))
+            row.GetType().GetField("volatility").SetValue(row, FxBPrices.COptionQuote.volCache.CreateCache(FxBPrices.COptionQuote.volStatusCache.CreateCache(level.Item3, level.Item3, FxBPrices.COptionQuote.genericStatus.Success, 0, 0)))
+            depth.Add(CType(row, FxBPrices.COptionQuote.accountOptionDataCache))
+        Next
+        Dim ticket As Object = Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(ProTrader.Utilities.PTTicketMultilegOptionsTabManager))
+        For Each vwap In {("GetVWAPPrice", 0.05 / 3), ("GetVWAPVol", 0.5 / 3)}
+            Dim method As MethodInfo = ticket.GetType().GetMethod(vwap.Item1, BindingFlags.Instance Or BindingFlags.NonPublic, Nothing,
+                                                                  {GetType(Double).MakeByRefType(), GetType(FxBPricesInterfaces.PriceValueTypes).MakeByRefType(), depth.GetType()}, Nothing)
+            For i As Integer = 1 To 10
+                Assert.Equal(vwap.Item2, CDbl(method.Invoke(ticket, {3000000.0, FxBPricesInterfaces.PriceValueTypes.Bid, depth})), 9)
+            Next
+        Next
+    End Sub
+
+    ''' <summary>
     ''' PTFormOpenPositions' rows (rowData) for a position and a pending limit, the limit's showing its requested
     ''' price; close-selected (a market close from createCloseOrder for the position, a cancel for the pending limit) sent
     ''' by the PTFormOrderResult window openOrderResultsForm shows for the window's account: its rows name the product and
