@@ -108,8 +108,11 @@ namespace PTPresentation.ViewModels
             set { SetValue("OrderTypes", value); }
         }
 
+        /// <summary>
+        /// Reads 0 until a price is stored; the store keeps null then so the Quote setter can tell.
+        /// </summary>
         public double Price {
-            get { return (double)GetValue("Price"); }
+            get { return (double)(GetValue("Price") ?? 0.0); }
             set { SetValue("Price", value); }
         }
 

@@ -87,5 +87,13 @@ namespace CSTests.Presentation
 
             Assert.Equal(BridgeTraderOrderType.PeggedToMidrate, Assert.Single(sent).OrderType);
         }
+
+        [Fact]
+        public void OrderTicketWithoutQuoteBuildsAnOrderAtNoPrice()
+        {
+            var ticket = new PTPresentation.ViewModels.OrderViewModel { Instrument = new Models.FX("EU", "EUR/USD", "Euro/US Dollar", 4, 0.0001) };
+
+            Assert.Equal(0.0, ticket.ToOrder().Price);
+        }
     }
 }
