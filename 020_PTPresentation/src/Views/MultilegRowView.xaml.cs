@@ -32,9 +32,8 @@ namespace PTPresentation.Views
         private delegate void InitializeControlsDelegate();
 
         /// <summary>
-        /// Expects a LegViewModel; any other non-null context throws on the cast. A null context
-        /// also throws after the row is made visible. Each context change adds another
-        /// PropertyChanged subscription and none is removed.
+        /// Expects a LegViewModel; any other non-null context throws on the cast. The old leg's
+        /// PropertyChanged subscription is removed, and a null context subscribes to nothing.
         /// </summary>
         private void MultilegRowView_DataContextChanged(object sender, DependencyPropertyChangedEventArgs e)
         {
@@ -45,7 +44,15 @@ namespace PTPresentation.Views
             QuantityNumericUpDown.NumberFormatInfo.NumberGroupSeparator = ",";
             Visibility = Visibility.Visible;
 
-            ((LegViewModel)DataContext).PropertyChanged += MultilegRowView_PropertyChanged;
+            var oldLeg = e.OldValue as LegViewModel;
+            if (oldLeg != null)
+            {
+                oldLeg.PropertyChanged -= MultilegRowView_PropertyChanged;
+            }
+            if (DataContext != null)
+            {
+                ((LegViewModel)DataContext).PropertyChanged += MultilegRowView_PropertyChanged;
+            }
         }
 
         /// <summary>
