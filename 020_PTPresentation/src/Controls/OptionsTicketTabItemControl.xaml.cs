@@ -442,11 +442,14 @@ namespace PTPresentation.Controls
         }
 
         /// <summary>
-        /// ParseDateTimeValue can fire with no date chosen, in which case SelectedDate.Value
-        /// throws. The date is formatted with the pattern from the app string table.
+        /// ParseDateTimeValue can fire with no date chosen; ExpiryText is then left as it was. The
+        /// date is formatted with the pattern from the app string table.
         /// </summary>
         private void datePicker_SelectionChanged(object sender, RoutedEventArgs e)
         {
+            if (!datePicker.SelectedDate.HasValue)
+                return;
+
             ((OrderTicketOptionsTabViewModel)DataContext).ExpiryText = datePicker.SelectedDate.Value.ToString(Util.Strings.Instance.PTStrings.GetValue("other.format.option.sheet.date.pattern"));
         }
 

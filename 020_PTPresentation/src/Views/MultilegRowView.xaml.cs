@@ -56,10 +56,11 @@ namespace PTPresentation.Views
         }
 
         /// <summary>
-        /// Assumes a date is selected; a cleared picker makes SelectedDate.Value throw.
+        /// Clearing the date leaves ExpiryText as it was rather than blanking it.
         /// </summary>
         private void datePicker_SelectionChanged(object sender, RoutedEventArgs e)
         {
+            if (!datePicker.SelectedDate.HasValue) { return; }
             ((LegViewModel)DataContext).ExpiryText = datePicker.SelectedDate.Value.ToString(Strings.Instance.PTStrings.GetValue("other.format.option.sheet.date.pattern"));
         }
 
