@@ -296,8 +296,10 @@ namespace PTPresentation.Controls
                 this.GetDrawingFontStyle());
             this.priceLimitUpDownControl.ForeColor = this.GetDrawingColor(
                 TicketViewStyle.Instance.LabelForegroundColor);
+            // With no model the control is being let go, so the shared style must not keep it.
             if (this.DataContext == null)
             {
+                TicketViewStyle.Instance.PropertyChanged -= this.TicketViewStyle_PropertyChanged;
                 return;
             }
             this.priceLimitUpDownControl.Increment = ((OrderTicketCashTabViewModel)this.DataContext).RequestedPriceIncrement;

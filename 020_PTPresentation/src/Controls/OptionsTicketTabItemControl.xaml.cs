@@ -287,8 +287,10 @@ namespace PTPresentation.Controls
 
 			strikeUpDownControl.ForeColor = GetDrawingColor(ViewModels.TicketViewStyle.Instance.LabelForegroundColor);
 
+            // With no view model the control is being let go, so the shared style must not keep it.
             if (this.DataContext == null)
             {
+                ViewModels.TicketViewStyle.Instance.PropertyChanged -= new System.ComponentModel.PropertyChangedEventHandler(TicketViewStyle_PropertyChanged);
                 return;
             }
 
@@ -392,7 +394,7 @@ namespace PTPresentation.Controls
             upDownControlDataInitialized = true;
 
             // Each DataContext change leaves one handler on the view model and one on
-            // TicketViewStyle.Instance.
+            // TicketViewStyle.Instance; the old view model's is removed in DataContextChanged.
             if (this.DataContext != null)
             {
                 ((PTPresentation.ViewModels.OrderTicketOptionsTabViewModel)this.DataContext).PropertyChanged += new System.ComponentModel.PropertyChangedEventHandler(OptionsTicketTabItemControl_PropertyChanged);
