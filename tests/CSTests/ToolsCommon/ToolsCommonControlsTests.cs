@@ -37,6 +37,17 @@ namespace CSTests.ToolsCommon
         }
 
         [Fact]
+        public void IntegerFormatMasksASpinEditWithNoDecimals()
+        {
+            using (var edit = new SpinEdit())
+            {
+                EvtaTro.Tools.Common.UI.DevEx.Helpers.FormatHelper.SetSpinEditFormat(edit, DoubleFormat.Integer);
+
+                Assert.Equal("n0", edit.Properties.Mask.EditMask);
+            }
+        }
+
+        [Fact]
         public void DisposingARunningWaitingControlStopsItsAnimation()
         {
             // A tool closing while it works disposes its running indicator (ForceHideWorking).
