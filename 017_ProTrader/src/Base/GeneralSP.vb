@@ -207,7 +207,10 @@ Public Class PTInternet
                 URLstr = requestState.URLForLog
                 requestState.isComplete = True
                 requestState.Ex = e
+                If requestState.ResponseStream IsNot Nothing Then requestState.ResponseStream.Close()
             End If
+            ' A response that came with an error status holds its connection until it is closed.
+            If TypeOf e Is WebException AndAlso CType(e, WebException).Response IsNot Nothing Then CType(e, WebException).Response.Close()
             ApplicationModel.AppMsgBox.LogErrorMsg("RespCallback (" + URLstr + ")", e)
         End Try
     End Sub
@@ -229,8 +232,8 @@ Public Class PTInternet
                 ' stream.
                 responseStream.BeginRead(requestState.BufferRead, 0, BUFFER_SIZE, New AsyncCallback(AddressOf ReadCallBack), requestState)
             Else
-                ' The flag is set before Close. If Close throws, the catch sets Ex and sets the
-                ' flag again.
+                ' The flag is set before Close. If Close throws, the catch sets Ex, sets the flag
+                ' again and closes the stream again.
                 requestState.isComplete = True
                 responseStream.Close()
             End If
@@ -241,6 +244,7 @@ Public Class PTInternet
                 URLstr = requestState.URLForLog
                 requestState.Ex = e
                 requestState.isComplete = True
+                requestState.ResponseStream.Close()
             End If
 
             ApplicationModel.AppMsgBox.LogErrorMsg("readcallback (" + URLstr + ")", e)
