@@ -1154,7 +1154,9 @@ Namespace Base
                     ' it is then marked pending.
                     If m_arrSymCompany.Where(Function(c) c.value = Symbol Or c.display = Symbol).Select(Function(c) New With {c.value, c.display}).Count = 0 Then
                         FxbRemoteCurrent.Subscribe(Symbol)
-                        m_hashSubscribeTimes(Symbol) = DateTime.UtcNow
+                        SyncLock m_hashSubscribeTimes.SyncRoot
+                            m_hashSubscribeTimes(Symbol) = DateTime.UtcNow
+                        End SyncLock
                         cpRet = FxbRemoteCurrent.CompanyPrices(Symbol)
                     End If
                 End If
@@ -1368,7 +1370,9 @@ Namespace Base
                         ApplicationModel.FxbRemoteCurrent.Subscribe(symbol)
                         ' Marks the symbol as pending; ReceivedUpdate_hlpr removes it on the first
                         ' update that carries a price.
-                        m_hashSubscribeTimes(symbol) = DateTime.UtcNow
+                        SyncLock m_hashSubscribeTimes.SyncRoot
+                            m_hashSubscribeTimes(symbol) = DateTime.UtcNow
+                        End SyncLock
                         ' A tick is 100 ns, so there are 10,000 ticks per millisecond: 25,000,000
                         ' ticks is 2500 ms.
                         delta_ms = (GetServerTime.Ticks - startTime.Ticks) / 10000.0
@@ -1496,6 +1500,7 @@ Namespace Base
                     'lets check just in case we missed the subscription
                     If m_hashSubscribeTimes.ContainsKey(Symbol) AndAlso Not IsManual Then
                         Dim subscribeTime As Date = CType(m_hashSubscribeTimes(Symbol), Date)
+                        Dim removedLast As Boolean = False
 
                         'if the current price is already available then this is second attempt
                         Try
@@ -1505,7 +1510,13 @@ Namespace Base
                             ' update.
                             If Main.ptApplication.GetCurrentPrice(Symbol) IsNot Nothing Then
                                 'ticket has auto subscribe, just remove the flag and mark expires for this symbol
-                                m_hashSubscribeTimes.Remove(Symbol)
+                                ' Removed and counted under the lock, so of updates on several threads only
+                                ' the one that takes out the last pending symbol sees the table empty.
+                                SyncLock m_hashSubscribeTimes.SyncRoot
+                                    removedLast = m_hashSubscribeTimes.ContainsKey(Symbol)
+                                    m_hashSubscribeTimes.Remove(Symbol)
+                                    removedLast = removedLast AndAlso m_hashSubscribeTimes.Count = 0
+                                End SyncLock
                             Else
                                 Logger.WriteToLog("ERROR null Subscription for '" & Symbol, LoggerConstants.LogLevel.DEBUG_LEVEL)
                             End If
@@ -1516,7 +1527,7 @@ Namespace Base
                         ' Reached only when this update removed the last pending symbol. It
                         ' records the total subscribe time and builds every expiry list, then
                         ' applies configuration before reporting 100%.
-                        If m_hashSubscribeTimes.Count = 0 Then
+                        If removedLast Then
                             Try
                                 RecordTiming("Main", "Subscribe", "Pricing", "symbol-count-" & m_arrSymCompany.Count, m_dateSubscribeStart, DateTime.UtcNow)
                                 SetExpiries()
