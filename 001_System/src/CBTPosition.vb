@@ -223,8 +223,8 @@ Imports System.ComponentModel
 	End Function
 
 	''' <summary>
-	''' Holds the commission used when order is imported. If the amount is over 0, it is used instead
-	''' of the configuration value
+	''' Holds the commission per lot used when order is imported: an imported order's commission
+	''' override goes here, and with the override flag set it is used instead of the configuration value
 	''' </summary>
 	Private m_dblCommissionPerQty As Double
 
@@ -764,7 +764,7 @@ Imports System.ComponentModel
 			Me.Quantity = OpenOrder.Quantity
 		End If
 		If OrderClose.CommissionOverride > 0 Then
-			Me.Fees = Val(OrderClose.CommissionOverride)
+			Me.ComissionPerQty = Val(OrderClose.CommissionOverride)
 			Me.m_blnCommissionOverride = True
 		End If
 		Me.OpenExchangeRate = OpenOrder.OpenExchangeRate
@@ -821,7 +821,7 @@ Imports System.ComponentModel
 		buyInd = (If((OpenOrder.BuyIndicator = BridgeTraderBuyIndicator.Buy), "BUY", "SELL"))
 		' Any value present, zero included, switches to the override.
 		If OpenOrder.CommissionOverride.HasValue Then
-			Me.Fees = OpenOrder.CommissionOverride.GetValueOrDefault()
+			Me.ComissionPerQty = OpenOrder.CommissionOverride.GetValueOrDefault()
 			Me.m_blnCommissionOverride = True
 		End If
 		' A value of 1 marks this as an open (isOpen).

@@ -96,6 +96,33 @@ Public Class AccountTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub CommissionOverrideIsChargedPerLotOnOpenAndClose()
+        Using calendar As New CFXCalendar(False, IO.Path.GetTempPath())
+            Dim bt = SessionTests.SignedIn(calendar)
+            Dim rows = {Setting("COMMLOT", "7"), New FxBRemotingClient.ConfigurationRow With {.Category = "COMMLOT", .Tag = "SPOTCLOSE", .Value = "3"}}
+            GetType(BTRemotingClient).GetField("m_configuration", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(bt.RemotingClient, New CConfiguration(rows))
+            Dim order As IOrderOpenSpot = New COrderOpenSpot
+            order.Symbol = "EURUSD"
+            order.Quantity = 2
+            order.PersonNumber = "1001"
+            order.RequestedPrice = 1.2
+            order.CommissionOverride = 2.5
+            Dim open As New CBTOpenPosition
+            open.ImportOpenOrder(order, bt, "EURUSD", Date.Today, 1.1, "USD", 100000, 0)
+            Dim close As IOrderClose = New COrderClose
+            close.Quantity = 2
+            close.CommissionOverride = 4
+            close.OrderType = BridgeTraderOrderType.Market
+            close.TimeInForce = BridgeTraderTimeInForce.Day
+            Dim closing As New CBTOpenPosition
+            closing.ImportOpenOrder(close, DirectCast(open, IBTOpenPosition), bt, Date.Today, 1, "USD")
+            ' The overrides replace the configured 7 and 3 a lot: 2.5 x 2 lots and 4 x 2 lots.
+            Assert.Equal(5.0, open.Fees, 10)
+            Assert.Equal(8.0, closing.Fees, 10)
+        End Using
+    End Sub
+
     Private Shared Function Setting(key As String, value As String) As FxBRemotingClient.ConfigurationRow
         Return New FxBRemotingClient.ConfigurationRow With {.Category = key, .Tag = "SPOTOPEN", .Value = value}
     End Function
