@@ -200,9 +200,9 @@ Partial Public Class CBTAccount
             If String.IsNullOrEmpty(p.expireDateStr) Then
                 p.expireDateStr = p.alt_expireDateStr
             End If
+            ' Read before non-zero order numbers clear it, for the per-product margin entry below.
+            Dim productMargin As Double = modBridgeTraderHelper.ParseDouble(p.product_margin, 0)
             If position.OrderNumber <> 0 Then
-                ' product_margin is read again below when the per-product margin entry is first
-                ' added, so for non-zero order numbers that entry is built from an empty string.
                 p.product_margin = String.Empty
             End If
             p.alt_expireDateStr = String.Empty
@@ -230,7 +230,7 @@ Partial Public Class CBTAccount
             m_accountNumbers.Add(position.AccountNumber)
 
             'Strutture di comodo per notifiche cumulo specifico per prodotto
-            If Not Me.m_productMargins.ContainsKey(alk) Then Me.m_productMargins.Add(alk, modBridgeTraderHelper.ParseDouble(p.product_margin, 0))
+            If Not Me.m_productMargins.ContainsKey(alk) Then Me.m_productMargins.Add(alk, productMargin)
 
             modBridgeTraderHelper.AddByAccount(m_positionsByAccount, position)
 

@@ -233,4 +233,23 @@ Public Class AccountMarginTests
                 Assert.Equal(-booked, margins(1), 2)
             End Sub)
     End Sub
+
+    ''' <summary>A positions report whose first row of the product is a position (order number not 0) carrying the product's margin.</summary>
+    <Fact>
+    Public Sub APositionRowBooksItsProductsMargin()
+        SignedIn(mServer,
+            Sub(bt)
+                Dim account As CBTAccount = DirectCast(bt.Accounts.GetAccount("1001"), CBTAccount)
+                account.ImportXml("<queryresults><row><AccountNumber>1001</AccountNumber><Product>EURUSD</Product><OrderNumber>11</OrderNumber><buyInd>BUY</buyInd>" &
+                    "<Quantity>2</Quantity><ContractSize>100000</ContractSize><Filled>1.1</Filled><txn_type>0</txn_type><openind>1</openind><processedind>2</processedind>" &
+                    "<value_currency>USD</value_currency><product_margin>500</product_margin></row></queryresults>", True, Nothing)
+                Dim close As IOrderClose = New COrderClose
+                close.OpenTransactionNumber = 11
+                close.Quantity = 2
+                close.OrderType = BridgeTraderOrderType.Market
+                close.TimeInForce = BridgeTraderTimeInForce.Day
+                ' Closing all of it frees the 500 booked.
+                Assert.Equal(-500.0, account.EstimatedBalanceInfo("1001", New ArrayList From {close}, True).MarginAdjustment, 2)
+            End Sub)
+    End Sub
 End Class
