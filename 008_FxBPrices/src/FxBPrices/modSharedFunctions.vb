@@ -514,6 +514,7 @@ Public Module modSharedFunctions
                         doneForLastSaved = False
                     ElseIf halfMinuteEarlier < lastSaved.validDate Then
                         lastSaved = Nothing
+                        doneForLastSaved = False
                     End If
 
                 End If

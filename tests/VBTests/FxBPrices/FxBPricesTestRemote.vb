@@ -124,3 +124,13 @@ Public Class CompanySettingsTests
         Xunit.Assert.Equal(42.0, prices.Settings.GetSAMData(SAMDataValues.sdFixMessageSequenceNumber))
     End Sub
 End Class
+
+Public Class PricesHistoryTests
+    <Xunit.Fact>
+    Public Sub AnUpdateOlderThanTheLastSavedOneIsNotSavedAfterIt()
+        Dim history As New modSharedFunctions.symbolCacheContainer
+        modSharedFunctions.updateCache("EURUSD", #12/22/2026 10:05:00 AM#, Nothing, Nothing, history, 60)
+        modSharedFunctions.updateCache("EURUSD", #12/22/2026 10:02:00 AM#, Nothing, Nothing, history, 60)
+        Xunit.Assert.Equal(#12/22/2026 10:05:00 AM#, modSharedFunctions.getCache("EURUSD", #12/22/2026 10:06:00 AM#, history).validDate)
+    End Sub
+End Class
