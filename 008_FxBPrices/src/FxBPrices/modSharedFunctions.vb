@@ -452,11 +452,8 @@ Public Module modSharedFunctions
             result = DateTime.Parse(value, System.Globalization.CultureInfo.InvariantCulture, styles)
             Return True
         Catch exception As FormatException
-            If String.IsNullOrEmpty(value) Then
-                Throw New FormatException("Дата не может быть пустой", exception)
-            Else
-                Throw New FormatException(String.Format("Неверный формат {0} даты", value), exception)
-            End If
+            result = defaultValue
+            Return False
         Catch exception As Exception
             result = defaultValue
             Return False

@@ -52,4 +52,12 @@ Public Class CalendarTests
             Assert.Equal(#3/22/2027#, settings.ExpirationDate)
         Next
     End Sub
+
+    <Fact>
+    Public Sub TextThatIsNotADateIsNotAnEnglishDate()
+        Dim result As Date
+        Assert.False(FxBPrices.modSharedFunctions.IsENDate("3M"))
+        Assert.False(FxBPrices.modSharedFunctions.TryParseDateEnglish("", result))
+        Assert.True(FxBPrices.modSharedFunctions.IsENDate("3/22/2027"))
+    End Sub
 End Class
