@@ -691,7 +691,7 @@ Partial Public Class COptionQuote
                         Dim aggAskDelta As Double
                         Dim aggBidTraderDelta As Double
                         Dim aggAskTraderDelta As Double
-                        If Not _cachedUnderlyingPrice.HasValue Then
+                        If Not IsUsingStrike Then
                             ' Unlike the per-feed solves, which pass Double.MinValue, the
                             ' aggregated raw vol is passed as the last argument here.
                             aggBidStrike = SolveImpliedVolatility(bidCache.underlying.PriceFor(PriceValueTypes.Bid), bidCache.underlying.MidPrice, bidCache.daysToExpire, bidCache.TimeValue, Nothing, Nothing, aggTime, FeedTypes.None, aggRates(0).Domestic, aggRates(0).Foreign, aggVols(0).Raw)
