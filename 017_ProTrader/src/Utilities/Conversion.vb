@@ -46,7 +46,7 @@ Module Conversion
         Dim result As Date
         Try
             ' "N/A" and the localized not-applicable label give the same 1900-01-01 sentinel that
-            ' a FormatException gives.
+            ' text which is not a date gives.
             If dateInEnglish = "N/A" OrElse dateInEnglish = Strings.GetValue("lbl.no.applicable") Then
                 Return New Date(1900, 1, 1)
             End If
