@@ -70,8 +70,7 @@ Public Class AccountTests
     Public Sub CommissionIsTheConfiguredRateWithItsMinimum()
         Using calendar As New CFXCalendar(False, IO.Path.GetTempPath())
             Dim bt = SessionTests.SignedIn(calendar)
-            Dim rows = {Setting("COMMTYPE", "2"), Setting("COMMRATE", "0.00002"), Setting("COMMMIN", "5")}
-            GetType(BTRemotingClient).GetField("m_configuration", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(bt.RemotingClient, New CConfiguration(rows))
+            Configure(bt, Setting("COMMTYPE", "2"), Setting("COMMRATE", "0.00002"), Setting("COMMMIN", "5"))
 
             ' 100000 x 1.2 x 0.00002 = 2.4 is raised to the minimum 5; 1000000 x 1.2 x 0.00002 = 24 is kept; both x rate 1.1 x 2 lots.
             Assert.Equal(11.0, NewSpotPosition(bt, 100000).Fees, 10)
@@ -83,14 +82,9 @@ Public Class AccountTests
     Public Sub CloseWithoutCommissionOverrideTakesTheConfiguredCommission()
         Using calendar As New CFXCalendar(False, IO.Path.GetTempPath())
             Dim bt = SessionTests.SignedIn(calendar)
-            Dim rows = {New FxBRemotingClient.ConfigurationRow With {.Category = "COMMLOT", .Tag = "SPOTCLOSE", .Value = "3"}}
-            GetType(BTRemotingClient).GetField("m_configuration", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(bt.RemotingClient, New CConfiguration(rows))
-            Dim close As IOrderClose = New COrderClose
-            close.Quantity = 2
-            close.OrderType = BridgeTraderOrderType.Market
-            close.TimeInForce = BridgeTraderTimeInForce.Day
+            Configure(bt, New FxBRemotingClient.ConfigurationRow With {.Category = "COMMLOT", .Tag = "SPOTCLOSE", .Value = "3"})
             Dim position As New CBTOpenPosition
-            position.ImportOpenOrder(close, DirectCast(NewSpotPosition(bt, 100000), IBTOpenPosition), bt, Date.Today, 1, "USD")
+            position.ImportOpenOrder(NewClose(Nothing), DirectCast(NewSpotPosition(bt, 100000), IBTOpenPosition), bt, Date.Today, 1, "USD")
             ' 3 a lot for closing spot, x 2 lots.
             Assert.Equal(6.0, position.Fees, 10)
         End Using
@@ -100,23 +94,10 @@ Public Class AccountTests
     Public Sub CommissionOverrideIsChargedPerLotOnOpenAndClose()
         Using calendar As New CFXCalendar(False, IO.Path.GetTempPath())
             Dim bt = SessionTests.SignedIn(calendar)
-            Dim rows = {Setting("COMMLOT", "7"), New FxBRemotingClient.ConfigurationRow With {.Category = "COMMLOT", .Tag = "SPOTCLOSE", .Value = "3"}}
-            GetType(BTRemotingClient).GetField("m_configuration", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(bt.RemotingClient, New CConfiguration(rows))
-            Dim order As IOrderOpenSpot = New COrderOpenSpot
-            order.Symbol = "EURUSD"
-            order.Quantity = 2
-            order.PersonNumber = "1001"
-            order.RequestedPrice = 1.2
-            order.CommissionOverride = 2.5
-            Dim open As New CBTOpenPosition
-            open.ImportOpenOrder(order, bt, "EURUSD", Date.Today, 1.1, "USD", 100000, 0)
-            Dim close As IOrderClose = New COrderClose
-            close.Quantity = 2
-            close.CommissionOverride = 4
-            close.OrderType = BridgeTraderOrderType.Market
-            close.TimeInForce = BridgeTraderTimeInForce.Day
+            Configure(bt, Setting("COMMLOT", "7"), New FxBRemotingClient.ConfigurationRow With {.Category = "COMMLOT", .Tag = "SPOTCLOSE", .Value = "3"})
+            Dim open = NewSpotPosition(bt, 100000, 2.5)
             Dim closing As New CBTOpenPosition
-            closing.ImportOpenOrder(close, DirectCast(open, IBTOpenPosition), bt, Date.Today, 1, "USD")
+            closing.ImportOpenOrder(NewClose(4), DirectCast(open, IBTOpenPosition), bt, Date.Today, 1, "USD")
             ' The overrides replace the configured 7 and 3 a lot: 2.5 x 2 lots and 4 x 2 lots.
             Assert.Equal(5.0, open.Fees, 10)
             Assert.Equal(8.0, closing.Fees, 10)
@@ -127,12 +108,27 @@ Public Class AccountTests
         Return New FxBRemotingClient.ConfigurationRow With {.Category = key, .Tag = "SPOTOPEN", .Value = value}
     End Function
 
-    Private Shared Function NewSpotPosition(bt As IBridgeTrader, contractSize As Double) As IBTPosition
+    Private Shared Sub Configure(bt As CBridgeTrader, ParamArray rows As FxBRemotingClient.ConfigurationRow())
+        GetType(BTRemotingClient).GetField("m_configuration", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(bt.RemotingClient, New CConfiguration(rows))
+    End Sub
+
+    ''' <summary>A market close of 2 lots, with the commission override given (Nothing for none).</summary>
+    Private Shared Function NewClose(commissionOverride As Double?) As IOrderClose
+        Dim close As IOrderClose = New COrderClose
+        close.Quantity = 2
+        close.CommissionOverride = commissionOverride
+        close.OrderType = BridgeTraderOrderType.Market
+        close.TimeInForce = BridgeTraderTimeInForce.Day
+        Return close
+    End Function
+
+    Private Shared Function NewSpotPosition(bt As IBridgeTrader, contractSize As Double, Optional commissionOverride As Double? = Nothing) As IBTPosition
         Dim order As IOrderOpenSpot = New COrderOpenSpot
         order.Symbol = "EURUSD"
         order.Quantity = 2
         order.PersonNumber = "1001"
         order.RequestedPrice = 1.2
+        order.CommissionOverride = commissionOverride
         Dim position As New CBTOpenPosition
         position.ImportOpenOrder(order, bt, "EURUSD", Date.Today, 1.1, "USD", contractSize, 0)
         Return position
