@@ -2176,7 +2176,10 @@ Namespace Base
             Dim symbol As String = GetSymbolId(Nothing, product)
             Dim name As String = GetSymbolName(Nothing, product)
 
-            ' A product with no price reaches this line with an empty symbol.
+            ' A product with no price yet has an empty symbol and no known size: -1, as for an empty product.
+            If String.IsNullOrEmpty(symbol) Then
+                Return -1
+            End If
             Dim companySettings As ICompanySettings = FxbRemoteCurrent.CompanyPrices(symbol).Settings
             Dim defaultSize = companySettings.GetSAMData(SAMDataValues.ltPrefSAMLotRatio)
 

@@ -179,6 +179,19 @@ Public Class OrderWindowsTests
     End Sub
 
     ''' <summary>
+    ''' PTFormOrder.GetTotalQuantityForPosition and the ticket's GetTotalQuantity ask GetContractSize for the window's
+    ''' product and take a negative size as unknown: a product whose price the stand-in doesn't carry (AUDUSD) has no
+    ''' size, -1, as an empty product has, while EURUSD has its lot ratio.
+    ''' </summary>
+    <Fact>
+    Public Sub AProductWithNoPriceHasNoContractSize()
+        Dim account As String = mApp.App.bridgeTrader.UserID
+        Assert.True(mApp.App.GetContractSize(account, "EURUSD") > 0)
+        Assert.Equal(-1L, mApp.App.GetContractSize(account, "AUDUSD"))
+        Assert.Equal(-1L, mApp.App.GetContractSize(account, ""))
+    End Sub
+
+    ''' <summary>
     ''' PTFormClosedCancelledPositions "after" a date: GetClosedPositions asks for AllNewerThanDate from the
     ''' picker's date, and createRows keeps the rows dated after it, the close's row holding its fill (col.closed).
     ''' </summary>
