@@ -2,8 +2,10 @@ Namespace Controls
 Partial Class PTActivityControl
     Inherits System.Windows.Forms.UserControl
 
-    'UserControl overrides dispose to clean up the component list.
+    'UserControl overrides dispose to clean up the component list and to end the animation
+    'thread, a foreground thread that would otherwise go on with the disposed control.
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso mThread.IsAlive Then StopAnimation()
         If disposing AndAlso components IsNot Nothing Then
             components.Dispose()
         End If

@@ -184,6 +184,24 @@ Public Class MainWindowTests
         End Using
     End Sub
 
+    ''' <summary>A started activity indicator disposed without StopAnimation: its animation thread, a foreground thread, ends with it.</summary>
+    <Fact>
+    Public Sub TheActivityIndicatorsThreadEndsWhenItIsDisposed()
+        Dim control As New ProTrader.Controls.PTActivityControl()
+        Using images As New ImageList()
+            images.Images.Add(New Drawing.Bitmap(1, 1))
+            control.SetImages(images)
+            Assert.NotEqual(IntPtr.Zero, control.Handle)
+            control.StartAnimation()
+            Dim thread = CType(GetType(ProTrader.Controls.PTActivityControl).GetField("mThread", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(control), Threading.Thread)
+            control.Dispose()
+            Dim ended As Boolean = thread.Join(2000)
+            ' Ends a thread left running, which would keep the test run from exiting.
+            If Not ended Then thread.Abort()
+            Assert.True(ended, "the animation thread still runs after the control was disposed")
+        End Using
+    End Sub
+
     Private Class FrameWatch
         Inherits ProTrader.Controls.PTActivityControl
         Public ReadOnly FrameThreads As New Concurrent.ConcurrentQueue(Of Integer)
