@@ -431,7 +431,7 @@ Partial Public Class COptionQuote
                                             bidTrader = askVol.Trader - volAdjust
                                         ElseIf bidVol.Raw > askVol.Raw Then
                                             bidTrader = (bidVol.Raw + askVol.Raw) / 2 - volAdjust / 2
-                                            askTrader = bidVol.Trader + volAdjust
+                                            askTrader = bidTrader + volAdjust
                                         Else
                                             adjustVols = False
                                         End If

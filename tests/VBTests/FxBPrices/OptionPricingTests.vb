@@ -115,6 +115,25 @@ Public Class OptionPricingTests
     End Sub
 
     <Fact>
+    Public Sub CrossedBidAndAskVolatilitiesAreSpreadAroundTheirMiddle()
+        ' Feed 1 (EUR/USD) quotes bids on settings model 1 and offers on model 2; the skew comes from model 0.
+        Dim link As IBridgeTrader = Fake.Of(Of IBridgeTrader)(Function(name, a) If(name = "get_UserID", "1001", If(name = "LiquidityProviders", New Hashtable(),
+            If(name = "GetConfigurationArrayList", New ArrayList(If(CStr(a(2)) = "MarketPrices", {"1"}, New String() {})), If(name.StartsWith("GetConfiguration"), a(4), Nothing)))))
+        Dim prices As ICompanyPrices = New CCompanyPrices(New FxBPricesTestRemote(New CFXCalendar(False, IO.Path.GetTempPath()), SymbolsXml, link))
+        Dim model = Function(number As Integer, skew As String) String.Format("<SettingsModel Symbol=""EURUSD""><PricesSettingsEntry ExpirationDate=""2027-03-22T00:00:00"" EntryDate=""2026-12-22T00:00:00"" " &
+            "VolatilityPercent=""0.1"" DOM_INTEREST=""0.02"" FOR_INTEREST=""0.01"" {1}SvtModel=""{0}"" Enabled=""1""><PS Tenor=""3M""/></PricesSettingsEntry></SettingsModel>", number, skew)
+        prices.ImportXml("<CompanyPrices><Price Symbol=""EURUSD"" Bid=""1.0999"" Offer=""1.1001""/><CompanySettings>" &
+            model(0, "BaseStrike=""1"" DeltaVolatility=""0.5"" ") & model(1, "") & model(2, "") & "</CompanySettings></CompanyPrices>")
+        ' A 25-delta put solves its strike from each side's spot; under the put skew the bid's lower strike has the higher vol, so bid and ask vols cross by about 0.0001.
+        Dim q As New COptionQuote(prices, Nothing)
+        q.ExpirationDate = Expiry
+        q.Delta = -0.25
+        Assert.Equal(PriceDataStatus.Active, CType(q, IOptionQuote).Status())
+        ' Crossed vols are replaced by trader vols 0.0073 apart around their middle.
+        Assert.Equal(0.0073, q.VolatilityUsed(PriceValueTypes.Ask) - q.VolatilityUsed(PriceValueTypes.Bid), 9)
+    End Sub
+
+    <Fact>
     Public Sub ATenorExpiryWithNoSettingsHasAMidnightCutTime()
         Dim q As IOptionQuote = New COptionQuote(New CCompanyPrices(New FxBPricesTestRemote(New CFXCalendar(False, IO.Path.GetTempPath()), SymbolsXml)), Nothing)
         q.ExpirationTenor = "3M"
