@@ -323,7 +323,13 @@ Partial Public Class PTFormChartFX
             ' Real-time price updates are held off until RunWorkerCompleted sets this back to
             ' True, so they cannot mix with the reload.
             readyForRealTimeUpdates = False
-            companyPrices = ApplicationModel.FxbRemoteCurrent.CompanyPrices(mSymbol)
+            ' The remote client throws, rather than returning Nothing, for a symbol it has no
+            ' prices for; that failure is logged and takes the early exit below as well.
+            Try
+                companyPrices = ApplicationModel.FxbRemoteCurrent.CompanyPrices(mSymbol)
+            Catch ex As Exception
+                ApplicationModel.AppMsgBox.LogErrorMsg("PTFormChartFX_GetHistory", ex)
+            End Try
 
             ' On this early exit the cursors, menus, toolbar, chart, real-time updates and the
             ' product combo are restored from the loading state set above.
@@ -336,6 +342,7 @@ Partial Public Class PTFormChartFX
                 Me.ChartFXChart.Enabled = Me.ChartFXChart.HasData
                 If Not Me.ChartFXChart.HasData Then SetNoHistoryChartText()
                 readyForRealTimeUpdates = True
+                mNoHistoryData = Not Me.ChartFXChart.HasData
                 EnableProductSelection()
                 Exit Sub
 

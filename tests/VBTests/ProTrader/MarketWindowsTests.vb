@@ -236,6 +236,27 @@ Public Class MarketWindowsTests
     End Sub
 
     ''' <summary>
+    ''' A chart of a symbol the prices server has no company prices for (one a saved workspace kept, say) asks for no
+    ''' history when it opens. A later history request, as the number-of-bars dialog's OK makes (GetHistory), finds none
+    ''' either and gives the window back: menus, toolbar and product list enabled, no wait cursor, the no-data text,
+    ''' live prices let through again.
+    ''' </summary>
+    <Fact>
+    Public Sub AHistoryRequestForASymbolWithNoPricesGivesTheChartBack()
+        ProTrader.Utilities.PTChartManager.LaunchChart("XXXYYY", "menu.show.chart.daily.titlecase")
+        Dim chart As Object = OpenedWindow(Of PTWorkspaceWinChartFX)()
+        Assert.Equal("XXXYYY", chart.Symbol)
+        chart.GetHistory()
+        Assert.True(chart.MainMenuStrip.Enabled)
+        Assert.True(Member(chart, "StudiesToolStripDropDownButton").Enabled)
+        Assert.True(Member(chart, "InstrumentToolStripComboBox").Enabled)
+        Assert.Equal(System.Windows.Forms.Cursors.Default, chart.Cursor)
+        Assert.Equal(System.Windows.Forms.Cursors.Default, Member(chart, "ChartFXChart").Cursor)
+        Assert.Equal(1, CInt(Member(chart, "mChartDataStatus")))
+        Assert.True(CBool(Member(chart, "readyForRealTimeUpdates")))
+    End Sub
+
+    ''' <summary>
     ''' After each live price the chart merges its live copy into its bars; a bar opened while the chart holds fewer
     ''' bars than it asked for (a tick chart, a short history) comes after the updated last bar and doesn't replace it.
     ''' </summary>
