@@ -827,7 +827,7 @@ Imports System.ComponentModel
 		' A value of 1 marks this as an open (isOpen).
 		Me.openind = "1"
 		Me.Product = product
-		Me.trade_type = (modBridgeTraderHelper.BridgeTraderPositionType_From_OrderType_TimeInForce(OpenOrder.OrderType, OpenOrder.TimeInForce).ToString)
+		Me.trade_type = (modBridgeTraderHelper.BridgeTraderPositionType_From_OrderType_TimeInForce(OpenOrder.OrderType, OpenOrder.TimeInForce) - 1).ToString
 	End Sub
 
 	''' <summary>

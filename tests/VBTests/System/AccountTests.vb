@@ -104,6 +104,22 @@ Public Class AccountTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub AnImportedOpenOrderGivesItsOrderTypeAndTimeInForce()
+        Using calendar As New CFXCalendar(False, IO.Path.GetTempPath())
+            Dim order As IOrderOpenSpot = New COrderOpenSpot
+            order.Symbol = "EURUSD"
+            order.Quantity = 2
+            order.PersonNumber = "1001"
+            order.OrderType = BridgeTraderOrderType.Limit
+            order.TimeInForce = BridgeTraderTimeInForce.ImmediateOrCancel
+            Dim position As New CBTOpenPosition
+            position.ImportOpenOrder(order, SessionTests.SignedIn(calendar), "EURUSD", Date.Today, 1.1, "USD", 100000, 0)
+            Assert.Equal(BridgeTraderOrderType.Limit, position.OrderType)
+            Assert.Equal(BridgeTraderTimeInForce.ImmediateOrCancel, position.TimeInForce)
+        End Using
+    End Sub
+
     Private Shared Function Setting(key As String, value As String) As FxBRemotingClient.ConfigurationRow
         Return New FxBRemotingClient.ConfigurationRow With {.Category = key, .Tag = "SPOTOPEN", .Value = value}
     End Function
