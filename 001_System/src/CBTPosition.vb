@@ -741,7 +741,7 @@ Imports System.ComponentModel
 		Me.OrderDate = OrderDate
 		Me.ReferenceOrder = OrderClose
 		Me.Product = OpenOrder.Product
-		Me.trade_type = modBridgeTraderHelper.BridgeTraderPositionType_From_OrderType_TimeInForce(OrderClose.OrderType, OrderClose.TimeInForce).ToString
+		Me.trade_type = (modBridgeTraderHelper.BridgeTraderPositionType_From_OrderType_TimeInForce(OrderClose.OrderType, OrderClose.TimeInForce) - 1).ToString
 		' The closing order takes the opposite side of the position it closes.
 		If OpenOrder.isBuy Then
 			buyInd = "SELL"

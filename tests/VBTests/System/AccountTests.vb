@@ -120,6 +120,20 @@ Public Class AccountTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub AnImportedCloseGivesItsOrderTypeAndTimeInForce()
+        Using calendar As New CFXCalendar(False, IO.Path.GetTempPath())
+            Dim bt = SessionTests.SignedIn(calendar)
+            Dim close = NewClose(Nothing)
+            close.OrderType = BridgeTraderOrderType.Limit
+            close.TimeInForce = BridgeTraderTimeInForce.FillOrKill
+            Dim closing As New CBTOpenPosition
+            closing.ImportOpenOrder(close, DirectCast(NewSpotPosition(bt, 100000), IBTOpenPosition), bt, Date.Today, 1, "USD")
+            Assert.Equal(BridgeTraderOrderType.Limit, closing.OrderType)
+            Assert.Equal(BridgeTraderTimeInForce.FillOrKill, closing.TimeInForce)
+        End Using
+    End Sub
+
     Private Shared Function Setting(key As String, value As String) As FxBRemotingClient.ConfigurationRow
         Return New FxBRemotingClient.ConfigurationRow With {.Category = key, .Tag = "SPOTOPEN", .Value = value}
     End Function
