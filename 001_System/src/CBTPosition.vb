@@ -473,7 +473,7 @@ Imports System.ComponentModel
 			Return modBridgeTraderHelper.BridgeTraderTimeInForce_From_PositionType(CType(CInt(lmtPosType), BridgeTraderPositionType))
 		End Get
 		Set(ByVal Value As BridgeTraderTimeInForce)
-			lmtPosType = modBridgeTraderHelper.BridgeTraderPositionType_From_OrderType_TimeInForce(BridgeTraderOrderType.Limit, Value).ToString
+			lmtPosType = CInt(modBridgeTraderHelper.BridgeTraderPositionType_From_OrderType_TimeInForce(BridgeTraderOrderType.Limit, Value)).ToString
 		End Set
 	End Property
 
@@ -617,7 +617,7 @@ Imports System.ComponentModel
 			Return modBridgeTraderHelper.BridgeTraderTimeInForce_From_PositionType(CType(CInt(stopPosType), BridgeTraderPositionType))
 		End Get
 		Set(ByVal Value As BridgeTraderTimeInForce)
-			stopPosType = modBridgeTraderHelper.BridgeTraderPositionType_From_OrderType_TimeInForce(BridgeTraderOrderType.Stop, Value).ToString
+			stopPosType = CInt(modBridgeTraderHelper.BridgeTraderPositionType_From_OrderType_TimeInForce(BridgeTraderOrderType.Stop, Value)).ToString
 		End Set
 	End Property
 

@@ -134,6 +134,15 @@ Public Class AccountTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub LimitAndStopTimeInForceReadBackAsSet()
+        Dim position As New CBTOpenPosition
+        position.LimitTimeInForce = BridgeTraderTimeInForce.ImmediateOrCancel
+        position.StopTimeInForce = BridgeTraderTimeInForce.FillOrKill
+        Assert.Equal(BridgeTraderTimeInForce.ImmediateOrCancel, position.LimitTimeInForce)
+        Assert.Equal(BridgeTraderTimeInForce.FillOrKill, position.StopTimeInForce)
+    End Sub
+
     Private Shared Function Setting(key As String, value As String) As FxBRemotingClient.ConfigurationRow
         Return New FxBRemotingClient.ConfigurationRow With {.Category = key, .Tag = "SPOTOPEN", .Value = value}
     End Function
