@@ -53,7 +53,12 @@ Partial Public Class CBridgeTrader
         Dim l_Ar As System.Runtime.Remoting.Messaging.AsyncResult = s
         Dim l_Delegate As ExecuteOrdersHandler = l_Ar.AsyncDelegate
         Dim l_Results As List(Of BridgeTraderInterfaces.IOrderResult) = Nothing
-        l_Delegate.EndInvoke(s)
+        Try
+            l_Delegate.EndInvoke(s)
+        Catch ex As Exception
+            ' A failed local execution reaches the orders' results, as a failed remote one does.
+            DirectCast(s.AsyncState, BridgeTraderInterfaces.IOrders).DeserializeResults("", ex, False)
+        End Try
         If Not (s.AsyncState Is Nothing) Then
             l_Results = DirectCast(s.AsyncState, BridgeTraderInterfaces.IOrders).UnknownResults
         End If

@@ -53,4 +53,23 @@ Public Class OrderTests
         Assert.False(orders(0).ExecutionResult.Success)
         Assert.Contains("Cannot load order results", orders(0).ExecutionResult.ExceptionMessage)
     End Sub
+
+    ''' <summary>A set executed here, not through the service (SendExecutionToDealNotification 0), and asynchronously: an empty set, which that execution refuses.</summary>
+    <Fact>
+    Public Sub FailedLocalAsyncExecutionReachesTheListeners()
+        Using calendar As New FxBPrices.CFXCalendar(False, IO.Path.GetTempPath())
+            Dim bt = SessionTests.SignedIn(calendar)
+            GetType(BTRemotingClient).GetField("m_configuration", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(bt.RemotingClient,
+                New CConfiguration({New FxBRemotingClient.ConfigurationRow With {.Category = "SendExecutionToDealNotification", .Tag = "Security", .Value = "0"}}))
+            Dim status As ExecutionStatusEventArgs = Nothing
+            Dim done As New Threading.ManualResetEvent(False)
+            AddHandler bt.ExecutionStatus, Sub(sender, e)
+                                               status = e
+                                               done.Set()
+                                           End Sub
+            DirectCast(bt, IBridgeTrader).ExecuteAsync(New COrdersIndependent)
+            Assert.True(done.WaitOne(10000), "no execution status")
+            Assert.Equal("Unexpected orders object", status.UnknownResults.Single().ExceptionMessage)
+        End Using
+    End Sub
 End Class
