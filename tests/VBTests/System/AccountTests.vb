@@ -107,10 +107,7 @@ Public Class AccountTests
     <Fact>
     Public Sub AnImportedOpenOrderGivesItsOrderTypeAndTimeInForce()
         Using calendar As New CFXCalendar(False, IO.Path.GetTempPath())
-            Dim order As IOrderOpenSpot = New COrderOpenSpot
-            order.Symbol = "EURUSD"
-            order.Quantity = 2
-            order.PersonNumber = "1001"
+            Dim order = NewSpotOrder(Nothing)
             order.OrderType = BridgeTraderOrderType.Limit
             order.TimeInForce = BridgeTraderTimeInForce.ImmediateOrCancel
             Dim position As New CBTOpenPosition
@@ -147,7 +144,7 @@ Public Class AccountTests
         Return New FxBRemotingClient.ConfigurationRow With {.Category = key, .Tag = "SPOTOPEN", .Value = value}
     End Function
 
-    Private Shared Sub Configure(bt As CBridgeTrader, ParamArray rows As FxBRemotingClient.ConfigurationRow())
+    Friend Shared Sub Configure(bt As CBridgeTrader, ParamArray rows As FxBRemotingClient.ConfigurationRow())
         GetType(BTRemotingClient).GetField("m_configuration", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(bt.RemotingClient, New CConfiguration(rows))
     End Sub
 
@@ -161,15 +158,20 @@ Public Class AccountTests
         Return close
     End Function
 
-    Private Shared Function NewSpotPosition(bt As IBridgeTrader, contractSize As Double, Optional commissionOverride As Double? = Nothing) As IBTPosition
+    ''' <summary>A spot open of 2 lots EURUSD at 1.2, with the commission override given (Nothing for none).</summary>
+    Private Shared Function NewSpotOrder(commissionOverride As Double?) As IOrderOpenSpot
         Dim order As IOrderOpenSpot = New COrderOpenSpot
         order.Symbol = "EURUSD"
         order.Quantity = 2
         order.PersonNumber = "1001"
         order.RequestedPrice = 1.2
         order.CommissionOverride = commissionOverride
+        Return order
+    End Function
+
+    Private Shared Function NewSpotPosition(bt As IBridgeTrader, contractSize As Double, Optional commissionOverride As Double? = Nothing) As IBTPosition
         Dim position As New CBTOpenPosition
-        position.ImportOpenOrder(order, bt, "EURUSD", Date.Today, 1.1, "USD", contractSize, 0)
+        position.ImportOpenOrder(NewSpotOrder(commissionOverride), bt, "EURUSD", Date.Today, 1.1, "USD", contractSize, 0)
         Return position
     End Function
 End Class

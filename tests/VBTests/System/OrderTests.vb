@@ -59,8 +59,7 @@ Public Class OrderTests
     Public Sub FailedLocalAsyncExecutionReachesTheListeners()
         Using calendar As New FxBPrices.CFXCalendar(False, IO.Path.GetTempPath())
             Dim bt = SessionTests.SignedIn(calendar)
-            GetType(BTRemotingClient).GetField("m_configuration", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(bt.RemotingClient,
-                New CConfiguration({New FxBRemotingClient.ConfigurationRow With {.Category = "SendExecutionToDealNotification", .Tag = "Security", .Value = "0"}}))
+            AccountTests.Configure(bt, New FxBRemotingClient.ConfigurationRow With {.Category = "SendExecutionToDealNotification", .Tag = "Security", .Value = "0"})
             Dim status As ExecutionStatusEventArgs = Nothing
             Dim done As New Threading.ManualResetEvent(False)
             AddHandler bt.ExecutionStatus, Sub(sender, e)
